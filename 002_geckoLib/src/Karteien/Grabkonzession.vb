@@ -1,0 +1,6 @@
+Namespace Karteien
+Public Class Grabkonzession
+
+End Class
+
+End Namespace

@@ -14,7 +14,7 @@ using System.ServiceProcess;
 using System.Timers;
 using System.Threading;
 using System.Globalization;
-using gecko.lib;
+using gecko.Lib;
 using gecko.runtime;
 
 namespace gecko.DbBatch
@@ -225,6 +225,8 @@ namespace gecko.DbBatch
 			{
 				// setze Ländercode, Sprache 
 				var ci = new System.Globalization.CultureInfo("de-CH");
+				Thread.CurrentThread.CurrentCulture = ci;
+				Thread.CurrentThread.CurrentUICulture = ci;
 				#region check Uhrzeit
 				if (mstrTimeDaily.Length != 0)
 				{
@@ -301,12 +303,12 @@ namespace gecko.DbBatch
 						if (mstrAppID == "NEST")
 						{
 							// intentionally 'no interactive mode'
-							gecko.lib.Umsystem.Nest aNest = new gecko.lib.Umsystem.Nest(true, "");
+							gecko.Lib.Umsystem.Nest aNest = new gecko.Lib.Umsystem.Nest(true, "");
 							strResult = aNest.Start(strConfigFile);
 						}
 						else if (mstrAppID == "GEMOWIN")
 						{
-							gecko.lib.Umsystem.GemoWin aGemo = new gecko.lib.Umsystem.GemoWin();
+							gecko.Lib.Umsystem.GemoWin aGemo = new gecko.Lib.Umsystem.GemoWin();
 							strResult = aGemo.Start(strConfigFile);
 						}
 						// A non-empty result string from Start is treated as an error text.

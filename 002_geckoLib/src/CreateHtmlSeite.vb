@@ -165,11 +165,11 @@ Public Class CreateHtmlSeite
     Dim mergedItems As New Auftragskontrolle.Auftrag.Items
     mergedItems.Read_TOCHECK(searchCriteria, orderFields, connectString, modulID)
 
-    If Not mergedItems.List.Count = 0 Then
+    If Not mergedItems.u.Count = 0 Then
 
       addedItem = True
       tmpGeschäftsbereichID = String.Empty
-      For Each itm As Auftragskontrolle.Auftrag.Item In mergedItems.List
+      For Each itm As Auftragskontrolle.Auftrag.Item In mergedItems.u
         bulletColor = "#FFFFFF"
         If changeColor Then
           bulletColor = "#EFF3FB"
@@ -558,7 +558,7 @@ Public Class CreateHtmlSeite
       eintrag &= "<td style='width:150px'>" & id & " " & znr & "</td>"
       eintrag &= "<td style='width:110px'>"
       eintrag &= "<span style='color:#878787'>" & "Eingang</span>"
-      eintrag &= "<br />" & Format.ToDateString(stichDatum, Format.FormatProvider.ShortDate) & "</td>"
+      eintrag &= "<br />" & Format.ToDateString(stichDatum, Format.FormatProvider.Datum) & "</td>"
 
       eintrag &= "<td style='width:110px'>"
       eintrag &= "<span style='color:#878787'>" & "Baukosten</span>"
@@ -572,11 +572,11 @@ Public Class CreateHtmlSeite
       If Not auflageVon.Length = 0 Then
         eintrag &= "<span style='color:#878787'>" & "Auflage" & "</span>" & "<br />"
         If CDate(auflageVon).Year = auflageBis.Year Then
-          eintrag &= Format.ToDateString(auflageVon, Format.FormatProvider.DayMonth)
-          eintrag &= " bis " & Format.ToDateString(auflageBis, Format.FormatProvider.ShortDate)
+          eintrag &= Format.ToDateString(auflageVon, Format.FormatProvider.DatumMonatKurzSameYear)
+          eintrag &= " bis " & Format.ToDateString(auflageBis, Format.FormatProvider.Datum)
         Else
-          eintrag &= Format.ToDateString(auflageVon, Format.FormatProvider.ShortDate)
-          eintrag &= " bis " & Format.ToDateString(auflageBis, Format.FormatProvider.ShortDate)
+          eintrag &= Format.ToDateString(auflageVon, Format.FormatProvider.Datum)
+          eintrag &= " bis " & Format.ToDateString(auflageBis, Format.FormatProvider.Datum)
         End If
       End If
       eintrag &= "</td>"
@@ -1170,7 +1170,7 @@ Public Class CreateHtmlSeite
     Dim myItems As New MailVersand.Items(False)
     myItems.Read(searchCriteria, "", connectString)
 
-    If Not myItems.List.Count = 0 Then
+    If Not myItems.bd.Count = 0 Then
 
       ' Die Tabelle aufbereiten
       Dim index As Integer = 0
@@ -1184,7 +1184,7 @@ Public Class CreateHtmlSeite
       tableRows &= "<th>Betreff</th>"
       tableRows &= "</tr>"
 
-      For Each mvItem As MailVersand.Item In myItems.List
+      For Each mvItem As MailVersand.Item In myItems.bd
 
         index += 1
         Dim color As String = "#ffffff"
@@ -1269,9 +1269,9 @@ Public Class CreateHtmlSeite
     Dim myItems As New Karteien.Parzelle.Items
     myItems.Read(searchCriteria, pCreateForWeb, "", connectString)
 
-    If Not myItems.List.Count = 0 Then
+    If Not myItems.bh.Count = 0 Then
 
-      Dim item As Karteien.Parzelle.Item = myItems.List(0)
+      Dim item As Karteien.Parzelle.Item = myItems.bh(0)
 
       Dim result As String = ""
       result &= "<table class='table blind' cellpadding='0' cellspacing='0'>"
@@ -1317,14 +1317,14 @@ Public Class CreateHtmlSeite
       Dim ownerItems As New Karteien.Grundeigentümer.Items
       ownerItems.Read(parzelleID, False, "", connectString)
 
-      If ownerItems.List.Count = 0 Then
+      If ownerItems.au.Count = 0 Then
         result &= "<p>Keine Einträge vorhanden.</p><br />"
       Else
 
         Dim tableRows As String = String.Empty
         Dim bgColor As Boolean = False
 
-        Dim grundstückRechte As Boolean = ownerItems.List(0).HatGrundstückRechte
+        Dim grundstückRechte As Boolean = ownerItems.au(0).HatGrundstückRechte
 
         tableRows = ""
         tableRows &= "<tr>"
@@ -1338,7 +1338,7 @@ Public Class CreateHtmlSeite
         tableRows &= "<th>Anteil</th>"
         tableRows &= "</tr>"
 
-        For Each ownerItem As Karteien.Grundeigentümer.Item In ownerItems.List
+        For Each ownerItem As Karteien.Grundeigentümer.Item In ownerItems.au
           Dim color As String = "#ffffff"
           If bgColor Then
             color = "#EFF3FB"
@@ -1375,7 +1375,7 @@ Public Class CreateHtmlSeite
       searchCriteria = "Gebaeude.PARZNR='" & SqlText(parzelleID) & "'"
       Dim orderFields As String = "GebEingang.EGID,GebEingang.EDID"
       gebEingangItems.Read_TOCHECK(searchCriteria, orderFields, connectString, False, False)
-      If gebEingangItems.List.Count = 0 Then
+      If gebEingangItems.ak.Count = 0 Then
         result &= "<p>Keine Einträge vorhanden.</p><br />"
       Else
 
@@ -1393,7 +1393,7 @@ Public Class CreateHtmlSeite
 
         Dim itemEGID As String
         itemEGID = ""
-        For Each itm As Karteien.GebEingang.Item In gebEingangItems.List
+        For Each itm As Karteien.GebEingang.Item In gebEingangItems.ak
           Dim color As String = "#ffffff"
           If bgColor Then
             color = "#EFF3FB"
@@ -1426,7 +1426,7 @@ Public Class CreateHtmlSeite
 
       'Wohnungen
 
-      For Each itm As Karteien.GebEingang.Item In gebEingangItems.List
+      For Each itm As Karteien.GebEingang.Item In gebEingangItems.ak
 
         result &= "<p class='header'>" & "Wohnungen " & itm.StrassenameLang & " " & itm.HausNr & " (EGID: " & itm.EGID & ")" & "</p>"
 
@@ -1435,7 +1435,7 @@ Public Class CreateHtmlSeite
         Dim wohnungItems As New Karteien.Wohnung.Items
         orderFields = "Wohnung.AMTLWHGNR, Wohnung.WSTWK"
         wohnungItems.Read(searchCriteria, orderFields, connectString, False)
-        If wohnungItems.List.Count = 0 Then
+        If wohnungItems.ao.Count = 0 Then
           result &= "<p>Keine Einträge vorhanden.</p><br />"
         Else
 
@@ -1451,7 +1451,7 @@ Public Class CreateHtmlSeite
           tableRows &= "<th class='hidden-xs'>EWID</th>"
           tableRows &= "</tr>"
 
-          For Each itmWohnung As Karteien.Wohnung.Item In wohnungItems.List
+          For Each itmWohnung As Karteien.Wohnung.Item In wohnungItems.ao
             Dim color As String = "#ffffff"
             If bgColor Then
               color = "#EFF3FB"
@@ -1561,7 +1561,7 @@ Public Class CreateHtmlSeite
       Dim myBauItems As New Bau.Dossier.Items
       searchCriteria = "PenKopf.PARZSTR1='" & SqlText(parzelleID) & "'"
       myBauItems.Read(searchCriteria, "", connectString)
-      If myBauItems.List.Count = 0 Then
+      If myBauItems.v.Count = 0 Then
         result &= "<p>Keine Einträge vorhanden.</p><br />"
 
       Else
@@ -1580,7 +1580,7 @@ Public Class CreateHtmlSeite
         tableRows &= "<th class='hidden-xs' style='text-align:right'>Bausumme</th>"
         tableRows &= "</tr>"
 
-        For Each itm As Bau.Dossier.Item In myBauItems.List
+        For Each itm As Bau.Dossier.Item In myBauItems.v
 
           Dim color As String = "#ffffff"
 
@@ -1726,7 +1726,7 @@ Public Class CreateHtmlSeite
       Dim adrGruppen As New AdressGruppen.Items(pAdressID)
       adrGruppen.Read("", "", connectString, True)
 
-      If adrGruppen.List.Count = 0 Then
+      If adrGruppen.e.Count = 0 Then
         result &= "<p>Keine Einträge vorhanden.</p><br />"
       Else
         Dim tableRows As String = String.Empty
@@ -1737,7 +1737,7 @@ Public Class CreateHtmlSeite
         tableRows &= "<th>Adresse</th>"
         tableRows &= "</tr>"
 
-        For Each itm As AdressGruppen.Item In adrGruppen.List
+        For Each itm As AdressGruppen.Item In adrGruppen.e
           Dim color As String = "#ffffff"
           If bgColor Then
             color = "#EFF3FB"
@@ -1768,7 +1768,7 @@ Public Class CreateHtmlSeite
 
       eigentümerItems.Read(True, searchCriteria, connectString)
 
-      If eigentümerItems.List.Count = 0 Then
+      If eigentümerItems.av.Count = 0 Then
         result &= "<p>Keine Einträge vorhanden.</p><br />"
       Else
         Dim tableRows As String = String.Empty
@@ -1780,7 +1780,7 @@ Public Class CreateHtmlSeite
         tableRows &= "<th>Anteil</th>"
         tableRows &= "</tr>"
 
-        For Each itm As Karteien.Grundeigentümer.Eigentümer.Item In eigentümerItems.List
+        For Each itm As Karteien.Grundeigentümer.Eigentümer.Item In eigentümerItems.av
           Dim color As String = "#ffffff"
           If bgColor Then
             color = "#EFF3FB"
@@ -1995,8 +1995,8 @@ Public Class CreateHtmlSeite
     gebiede.Read(mySearchCriteria, "", connectString)
 
     If gebiede IsNot Nothing Then
-      If gebiede.List.Count <> 0 Then
-        itemGecko = gebiede.List(0)
+      If gebiede.aq.Count <> 0 Then
+        itemGecko = gebiede.aq(0)
       End If
     End If
 
@@ -2391,7 +2391,7 @@ Public Class CreateHtmlSeite
       heizungWärmeerzeugerGwr = gwr.HeizungSekundärWärmeerzeuger
       heizungEnergiequelleGecko = gecko.HeizungSekundärEnergiequelle
       heizungEnergiequelleGwr = gwr.HeizungSekundärEnergiequelle
-      heizungInfoquelleDatum = gwr.HeizungInformationsQuelle_1 & "<br />" & gwr.HeizungAktualisierungsdatum_1
+      heizungInfoquelleDatum = gwr.HeizungInformationsQuelle_2 & "<br />" & gwr.HeizungAktualisierungsdatum_2
       versionWarmwasser = "Zusätzliches System für Warmwasser"
       warmwasserWärmeerzeugerGecko = gecko.HeizungSekundärWärmeerzeuger.Replace("74", "76")
       warmwasserWärmeerzeugerGwr = gwr.WarmwasserSekundärWärmeerzeuger
@@ -2520,8 +2520,8 @@ skipWarmwassersystem:
     projektItems.Read(mySearchCriteria, "", params, connectString)
 
     If projektItems IsNot Nothing Then
-      If projektItems.List.Count <> 0 Then
-        itemGecko = projektItems.List(0)
+      If projektItems.x.Count <> 0 Then
+        itemGecko = projektItems.x(0)
       End If
     End If
 

@@ -2,7 +2,7 @@ Imports gecko.runtime
 
 Public Class EventMembersDB
 	Private Const cTableName As String = "Portal_EventMembers"
-	Private Shared pt As DataLayer.ProviderType = DataLayer.ProviderType.Bde
+	Private Shared pt As DataLayer.ProviderType = DataLayer.ProviderType.SqlServer
 
 	Public Enum StatusCd
 		Erfasst = 0

@@ -1160,7 +1160,7 @@ Public Class EventsDB
 			Dim result As String = ""
 			Dim s As String = GetValue(eventID, "DATUM", connectString)
 			If Validation.IsDate(s) Then
-				result = Format.ToDateString(s, Format.FormatProvider.Deutschschweiz_Long)
+				result = Format.ToDateString(s, Format.FormatProvider.DatumLang)
 				result += ", " & GetValue(eventID, "VON", connectString) & " Uhr"
 			End If
 
@@ -2660,7 +2660,7 @@ Public Class EventsDB
 			result += "<div class='info-monitor-body'><div class='info-monitor-innerbody'>"
 			If displayForDesktop = False Then
 				result += "<p class='info-monitor-title'>THEATERTOUREN UND WEITERE ANGEBOTE HEUTE</p>"
-				result += "<p class='info-monitor-currentdate'>" & Format.ToDateString(Today, Format.FormatProvider.Deutschschweiz_Long) & "</p>"
+				result += "<p class='info-monitor-currentdate'>" & Format.ToDateString(Today, Format.FormatProvider.DatumLang) & "</p>"
 			End If
 
 			Dim oEvents As New EventsDB
@@ -2840,7 +2840,7 @@ Public Class EventsDB
 					' arrive ordered by ExpireDate and VON.
 					If theDatum <> thisExpireDate Then
 						result += "<tr class='info-spielplan-events-datum'>"
-						result += "<td colspan='4'>" & Format.ToDateString(theDatum, Format.FormatProvider.Deutschschweiz_Long) & "</td>"
+						result += "<td colspan='4'>" & Format.ToDateString(theDatum, Format.FormatProvider.DatumLang) & "</td>"
 						result += "</tr>"
 					End If
 				End If

@@ -193,7 +193,7 @@ Public Class MailVersand
     ''' <summary>
     ''' Every query of this class uses the MS SQL provider.
     ''' </summary>
-    Private Shared pt As Global.gecko.runtime.DataLayer.ProviderType = Global.gecko.runtime.DataLayer.ProviderType.MsSql
+    Private Shared pt As Global.gecko.runtime.DataLayer.ProviderType = Global.gecko.runtime.DataLayer.ProviderType.SqlServer
 
     Private mMailTo As String = ""
     Private mMailFrom As String = ""

@@ -171,7 +171,7 @@ Public Class WinClient
         If strTarget.ToLower.StartsWith("http") Or strTarget.ToLower.StartsWith("https") Then
             ' Absolute Adresse...
         Else
-            strTarget = Runtime.myHelp.UrlHelp & strTarget
+            strTarget = Runtime.myHelp.UrlHelp(False) & strTarget
         End If
         Return StartBrowser(strTarget)
     End Function

@@ -2181,7 +2181,7 @@ namespace gecko.runtime
         /// schreibt eine Fehlermeldung in die Fehlerprotokolldatei
         /// </summary>
         /// <param name="errorMessage"></param>
-        internal static void WriteErrorLog(string errorMessage)
+        public static void WriteErrorLog(string errorMessage)
         {
             var xmlDocument = new XmlDocument();
             xmlDocument.XmlResolver = null;

@@ -162,7 +162,7 @@ Public Class Rechtsmittel
             If _tableName = "PendenzRecht" Then
                 If _fallBEREICH.Length = 0 Then Return "BEREICH nicht definiert"
             End If
-            If _itemID.Length = 0 Then _itemID = GetNewID()
+            If _itemID.Length = 0 Then _itemID = Db.GetNewID()
             If _bezeichnung.Length = 0 Then _bezeichnung = "<untitled>"
             If Not IsDate(_antwortAm) Then _verfahrensAusgang = "-"
             '___definieren: Schlüsselfeldliste und Schlüsselfeldwertliste (Parameter für Recadd)
@@ -205,11 +205,11 @@ Public Class Rechtsmittel
             End If
             '___Sicherung ausführen
             Dim err As String
-            If RecIsAdded(_tableName, Schluesselfelder, Schluesselwerte, connectString, Nothing) Then
-                err = RecEdit(_tableName, Felder, Werte, Schluesselfelder, Schluesselwerte, _
+            If Db.RecIsAdded(_tableName, Schluesselfelder, Schluesselwerte, connectString, Nothing) Then
+                err = Db.RecEdit(_tableName, Felder, Werte, Schluesselfelder, Schluesselwerte, _
                       benutzerID, connectString, False)
             Else
-                err = RecAdd(_tableName, Felder, Werte, benutzerID, connectString, False)
+                err = Db.RecAdd(_tableName, Felder, Werte, benutzerID, connectString, False)
             End If
             Return err
         End Function
@@ -273,7 +273,7 @@ Public Class Rechtsmittel
             If filter.Length <> 0 Then sql &= " And " & filter
             sql &= " Order By " & sort
             '____Daten lesen
-            Dim dt As DataTable = GetDataTable(sql, connectString, Db.ConnectionType.Missing)
+            Dim dt As DataTable = Db.GetDataTable(sql, connectString, Db.ConnectionType.Missing)
             If dt Is Nothing Then Exit Sub
             '____Tabelle durchlaufen und Items-Collection füllen
             For Each dr As DataRow In dt.Rows
@@ -387,7 +387,7 @@ Public Class Rechtsmittel
             '___Zugang definieren / lesen
             Dim sql As String = "Select ADRESSID From " & _tableName
             sql &= " Where ID='" & SqlText(itemID) & "'"
-            Dim results As ArrayList = LoadDataArray(sql, connectString)
+            Dim results As ArrayList = Db.LoadDataArray(sql, connectString)
             If Not results Is Nothing Then
                 If results.Count = 1 Then
                     objValue = IsVar(results(0))
@@ -409,7 +409,7 @@ Public Class Rechtsmittel
         If _tableName = "PendenzRecht" Then sql &= " And BEREICH='" & SqlText(_bereichID) & "'"
         sql &= " And LC<>'J'"   'non logical deleted
         sql &= " Order By BEZ"
-        Dim dt As DataTable = GetDataTable(sql, connectString, Db.ConnectionType.Missing)
+        Dim dt As DataTable = Db.GetDataTable(sql, connectString, Db.ConnectionType.Missing)
         Return dt
     End Function
     Public Overloads Function GetItems(ByVal fallID As String,
@@ -427,7 +427,7 @@ Public Class Rechtsmittel
         End If
         sql &= " And LC<>'J'"   'non logical deleted
         sql &= " Order By BEZ"
-        Dim dt As DataTable = GetDataTable(sql, connectString, Db.ConnectionType.Missing)
+        Dim dt As DataTable = Db.GetDataTable(sql, connectString, Db.ConnectionType.Missing)
         Return dt
     End Function
     Public Function Delete(ByVal itemID As String,
@@ -437,7 +437,7 @@ Public Class Rechtsmittel
         '----------------------------------------------------------
         Dim fieldsname() As String = {"ID"}
         Dim fieldsvalue() As String = {itemID}
-        Return RecDel(_tableName, fieldsname, fieldsvalue, connectString)
+        Return Db.RecDel(_tableName, fieldsname, fieldsvalue, connectString)
     End Function
     Public Shared Function VerfahrensausgangToList() As List(Of KeyValuePair(Of String, String))
         Dim lstString As New List(Of KeyValuePair(Of String, String))

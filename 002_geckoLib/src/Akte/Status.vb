@@ -29,7 +29,7 @@ Namespace Akte
         ''' <summary>
         ''' Every query in this class goes through the SQL provider.
         ''' </summary>
-        Private Shared pt As gecko.runtime.DataLayer.ProviderType = gecko.runtime.DataLayer.ProviderType.Sql
+        Private Shared pt As gecko.runtime.DataLayer.ProviderType = gecko.runtime.DataLayer.ProviderType.SqlServer
 
         ''' <summary>
         ''' Unknown codes give "". ToTableFriendly relies on this, so an unknown code shows as an

@@ -6,7 +6,7 @@ Imports gecko.runtime.DataLayer
 Namespace Aufgaben
 Public Class FolgeTermine
 
-	Friend Shared pt As ProviderType = ProviderType.SqlClient
+	Friend Shared pt As ProviderType = ProviderType.SqlServer
 
 #Region "GetFolgeTermine" 'pro Fall
 	Public Shared Function GetItems(modulID As String, fallID As String, fallZNR As String, fallBereichID As String, connectString As String) As DataTable
@@ -210,7 +210,7 @@ Public Class FolgeTermine
 			End Get
 		End Property
 		Public Sub New(modulID As String)
-			_table = Termin.TableName(modulID)
+			_table = If(modulID = "PEKO", "PendenzPosFolge", "PenPosFolge")
 		End Sub
 		Public Sub New(dr As DataRow)
 			CollectData(dr)
@@ -292,7 +292,7 @@ Public Class FolgeTermine
 			End Set
 		End Property
 		Public Sub New(modulID As String)
-			_table = Termin.TableName(modulID)
+			_table = If(modulID = "PEKO", "PendenzPosFolge", "PenPosFolge")
 		End Sub
 		Public Sub Read(filterExpression As String, sortExpression As String, connectString As String)
 

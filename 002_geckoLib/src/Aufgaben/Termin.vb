@@ -7,7 +7,7 @@ Namespace Aufgaben
 Public Class Termin
 
 
-	Friend Shared pt As ProviderType = ProviderType.SqlClient
+	Friend Shared pt As ProviderType = ProviderType.SqlServer
 
 	Private _modulID As String = String.Empty
 	Private _tableName As String = "PenPos"

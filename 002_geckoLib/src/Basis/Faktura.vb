@@ -854,6 +854,19 @@ Namespace Basis
             Dim fakturaTot As New FakturaTotal
             fakturaTot.Betrag = 0
             fakturaTot.MWST = 0
+            Dim keys As New List(Of DataColumn) From {gecko.runtime.DataLayer.CreateDataColumn("MODUL", pModulID), gecko.runtime.DataLayer.CreateDataColumn("AUFTRAG", pAuftragID)}
+            Dim sql As String = "SELECT TAXID, SUM(BETRAG) AS BETRAG FROM Faktura WHERE MODUL=@MODUL AND AUFTRAG=@AUFTRAG AND LC<>'J'"
+            If pAuftragZNR.Length <> 0 Then
+                sql &= " AND ZNR=@ZNR"
+                keys.Add(gecko.runtime.DataLayer.CreateDataColumn("ZNR", pAuftragZNR))
+            End If
+            Dim dt As DataTable = gecko.runtime.DataLayer.GetData(sql & " GROUP BY TAXID", keys.ToArray, connectString, gecko.runtime.DataLayer.ProviderType.SqlServer)
+            If dt Is Nothing Then Return fakturaTot
+            For Each dr As DataRow In dt.Rows
+                Dim betrag As Double = gecko.runtime.Validation.ToDouble(dr("BETRAG"))
+                fakturaTot.Betrag += betrag
+                fakturaTot.MWST += gecko.runtime.Format.RundeBetrag(betrag / 100.0 * Karteien.InternCode.MwstSatz(gecko.runtime.Format.ToString(dr("TAXID")), connectString))
+            Next
             Return fakturaTot
         End Function
 

@@ -4,7 +4,7 @@ Namespace Basis
 Public Class Rechnung
 
 	Private Const cTableName As String = "BuchRechnung"
-	Private Shared pt As gecko.runtime.DataLayer.ProviderType = DataLayer.ProviderType.Access
+	Private Shared pt As gecko.runtime.DataLayer.ProviderType = DataLayer.ProviderType.SqlServer
 
 	Public Structure DefTbl
 		Private Dummy As String

@@ -28,7 +28,7 @@ Namespace Bau
         Private Const ACODETXT8 As String = "Bauprojekt abgeschlossen (bereit zum Archivieren)"
         Private Const ACODETXT9 As String = "Dossier archiviert"
         '
-        Private Shared pt As ProviderType = ProviderType.AccessDB
+        Private Shared pt As ProviderType = ProviderType.SqlServer
         '
         Private Shared Function SqlText(value As String) As String
             ' Nothing passes through unchanged. Each single quote is doubled so the value stays
@@ -1326,7 +1326,7 @@ Namespace Bau
                         End If
                     End If
                     '
-                    ocExec = DataLayer.ExecuteSqlCommand(strCOMMAND, connectString, ProviderType.AccessDB)
+                    ocExec = DataLayer.ExecuteSqlCommand(strCOMMAND, connectString, pt)
                     If ocExec.ErrorMessage.Length Then
                         Return (ocExec.ErrorMessage)
                     End If
@@ -1338,7 +1338,7 @@ Namespace Bau
             strSql &= " Set BEREICH='" & SqlText(strNewBereichID) & "'"
             strSql &= " Where ID='" & SqlText(strFallID) & "'"
             strSql &= " And ZNR='" & SqlText(strFallZNR) & "'"
-            ocUPDATE = DataLayer.ExecuteSqlCommand(strSql, connectString, ProviderType.AccessDB)
+            ocUPDATE = DataLayer.ExecuteSqlCommand(strSql, connectString, pt)
             '
             If ocUPDATE.ErrorMessage.Length Then
                 Return (ocUPDATE.ErrorMessage)
@@ -1713,7 +1713,7 @@ Namespace Bau
                     strSql = "UPDATE " & tNames(i)
                     strSql &= " Set FALLID='" & SqlText(strNew) & "'"
                     strSql &= " Where FALLID='" & SqlText(fallID_Alt) & "'"
-                    ocExec = DataLayer.ExecuteSqlCommand(strSql, connectString, ProviderType.AccessDB)
+                    ocExec = DataLayer.ExecuteSqlCommand(strSql, connectString, pt)
                     If ocExec.ErrorMessage.Length Then
                         strReturn(0) = "Rename: FALLID konnte in der Tabelle " & tNames(i) & " nicht aktualisiert werden."
                         strReturn(1) = ocExec.ErrorMessage
@@ -1734,7 +1734,7 @@ Namespace Bau
                     strSql &= " Where ID='" & SqlText(fallID_Alt) & "'"
                     ' In the workflow tables, building cases are the rows with BEREICH 'BG'.
                     strSql &= " And BEREICH='BG'"
-                    ocUPDATE = DataLayer.ExecuteSqlCommand(strSql, connectString, ProviderType.AccessDB)
+                    ocUPDATE = DataLayer.ExecuteSqlCommand(strSql, connectString, pt)
                     If ocUPDATE.ErrorMessage.Length Then
                         strReturn(0) = "Rename: ID konnte in der Tabelle " & tNames(i) & " nicht aktualisiert werden."
                         strReturn(1) = ocUPDATE.ErrorMessage
@@ -1784,7 +1784,7 @@ Namespace Bau
                     strSql &= " Set FALLID='" & SqlText(strNew) & "'"
                     strSql &= " Where FALLID='" & SqlText(fallID_Alt) & "'"
                     strSql &= " And MODUL='BAKO'"
-                    ocExec = DataLayer.ExecuteSqlCommand(strSql, connectString, ProviderType.AccessDB)
+                    ocExec = DataLayer.ExecuteSqlCommand(strSql, connectString, pt)
                     If ocExec.ErrorMessage.Length Then
                         strReturn(0) = "Rename: FALLID konnte in der Tabelle " & tNames(i) & " nicht aktualisiert werden."
                         strReturn(1) = ocExec.ErrorMessage
@@ -1797,19 +1797,19 @@ Namespace Bau
                 strSql = "UPDATE Stunden"
                 strSql &= " Set GENR='" & SqlText(strNew) & "'"
                 strSql &= " Where GENR='" & SqlText(fallID_Alt) & "'"
-                Dim ocExec5 As DbOperationResult = DataLayer.ExecuteSqlCommand(strSql, connectString, ProviderType.AccessDB)
+                Dim ocExec5 As DbOperationResult = DataLayer.ExecuteSqlCommand(strSql, connectString, pt)
                 If ocExec5.ErrorMessage.Length Then
                     strReturn(0) = "Rename: GENR konnte in der Tabelle Stunden nicht aktualisiert werden."
                     strReturn(1) = ocExec5.ErrorMessage
                     Return strReturn
                 End If
             End If
-            If DbTableExists("QmsPendenz", connectString, ProviderType.AccessDB, "LC") Then
+            If DbTableExists("QmsPendenz", connectString, pt, "LC") Then
                 strSql = "UPDATE QmsPendenz"
                 strSql &= " Set GENR='" & SqlText(strNew) & "'"
                 strSql &= " Where GENR='" & SqlText(fallID_Alt) & "'"
                 strSql &= " And MODUL='BAKO'"
-                Dim ocExec5 As DbOperationResult = DataLayer.ExecuteSqlCommand(strSql, connectString, ProviderType.AccessDB)
+                Dim ocExec5 As DbOperationResult = DataLayer.ExecuteSqlCommand(strSql, connectString, pt)
                 If ocExec5.ErrorMessage.Length Then
                     strReturn(0) = "Rename: GENR konnte in der Tabelle QmsPendenz nicht aktualisiert werden."
                     strReturn(1) = ocExec5.ErrorMessage
@@ -1836,7 +1836,7 @@ Namespace Bau
             strSql &= " Set ID='" & SqlText(strNew) & "'"
             strSql &= " Where ID='" & SqlText(fallID_Alt) & "'"
             ocUPDATE = DataLayer.ExecuteSqlCommand(strSql,
-                                connectString, ProviderType.AccessDB)
+                                connectString, pt)
             If ocUPDATE.ErrorMessage.Length Then
                 strReturn(0) = "Rename: ID konnte in der Tabelle PenKopf nicht aktualisiert werden."
                 strReturn(1) = ocUPDATE.ErrorMessage
@@ -1946,7 +1946,7 @@ Namespace Bau
             tNames(0) = "Verfahren"
             tNames(1) = "TraktandenPos"
             For i = 0 To tNames.Length - 1
-                ocDELETE = DataLayer.DeleteRow(tNames(i), strFELDS, strVALUES, connectString, ProviderType.AccessDB)
+                ocDELETE = DataLayer.DeleteRow(tNames(i), strFELDS, strVALUES, connectString, pt)
                 If ocDELETE.ErrorMessage.Length Then
                     strReturn(0) = "Dossier konnte in der Tabelle " & tNames(i) & " nicht gelöscht werden."
                     strReturn(1) = ocDELETE.ErrorMessage
@@ -2060,7 +2060,7 @@ Namespace Bau
             '
             If DbTableExists("TEMPFILE", connectString, pt, "LC") Then
                 strCommand = "DROP TABLE TEMPFILE"
-                ocEXEC = DataLayer.ExecuteSqlCommand(strCommand, connectString, ProviderType.AccessDB)
+                ocEXEC = DataLayer.ExecuteSqlCommand(strCommand, connectString, pt)
                 If ocEXEC.ErrorMessage.Length Then
                     strReturn(0) = "Tabelle TEMPFILE konnte nicht gelöscht werden."
                     strReturn(1) = ocEXEC.ErrorMessage
@@ -2078,7 +2078,7 @@ Namespace Bau
                 ' Of the positions, only the one with FOLGE '00' is copied; the other procedure
                 ' steps stay with the source.
                 If tNames(i) = "PenPos" Then strSql &= " And FOLGE='00'"
-                ocEXEC = DataLayer.ExecuteSqlCommand(strSql, connectString, ProviderType.AccessDB)
+                ocEXEC = DataLayer.ExecuteSqlCommand(strSql, connectString, pt)
                 If ocEXEC.ErrorMessage.Length Then
                     strReturn(0) = "Tabelle " & tNames(i) & " konnte nicht erstellt werden."
                     strReturn(1) = ocEXEC.ErrorMessage
@@ -2114,7 +2114,7 @@ Namespace Bau
                 End If
                 strSql &= " Where " & strFallID & "='" & SqlText(fallID_From) & "'"
                 strSql &= " And ZNR='" & SqlText(fallZNR_From) & "'"
-                ocEXEC = DataLayer.ExecuteSqlCommand(strSql, connectString, ProviderType.AccessDB)
+                ocEXEC = DataLayer.ExecuteSqlCommand(strSql, connectString, pt)
                 If ocEXEC.ErrorMessage.Length Then
                     strReturn(0) = "Tabelle " & tNames(i) & " konnte nicht aktualisiert werden."
                     strReturn(1) = ocEXEC.ErrorMessage
@@ -2126,7 +2126,7 @@ Namespace Bau
                 strSql &= " SELECT * FROM TEMPFILE"
                 strSql &= " Where " & strFallID & "='" & SqlText(strKopie) & "'"
                 strSql &= " And ZNR='" & SqlText(strZNR) & "'"
-                ocEXEC = DataLayer.ExecuteSqlCommand(strSql, connectString, ProviderType.AccessDB)
+                ocEXEC = DataLayer.ExecuteSqlCommand(strSql, connectString, pt)
                 If ocEXEC.ErrorMessage.Length Then
                     strReturn(0) = "Tabelle " & tNames(i) & " konnte nicht erstellt werden."
                     strReturn(1) = ocEXEC.ErrorMessage
@@ -2136,7 +2136,7 @@ Namespace Bau
                 strSql = "DROP TABLE TEMPFILE"
                 ' TEMPFILE is dropped after each table, so the next SELECT INTO can create it
                 ' again.
-                ocEXEC = DataLayer.ExecuteSqlCommand(strSql, connectString, ProviderType.AccessDB)
+                ocEXEC = DataLayer.ExecuteSqlCommand(strSql, connectString, pt)
                 If ocEXEC.ErrorMessage.Length Then
                     strReturn(0) = "Tabelle TEMPFILE konnte nicht gelöscht werden."
                     strReturn(1) = ocEXEC.ErrorMessage
@@ -2236,7 +2236,7 @@ Namespace Bau
             ' when the table exists.
             If DbTableExists("TEMPFILE", connectString, pt, "LC") Then
                 strCommand = "DROP TABLE TEMPFILE"
-                ocEXEC = DataLayer.ExecuteSqlCommand(strCommand, connectString, ProviderType.AccessDB)
+                ocEXEC = DataLayer.ExecuteSqlCommand(strCommand, connectString, pt)
                 If ocEXEC.ErrorMessage.Length Then
                     strReturn.Message = "Tabelle TEMPFILE konnte nicht gelöscht werden."
                     strReturn.ErrorMessage = ocEXEC.ErrorMessage
@@ -2254,7 +2254,7 @@ Namespace Bau
                 ' The source is always sub-number 00, and all of its positions are copied, not
                 ' only the entrance one.
                 strSql &= " AND ZNR='00'"
-                ocEXEC = DataLayer.ExecuteSqlCommand(strSql, connectString, ProviderType.AccessDB)
+                ocEXEC = DataLayer.ExecuteSqlCommand(strSql, connectString, pt)
                 If ocEXEC.ErrorMessage.Length Then
                     strReturn.Message = "Tabelle TEMPFILE konnte nicht erstellt werden."
                     strReturn.ErrorMessage = ocEXEC.ErrorMessage
@@ -2282,7 +2282,7 @@ Namespace Bau
                 End If
                 strSql &= " WHERE " & strTEMPID & "='" & SqlText(fallID) & "'"
                 strSql &= " AND ZNR='00'"
-                ocEXEC = DataLayer.ExecuteSqlCommand(strSql, connectString, ProviderType.AccessDB)
+                ocEXEC = DataLayer.ExecuteSqlCommand(strSql, connectString, pt)
                 If ocEXEC.ErrorMessage.Length Then
                     strReturn.Message = "Tabelle TEMPFILE konnte nicht aktualisiert werden."
                     strReturn.ErrorMessage = ocEXEC.ErrorMessage
@@ -2293,7 +2293,7 @@ Namespace Bau
                 strSql &= " SELECT * FROM TEMPFILE"
                 strSql &= " WHERE " & strTEMPID & "='" & SqlText(fallID) & "'"
                 strSql &= " AND ZNR='" & SqlText(strNextZNR) & "'"
-                ocEXEC = DataLayer.ExecuteSqlCommand(strSql, connectString, ProviderType.AccessDB)
+                ocEXEC = DataLayer.ExecuteSqlCommand(strSql, connectString, pt)
                 If ocEXEC.ErrorMessage.Length Then
                     strReturn.Message = "Tabelle " & tNames(i) & " konnte nicht erstellt werden."
                     strReturn.ErrorMessage = ocEXEC.ErrorMessage
@@ -2301,7 +2301,7 @@ Namespace Bau
                 End If
                 '
                 strSql = "DROP TABLE TEMPFILE"
-                ocEXEC = DataLayer.ExecuteSqlCommand(strSql, connectString, ProviderType.AccessDB)
+                ocEXEC = DataLayer.ExecuteSqlCommand(strSql, connectString, pt)
                 If ocEXEC.ErrorMessage.Length Then
                     strReturn.Message = "Tabelle TEMPFILE konnte nicht gelöscht werden."
                     strReturn.ErrorMessage = ocEXEC.ErrorMessage
@@ -2326,7 +2326,7 @@ Namespace Bau
             strMsg &= " WHERE ID='" & SqlText(fallID) & "'"
             strMsg &= " AND ZNR='" & SqlText(fallZNR) & "'"
             Dim ocUPDATE As DbOperationResult = DataLayer.ExecuteSqlCommand(strMsg,
-                connectString, ProviderType.AccessDB)
+                connectString, pt)
             Return ocUPDATE.ErrorMessage
             '
         End Function
@@ -2602,7 +2602,7 @@ Namespace Bau
                 If fallZNR.Length Then strSql &= " And ZNR='" & SqlText(fallZNR) & "'"
                 '
                 Dim ocUPDATE As DbOperationResult = DataLayer.ExecuteSqlCommand(strSql,
-                                    connectString, ProviderType.AccessDB)
+                                    connectString, pt)
                 If ocUPDATE.ErrorMessage.Length Then
                     strReturn(0) = "Statistikflag konnte nicht aktualisiert werden."
                     strReturn(1) = ocUPDATE.ErrorMessage
@@ -2636,7 +2636,7 @@ Namespace Bau
                         ' Statistics records marked as booked (VERBUCHT '1') keep their status.
                         strSql &= " And VERBUCHT<>'1'"
                         Dim ocUPDATE1 As DbOperationResult = DataLayer.ExecuteSqlCommand(strSql,
-                                            connectString, ProviderType.AccessDB)
+                                            connectString, pt)
                         ' PenKopf is already changed when this update fails; the error is returned
                         ' without undoing it.
                         If ocUPDATE1.ErrorMessage.Length Then
@@ -2758,7 +2758,7 @@ Namespace Bau
                                         strSql &= " And ZNR='" & SqlText(fallZNR) & "'"
                                         strSql &= " And ID='" & SqlText(strLASTStep) & "'"
                                         Dim ocDelete As DbOperationResult =
-                                            DataLayer.ExecuteSqlCommand(strSql, connectString, ProviderType.AccessDB)
+                                            DataLayer.ExecuteSqlCommand(strSql, connectString, pt)
                                         If ocDelete.ErrorMessage.Length Then
                                             strReturn(0) =
                                                 "Verfahrenschritt " & strLASTStep &

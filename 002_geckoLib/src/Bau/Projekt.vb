@@ -6,7 +6,7 @@ Partial Public Class Statistik8
     ''' <summary>
     ''' All queries of this class and its nested class use this provider type.
     ''' </summary>
-    Private Shared pt As ProviderType = ProviderType.oleDB
+    Private Shared pt As ProviderType = ProviderType.SqlServer
 
     Partial Public Class Projekt
         Private Const cConstructionProject As String = "BauPRO"

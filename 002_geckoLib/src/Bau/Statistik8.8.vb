@@ -53,7 +53,7 @@ Partial Public Class Statistik8
                     strSQL = strSQL + " And " + filterExpression
                 End If
                 strSQL = strSQL + " ORDER BY " + sortExpr
-                tbl = runtime.DataLayer.GetData(strSQL, Nothing, connectString, pt, "", Nothing)
+                tbl = gecko.runtime.DataLayer.GetData(strSQL, Nothing, connectString, pt, "", Nothing)
                 If Not tbl Is Nothing Then
                     For Each dr In tbl.Rows
                         newItem = New Item(dr, params, connectString)
@@ -169,7 +169,7 @@ Partial Public Class Statistik8
             fields = New String() {"FALLID", "ZNR", "EINGID"}
             values = New String() {fallID, fallZNR, eingangsID}
 
-            Return runtime.DataLayer.RowIsAdded(cConstructionProjectBuildingEntrance, fields, values, connectString, pt, False)
+            Return gecko.runtime.DataLayer.RowIsAdded(cConstructionProjectBuildingEntrance, fields, values, connectString, pt, False)
 
         End Function
         '********* Procedure: IsExisting *********************************************************
@@ -206,7 +206,7 @@ Partial Public Class Statistik8
             strSQL = strSQL + " And EINGID='" + Replace(eingangsID, "'", "''") + "'"
             ' Rows with LC='J' are treated as absent here, as in every Read of this file.
             strSQL = strSQL + " And LC<>'J'"
-            value = runtime.DataLayer.GetSingleStringValue(strSQL, Nothing, connectString, pt, "", Nothing)
+            value = gecko.runtime.DataLayer.GetSingleStringValue(strSQL, Nothing, connectString, pt, "", Nothing)
 
             Return value
         End Function
@@ -253,7 +253,7 @@ Partial Public Class Statistik8
         Public Shared Function Delete(ByVal fallID As String, ByVal fallZNR As String, ByVal strEingangsID As String, ByVal boolDeleteWohnungen As Boolean, ByVal connectString As String) As String
             Dim fields As String()
             Dim values As String()
-            Dim dbRes As runtime.DataLayer.DbOperationResult
+            Dim dbRes As gecko.runtime.DataLayer.DbOperationResult
             Dim sql As String
 
             ' An empty entrance ID returns a message before anything is deleted. Without it, the
@@ -268,7 +268,7 @@ Partial Public Class Statistik8
                 sql = sql + " WHERE FALLID='" + Replace(fallID, "'", "''") + "'"
                 sql = sql + " And ZNR='" + Replace(fallZNR, "'", "''") + "'"
                 sql = sql + " And EINGID='" + Replace(strEingangsID, "'", "''") + "'"
-                dbRes = runtime.DataLayer.ExecuteSqlCommand(sql, connectString, pt)
+                dbRes = gecko.runtime.DataLayer.ExecuteSqlCommand(sql, connectString, pt)
                 If dbRes.ErrorMessage.Length <> 0 Then
                     Return dbRes.ErrorMessage
                 End If
@@ -280,7 +280,7 @@ Partial Public Class Statistik8
 
             ' This runs on both paths. When boolDeleteWohnungen is False, dwellings that point at
             ' this entrance are not touched.
-            dbRes = runtime.DataLayer.DeleteRow(cConstructionProjectBuildingEntrance, fields, values, connectString, pt)
+            dbRes = gecko.runtime.DataLayer.DeleteRow(cConstructionProjectBuildingEntrance, fields, values, connectString, pt)
 
             Return dbRes.ErrorMessage
         End Function
@@ -555,7 +555,7 @@ Partial Public Class Statistik8
                 ' below when the row is new, so indexes 4 to 8 exist only on the insert path.
                 Dim fieldsIU_add As String() = New String(3) {}
                 Dim valuesIU_add As String() = New String(3) {}
-                Dim dbRes As runtime.DataLayer.DbOperationResult
+                Dim dbRes As gecko.runtime.DataLayer.DbOperationResult
                 Dim boolUpdate As Boolean
 
                 ' These checks return a message before any database access, so a half-filled item
@@ -585,7 +585,7 @@ Partial Public Class Statistik8
                 ' The row is found by case number, case ZNR and entrance ID. If it exists, only
                 ' EDID, EINGID, GEBID and EGID are rewritten, and JAHR, VERBUCHT and EINGNR keep
                 ' their stored values.
-                If runtime.DataLayer.RowIsAdded(cConstructionProjectBuildingEntrance, fieldsU, valuesU, connectString, pt, False) Then
+                If gecko.runtime.DataLayer.RowIsAdded(cConstructionProjectBuildingEntrance, fieldsU, valuesU, connectString, pt, False) Then
                     boolUpdate = True
                 Else
                     fieldsIU_add = New String(8) {}
@@ -623,13 +623,13 @@ Partial Public Class Statistik8
 
                 If boolUpdate Then
                     'try to update
-                    dbRes = runtime.DataLayer.UpdateRow(cConstructionProjectBuildingEntrance, _
+                    dbRes = gecko.runtime.DataLayer.UpdateRow(cConstructionProjectBuildingEntrance, _
                     fieldsU, valuesU, _
                     fieldsIU_add, valuesIU_add, _
                     benutzerID, _
                     connectString, pt, False, False)
                 Else
-                    dbRes = runtime.DataLayer.AddRow(cConstructionProjectBuildingEntrance, _
+                    dbRes = gecko.runtime.DataLayer.AddRow(cConstructionProjectBuildingEntrance, _
                     fieldsIU_add, valuesIU_add, _
                     benutzerID, _
                     connectString, pt, False)
@@ -720,7 +720,7 @@ Partial Public Class Statistik8
                     strSQL = strSQL + " And " + filterExpression
                 End If
                 strSQL = strSQL + " Order By " + sortExpr
-                tbl = runtime.DataLayer.GetData(strSQL, Nothing, connectString, pt, "", Nothing)
+                tbl = gecko.runtime.DataLayer.GetData(strSQL, Nothing, connectString, pt, "", Nothing)
                 If Not tbl Is Nothing Then
                     For Each dr In tbl.Rows
                         ' Every row triggers a separate street lookup in CollectData when it has a
@@ -839,7 +839,7 @@ Partial Public Class Statistik8
             ' uses.
             fields = New String() {"FALLID", "ZNR", "WHGID"}
             values = New String() {fallID, fallZNR, wohnungsID}
-            Return runtime.DataLayer.RowIsAdded(cConstructionProjectDwelling, fields, values, connectString, pt, False)
+            Return gecko.runtime.DataLayer.RowIsAdded(cConstructionProjectDwelling, fields, values, connectString, pt, False)
         End Function
         ''' <summary>
         ''' Matches WHGID alone, so a dwelling in any case counts. The overload above is limited to
@@ -851,7 +851,7 @@ Partial Public Class Statistik8
             Dim values As String()
             fields = New String() {"WHGID"}
             values = New String() {wohnungsID}
-            Return runtime.DataLayer.RowIsAdded(cConstructionProjectDwelling, fields, values, connectString, pt, False)
+            Return gecko.runtime.DataLayer.RowIsAdded(cConstructionProjectDwelling, fields, values, connectString, pt, False)
         End Function
         '********* Procedure: IsExisting *********************************************************
         '********* Procedure: IsPublished ********************************************************
@@ -879,7 +879,7 @@ Partial Public Class Statistik8
             strSQL = strSQL + " AND ZNR='" + Replace(fallZNR, "'", "''") + "'"
             strSQL = strSQL + " AND WHGID='" + Replace(wohnungsID, "'", "''") + "'"
             strSQL = strSQL + " AND LC<>'J'"
-            value = runtime.DataLayer.GetSingleStringValue(strSQL, Nothing, connectString, pt, "", Nothing)
+            value = gecko.runtime.DataLayer.GetSingleStringValue(strSQL, Nothing, connectString, pt, "", Nothing)
             Return value
         End Function
         '********* Procedure: GetValue ***********************************************************
@@ -914,13 +914,13 @@ Partial Public Class Statistik8
         Public Shared Function Delete(ByVal fallID As String, ByVal fallZNR As String, ByVal wohnungsID As String, ByVal connectString As String) As String
             Dim fields As String()
             Dim values As String()
-            Dim dbRes As runtime.DataLayer.DbOperationResult
+            Dim dbRes As gecko.runtime.DataLayer.DbOperationResult
             'delete definition
             fields = New String() {"FALLID", "ZNR", "WHGID"}
             values = New String() {fallID, fallZNR, wohnungsID}
             ' Deletes only the dwelling row of this case. No entrance or building record is
             ' touched.
-            dbRes = runtime.DataLayer.DeleteRow(cConstructionProjectDwelling, fields, values, connectString, pt)
+            dbRes = gecko.runtime.DataLayer.DeleteRow(cConstructionProjectDwelling, fields, values, connectString, pt)
             Return dbRes.ErrorMessage
         End Function
         '********* Procedure: Delete *************************************************************

@@ -89,7 +89,7 @@ Partial Public Class Db
     'SQL-Select
     strSQL = "SELECT LC FROM " & strTableName & " WHERE "
     If keyColumn Is Nothing Then
-      strSQL &= MakeSqlWhereClause(strTableName, strKeyName, strKeyWert)
+      strSQL &= MakeSqlWhereClauseWithNull(strTableName, strKeyName, strKeyWert)
     Else
       strSQL &= MakeSqlWhereClauseWithParameter(keyColumn, IsSqlServer)
     End If
@@ -331,7 +331,7 @@ Partial Public Class Db
       Exit Function
     End If
 
-    strWhereClause = MakeSqlWhereClause(strTableName, strKeyName, strKeyWert)
+    strWhereClause = MakeSqlWhereClauseWithNull(strTableName, strKeyName, strKeyWert)
 
     If benutzerLogin.Length = 0 Then
       benutzerLogin = "Unknown"
@@ -519,7 +519,7 @@ Partial Public Class Db
       Exit Function
     End If
 
-    strWhereClause = MakeSqlWhereClause(strTableName, strKeyName, strKeyWert)
+    strWhereClause = MakeSqlWhereClauseWithNull(strTableName, strKeyName, strKeyWert)
 
     strSQL = "DELETE FROM " & strTableName & " WHERE " & strWhereClause
     strValue = DbsExecuteNoneQuery(strSQL, connectString)

@@ -443,7 +443,7 @@ Partial Public Class Db
             '---- XML-File
             '     Load ddl-value from xml-file
             Dim strWhereKlausel As String
-            strWhereKlausel = Db.MakeSqlWhereClause(strTableName, strKeyName, strKeyWert)
+            strWhereKlausel = Db.MakeSqlWhereClauseWithNull(strTableName, strKeyName, strKeyWert)
 
             strSqlCommand = "SELECT " & colName & " FROM " & strTableName & " WHERE " & strWhereKlausel
 
@@ -699,7 +699,7 @@ Partial Public Class Db
             Dim dtTableSchema As DataTable = pTableSchema
             If dtTableSchema Is Nothing Then
                 '---- Load Schema 
-                Dim schemaResult As DbSchema.Result = DbSchema.GetTables(connectString, True)
+                Dim schemaResult As gecko.Lib.Data.DbSchema.Result = gecko.Lib.Data.DbSchema.GetTables(connectString, True)
                 If schemaResult.ErrorMessage.Length = 0 And Not schemaResult.Tabelle Is Nothing Then
                     dtTableSchema = schemaResult.Tabelle
 

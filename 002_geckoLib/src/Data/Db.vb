@@ -11,17 +11,6 @@ Partial Public Class Db
     Public Const cSchemaColNameTableName As String = "TABLE_NAME"
 
 
-    Public Enum DbType As Integer
-        DbText
-        dbInt16
-        dbInt32
-        dbInt64
-        dbSingle
-        dbDouble
-        dbMemo
-        dbBlob
-        dbDate
-    End Enum
 
     Public Shared Function CreateSearchLike(ByVal valueToSearchFor As String) As String
         Dim value As String = ""
@@ -591,7 +580,7 @@ Partial Public Class Db
             '***************************
             '   Ermitteln des anzuwendenden Kopf-Numerierungs-Formats:
             '***************************
-            strFormatID = Umgebung.GetPrivateINIString("BAKO", "pFormatID")
+            strFormatID = Umgebung.GetPrivateINIString("BAKO", "pFormatID", "")
             If strFormatID Is Nothing Then strFormatID = ""
         ElseIf pModulID = "RES" Then
             strName = "BuchRechnung"

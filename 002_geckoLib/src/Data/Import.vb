@@ -195,5 +195,136 @@ EndOfImport:
         Public Ort As String
         Public AdressZusatzzeile As String
     End Structure
+
+    ''' <summary>
+    ''' Result of saving one address of an outside system: ErrMsg "" means success, AdressID is
+    ''' the gecko Adresse.ID. A Structure, so callers can use it unassigned or set to Nothing.
+    ''' </summary>
+    Public Structure resultAdrSave
+        Public HasError As Boolean
+        Public ErrMsg As String
+        Public AdressID As String
+    End Structure
+
+    ''' <summary>
+    ''' Filled by SetRangeAdressID for one case as parenthesised lists of quoted values for an SQL
+    ''' IN, e.g. "('12','34')", or "" when the case has none.
+    ''' </summary>
+    Public Shared m_InRangeSubjektID As String = ""
+    Public Shared m_InRangeAdressID As String = ""
+
+    ''' <summary>
+    ''' Sets m_InRangeAdressID to the addresses of one case (module BAKO: PenAdr by FALLID,
+    ''' otherwise PendenzAdr by BEREICH and FALLID) and m_InRangeSubjektID to their non-empty
+    ''' external numbers (Adresse.ADRNREXT).
+    ''' </summary>
+    Public Shared Sub SetRangeAdressID(modulID As String, fallID As String, bereichID As String, connectString As String)
+        m_InRangeSubjektID = ""
+        m_InRangeAdressID = ""
+        Dim keys As New List(Of DataColumn)
+        Dim tbl As String = "PendenzAdr"
+        If modulID = Karteien.Mandant.Gruppe.Baukontrolle Then tbl = "PenAdr"
+        Dim sql As String = "SELECT DISTINCT " & tbl & ".ID, Adresse.ADRNREXT FROM " & tbl
+        sql &= " LEFT JOIN Adresse ON (" & tbl & ".ID=Adresse.ID)"
+        sql &= " WHERE " & tbl & ".FALLID=@FALLID"
+        keys.Add(DataLayer.CreateDataColumn("FALLID", fallID))
+        If tbl = "PendenzAdr" Then
+            sql &= " AND PendenzAdr.BEREICH=@BEREICH"
+            keys.Add(DataLayer.CreateDataColumn("BEREICH", bereichID))
+        End If
+        Dim dt As DataTable = DataLayer.GetData(sql, keys.ToArray, connectString, DataLayer.ProviderType.SqlServer, "", Nothing)
+        If dt Is Nothing Then Return
+        Dim ids As String = "", subjekte As String = ""
+        For Each dr As DataRow In dt.Rows
+            ids &= ",'" & Check.IsVar(dr("ID")).Replace("'", "''") & "'"
+            Dim nr As String = Check.IsVar(dr("ADRNREXT")).Trim
+            If nr.Length <> 0 And nr <> "-" Then subjekte &= ",'" & nr.Replace("'", "''") & "'"
+        Next
+        If ids.Length Then m_InRangeAdressID = "(" & ids.Substring(1) & ")"
+        If subjekte.Length Then m_InRangeSubjektID = "(" & subjekte.Substring(1) & ")"
+    End Sub
+
+    ''' <summary>
+    ''' Reference table gecko Adresse.ID (column ID) to external number (column AdrNrExt) of the
+    ''' addresses that have one, optionally limited to an IN list of IDs and to one external number.
+    ''' withNames adds BEZ1, NACHNAME, RUFNAME and PLZ for FindAdresse and then takes addresses
+    ''' without an external number too. Always a table with these columns, possibly empty.
+    ''' </summary>
+    Public Shared Function GetAdressReferenzen(inRangeAdressID As String, connectString As String, subjektID As String, withNames As Boolean) As DataTable
+        Dim keys As New List(Of DataColumn)
+        Dim sql As String = "SELECT ID, ADRNREXT AS AdrNrExt"
+        If withNames Then sql &= ", BEZ1, NACHNAME, RUFNAME, PLZ"
+        sql &= " FROM Adresse WHERE 1=1"
+        If Not withNames Then sql &= " AND ADRNREXT IS NOT NULL AND ADRNREXT<>'' AND ADRNREXT<>'-'"
+        If inRangeAdressID.Length Then sql &= " AND ID IN " & inRangeAdressID
+        If subjektID.Length Then
+            sql &= " AND ADRNREXT=@ADRNREXT"
+            keys.Add(DataLayer.CreateDataColumn("ADRNREXT", subjektID))
+        End If
+        Dim dt As DataTable = DataLayer.GetData(sql, If(keys.Count, keys.ToArray, Nothing), connectString, DataLayer.ProviderType.SqlServer, "", Nothing)
+        If dt Is Nothing Then
+            dt = New DataTable("Adresse")
+            dt.Columns.Add("ID", GetType(String))
+            dt.Columns.Add("AdrNrExt", GetType(String))
+            If withNames Then
+                For Each c As String In {"BEZ1", "NACHNAME", "RUFNAME", "PLZ"}
+                    dt.Columns.Add(c, GetType(String))
+                Next
+            End If
+        End If
+        Return dt
+    End Function
+
+    ''' <summary>
+    ''' gecko ID for an external number in a table from GetAdressReferenzen, retried with the
+    ''' alternative number when nothing is found. "" for no match, "none" for several.
+    ''' </summary>
+    Public Shared Function AdressIDGecko(adrNrExtern As String, dt As DataTable, adrNrExternAlt As String) As String
+        If dt Is Nothing Then Return ""
+        Dim rows() As DataRow = dt.Select("AdrNrExt='" & adrNrExtern.Replace("'", "''") & "'")
+        If rows.Length = 0 And adrNrExternAlt.Length <> 0 Then rows = dt.Select("AdrNrExt='" & adrNrExternAlt.Replace("'", "''") & "'")
+        If rows.Length = 1 Then Return Check.IsVar(rows(0)("ID"))
+        If rows.Length > 1 Then Return "none"
+        Return ""
+    End Function
+
+    ''' <summary>
+    ''' Looks a person up in a table from GetAdressReferenzen(…, True): with a first name by
+    ''' NACHNAME, RUFNAME and (when given) PLZ as Adresse.FindPerson, otherwise by BEZ1 and PLZ as
+    ''' Adresse.FindKontaktByFullName. The ID of exactly one match, else "".
+    ''' </summary>
+    Public Shared Function FindAdresse(fullName As String, nachname As String, vorname As String, plz As String, dt As DataTable) As String
+        If dt Is Nothing Then Return ""
+        Dim filter As String
+        If vorname.Length Then
+            filter = "NACHNAME='" & nachname.Replace("'", "''") & "' AND RUFNAME='" & vorname.Replace("'", "''") & "'"
+            If plz.Length Then filter &= " AND PLZ='" & plz.Replace("'", "''") & "'"
+        Else
+            filter = "BEZ1='" & fullName.Replace("'", "''") & "' AND PLZ='" & plz.Replace("'", "''") & "'"
+        End If
+        Dim rows() As DataRow = dt.Select(filter)
+        If rows.Length = 1 Then Return Check.IsVar(rows(0)("ID"))
+        Return ""
+    End Function
+
+    ''' <summary>
+    ''' Result of OpenExcelFile: the sheet's rows, or Nothing when it could not be read.
+    ''' </summary>
+    Public Class ConnectExcel
+        Public DataTable As DataTable
+    End Class
+
+    ''' <summary>
+    ''' Reads one sheet of an Excel file through OLE DB; provider and version from section EXCEL
+    ''' (pProvider, pVersion) of the config file. Windows only (OLE DB).
+    ''' </summary>
+    Public Shared Function OpenExcelFile(fileName As String, tableName As String, configFile As String) As ConnectExcel
+        Dim result As New ConnectExcel
+        Dim provider As String = Umgebung.GetPrivateINIString("EXCEL", "pProvider", "Microsoft.Jet.OLEDB.4.0", configFile)
+        Dim version As String = Umgebung.GetPrivateINIString("EXCEL", "pVersion", "8.0", configFile)
+        Dim conn As String = "Provider=" & provider & ";Data Source=" & fileName & ";Extended Properties=Excel " & version & ";"
+        result.DataTable = Db.GetDataTable("Select * From [" & tableName & "$]", conn, Db.ConnectionType.Missing)
+        Return result
+    End Function
 End Class
 End Namespace

@@ -344,8 +344,10 @@ Public Class Dokumente
 
       mColNameObjectID = GetColNameForObjectId(modulID)
 
+      Dim znrCol As String = ", ZNR"
+      If (modulID = "RES") Or (modulID = "RAPP") Then znrCol = ""
       Dim strSql As String
-      strSql = "SELECT " & mColNameObjectID & ", ZNR, Count(LC) As TOTAL"
+      strSql = "SELECT " & mColNameObjectID & znrCol & ", Count(LC) As TOTAL"
       strSql += " FROM " & tblName
       strSql += " WHERE LC<>'J'"
       ' An empty bereichID leaves BEREICH unfiltered, except for PROJ, which was forced to "PRJ"
@@ -356,7 +358,7 @@ Public Class Dokumente
       If modulID = "ANBU" Then
         strSql += " And AREAID='" & SqlText(areaID) & "'"
       End If
-      strSql += " GROUP BY " & mColNameObjectID & ", ZNR"
+      strSql += " GROUP BY " & mColNameObjectID & znrCol
 
       mDtSourceTable = Db.GetDataTable(strSql, connectString, Db.ConnectionType.Missing)
     End Sub

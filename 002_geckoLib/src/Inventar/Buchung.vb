@@ -415,7 +415,7 @@ Namespace Inventar
                                  ByVal strBestandesKonto As String,
                                  ByVal intAnlageTyp As Integer) As String
 
-            If intAnlageTyp = Anlage.AnlagenTyp.NichtAktivierung Then
+            If intAnlageTyp = Anlage.TYP.OhneSaldoführung Then
                Return "Anlagen ohne Bestandesführung können nicht bewertet werden."
             End If
             If dblBilanzwert = 0 Then
@@ -573,7 +573,7 @@ Namespace Inventar
                      isExecute = False
                      isBerechnen = False
                   Else
-                     If intAnlageTyp = Anlage.AnlagenTyp.Investitionseinnahme Then
+                     If intAnlageTyp = Anlage.TYP.Investitionseinnahme Then
                         isBuchen = False
                         isBerechnen = False
                      ElseIf strBuchVorgang = "AK" And kontierung.AbschreibungUnterNull Then
@@ -643,7 +643,7 @@ Namespace Inventar
                         Else
                            basisBewertung = dblBilanzwert
                         End If
-                        If intAnlageTyp = Anlage.AnlagenTyp.Investitionseinnahme And restlaufzeit <= 0 Then
+                        If intAnlageTyp = Anlage.TYP.Investitionseinnahme And restlaufzeit <= 0 Then
                            kalkZinsen = 0
                         Else
                            kalkZinsen = Anlage.KalkZinsen(kontierung.ZinsMethode, basisBewertung, kontierung.Zinssatz1)

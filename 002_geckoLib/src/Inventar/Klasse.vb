@@ -75,7 +75,7 @@ Namespace Inventar
 
 		Public Shared ReadOnly Property IsExisting(ByVal strKlasseID As String, strAreaID As String, connectString As String) As Boolean
 			Get
-				Dim bRet As Boolean = Basis.IsExisting(Basis.typeOfKartei.Anlagenklasse, strKlasseID, strAreaID, connectString, "", "")
+				Dim bRet As Boolean = Karteien.Basis.IsExisting(Karteien.Basis.typeOfKartei.Anlagenklasse, strKlasseID, strAreaID, connectString, "", "")
 				Return bRet
 			End Get
 		End Property
@@ -199,7 +199,7 @@ Namespace Inventar
 
 		Public Shared ReadOnly Property Bezeichnung(strID As String, strAreaID As String, connectString As String) As String
 			Get
-				Return Basis.GetValue(Basis.typeOfKartei.Anlagenklasse, _
+				Return Karteien.Basis.GetValue(Karteien.Basis.typeOfKartei.Anlagenklasse, _
 									  "BEZ", _
 									  strID, _
 									  strAreaID, _
@@ -212,7 +212,7 @@ Namespace Inventar
 		Public Shared ReadOnly Property Investitionskonto(strID As String, strAreaID As String, connectString As String) As String
 
 			Get
-				Return Basis.GetValue(Basis.typeOfKartei.Anlagenklasse, _
+				Return Karteien.Basis.GetValue(Karteien.Basis.typeOfKartei.Anlagenklasse, _
 									  "KONTO1", _
 									  strID, _
 									  strAreaID, _
@@ -224,7 +224,7 @@ Namespace Inventar
 
 		Public Shared ReadOnly Property Abschreibungsart(strID As String, strAreaID As String, connectString As String) As String
 			Get
-				Return Basis.GetValue(Basis.typeOfKartei.Anlagenklasse, _
+				Return Karteien.Basis.GetValue(Karteien.Basis.typeOfKartei.Anlagenklasse, _
 									  "AART", _
 									  strID, _
 									  strAreaID, _

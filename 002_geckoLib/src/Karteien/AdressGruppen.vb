@@ -11,7 +11,7 @@ Namespace Karteien
 
         'Tabellenname
         Private Const cTableName As String = "AdrGruppe"
-        Private Shared pt As DataLayer.ProviderType = DataLayer.ProviderType.OleDB
+        Private Shared pt As DataLayer.ProviderType = DataLayer.ProviderType.SqlServer
 
 
 #Region "Private Hilfsdatenstrukturen"

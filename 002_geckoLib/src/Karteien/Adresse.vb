@@ -18,7 +18,7 @@ Namespace Karteien
         ''' <summary>
         ''' Provider passed to every DataLayer call in this class.
         ''' </summary>
-        Private Shared pt As runtime.DataLayer.ProviderType = DataLayer.ProviderType.SqlServer
+        Private Shared pt As gecko.runtime.DataLayer.ProviderType = DataLayer.ProviderType.SqlServer
 
         ''' <summary>
         ''' Doubles single quotes so the value stays inside a quoted SQL or DataTable filter

@@ -5,7 +5,7 @@ Namespace Karteien
   ''' A condition is a Stamm row with TYP 'O'. Its references live in PenAufl.ID.
   ''' </summary>
   Public Class Auflage
-    Private Shared pt As gecko.runtime.DataLayer.ProviderType = runtime.DataLayer.ProviderType.SqlClient
+    Private Shared pt As gecko.runtime.DataLayer.ProviderType = gecko.runtime.DataLayer.ProviderType.SqlServer
 
     ''' <summary>
     ''' Holds the field values of one condition for Save.
@@ -35,7 +35,7 @@ Namespace Karteien
         Dim field() As String = {"BEZ", "GULTIGVON", "GULTIGBIS", "VIEWORDER"}
         Dim value() As String = {Bezeichnung, GültigVon, GültigBis, ViewOrder}
 
-        Dim result As runtime.DataLayer.DbOperationResult = runtime.DataLayer.UpdateRow("Stamm", key, keyValue, field, value, benutzerID, connectString, pt, False, False)
+        Dim result As gecko.runtime.DataLayer.DbOperationResult = gecko.runtime.DataLayer.UpdateRow("Stamm", key, keyValue, field, value, benutzerID, connectString, pt, False, False)
         Return result.ErrorMessage
       End Function
 
@@ -98,7 +98,7 @@ Namespace Karteien
       ' TYP is part of the key, so rows of other types with the same ID stay.
       Dim key() As String = {"ID", "TYP"}
       Dim value() As String = {auflageID, "O"}
-      Dim result As runtime.DataLayer.DbOperationResult = runtime.DataLayer.DeleteRow("Stamm", key, value, connectString, pt)
+      Dim result As gecko.runtime.DataLayer.DbOperationResult = gecko.runtime.DataLayer.DeleteRow("Stamm", key, value, connectString, pt)
       If result.ErrorMessage.Length <> 0 Then
         arrMessages(0) = auflageID & " konnte in der Datenbank nicht gelöscht werden."
         arrMessages(1) = result.ErrorMessage
@@ -128,7 +128,7 @@ Namespace Karteien
       Dim field() As String = {"INFO"}
       Dim fieldValue() As String = {value}
 
-      Dim result As runtime.DataLayer.DbOperationResult = runtime.DataLayer.UpdateRow("Stamm", key, keyValue, field, fieldValue, benutzerID, connectString, pt, False, False)
+      Dim result As gecko.runtime.DataLayer.DbOperationResult = gecko.runtime.DataLayer.UpdateRow("Stamm", key, keyValue, field, fieldValue, benutzerID, connectString, pt, False, False)
       Return result.ErrorMessage
     End Function
 
@@ -153,18 +153,18 @@ Namespace Karteien
       End If
 
       'Bedingungen geprüft
-      Dim result As runtime.DataLayer.DbOperationResult
+      Dim result As gecko.runtime.DataLayer.DbOperationResult
       Dim strCmd As String
       ' PenAufl is changed before Stamm. If the Stamm update fails, PenAufl already holds the new
       ' ID.
       Dim arrRefTabNamen() As String = {"PenAufl"}
       For i As Integer = 0 To arrRefTabNamen.Length - 1
         ' A missing table is skipped rather than treated as an error.
-        If runtime.DataLayer.DbTableExists(arrRefTabNamen(i), connectString, pt, "LC") Then
+        If gecko.runtime.DataLayer.DbTableExists(arrRefTabNamen(i), connectString, pt, "LC") Then
           strCmd = "Update " & arrRefTabNamen(i)
           strCmd &= " Set ID='" & Basis.SqlText(strID_New) & "'"
           strCmd &= " Where ID='" & Basis.SqlText(strID_Old) & "'"
-          result = runtime.DataLayer.ExecuteSqlCommand(strCmd, connectString, pt)
+          result = gecko.runtime.DataLayer.ExecuteSqlCommand(strCmd, connectString, pt)
           If result.ErrorMessage.Length <> 0 Then
             arrMessages(0) = "Rename: ID konnte in der Tabelle " & arrRefTabNamen(i) & " nicht aktualisiert werden."
             arrMessages(1) = result.ErrorMessage
@@ -176,7 +176,7 @@ Namespace Karteien
       strCmd &= " Set ID='" & Basis.SqlText(strID_New) & "'"
       strCmd &= " Where ID='" & Basis.SqlText(strID_Old) & "'" 'ohne LC
       strCmd &= " And TYP='O'"
-      result = runtime.DataLayer.ExecuteSqlCommand(strCmd, connectString, pt)
+      result = gecko.runtime.DataLayer.ExecuteSqlCommand(strCmd, connectString, pt)
       If result.ErrorMessage.Length <> 0 Then
         arrMessages(0) = "Rename: ID konnte in der Tabelle Stamm nicht aktualisiert werden."
         arrMessages(1) = result.ErrorMessage
@@ -197,11 +197,11 @@ Namespace Karteien
       Dim strCmd As String
       Dim arrRefTabNamen() As String = {"PenAufl"}
       For i As Integer = 0 To arrRefTabNamen.Length - 1
-        If runtime.DataLayer.DbTableExists(arrRefTabNamen(i), connectString, pt, "LC") Then
+        If gecko.runtime.DataLayer.DbTableExists(arrRefTabNamen(i), connectString, pt, "LC") Then
           strCmd = "Select LC From " & arrRefTabNamen(i)
           strCmd &= " Where ID='" & Basis.SqlText(auflageID) & "'"
           strCmd &= " And LC<>'J'"
-          Dim strValue As String = runtime.DataLayer.GetSingleStringValue(strCmd, Nothing, connectString, pt, "", Nothing)
+          Dim strValue As String = gecko.runtime.DataLayer.GetSingleStringValue(strCmd, Nothing, connectString, pt, "", Nothing)
           If strValue.Length <> 0 Then
             Return True
           End If

@@ -4,7 +4,7 @@ Namespace Karteien
   ''' tables. Every query here skips rows whose LC is 'J'.
   ''' </summary>
   Public Class Basis
-    Private Shared pt As gecko.runtime.DataLayer.ProviderType = runtime.DataLayer.ProviderType.SqlClient
+    Private Shared pt As gecko.runtime.DataLayer.ProviderType = gecko.runtime.DataLayer.ProviderType.SqlServer
     Friend Enum typeOfKartei
       Anlagenklasse
       InternCode
@@ -72,7 +72,7 @@ Namespace Karteien
           End If
         End If
         strSQL &= " And LC<>'J'"
-        Dim strResult As String = runtime.DataLayer.GetSingleStringValue(strSQL, Nothing, connectString, pt, "", Nothing)
+        Dim strResult As String = gecko.runtime.DataLayer.GetSingleStringValue(strSQL, Nothing, connectString, pt, "", Nothing)
         ' An empty result counts as not found.
         If strResult.Length = 0 Then
           Return False
@@ -133,7 +133,7 @@ Namespace Karteien
         End If
       End If
       strSQL &= " And LC<>'J'"
-      Dim strResult As String = runtime.DataLayer.GetSingleStringValue(strSQL, Nothing, connectString, pt, "", Nothing)
+      Dim strResult As String = gecko.runtime.DataLayer.GetSingleStringValue(strSQL, Nothing, connectString, pt, "", Nothing)
       Return strResult
     End Function
 

@@ -6,7 +6,7 @@ Namespace Karteien
   ''' internal task codes (Aufgabe). The GRUPPE column tells the two kinds apart.
   ''' </summary>
   Public Class Baurecht
-    Private Shared pt As gecko.runtime.DataLayer.ProviderType = runtime.DataLayer.ProviderType.SqlClient
+    Private Shared pt As gecko.runtime.DataLayer.ProviderType = gecko.runtime.DataLayer.ProviderType.SqlServer
 
     Public Enum BaurechtCd
       Amtsstelle
@@ -25,7 +25,7 @@ Namespace Karteien
 
     Public Shared Function GetItems(ByVal pModulID As String, ByVal bereichID As String, ByVal gruppe As BaurechtCd, ByVal connectString As String) As DataTable
       Dim strSQL As String = GetSql(pModulID, bereichID, gruppe)
-      Dim dt As DataTable = runtime.DataLayer.GetData(strSQL, Nothing, connectString, pt, "", Nothing)
+      Dim dt As DataTable = gecko.runtime.DataLayer.GetData(strSQL, Nothing, connectString, pt, "", Nothing)
       Return dt
     End Function
 
@@ -83,7 +83,7 @@ Namespace Karteien
       If gruppe = BaurechtCd.Aufgabe Then
         value(3) = BaurechtGruppe.Aufgabe
       End If
-      Dim result As runtime.DataLayer.DbOperationResult = runtime.DataLayer.DeleteRow("Baurecht", key, value, connectString, pt)
+      Dim result As gecko.runtime.DataLayer.DbOperationResult = gecko.runtime.DataLayer.DeleteRow("Baurecht", key, value, connectString, pt)
 
       Return result.ErrorMessage
     End Function
@@ -104,11 +104,11 @@ Namespace Karteien
       End If
 
       ' An existing row with the same four key values is left unchanged and counts as success.
-      If runtime.DataLayer.RowIsAdded("Baurecht", key, value, connectString, pt, False) Then
+      If gecko.runtime.DataLayer.RowIsAdded("Baurecht", key, value, connectString, pt, False) Then
         Return ""
       End If
 
-      Dim result As runtime.DataLayer.DbOperationResult = runtime.DataLayer.AddRow("Baurecht", key, value, benutzerID, connectString, pt, False)
+      Dim result As gecko.runtime.DataLayer.DbOperationResult = gecko.runtime.DataLayer.AddRow("Baurecht", key, value, benutzerID, connectString, pt, False)
       Return result.ErrorMessage
     End Function
 

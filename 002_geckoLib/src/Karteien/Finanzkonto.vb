@@ -441,7 +441,7 @@ Public Class Finanzkonto
             colValues(10) = _sammelKonto
             colValues(11) = _kontoIR
             '
-            Dim result As runtime.DataLayer.DbOperationResult = UpdateRow( _
+            Dim result As gecko.runtime.DataLayer.DbOperationResult = UpdateRow( _
                                     cTableName, _
                                     columnNames, columnValues, _
                                     colNames, colValues, _

@@ -6,7 +6,7 @@ Public Class GebEingang
 	Public Const inRangeGebäudeEingangNotExisting As String = "('2007','2009')"
 	Private Const mTableName As String = "GebEingang"
 	Public Const def_EDID As String = "00"
-    Private Shared pt As DataLayer.ProviderType = DataLayer.ProviderType.VistaDB
+    Private Shared pt As DataLayer.ProviderType = DataLayer.ProviderType.SqlServer
 
     Public Structure Status
 		Dim Dummy As String

@@ -52,13 +52,13 @@ Partial Public Class Gebäude
 		Dim sqlWHERE As String = "Gebaeude.ID='" & Replace(strID_From, "'", "''") & "'"
 		Dim itms As New Items
 		itms.Read(sqlWHERE, "", connectString)
-		If itms.List.Count = 0 Then
+		If itms.aq.Count = 0 Then
 			result(0) = "Gebäude konnte in der gecko Datenbank nicht gefunden werden."
 			Return result
 		End If
 		Dim itm As New Item
 		' Only the first matching row is copied.
-		itm = itms.List(0)
+		itm = itms.aq(0)
 		With itm
 			.GebäudeID = strID_To
 			.GebVersNr = pGebäudeNrNew
@@ -83,8 +83,8 @@ Partial Public Class Gebäude
 		sqlWHERE = "GebEingang.GEBID='" & Replace(strID_From, "'", "''") & "'"
 		Dim geb_eig_itms As New GebEingang.Items
 		geb_eig_itms.Read_TOCHECK(sqlWHERE, "", connectString, False, False)
-		If geb_eig_itms.List.Count <> 0 Then
-			For Each geb_eig_itm As GebEingang.Item In geb_eig_itms.List
+		If geb_eig_itms.ak.Count <> 0 Then
+			For Each geb_eig_itm As GebEingang.Item In geb_eig_itms.ak
 				' The old entrance ID is kept before it is overwritten, because the dwellings
 				' below are still stored under the old entrance and are looked up by it.
 				Dim strGebEingangID_old As String = geb_eig_itm.EingangsID
@@ -107,8 +107,8 @@ Partial Public Class Gebäude
 				sqlWHERE = "Wohnung.EINGID='" & Replace(strGebEingangID_old, "'", "''") & "'"
 				Dim wohn_itms As New Wohnung.Items
 				wohn_itms.Read(sqlWHERE, "", connectString, False)
-				If wohn_itms.List.Count <> 0 Then
-					For Each wohn_itm As Wohnung.Item In wohn_itms.List
+				If wohn_itms.ao.Count <> 0 Then
+					For Each wohn_itm As Wohnung.Item In wohn_itms.ao
 						With wohn_itm
 							' Each dwelling is re-attached to the new building and to the new
 							' entrance, and its identifiers are cleared like the building's.
@@ -652,7 +652,7 @@ Partial Public Class Gebäude
 	''' <remarks></remarks>
 	Public Shared Function SetBAGID(gebäudeID As String, setForGebäude As Boolean, setForEingägeAndWohnungen As Boolean, connectString As String) As String
 
-		Dim strError As String
+		Dim strError As String = ""
 
 		Dim gbagid As String = ""
 		If setForGebäude = True Then
@@ -715,6 +715,7 @@ Partial Public Class Gebäude
 					Next
 				End If
 			Next
+			If strError.Length <> 0 Then Return strError
 		End If
 		If setForGebäude = True Then
 			Dim strSQL As String

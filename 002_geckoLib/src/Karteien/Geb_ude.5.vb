@@ -602,10 +602,10 @@ Partial Public Class Gebäude
 			' against values already set by the loop above.
 			If _heizungEnergieträgerVersion2 <> "7200" And _heizungWärmeerzeuger(0).Length = 0 Then
 				_heizungWärmeerzeuger(0) = ResolveHeizungsartToWärmeerzeuger(_heizungEnergieträgerVersion2, _heizungArtVersion2)
-				If _heizungEnergiequelle(0).Length = 0 Then _heizungEnergiequelle(0) = Gebäude.ResolveEnergieträgerOldToNew1(_heizungEnergieträgerVersion2)
+				If _heizungEnergiequelle(0).Length = 0 Then _heizungEnergiequelle(0) = ResolveEnergieträgerOldToNew1(_heizungEnergieträgerVersion2)
 				' The warm-water source is derived here only when its carrier differs from the
 				' heating carrier and the slot is still empty.
-				If _heizungEnergieträgerVersion2 <> _warmWasserEnergieträgerVersion2 AndAlso _warmwasserEnergiequelle(0).Length = 0 Then _warmwasserEnergiequelle(0) = Gebäude.ResolveEnergieträgerOldToNew1(_warmWasserEnergieträgerVersion2)
+				If _heizungEnergieträgerVersion2 <> _warmWasserEnergieträgerVersion2 AndAlso _warmwasserEnergiequelle(0).Length = 0 Then _warmwasserEnergiequelle(0) = ResolveEnergieträgerOldToNew1(_warmWasserEnergieträgerVersion2)
 				_wärmeUsedForHeizung(0) = True
 				' Slot 0 is always marked as heating here, but it serves warm water only if GWWV
 				' was "1".

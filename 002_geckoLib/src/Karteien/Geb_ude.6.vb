@@ -242,9 +242,9 @@ Partial Public Class Gebäude
             stammList.Read(where, "", _connectString)
             ' One match updates that record, several matches reject the building, and no match
             ' falls back to GEBNR or creates a new record.
-            Select Case stammList.Count
+            Select Case stammList.aq.Count
                 Case 1    'gebäude found at gecko
-                    stamm = stammList.Item(0)
+                    stamm = stammList.aq(0)
                     gebäudeID = stamm.GebäudeID
                     ' For a building already in the database its stored GebVersNr wins over the
                     ' GEBNR from the file.
@@ -295,8 +295,8 @@ Partial Public Class Gebäude
                         where = "Gebaeude.GEBNR='" & gebNr.Replace("'", "''") & "'"
                         stammList = New Gebäude.Items
                         stammList.Read(where, "", _connectString)
-                        If stammList.Count = 1 Then
-                            stamm = stammList.Item(0)
+                        If stammList.aq.Count = 1 Then
+                            stamm = stammList.aq(0)
                         End If
                     End If
                     If gebNr.Length = 0 Then
@@ -310,7 +310,7 @@ Partial Public Class Gebäude
                         stamm.GebäudeID = gebäudeID
                         stamm.GebVersNr = gebNr
                     Else
-                        stamm = stammList.Item(0)
+                        stamm = stammList.aq(0)
                         gebäudeID = stamm.GebäudeID
                         gebNr = stamm.GebVersNr
                     End If
@@ -354,7 +354,7 @@ Partial Public Class Gebäude
                 End If
                 Dim s As String = Format.ToString(srcGebäude("GKAT"))
                 If s.Length Then .Kategorie = s
-                s = Format.ToString(srcGebäude("GKLASSE"))
+                s = Format.ToString(srcGebäude("GKLAS"))
                 If s.Length Then .Klasse = s
                 s = Format.ToString(srcGebäude("GBAUJ"))
                 If s.Length Then .JahrBau = s
@@ -425,8 +425,8 @@ Partial Public Class Gebäude
                 gebEingangList.Read_TOCHECK(where, String.Empty, _connectString, False, False)
                 ' Zero or more than one match both get a new entrance ID, so only a single
                 ' existing entrance is updated.
-                If gebEingangList.Count = 1 Then
-                    eingangItem = gebEingangList.Item(0)
+                If gebEingangList.ak.Count = 1 Then
+                    eingangItem = gebEingangList.ak(0)
                     eingangsID = eingangItem.EingangsID
                 Else
                     eingangsID = FormatValue.NewGUID()
@@ -519,10 +519,10 @@ Partial Public Class Gebäude
                     Dim wohnungList As New Wohnung.Items
                     wohnungList.Read(where, String.Empty, _connectString, False)
                     ' Several matches skip only this dwelling; the loop goes on with the next one.
-                    If wohnungList.Count = 0 Then
+                    If wohnungList.ao.Count = 0 Then
                         wohnungsID = FormatValue.NewGUID
-                    ElseIf wohnungList.Count = 1 Then
-                        wohnungItem = wohnungList.Item(0)
+                    ElseIf wohnungList.ao.Count = 1 Then
+                        wohnungItem = wohnungList.ao(0)
                         eingangsID = wohnungItem.EingangID
                         wohnungsID = wohnungItem.WohnungsID
                         nummerGecko = wohnungItem.WohnungsNrGecko

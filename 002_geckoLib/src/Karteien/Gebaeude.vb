@@ -13,7 +13,7 @@ Namespace Karteien
 		''' <summary>
 		''' Every query in this class goes through the SqlClient provider.
 		''' </summary>
-		Shared pt As ProviderType = ProviderType.SqlClient
+		Shared pt As ProviderType = ProviderType.SqlServer
 #End Region
 
 		Public Shared Function UrlGeoAdmin(ByVal koordinateE As Double, ByVal koordinateN As Double, Optional ByVal embed As Boolean = True, Optional ByVal layer As String = "ch.bfs.gebaeude_wohnungs_register") As String
@@ -205,7 +205,7 @@ Namespace Karteien
 				' With several entrances, the ordering by entrance number decides which row is
 				' taken.
 				strSql &= " ORDER BY GebEingang.GEBID, GebEingang.EINGNR"
-				Row = DataLayer.GetDataRow(strSql, Nothing, connectString, pt, True, "", Nothing)
+				Row = DataLayer.GetDataRow(strSql, Nothing, connectString, pt, False, "", Nothing)
 				If Not (Row Is Nothing) Then
 					eingang.GebäudeID = Format.ToString(Row("GEBID"))
 					eingang.GebäudeEingangID = Format.ToString(Row("ID"))
@@ -261,7 +261,7 @@ Namespace Karteien
 					End If
 				Else
 					'use the pGrundbuchKreisNr from parzelle
-					Dim ParzInfo1 As Parzelle.ParzellenInfo1 = Parzelle.get_ParzInfo(pParzelleID, "", "", connectString)
+					Dim ParzInfo1 As Parzelle.ParzellenInfo1 = Parzelle.ParzInfo(pParzelleID, "", "", connectString)
 					If ParzInfo1.ID.Length <> 0 Then
 						pGrundbuchKreisNr = ParzInfo1.GrundbuchKreisNr
 					End If
@@ -478,7 +478,7 @@ Namespace Karteien
 				strSql &= " AND GebEingang.LC<>'J'"
 				strSql &= " ORDER BY GebEingang.EINGNR"
 
-				Dim Row As DataRow = DataLayer.GetDataRow(strSql, Nothing, connectString, pt, True, "", Nothing)
+				Dim Row As DataRow = DataLayer.GetDataRow(strSql, Nothing, connectString, pt, False, "", Nothing)
 				If Not (Row Is Nothing) Then
 					strResult = Format.ToString(Row("GSTR")) & " " & Format.ToString(Row("GEINR")) & ", "
 					strResult &= Format.ToString(Row("GPLZ")) & " " & Format.ToString(Row("SPLZNAME"))
@@ -519,7 +519,7 @@ Namespace Karteien
 				End If
 			Else
 				'use the pGrundbuchKreisNr from parzelle
-				Dim ParzInfo1 As Parzelle.ParzellenInfo1 = Parzelle.get_ParzInfo(pParzelleID, "", "", connectString)
+				Dim ParzInfo1 As Parzelle.ParzellenInfo1 = Parzelle.ParzInfo(pParzelleID, "", "", connectString)
 				If ParzInfo1.ID.Length <> 0 Then
 					pGrundbuchKreisNr = ParzInfo1.GrundbuchKreisNr
 				End If
@@ -577,10 +577,10 @@ Namespace Karteien
 			' parts when the Mandant uses Grundbuch numbers (a KreisNr of 0 counts as none), then
 			' the parcel. If none is found, all Kreise are searched.
 			If GrundbuchNrTmp.Length = 0 And Parzelle.HasGrundbuchNr(pParams) Then
-				Dim parzParts As Parzelle.ParzellenParts = Parzelle.get_ParzParts(pParzelleID, connectString)
+				Dim parzParts As Parzelle.ParzellenParts = Parzelle.ParzParts(pParzelleID, connectString)
 				If parzParts.ParzelleKreisNr <> 0 Then GrundbuchNrTmp = parzParts.ParzelleKreisNr.ToString
 			ElseIf GrundbuchNrTmp.Length = 0 And pParzelleID.Length <> 0 Then
-				GrundbuchNrTmp = Parzelle.get_GrundbuchNr(pParzelleID, connectString)
+				GrundbuchNrTmp = Parzelle.GrundbuchNr(pParzelleID, connectString)
 			End If
 
 			Dim f As String = "Gebaeude.GEBNR='" & Replace(pGebäudeNr, "'", "''") & "'"

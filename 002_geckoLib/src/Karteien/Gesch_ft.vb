@@ -5,7 +5,7 @@ Namespace Karteien
   ''' A business case is a Stamm row with TYP 'B'. Save writes the instance fields.
   ''' </summary>
   Public Class Geschäft
-    Private Shared pt As gecko.runtime.DataLayer.ProviderType = runtime.DataLayer.ProviderType.SqlClient
+    Private Shared pt As gecko.runtime.DataLayer.ProviderType = gecko.runtime.DataLayer.ProviderType.SqlServer
     Public ID As String = String.Empty
     Public Bezeichnung As String = String.Empty
     Public GültigVon As String = String.Empty
@@ -31,7 +31,7 @@ Namespace Karteien
         strSqlCmd &= " Where TYP='B'"
         strSqlCmd &= " And ID='" & Basis.SqlText(geschäftID) & "'"
         strSqlCmd &= " And LC<>'J'"
-        Dim dr As DataRow = runtime.DataLayer.GetDataRow(strSqlCmd, Nothing, connectString, pt, True, "", Nothing)
+        Dim dr As DataRow = gecko.runtime.DataLayer.GetDataRow(strSqlCmd, Nothing, connectString, pt, True, "", Nothing)
         Return dr
       End Get
     End Property
@@ -76,7 +76,7 @@ Namespace Karteien
       ' TYP is part of the key, so Stamm rows with the same ID but another TYP stay.
       Dim key() As String = {DefTbl.ID, "TYP"}
       Dim value() As String = {geschäftID, "B"}
-      Dim result As runtime.DataLayer.DbOperationResult = runtime.DataLayer.DeleteRow("Stamm", key, value, connectString, pt)
+      Dim result As gecko.runtime.DataLayer.DbOperationResult = gecko.runtime.DataLayer.DeleteRow("Stamm", key, value, connectString, pt)
       If result.ErrorMessage.Length <> 0 Then
         arrMessages(0) = geschäftID & " konnte in der Datenbank nicht gelöscht werden."
         arrMessages(1) = result.ErrorMessage
@@ -111,19 +111,19 @@ Namespace Karteien
       End If
 
       'Bedingungen geprüft
-      Dim result As runtime.DataLayer.DbOperationResult
+      Dim result As gecko.runtime.DataLayer.DbOperationResult
       Dim strCmd As String
       ' References are updated before the Stamm row. If the Stamm update then fails, QmsPendenz
       ' already carries the new ID.
       Dim arrRefTabNamen() As String = {"QmsPendenz"}
       For i As Integer = 0 To arrRefTabNamen.Length - 1
         ' A table absent from this database is skipped rather than treated as an error.
-        If runtime.DataLayer.DbTableExists(arrRefTabNamen(i), connectString, pt, "LC") Then
+        If gecko.runtime.DataLayer.DbTableExists(arrRefTabNamen(i), connectString, pt, "LC") Then
           strCmd = "Update " & arrRefTabNamen(i)
           strCmd &= " Set GENR='" & Basis.SqlText(strID_New) & "'"
           ' All rows with the old GENR are changed, whatever their LC.
           strCmd &= " Where GENR='" & Basis.SqlText(strID_Old) & "'"
-          result = runtime.DataLayer.ExecuteSqlCommand(strCmd, connectString, pt)
+          result = gecko.runtime.DataLayer.ExecuteSqlCommand(strCmd, connectString, pt)
           If result.ErrorMessage.Length <> 0 Then
             arrMessages(0) = "Rename: GENR konnte in der Tabelle " & arrRefTabNamen(i) & " nicht aktualisiert werden."
             arrMessages(1) = result.ErrorMessage
@@ -135,7 +135,7 @@ Namespace Karteien
       strCmd &= " Set ID='" & Basis.SqlText(strID_New) & "'"
       strCmd &= " Where ID='" & Basis.SqlText(strID_Old) & "'" 'ohne LC
       strCmd &= " And TYP='B'"
-      result = runtime.DataLayer.ExecuteSqlCommand(strCmd, connectString, pt)
+      result = gecko.runtime.DataLayer.ExecuteSqlCommand(strCmd, connectString, pt)
       If result.ErrorMessage.Length <> 0 Then
         arrMessages(0) = "Rename: ID konnte in der Tabelle Stamm nicht aktualisiert werden."
         arrMessages(1) = result.ErrorMessage
@@ -156,11 +156,11 @@ Namespace Karteien
       Dim strCmd As String
       Dim arrRefTabNamen() As String = {"QmsPendenz"}
       For i As Integer = 0 To arrRefTabNamen.Length - 1
-        If runtime.DataLayer.DbTableExists(arrRefTabNamen(i), connectString, pt, "LC") Then
+        If gecko.runtime.DataLayer.DbTableExists(arrRefTabNamen(i), connectString, pt, "LC") Then
           strCmd = "Select LC From " & arrRefTabNamen(i)
           strCmd &= " Where GENR='" & Basis.SqlText(geschäftsID) & "'"
           strCmd &= " And LC<>'J'"
-          Dim strValue As String = runtime.DataLayer.GetSingleStringValue(strCmd, Nothing, connectString, pt, "", Nothing)
+          Dim strValue As String = gecko.runtime.DataLayer.GetSingleStringValue(strCmd, Nothing, connectString, pt, "", Nothing)
           If strValue.Length <> 0 Then
             Return True
           End If
@@ -193,7 +193,7 @@ Namespace Karteien
       Dim field() As String = {"BEZ", "GULTIGVON", "GULTIGBIS"}
       Dim value() As String = {Bezeichnung, GültigVon, GültigBis}
 
-      Dim result As runtime.DataLayer.DbOperationResult = runtime.DataLayer.UpdateRow("Stamm", key, keyValue, field, value, benutzerID, connectString, pt, False, False)
+      Dim result As gecko.runtime.DataLayer.DbOperationResult = gecko.runtime.DataLayer.UpdateRow("Stamm", key, keyValue, field, value, benutzerID, connectString, pt, False, False)
       Return result.ErrorMessage
     End Function
 

@@ -4,7 +4,6 @@ Imports System.Data.OleDb
 Imports gecko.runtime
 Imports gecko.runtime.FormatValue
 Imports gecko.runtime.DataLayer
-Imports gecko.runtime.DataLayer.ProviderType
 Imports gecko.runtime.Validation
 
 Namespace Karteien
@@ -12,7 +11,7 @@ Namespace Karteien
 	Public Class Grundeigentümer
 
 		Public Const DefKontaktID As String = "Eigentumsverhaeltnis.RechtGrundstueck"
-		Private Shared pt As gecko.runtime.DataLayer.ProviderType = ProviderType.MSSQL
+		Private Shared pt As gecko.runtime.DataLayer.ProviderType = ProviderType.SqlServer
 
 		Private Shared Function SqlText(ByVal value As String) As String
 			If value Is Nothing Then

@@ -371,7 +371,7 @@ Namespace Karteien
                 Dim f = Dateien.GetCurrentFallDirectory("QMS", oldValueDocumentID, "", "", params, False)
                 If f.ErrMessage.Length <> 0 Then
                     Msg(0) = "Dokumentenverzeichnis konnte nicht ermittelt werden."
-                    Msg(1) = Err : Return Msg
+                    Msg(1) = f.ErrMessage : Return Msg
                 End If
                 If f.Value.Length <> 0 Then
                     If Umgebung.DirectoryExists(f.Value) Then

@@ -639,7 +639,7 @@ Namespace Karteien
       Dim dt As DataTable = GetData(sql, Nothing, connectString, pt)
       If Not dt Is Nothing Then
         For Each dr As DataRow In dt.Rows
-          If Validation.RecIsGültig(dr) Then
+          If Validation.RecIsGültig(dr, True) Then
             liste.Add(New KeyValuePair(Of String, String)(Format.ToString(dr(DefTbl.ID)), Format.ToString(dr(DefTbl.BEZ))))
           End If
         Next
@@ -663,7 +663,7 @@ Namespace Karteien
       Dim dt As DataTable = GetData(sql, Nothing, connectString, pt)
       If Not dt Is Nothing Then
         For Each dr As DataRow In dt.Rows
-          If Validation.RecIsGültig(dr) Then
+          If Validation.RecIsGültig(dr, True) Then
             If Validation.IsGanzzahl(dr(DefTbl.ID)) Then
               Dim wert As Integer = Convert.ToInt32(dr(DefTbl.ID))
               Dim text As String = Format.ToString(dr(DefTbl.BEZ))
@@ -772,7 +772,7 @@ Namespace Karteien
       dt = GetData(sql, Nothing, connectString, pt)
       If Not dt Is Nothing Then
         For Each dr As DataRow In dt.Rows
-          If Validation.RecIsGültig(dr) = False Then
+          If Validation.RecIsGültig(dr, True) = False Then
             dr.Delete()
           End If
         Next
@@ -787,7 +787,7 @@ Namespace Karteien
       dt = GetData(sql, Nothing, connectString, pt)
       If Not dt Is Nothing Then
         For Each dr As DataRow In dt.Rows
-          If Validation.RecIsGültig(dr) = False Then
+          If Validation.RecIsGültig(dr, True) = False Then
             dr.Delete()
           End If
         Next
@@ -2415,7 +2415,7 @@ Namespace Karteien
       ElseIf strGruppe = "QBETREFF" Then
         ReDim sCheckSQls(1)
         sCheckSQls(0) = "SELECT TOP 1 LC FROM Stamm WHERE GRUPPE4='" & strID & "'"
-        sCheckSQls(0) = sCheckSQls(0) & " AND GRUPPE='F'"
+        sCheckSQls(0) = sCheckSQls(0) & " AND TYP='F'"
         If DbTableExists("QmsPendenz", connectString, pt, "LC") Then
           sCheckSQls(1) = "SELECT TOP 1 LC FROM QmsPendenz WHERE BETREFF='" & strID & "'"
         Else

@@ -6,7 +6,7 @@ Public Class Kalender
     ''' <summary>
     ''' Every query in this class uses this SQL Server provider.
     ''' </summary>
-    Private Shared pt As DataLayer.ProviderType = DataLayer.ProviderType.SqlClientSqlServer
+    Private Shared pt As DataLayer.ProviderType = DataLayer.ProviderType.SqlServer
 
     Public Structure DefTbl
         ''' <summary>

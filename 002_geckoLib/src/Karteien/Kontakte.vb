@@ -4,7 +4,7 @@ Namespace Karteien
 Public Class Kontakte
     Private Const cTableName As String = "AdrKontakt"
     Public Const ID2_Postadresse As String = "Postadresse"
-    Private Shared pt As runtime.DataLayer.ProviderType = DataLayer.ProviderdefaultType
+    Private Shared pt As gecko.runtime.DataLayer.ProviderType = DataLayer.ProviderType.SqlServer
 #Region " Properties and Methods "
     ''' <summary>
     ''' The first row in dt whose ID matches is formatted as one line. Group is not filtered here,

@@ -4,7 +4,7 @@ Namespace Karteien
 
 Public Class KontoKore
 	Private Const cTableName As String = "Stamm"
-	Private Shared pt As DataLayer.ProviderType = DataLayer.ProviderType.Odbc
+	Private Shared pt As DataLayer.ProviderType = DataLayer.ProviderType.SqlServer
 
 
 	'####################################################################
@@ -361,7 +361,7 @@ Public Class KontoKore
 			strSQLupdate = strSQLupdate & " AND " & DefTbl.TYP & "='T'"
 		End If
 
-		Dim result As DataLayer.DbOperationResult = DataLayer.ExecuteSqlCommand(strSQLupdate, connectString)
+		Dim result As DataLayer.DbOperationResult = DataLayer.ExecuteSqlCommand(strSQLupdate, connectString, pt)
 		If result.ErrorMessage.Length <> 0 Then
 			aniMsg(0) = "Rename: ID konnte in der Tabelle Stamm nicht aktualisiert werden."
 			aniMsg(1) = result.ErrorMessage

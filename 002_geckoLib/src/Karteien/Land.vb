@@ -566,7 +566,7 @@ Public Class Land
             If DataLayer.DbFieldExists(cTableName, "CODE", connectString, Land.pt) = False Then
                 msg = ""
                 If DataLayer.DbFieldExists(cTableName, "CODE", connectString, Land.pt) = False Then
-                    msg = DataLayer.DbFieldAdd(cTableName, "CODE", DataLayer.FieldType.ftChar, 5, connectString, Land.pt)
+                    msg = DataLayer.DbFieldAdd(cTableName, "CODE", DataLayer.FieldType.Text, 5, connectString, Land.pt)
                     If msg.Length <> Nothing Then Return "Tabelle v_land: Feld CODE konnte nicht erstellt werden."
                 End If
 
@@ -581,7 +581,7 @@ Public Class Land
                 If msg.Length <> Nothing Then Return msg
 
                 ' Spalte erstellen
-                msg = DataLayer.DbFieldAdd(cTableName, "ID", DataLayer.FieldType.ftNumeric, 0, connectString, Land.pt)
+                msg = DataLayer.DbFieldAdd(cTableName, "ID", DataLayer.FieldType.Int32, 0, connectString, Land.pt)
                 If msg.Length <> Nothing Then Return "Tabelle v_land: Feld ID konnte nicht erstellt werden."
 
             End If

@@ -50,7 +50,7 @@ Namespace Karteien
 
         Public Const DefKonto As String = "999.xx"
 
-        Private Shared pt As DataLayer.ProviderType = DataLayer.ProviderType.FoxPro
+        Private Shared pt As DataLayer.ProviderType = DataLayer.ProviderType.SqlServer
 
         ''' <summary>
         ''' Gibt Liste zur Auswahl der Verrechnungsart zurück

@@ -2330,7 +2330,7 @@ Public Class Mandant
 #Region "Declarations"
 
     'Mandant, aus Table Mandant
-    Private Shared pt As DataLayer.ProviderType
+    Private Shared pt As DataLayer.ProviderType = DataLayer.ProviderType.SqlServer
     Private Shared _id As String
     Private Shared _updatedBy As String
     Private Shared _updatedWhen As String
@@ -2423,8 +2423,8 @@ Public Class Mandant
     Private Shared mRapp_RangeKtoKorrGLZplus As String
     Private Shared mRapp_RangeKtoKorrUeberStd As String
 
-    Private Shared mRapp_alKtoKorrekturGlzID As ArrayList
-    Private Shared mRapp_alKtoKorrekturGlzBEZ As ArrayList
+    Private Shared mRapp_alKtoKorrekturGlzID As New ArrayList
+    Private Shared mRapp_alKtoKorrekturGlzBEZ As New ArrayList
 
     Private Shared mBako_FachAppUseTables As Boolean
 

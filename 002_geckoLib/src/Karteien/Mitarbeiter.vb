@@ -216,7 +216,7 @@ Public Class Mitarbeiter
                 For Each dr As DataRow In dt.Rows
                     ' Rows with a non-numeric PENSUM add nothing but still count in the divisor.
                     ' For example, 80, 100 and an empty value average to (80 + 100 + 0) / 3 = 60.
-                    If Runtime.Validation.IsSingle(dr("PENSUM")) Then summe += Convert.ToSingle(dr("PENSUM"))
+                    If gecko.runtime.Validation.IsSingle(dr("PENSUM")) Then summe += Convert.ToSingle(dr("PENSUM"))
                 Next
                 pensumResult = summe / dt.Rows.Count
             End If
@@ -232,7 +232,7 @@ Public Class Mitarbeiter
             Dim value As String = GetSingleStringValue(sql, Nothing, connectString, pt, "", Nothing)
             ' A missing or non-numeric yearly value leaves the result at -1.
             If value.Length <> 0 Then
-                If Runtime.Validation.IsSingle(value) Then
+                If gecko.runtime.Validation.IsSingle(value) Then
                     pensumResult = Convert.ToSingle(value)
                 End If
             End If
@@ -252,7 +252,7 @@ Public Class Mitarbeiter
         sql &= " And JAHR='" & SqlText(jahr) & "'"
         sql &= " And LC<>'J'"
         Dim value As String = GetSingleStringValue(sql, Nothing, connectString, pt, "", Nothing)
-        If Runtime.Validation.IsSingle(value) Then
+        If gecko.runtime.Validation.IsSingle(value) Then
             Return Convert.ToSingle(value)
         End If
         Return 0
@@ -282,7 +282,7 @@ Public Class Mitarbeiter
 
         ' An unparseable date leaves buchungsjahr and monat empty. That skips the monthly, yearly
         ' and schedule lookups and leads straight to the client-wide default.
-        If Runtime.Validation.IsDate(datum) Then
+        If gecko.runtime.Validation.IsDate(datum) Then
             buchungsjahr = Convert.ToDateTime(datum).Year.ToString
             monat = Convert.ToDateTime(datum).Month.ToString.PadLeft(2, "0"c)
         End If
@@ -305,14 +305,14 @@ Public Class Mitarbeiter
             sql &= " And JAHR='" & buchungsjahr & "'"
             sql &= " And MONAT='" & monat & "'"
             sql &= " And LC<>'J'"
-            Dim dr As DataRow = Runtime.DataLayer.GetDataRow(sql, Nothing, connectString, pt, True, "", Nothing)
+            Dim dr As DataRow = gecko.runtime.DataLayer.GetDataRow(sql, Nothing, connectString, pt, True, "", Nothing)
             If dr IsNot Nothing Then
                 ' The monthly PENSUM is read even when the weekly plan already gave hours, but it
                 ' then has no effect, because no scaling follows.
-                If Runtime.Validation.IsSingle(dr("PENSUM")) Then pensumProzent = Convert.ToSingle(dr("PENSUM"))
+                If gecko.runtime.Validation.IsSingle(dr("PENSUM")) Then pensumProzent = Convert.ToSingle(dr("PENSUM"))
 
                 'monatliche Überstunden (wenn keine Wochen(-Pläne) / Ausnahme
-                If normalArbeitszeit = 0 AndAlso Runtime.Validation.IsSingle(dr("STDSOLL")) Then normalArbeitszeit = Convert.ToSingle(dr("STDSOLL"))
+                If normalArbeitszeit = 0 AndAlso gecko.runtime.Validation.IsSingle(dr("STDSOLL")) Then normalArbeitszeit = Convert.ToSingle(dr("STDSOLL"))
             End If
         End If
 
@@ -325,15 +325,15 @@ Public Class Mitarbeiter
             sql &= " And TYP='M'"
             sql &= " And JAHR='" & buchungsjahr & "'"
             sql &= " And LC<>'J'"
-            Dim dr As DataRow = Runtime.DataLayer.GetDataRow(sql, Nothing, connectString, pt, True, "", Nothing)
+            Dim dr As DataRow = gecko.runtime.DataLayer.GetDataRow(sql, Nothing, connectString, pt, True, "", Nothing)
             If dr IsNot Nothing Then
                 'anhand Stundenplan
-                stundenplanID = Runtime.Format.ToString(dr("STDPLAN"))
+                stundenplanID = gecko.runtime.Format.ToString(dr("STDPLAN"))
 
                 'jährliche Überstunden
-                If Runtime.Validation.IsSingle(dr("STDSOLL")) Then normalArbeitszeit = Convert.ToSingle(dr("STDSOLL"))
+                If gecko.runtime.Validation.IsSingle(dr("STDSOLL")) Then normalArbeitszeit = Convert.ToSingle(dr("STDSOLL"))
                 'jährliches Pensum
-                If Runtime.Validation.IsSingle(dr("PENSUM")) Then pensumProzent = Convert.ToSingle(dr("PENSUM"))
+                If gecko.runtime.Validation.IsSingle(dr("PENSUM")) Then pensumProzent = Convert.ToSingle(dr("PENSUM"))
             End If
         End If
 
@@ -344,7 +344,7 @@ Public Class Mitarbeiter
             sql &= " Where ID='" & SqlText(stundenplanID) & "'"
             sql &= " And JAHR='" & buchungsjahr & "'"
             sql &= " And LC<>'J'"
-            Dim dr As DataRow = Runtime.DataLayer.GetDataRow(sql, Nothing, connectString, pt, True, "", Nothing)
+            Dim dr As DataRow = gecko.runtime.DataLayer.GetDataRow(sql, Nothing, connectString, pt, True, "", Nothing)
             If dr IsNot Nothing Then
                 Dim Tag As String = ""
                 ' SollStd has only TAG1 to TAG5. On Saturday and Sunday Tag stays empty and the
@@ -361,7 +361,7 @@ Public Class Mitarbeiter
                     Tag = "TAG5"
                 End If
 
-                If Tag.Length <> 0 AndAlso Runtime.Validation.IsSingle(dr(Tag)) Then
+                If Tag.Length <> 0 AndAlso gecko.runtime.Validation.IsSingle(dr(Tag)) Then
                     normalArbeitszeit = Convert.ToSingle(dr(Tag))
                     ' Example: TAG3 of 8.0 h at a pensum of 80 gives 8.0 / 100 * 80 = 6.4 h.
                     normalArbeitszeit = (normalArbeitszeit / 100) * pensumProzent
@@ -401,7 +401,7 @@ Public Class Mitarbeiter
 
         Dim keyColumn As DataColumn() = CollectKeyColumns(whereCols)
         Dim value As String = GetSingleStringValue(strSql, keyColumn, connectString, pt, "", Nothing)
-        If Runtime.Validation.IsDate(value) Then
+        If gecko.runtime.Validation.IsDate(value) Then
             ' The implicit conversion from String to Date uses the current culture.
             Dim dt As Date = value
             If dt.Year < Today.Year - 3 Then
@@ -494,7 +494,7 @@ Public Class Mitarbeiter
         Dim tables() As String = {"Stunden", "Faktura", "Buchung"}
 
         For i As Integer = 0 To tables.Length - 1
-            If Runtime.DataLayer.DbTableExists(tables(i), connectString, pt, "LC") = True Then
+            If gecko.runtime.DataLayer.DbTableExists(tables(i), connectString, pt, "LC") = True Then
                 Dim strSql As String = "SELECT TOP 1 LC FROM " & tables(i)
                 strSql &= " WHERE RESSOURCE='" & SqlText(strID) & "'"
                 strSql &= " And LC<>'J'"
@@ -525,9 +525,9 @@ Public Class Mitarbeiter
         Dim dt As DataTable = GetData(sql, Nothing, connectString, pt, "", Nothing)
         If dt IsNot Nothing Then
             For Each dr As DataRow In dt.Rows
-                Dim MitarbeiterID_Vergeben As String = Runtime.Format.ToString(dr("ID"))
-                Dim LoginID_Vergeben As String = Runtime.Format.ToString(dr("GRUPPE2"))
-                Dim LoginID_Web_Vergeben As String = Runtime.Format.ToString(dr("URL"))
+                Dim MitarbeiterID_Vergeben As String = gecko.runtime.Format.ToString(dr("ID"))
+                Dim LoginID_Vergeben As String = gecko.runtime.Format.ToString(dr("GRUPPE2"))
+                Dim LoginID_Web_Vergeben As String = gecko.runtime.Format.ToString(dr("URL"))
 
                 ' For each row the Windows login is checked before the web login; the first clash
                 ' ends the search.
@@ -643,7 +643,7 @@ Public Class Mitarbeiter
         For i As Integer = 0 To tables.Length - 1
             ' Blank names and tables that do not exist are skipped without error.
             If tables(i).Trim.Length = 0 Then
-            ElseIf Not Runtime.DataLayer.DbTableExists(tables(i), connectString, pt, "LC") Then
+            ElseIf Not gecko.runtime.DataLayer.DbTableExists(tables(i), connectString, pt, "LC") Then
             Else
 
                 If deleteRecords = True Then
@@ -737,9 +737,9 @@ Public Class Mitarbeiter
     ''' employees are removed and not recreated.
     ''' </summary>
     Public Shared Function JahresdatenVortragen(ByVal strJahrFROM As String, ByVal strJahrTO As String, benutzerID As String, ByVal connectString As String) As String
-        ' A year is accepted only if "01.01." followed by it passes Runtime.Validation.IsDate.
-        If Not Runtime.Validation.IsDate("01.01." & strJahrFROM) Then Return "Von Jahr: Keine Jahreszahl"
-        If Not Runtime.Validation.IsDate("01.01." & strJahrTO) Then Return "Nach Jahr: Keine Jahreszahl"
+        ' A year is accepted only if "01.01." followed by it passes gecko.runtime.Validation.IsDate.
+        If Not gecko.runtime.Validation.IsDate("01.01." & strJahrFROM) Then Return "Von Jahr: Keine Jahreszahl"
+        If Not gecko.runtime.Validation.IsDate("01.01." & strJahrTO) Then Return "Nach Jahr: Keine Jahreszahl"
 
         'Löschen
         Dim strSql As String = "DELETE FROM StammJahr"
@@ -800,9 +800,9 @@ Public Class Mitarbeiter
         Dim findValue As String = pUserEmail
         If findValue.Length = 0 Then findValue = pUserLogin
         If connectStringUserDB.Length = 0 Then
-            UserId = Runtime.UsersModel.Users.UserId(findValue, connectStringDB, pt)
+            UserId = gecko.runtime.UsersModel.Users.UserId(findValue, connectStringDB, pt)
         Else
-            UserId = Runtime.UsersModel.Users.UserId(findValue, connectStringUserDB, pt)
+            UserId = gecko.runtime.UsersModel.Users.UserId(findValue, connectStringUserDB, pt)
 
         End If
         If UserId.Length = 0 Then Return "UserID für '" & pUserLogin & "' konnte nicht ermittelt werden."
@@ -888,7 +888,7 @@ Public Class Mitarbeiter
     ''' </summary>
     Private Shared Function SetFreigaben(ByVal mitarbeiterID As String, ByVal newMitarbeiterID As String, ByVal bIsDependingFreigabe As Boolean, ByVal connectString As String) As String
         Dim tabelle As String = "StdZugriff"
-        If Runtime.DataLayer.DbTableExists(tabelle, connectString, pt, "LC") = True Then
+        If gecko.runtime.DataLayer.DbTableExists(tabelle, connectString, pt, "LC") = True Then
 
             Dim strSql As String = ""
             If bIsDependingFreigabe Then
@@ -973,7 +973,7 @@ Public Class Mitarbeiter
                 ' Text that is not a number sets 0 instead of keeping the old value; the Saldo
                 ' setters behave the same way.
                 _stdsatz = 0
-                If Runtime.Validation.IsDouble(value) Then _stdsatz = Convert.ToDouble(value)
+                If gecko.runtime.Validation.IsDouble(value) Then _stdsatz = Convert.ToDouble(value)
             End Set
         End Property
         Public Property Eintritt As String
@@ -1089,7 +1089,7 @@ Public Class Mitarbeiter
             End Get
             Set(value As String)
                 _saldoFerienTage = 0
-                If Runtime.Validation.IsDouble(value) Then _saldoFerienTage = Convert.ToDouble(value)
+                If gecko.runtime.Validation.IsDouble(value) Then _saldoFerienTage = Convert.ToDouble(value)
             End Set
         End Property
         Public Property SaldoFerienStd As String
@@ -1098,7 +1098,7 @@ Public Class Mitarbeiter
             End Get
             Set(value As String)
                 _saldoFerienStd = 0
-                If Runtime.Validation.IsDouble(value) Then _saldoFerienStd = Convert.ToDouble(value)
+                If gecko.runtime.Validation.IsDouble(value) Then _saldoFerienStd = Convert.ToDouble(value)
             End Set
         End Property
         Public Property SaldoGleitzeit As String
@@ -1107,7 +1107,7 @@ Public Class Mitarbeiter
             End Get
             Set(value As String)
                 _saldoGleitzeit = 0
-                If Runtime.Validation.IsDouble(value) Then _saldoGleitzeit = Convert.ToDouble(value)
+                If gecko.runtime.Validation.IsDouble(value) Then _saldoGleitzeit = Convert.ToDouble(value)
             End Set
         End Property
         Public Property SaldoKompensation As String
@@ -1116,7 +1116,7 @@ Public Class Mitarbeiter
             End Get
             Set(value As String)
                 _saldoKompensation = 0
-                If Runtime.Validation.IsDouble(value) Then _saldoKompensation = Convert.ToDouble(value)
+                If gecko.runtime.Validation.IsDouble(value) Then _saldoKompensation = Convert.ToDouble(value)
             End Set
         End Property
         Public Property SaldoÜberzeit As String
@@ -1125,7 +1125,7 @@ Public Class Mitarbeiter
             End Get
             Set(value As String)
                 _saldoÜberzeit = 0
-                If Runtime.Validation.IsDouble(value) Then _saldoÜberzeit = Convert.ToDouble(value)
+                If gecko.runtime.Validation.IsDouble(value) Then _saldoÜberzeit = Convert.ToDouble(value)
             End Set
         End Property
 
@@ -1180,29 +1180,29 @@ Public Class Mitarbeiter
         ''' dr must hold every column read here; Items.Read provides them through SELECT *.
         ''' </summary>
         Private Sub CollectData(dr As DataRow)
-            _id = Runtime.Format.ToString(dr("ID"))
-            _bez = Runtime.Format.ToString(dr("BEZ"))
+            _id = gecko.runtime.Format.ToString(dr("ID"))
+            _bez = gecko.runtime.Format.ToString(dr("BEZ"))
 
-            _eintritt = Runtime.Format.ToString(dr("GULTIGVON"))
-            _austritt = Runtime.Format.ToString(dr("GULTIGBIS"))
+            _eintritt = gecko.runtime.Format.ToString(dr("GULTIGVON"))
+            _austritt = gecko.runtime.Format.ToString(dr("GULTIGBIS"))
 
-            _lohnKostenstelle = Runtime.Format.ToString(dr("GRUPPE1"))
-            _userLogin = Runtime.Format.ToString(dr("GRUPPE2"))
-            _userLoginExtern = Runtime.Format.ToString(dr("URL"))
-            _stammKostenstelle = Runtime.Format.ToString(dr("GRUPPE3"))
-            _personalNrLohn = Runtime.Format.ToString(dr("KONTO"))
-            _personalNrPZ = Runtime.Format.ToString(dr("PERSNR"))
-            _bereich = Runtime.Format.ToString(dr("BEREICH"))
-            _kategorie = Runtime.Format.ToString(dr("KATEGORIE"))
+            _lohnKostenstelle = gecko.runtime.Format.ToString(dr("GRUPPE1"))
+            _userLogin = gecko.runtime.Format.ToString(dr("GRUPPE2"))
+            _userLoginExtern = gecko.runtime.Format.ToString(dr("URL"))
+            _stammKostenstelle = gecko.runtime.Format.ToString(dr("GRUPPE3"))
+            _personalNrLohn = gecko.runtime.Format.ToString(dr("KONTO"))
+            _personalNrPZ = gecko.runtime.Format.ToString(dr("PERSNR"))
+            _bereich = gecko.runtime.Format.ToString(dr("BEREICH"))
+            _kategorie = gecko.runtime.Format.ToString(dr("KATEGORIE"))
 
-            _stdsatz = Runtime.Validation.ToDouble(dr("VSATZ"))
-            _saldoFerienTage = Runtime.Validation.ToDouble(dr("EsFERIEN"))
-            _saldoFerienStd = Runtime.Validation.ToDouble(dr("EsFerienStd"))
-            _saldoGleitzeit = Runtime.Validation.ToDouble(dr("EsGLZ"))
-            _saldoKompensation = Runtime.Validation.ToDouble(dr("EsKOMP"))
-            _saldoÜberzeit = Runtime.Validation.ToDouble(dr("EsMAZ"))
+            _stdsatz = gecko.runtime.Validation.ToDouble(dr("VSATZ"))
+            _saldoFerienTage = gecko.runtime.Validation.ToDouble(dr("EsFERIEN"))
+            _saldoFerienStd = gecko.runtime.Validation.ToDouble(dr("EsFerienStd"))
+            _saldoGleitzeit = gecko.runtime.Validation.ToDouble(dr("EsGLZ"))
+            _saldoKompensation = gecko.runtime.Validation.ToDouble(dr("EsKOMP"))
+            _saldoÜberzeit = gecko.runtime.Validation.ToDouble(dr("EsMAZ"))
 
-            If Runtime.Format.ToString(dr("VCODE")) = "1" Then
+            If gecko.runtime.Format.ToString(dr("VCODE")) = "1" Then
                 _bucheVerfallGLZ = True
             Else
                 _bucheVerfallGLZ = False
@@ -1210,20 +1210,20 @@ Public Class Mitarbeiter
 
             ' STATUS is read into Inaktiv, but Save derives STATUS from the exit date and does not
             ' use Inaktiv.
-            If Runtime.Format.ToString(dr("STATUS")) = Mitarbeiter.Status.Inaktiv Then
+            If gecko.runtime.Format.ToString(dr("STATUS")) = Mitarbeiter.Status.Inaktiv Then
                 _inaktiv = True
             Else
                 _inaktiv = False
             End If
-            If Runtime.Format.ToString(dr("KORE")) = Mitarbeiter.Lehrling Then
+            If gecko.runtime.Format.ToString(dr("KORE")) = Mitarbeiter.Lehrling Then
                 _lehrling = True
             Else
                 _lehrling = False
             End If
 
 
-            _mutiertAm = Runtime.Format.ToString(dr("MDATUM"))
-            _mutiertDurch = Runtime.Format.ToString(dr("BENUTZER"))
+            _mutiertAm = gecko.runtime.Format.ToString(dr("MDATUM"))
+            _mutiertDurch = gecko.runtime.Format.ToString(dr("BENUTZER"))
 
         End Sub
 
@@ -1252,12 +1252,12 @@ Public Class Mitarbeiter
             ' other text is kept as is.
             If _eintritt.Length = 0 Then
                 _eintritt = "-"
-            ElseIf Runtime.Validation.IsDate(_eintritt) Then
+            ElseIf gecko.runtime.Validation.IsDate(_eintritt) Then
                 _eintritt = Convert.ToDateTime(_eintritt).ToString("dd.MM.yyyy")
             End If
             If _austritt.Length = 0 Then
                 _austritt = "-"
-            ElseIf Runtime.Validation.IsDate(_austritt) Then
+            ElseIf gecko.runtime.Validation.IsDate(_austritt) Then
                 _austritt = Convert.ToDateTime(_austritt).ToString("dd.MM.yyyy")
             End If
 
@@ -1336,7 +1336,7 @@ Public Class Mitarbeiter
                 ' Runs only when that check was False, the save succeeded, and the exit date is a
                 ' valid date; "-" never qualifies. StdZugriff rows whose RESSOURCE equals the ID
                 ' are then deleted.
-                If Runtime.Validation.IsDate(_austritt) Then
+                If gecko.runtime.Validation.IsDate(_austritt) Then
                     ' Freigabe löschen
                     msg = SetFreigaben(_id, "", True, connectString)
                 End If
@@ -1639,20 +1639,20 @@ Public Class Mitarbeiter
 
             Private Sub CollectData(dr As DataRow)
 
-                _buchungsjahr = Runtime.Format.ToString(dr("JAHR"))
-                _id = Runtime.Format.ToString(dr("ID"))
-                _stdPlan = Runtime.Format.ToString(dr("STDPLAN"))
-                _ferienTage = Runtime.Validation.ToSingle(dr("FERIEN"))
-                _ferienStd = Runtime.Validation.ToSingle(dr("FERIENSTD"))
-                _pensum = Runtime.Validation.ToSingle(dr("PENSUM"))
-                _stdSatz = Runtime.Validation.ToSingle(dr("VSATZ"))
-                _jahreslohn = Runtime.Validation.ToSingle(dr("LOHN"))
-                _normalarbeitszeit = Runtime.Validation.ToSingle(dr("STDSOLL"))
-                _minGLZ = Runtime.Validation.ToSingle(dr("MINGLZ"))
-                _maxGLZ = Runtime.Validation.ToSingle(dr("MAXGLZ"))
+                _buchungsjahr = gecko.runtime.Format.ToString(dr("JAHR"))
+                _id = gecko.runtime.Format.ToString(dr("ID"))
+                _stdPlan = gecko.runtime.Format.ToString(dr("STDPLAN"))
+                _ferienTage = gecko.runtime.Validation.ToSingle(dr("FERIEN"))
+                _ferienStd = gecko.runtime.Validation.ToSingle(dr("FERIENSTD"))
+                _pensum = gecko.runtime.Validation.ToSingle(dr("PENSUM"))
+                _stdSatz = gecko.runtime.Validation.ToSingle(dr("VSATZ"))
+                _jahreslohn = gecko.runtime.Validation.ToSingle(dr("LOHN"))
+                _normalarbeitszeit = gecko.runtime.Validation.ToSingle(dr("STDSOLL"))
+                _minGLZ = gecko.runtime.Validation.ToSingle(dr("MINGLZ"))
+                _maxGLZ = gecko.runtime.Validation.ToSingle(dr("MAXGLZ"))
 
-                _mutiertAm = Runtime.Format.ToString(dr("MDATUM"))
-                _mutiertDurch = Runtime.Format.ToString(dr("BENUTZER"))
+                _mutiertAm = gecko.runtime.Format.ToString(dr("MDATUM"))
+                _mutiertDurch = gecko.runtime.Format.ToString(dr("BENUTZER"))
 
             End Sub
 
@@ -1820,8 +1820,8 @@ Public Class Mitarbeiter
                 strSql &= " AND LC<>'J'"
                 Dim dr As DataRow = GetDataRow(strSql, Nothing, connectString, pt, True, "", Nothing)
                 If dr IsNot Nothing Then
-                    If Runtime.Validation.IsSingle(dr("PENSUM")) Then result.Pensum = dr("PENSUM")
-                    If Runtime.Validation.IsSingle(dr("STDSOLL")) Then result.Tagessoll = dr("STDSOLL")
+                    If gecko.runtime.Validation.IsSingle(dr("PENSUM")) Then result.Pensum = dr("PENSUM")
+                    If gecko.runtime.Validation.IsSingle(dr("STDSOLL")) Then result.Tagessoll = dr("STDSOLL")
                 End If
             End If
 
@@ -1856,7 +1856,7 @@ Public Class Mitarbeiter
             'Order
             strSql &= " ORDER BY JAHR, MONAT"
 
-            Dim dt As DataTable = Runtime.DataLayer.GetData(strSql, Nothing, connectString, pt, "", Nothing)
+            Dim dt As DataTable = gecko.runtime.DataLayer.GetData(strSql, Nothing, connectString, pt, "", Nothing)
             Return dt
         End Function
 
@@ -1905,7 +1905,7 @@ Public Class Mitarbeiter
             'Order
             strSql &= " Order By JAHR, MONAT"
 
-            Dim dt As DataTable = Runtime.DataLayer.GetData(strSql, Nothing, connectString, pt, "", Nothing)
+            Dim dt As DataTable = gecko.runtime.DataLayer.GetData(strSql, Nothing, connectString, pt, "", Nothing)
             Return dt
         End Function
 
@@ -1916,10 +1916,10 @@ Public Class Mitarbeiter
         ''' </summary>
         Friend Shared Function Tagessoll(ByVal pMitarbeiterID As String, ByVal pDatum As String, ByVal connectString As String) As Single
             Dim result As Single = 0
-            If pMitarbeiterID.Length = 0 Or Not Runtime.Validation.IsDate(pDatum) Then Return result
+            If pMitarbeiterID.Length = 0 Or Not gecko.runtime.Validation.IsDate(pDatum) Then Return result
 
-            Dim buchungsjahr As String = Runtime.Extract.DatePart(pDatum, "y")
-            Dim monat As String = Runtime.Extract.DatePart(pDatum, "m")
+            Dim buchungsjahr As String = gecko.runtime.Extract.DatePart(pDatum, "y")
+            Dim monat As String = gecko.runtime.Extract.DatePart(pDatum, "m")
 
             Dim tag As String = ""
             Select Case CDate(pDatum).DayOfWeek
@@ -1948,7 +1948,7 @@ Public Class Mitarbeiter
             ' Any month value sorts above '00' in descending order, so the month row comes first.
             sql &= " Order By MONAT Desc"
             Dim value As String = GetSingleStringValue(sql, Nothing, connectString, pt, "", Nothing)
-            If value.Length <> 0 AndAlso Runtime.Validation.IsSingle(value) Then
+            If value.Length <> 0 AndAlso gecko.runtime.Validation.IsSingle(value) Then
                 result = value
             End If
 
@@ -2020,11 +2020,11 @@ Public Class Mitarbeiter
             Dim currentYear As Integer = Date.Today.Year
             Dim currentIndex As Integer = -1
 
-            Dim dt As DataTable = Runtime.DataLayer.GetData(sqlSelectCommand, Nothing, connectString, pt, "", Nothing)
+            Dim dt As DataTable = gecko.runtime.DataLayer.GetData(sqlSelectCommand, Nothing, connectString, pt, "", Nothing)
             If dt IsNot Nothing Then
                 Dim jahrIndex As Integer = 0
                 For Each dr As DataRow In dt.Rows
-                    Dim buchungsjahr As Integer = Runtime.Validation.ToInteger(dr("JAHR"))
+                    Dim buchungsjahr As Integer = gecko.runtime.Validation.ToInteger(dr("JAHR"))
                     ' Rows whose JAHR does not convert to a non-zero integer are skipped and do
                     ' not advance jahrIndex.
                     If Not buchungsjahr = 0 Then

@@ -639,7 +639,7 @@ Public Class Parzelle
         Return ""
     End Function
 #End Region
-    Private Shared pt As DataLayer.ProviderType = DataLayer.ProviderType.OleDb
+    Private Shared pt As DataLayer.ProviderType = DataLayer.ProviderType.SqlServer
 
     Private Shared Function SqlText(ByVal value As String) As String
         If value Is Nothing Then

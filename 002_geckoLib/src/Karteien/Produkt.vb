@@ -6,7 +6,7 @@ Namespace Karteien
   ''' therefore exist once per area.
   ''' </summary>
   Public Class Produkt
-    Private Shared pt As gecko.runtime.DataLayer.ProviderType = runtime.DataLayer.ProviderType.SqlClient
+    Private Shared pt As gecko.runtime.DataLayer.ProviderType = gecko.runtime.DataLayer.ProviderType.SqlServer
     Public ID As String = String.Empty
     Public Bezeichnung As String = String.Empty
     Public Bereich As String = String.Empty
@@ -40,7 +40,7 @@ Namespace Karteien
         strCmd &= " And BEREICH='" & Basis.SqlText(strBereichID) & "'"
         strCmd &= " And TYP='C'"
         strCmd &= " And LC<>'J'"
-        Dim strID As String = runtime.DataLayer.GetSingleStringValue(strCmd, Nothing, connectString, pt, "", Nothing)
+        Dim strID As String = gecko.runtime.DataLayer.GetSingleStringValue(strCmd, Nothing, connectString, pt, "", Nothing)
         Return strID
       End Get
     End Property
@@ -95,7 +95,7 @@ Namespace Karteien
       ' Deletes only the product in this area. The same ID in other areas remains.
       Dim key() As String = {"ID", "BEREICH", "TYP"}
       Dim value() As String = {produktID, bereichID, "C"}
-      Dim result As runtime.DataLayer.DbOperationResult = runtime.DataLayer.DeleteRow("Stamm", key, value, connectString, pt)
+      Dim result As gecko.runtime.DataLayer.DbOperationResult = gecko.runtime.DataLayer.DeleteRow("Stamm", key, value, connectString, pt)
       If result.ErrorMessage.Length <> 0 Then
         arrMessages(0) = produktID & " konnte in der Datenbank nicht gelöscht werden."
         arrMessages(1) = result.ErrorMessage
@@ -134,19 +134,19 @@ Namespace Karteien
       End If
 
       'Bedingungen geprüft
-      Dim result As runtime.DataLayer.DbOperationResult
+      Dim result As gecko.runtime.DataLayer.DbOperationResult
       Dim strCmd As String
       ' PenKopf is updated before Stamm. If the Stamm update fails, PenKopf already holds the new
       ' ID.
       Dim arrRefTabNamen() As String = {"PenKopf"}
       For i As Integer = 0 To arrRefTabNamen.Length - 1
-        If runtime.DataLayer.DbTableExists(arrRefTabNamen(i), connectString, pt, "LC") Then
+        If gecko.runtime.DataLayer.DbTableExists(arrRefTabNamen(i), connectString, pt, "LC") Then
           strCmd = "Update " & arrRefTabNamen(i)
           strCmd &= " Set PRODUKT='" & Basis.SqlText(strID_New) & "'"
           strCmd &= " Where PRODUKT='" & Basis.SqlText(strID_Old) & "'"
           ' References in other areas keep the old ID, matching the area-bound Stamm update below.
           strCmd &= " And BEREICH='" & Basis.SqlText(bereichID) & "'"
-          result = runtime.DataLayer.ExecuteSqlCommand(strCmd, connectString, pt)
+          result = gecko.runtime.DataLayer.ExecuteSqlCommand(strCmd, connectString, pt)
           If result.ErrorMessage.Length <> 0 Then
             arrMessages(0) = "Rename: PRODUKT konnte in der Tabelle " & arrRefTabNamen(i) & " nicht aktualisiert werden."
             arrMessages(1) = result.ErrorMessage
@@ -159,7 +159,7 @@ Namespace Karteien
       strCmd &= " Where ID='" & Basis.SqlText(strID_Old) & "'" 'ohne LC
       strCmd &= " And TYP='C'"
       strCmd &= " And BEREICH='" & Basis.SqlText(bereichID) & "'"
-      result = runtime.DataLayer.ExecuteSqlCommand(strCmd, connectString, pt)
+      result = gecko.runtime.DataLayer.ExecuteSqlCommand(strCmd, connectString, pt)
       If result.ErrorMessage.Length <> 0 Then
         arrMessages(0) = "Rename: ID konnte in der Tabelle Stamm nicht aktualisiert werden."
         arrMessages(1) = result.ErrorMessage
@@ -180,12 +180,12 @@ Namespace Karteien
       Dim strCmd As String
       Dim arrRefTabNamen() As String = {"PenKopf"}
       For i As Integer = 0 To arrRefTabNamen.Length - 1
-        If runtime.DataLayer.DbTableExists(arrRefTabNamen(i), connectString, pt, "LC") Then
+        If gecko.runtime.DataLayer.DbTableExists(arrRefTabNamen(i), connectString, pt, "LC") Then
           strCmd = "Select LC From " & arrRefTabNamen(i)
           strCmd &= " Where PRODUKT='" & Basis.SqlText(produktID) & "'"
           strCmd &= " And BEREICH='" & Basis.SqlText(bereichID) & "'"
           strCmd &= " And LC<>'J'"
-          Dim strValue As String = runtime.DataLayer.GetSingleStringValue(strCmd, Nothing, connectString, pt, "", Nothing)
+          Dim strValue As String = gecko.runtime.DataLayer.GetSingleStringValue(strCmd, Nothing, connectString, pt, "", Nothing)
           If strValue.Length <> 0 Then
             Return True
           End If
@@ -224,7 +224,7 @@ Namespace Karteien
       Dim field() As String = {"BEZ", "GULTIGVON", "GULTIGBIS", "GRUPPE1"}
       Dim value() As String = {Bezeichnung, GültigVon, GültigBis, codeBfsArbeit}
 
-      Dim result As runtime.DataLayer.DbOperationResult = runtime.DataLayer.UpdateRow("Stamm", key, keyValue, field, value, benutzerID, connectString, pt, False, False)
+      Dim result As gecko.runtime.DataLayer.DbOperationResult = gecko.runtime.DataLayer.UpdateRow("Stamm", key, keyValue, field, value, benutzerID, connectString, pt, False, False)
       Return result.ErrorMessage
     End Function
 

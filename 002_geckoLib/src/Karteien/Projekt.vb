@@ -6,7 +6,7 @@ Public Class Projekt
   ''' <summary>
   ''' Every query in this class, including the nested classes, uses this provider type.
   ''' </summary>
-  Private Shared pt As gecko.runtime.DataLayer.ProviderType = gecko.runtime.DataLayer.ProviderType.MicrosoftOledbProvider
+  Private Shared pt As gecko.runtime.DataLayer.ProviderType = gecko.runtime.DataLayer.ProviderType.SqlServer
 
   ''' <summary>
   ''' Column names of table Stamm, shared by CollectData, IsAdded and Save.

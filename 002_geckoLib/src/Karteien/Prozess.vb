@@ -332,7 +332,7 @@ Namespace Karteien
 
                 _webFileName = Check.IsVar(dr.Item("wUrl"))
                 If _webFileName.Length Then
-                    _webFileName = Extrakt.FileName(_webFileName)
+                    _webFileName = Extrakt.FileName(_webFileName, False)
                 End If
             End Sub
 

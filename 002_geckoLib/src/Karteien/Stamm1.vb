@@ -42,9 +42,9 @@ Public Class Stamm1
     Public Inaktiv As Boolean
 
     ''' <summary>
-    ''' Every query and update in this class goes through the Access provider.
+    ''' Every query and update in this class goes through the SQL Server provider.
     ''' </summary>
-    Private Shared pt As ProviderType = ProviderType.Access
+    Private Shared pt As ProviderType = ProviderType.SqlServer
 
     Structure DefTbl
 

@@ -4,7 +4,7 @@ Imports gecko.runtime.DataLayer
 Namespace Karteien
 Public Class Strasse
     Private Const mTableName As String = "Strasse"
-    Private Shared pt As ProviderType = ProviderType.SqlClient
+    Private Shared pt As ProviderType = ProviderType.SqlServer
 
     Public Enum SprachCode
         German = 9901

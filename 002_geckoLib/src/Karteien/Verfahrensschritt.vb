@@ -18,7 +18,7 @@ Namespace Karteien
 #Region "Members"
 
         '--- private class members ------------------------------------------------------
-        Private Shared pt As ProviderType = ProviderType.Access
+        Private Shared pt As ProviderType = ProviderType.SqlServer
         Private Const cTableName As String = "KPunkt"
 
 #End Region

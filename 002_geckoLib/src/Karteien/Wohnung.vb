@@ -216,21 +216,21 @@ Public Class Wohnung
         Get
             Dim myValue As String = ""
 
-            If gebäudeStatus = Gebaeude.Status.Projektiert Then
+            If gebäudeStatus = Gebäude.Status.Projektiert Then
                 myValue = Wohnung.Status.Projektiert
-            ElseIf gebäudeStatus = Gebaeude.Status.Bewilligt Then
+            ElseIf gebäudeStatus = Gebäude.Status.Bewilligt Then
                 myValue = Wohnung.Status.Bewilligt
-            ElseIf gebäudeStatus = Gebaeude.Status.Inbau Then
+            ElseIf gebäudeStatus = Gebäude.Status.Inbau Then
                 myValue = Wohnung.Status.InBau
-            ElseIf gebäudeStatus = Gebaeude.Status.Bestehend Then
+            ElseIf gebäudeStatus = Gebäude.Status.Bestehend Then
                 myValue = Wohnung.Status.Bestehend
-            ElseIf gebäudeStatus = Gebaeude.Status.NichtNutzbar Then
+            ElseIf gebäudeStatus = Gebäude.Status.NichtNutzbar Then
                 myValue = Wohnung.Status.NichtNutzbar
-            ElseIf gebäudeStatus = Gebaeude.Status.Aufgehoben Then
+            ElseIf gebäudeStatus = Gebäude.Status.Abgebrochen Then
                 myValue = Wohnung.Status.Aufgehoben
-            ElseIf gebäudeStatus = Gebaeude.Status.NichtRealisiert Then
+            ElseIf gebäudeStatus = Gebäude.Status.NichtRealisiert Then
                 myValue = Wohnung.Status.NichtRealisiert
-            ElseIf gebäudeStatus = Gebaeude.Status.Annulliert Then
+            ElseIf gebäudeStatus = Gebäude.Status.Annulliert Then
                 myValue = Wohnung.Status.Annulliert
             End If
 

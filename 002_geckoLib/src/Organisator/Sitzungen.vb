@@ -737,7 +737,7 @@ Public Class Teilnehmer
       _rolleBezeichnung = DB.RolleBezeichnung(kommissionsID, Me.TeilnehmerID, sitzungsDatum, connectString)
 
       _nachname = Runtime.Check.IsVar(dr("NACHNAME"))
-      _vorname = Runtime.Check.IsVar(dr("RUFNAME"))
+      _vorname = Runtime.Check.IsVar(dr("VORNAME"))
 
       Dim strItemValue As String
       strItemValue = Runtime.Check.IsVar(dr("ANSATZ1"))

@@ -85,7 +85,7 @@ Public Class Buchung
 
       ' The trailing $ addresses the whole worksheet by name in an OLE DB Excel query.
       stCommand = "Select * From [" + stSheetname + "$]"
-      dtbExcel = Gecko.lib.Data.Db.GetDataTable(stCommand, connectString, gecko.lib.Data.Db.ConnectionType.Missing)
+      dtbExcel = Gecko.lib.Data.Db.GetDataTable(stCommand, stConnString, gecko.lib.Data.Db.ConnectionType.Missing)
       ' A failed read ends the import before any booking is written.
       If dtbExcel Is Nothing Then
          Return "Excel-Datei konnte nicht geöffnet werden. Überprüfe die Formatierung."

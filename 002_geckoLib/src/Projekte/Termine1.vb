@@ -37,22 +37,18 @@ Public Class Termine1
       If itemsV IsNot Nothing _
       AndAlso itemsV.bb.Count Then
          Dim itemV As gecko.lib.Karteien.Verfahrensschritt.Item = itemsV.bb(0)
-         Dim itemT As gecko.lib.Aufgaben.Termin.Item
+         Dim itemT As New Termine1.Item
 
-         ' The task is written through Aufgaben.Termin.Item, not through this class's Item, so its
-         ' own validation and columns apply.
-         itemT = New gecko.lib.Aufgaben.Termin.Item("PROJ")
-         itemT.FALLID = pProjektID
-         itemT.ZNR = pProjektZNR
-         itemT.Bereich = pProjektArt
-         itemT.FolgeNr = itemV.FolgeNr
-         itemT.ID = itemV.ID
-         itemT.Bezeichnung = itemV.Bezeichnung
-         itemT.Datum = pDatum
+         ' The task is written through this class's Item, so it lands in ProjTermin where
+         ' GetTermine and Items.Read look for it.
+         itemT.ProjektID = pProjektID
+         itemT.ProjektZNR = pProjektZNR
+         itemT.ProjektArt = pProjektArt
+         itemT.AufgabeFolge = itemV.FolgeNr
+         itemT.AufgabeID = itemV.ID
+         itemT.AufgabeBEZ = itemV.Bezeichnung
+         itemT.DatumStart = pDatum
          itemT.Verantwortlich = itemV.Verantwortlich
-         ' Advance and effective amounts start at zero.
-         itemT.BetragAkonto = 0.0
-         itemT.BetragEffektiv = 0.0
          itemT.Notizen = ""
 
          stError = itemT.Save(userLogin, connectString)

@@ -65,7 +65,7 @@ Namespace Qms
                 Dim i As Integer
                 Dim x As String
                 For i = 0 To arItems.Count - 1
-                    x = IsVar(arItems(0))
+                    x = IsVar(arItems(i))
                     If x.Length > 5 Then
                         x = x.Substring(5)
                         If IsNumeric(x) = True Then

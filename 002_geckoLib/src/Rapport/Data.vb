@@ -4,10 +4,10 @@ Imports gecko.lib.Karteien.Mandant
 
 Namespace Rapport
 ''' <summary>
-''' Shared query helpers; every database call goes through the OleDb provider in pt.
+''' Shared query helpers; every database call goes through the SQL Server provider in pt.
 ''' </summary>
 Public Class Data
-    Private Shared pt As ProviderType = ProviderType.OleDb
+    Private Shared pt As ProviderType = ProviderType.SqlServer
 
     ''' <summary>
     ''' Doubles single quotes for SQL literals and DataTable.Select filters. Nothing becomes "".
@@ -30,7 +30,7 @@ Public Class Data
             strSql &= " AND DATUM='" & strDatum.ToString("dd.MM.yyyy") & "'"
             strSql &= " AND VERRECH IN ('N', 'A')"
 
-            Dim str As String = runtime.DataLayer.GetSingleStringValue(strSql, Nothing, connectString, pt)
+            Dim str As String = gecko.runtime.DataLayer.GetSingleStringValue(strSql, Nothing, connectString, pt)
             If Validation.IsDouble(str) Then
                 total = System.Convert.ToDouble(str)
             End If
@@ -51,7 +51,7 @@ Public Class Data
             strSql &= " AND Stunden.DATUM='" & strDatum.ToString("dd.MM.yyyy") & "'"
             strSql &= " AND Stamm.VCODE IN ('V', 'P', 'I')"
 
-            Dim str As String = runtime.DataLayer.GetSingleStringValue(strSql, Nothing, connectString, pt)
+            Dim str As String = gecko.runtime.DataLayer.GetSingleStringValue(strSql, Nothing, connectString, pt)
             If Validation.IsDouble(str) Then
                 Return CDbl(str)
             End If
@@ -81,7 +81,7 @@ Public Class Data
             strSql &= " AND Stunden.VERRECH IN ('N', 'A')"
             strSql &= " AND Stunden.KONTO IN " & strKonten
 
-            Dim str As String = runtime.DataLayer.GetSingleStringValue(strSql, Nothing, connectString, pt)
+            Dim str As String = gecko.runtime.DataLayer.GetSingleStringValue(strSql, Nothing, connectString, pt)
             If Validation.IsDouble(str) Then
                 total = CDbl(str)
             End If
@@ -170,7 +170,7 @@ Public Class Data
         strSql &= " WHERE TYP='K'"
         strSql &= " ORDER BY BEREICH,ID"
 
-        DtStamm = runtime.DataLayer.GetData(strSql, Nothing, connectString, pt)
+        DtStamm = gecko.runtime.DataLayer.GetData(strSql, Nothing, connectString, pt)
 
         strSql = "SELECT ID"
         strSql &= ", DATUM"
@@ -185,7 +185,7 @@ Public Class Data
         strSql &= " AND LC<>'J'"
         strSql &= " ORDER BY DATSORT DESC"
 
-        dtHidSun = runtime.DataLayer.GetData(strSql, Nothing, connectString, pt)
+        dtHidSun = gecko.runtime.DataLayer.GetData(strSql, Nothing, connectString, pt)
 
         ' Nothing is returned only when the Stunden query failed. An employee without bookings
         ' gets an empty table.
@@ -216,61 +216,61 @@ Public Class Data
             Dim KORE As String
 
             'Fehlerhaft falsches Buchungsdatum
-            DatumStunden = runtime.Format.ToString(recS("DATUM"))
+            DatumStunden = gecko.runtime.Format.ToString(recS("DATUM"))
             ' The date text is dd.MM.yyyy, so characters 6-7 are the first two year digits. For
             ' example, "20" in a four-digit year starting with 20. Any year outside 19xx or 20xx
             ' is flagged.
             If DatumStunden.Length >= 6 AndAlso (DatumStunden.Substring(6, 2) <> "19" And DatumStunden.Substring(6, 2) <> "20") Then
                 dr = StundenView.NewRow
-                dr.Item("ID") = runtime.Format.ToString(recS("ID"))
-                dr.Item("DATUM") = runtime.Format.ToString(recS("DATUM"))
-                dr.Item("KONTO") = runtime.Format.ToString(recS("KONTO"))
-                dr.Item("MENGE") = runtime.Format.ToString(recS("MENGE"))
-                dr.Item("BUCHTXT") = runtime.Format.ToString(recS("BUCHTXT"))
+                dr.Item("ID") = gecko.runtime.Format.ToString(recS("ID"))
+                dr.Item("DATUM") = gecko.runtime.Format.ToString(recS("DATUM"))
+                dr.Item("KONTO") = gecko.runtime.Format.ToString(recS("KONTO"))
+                dr.Item("MENGE") = gecko.runtime.Format.ToString(recS("MENGE"))
+                dr.Item("BUCHTXT") = gecko.runtime.Format.ToString(recS("BUCHTXT"))
                 dr.Item("NOTIZ") = "Falsches Buchungsdatum"
                 StundenView.Rows.Add(dr)
             Else
                 'Fehlerhaft Id nicht definiert
                 If DtStamm IsNot Nothing Then
-                    KontoStunden = runtime.Format.ToString(recS("KONTO"))
-                    BereichStunden = runtime.Format.ToString(recS("BEREICH"))
+                    KontoStunden = gecko.runtime.Format.ToString(recS("KONTO"))
+                    BereichStunden = gecko.runtime.Format.ToString(recS("BEREICH"))
                     Filter = "ID='" & SqlText(KontoStunden) & "' And BEREICH='" & SqlText(BereichStunden) & "'"
                     xFilter = DtStamm.Select(Filter)
                     If xFilter.Length = 0 Then
                         dr = StundenView.NewRow
-                        dr.Item("ID") = runtime.Format.ToString(recS("ID"))
-                        dr.Item("DATUM") = runtime.Format.ToString(recS("DATUM"))
-                        dr.Item("KONTO") = runtime.Format.ToString(recS("KONTO"))
-                        dr.Item("MENGE") = runtime.Format.ToString(recS("MENGE"))
-                        dr.Item("BUCHTXT") = runtime.Format.ToString(recS("BUCHTXT"))
+                        dr.Item("ID") = gecko.runtime.Format.ToString(recS("ID"))
+                        dr.Item("DATUM") = gecko.runtime.Format.ToString(recS("DATUM"))
+                        dr.Item("KONTO") = gecko.runtime.Format.ToString(recS("KONTO"))
+                        dr.Item("MENGE") = gecko.runtime.Format.ToString(recS("MENGE"))
+                        dr.Item("BUCHTXT") = gecko.runtime.Format.ToString(recS("BUCHTXT"))
                         dr.Item("NOTIZ") = "ID Leistungsart nicht definiert"
                         StundenView.Rows.Add(dr)
                     Else
                         If koPflichtig = True Then
                             'Fehlerhaft Doppelkontierung Kostennummer oder Träger
-                            KOST = runtime.Format.ToString(recS("KOST"))
-                            KTR = runtime.Format.ToString(recS("KTR"))
+                            KOST = gecko.runtime.Format.ToString(recS("KOST"))
+                            KTR = gecko.runtime.Format.ToString(recS("KTR"))
                             If KOST.Length <> 0 And KTR.Length <> 0 Then
                                 dr = StundenView.NewRow
-                                dr.Item("ID") = runtime.Format.ToString(recS("ID"))
-                                dr.Item("DATUM") = runtime.Format.ToString(recS("DATUM"))
-                                dr.Item("KONTO") = runtime.Format.ToString(recS("KONTO"))
-                                dr.Item("MENGE") = runtime.Format.ToString(recS("MENGE"))
-                                dr.Item("BUCHTXT") = runtime.Format.ToString(recS("BUCHTXT"))
+                                dr.Item("ID") = gecko.runtime.Format.ToString(recS("ID"))
+                                dr.Item("DATUM") = gecko.runtime.Format.ToString(recS("DATUM"))
+                                dr.Item("KONTO") = gecko.runtime.Format.ToString(recS("KONTO"))
+                                dr.Item("MENGE") = gecko.runtime.Format.ToString(recS("MENGE"))
+                                dr.Item("BUCHTXT") = gecko.runtime.Format.ToString(recS("BUCHTXT"))
                                 dr.Item("NOTIZ") = "Doppelkontierung Kostenrechnung"
                                 StundenView.Rows.Add(dr)
                             ElseIf KOST.Length = 0 And KTR.Length = 0 Then
                                 'Fehlerhaft Kontierung Kostenrechnung fehlt
-                                KORE = runtime.Format.ToString(xFilter(0).Item("KORE"))
+                                KORE = gecko.runtime.Format.ToString(xFilter(0).Item("KORE"))
                                 ' KORE "N" marks an activity that needs no cost accounting, so a
                                 ' booking without KOST and KTR is fine there.
                                 If KORE.ToUpper <> "N" Then
                                     dr = StundenView.NewRow
-                                    dr.Item("ID") = runtime.Format.ToString(recS("ID"))
-                                    dr.Item("DATUM") = runtime.Format.ToString(recS("DATUM"))
-                                    dr.Item("KONTO") = runtime.Format.ToString(recS("KONTO"))
-                                    dr.Item("MENGE") = runtime.Format.ToString(recS("MENGE"))
-                                    dr.Item("BUCHTXT") = runtime.Format.ToString(recS("BUCHTXT"))
+                                    dr.Item("ID") = gecko.runtime.Format.ToString(recS("ID"))
+                                    dr.Item("DATUM") = gecko.runtime.Format.ToString(recS("DATUM"))
+                                    dr.Item("KONTO") = gecko.runtime.Format.ToString(recS("KONTO"))
+                                    dr.Item("MENGE") = gecko.runtime.Format.ToString(recS("MENGE"))
+                                    dr.Item("BUCHTXT") = gecko.runtime.Format.ToString(recS("BUCHTXT"))
                                     dr.Item("NOTIZ") = "Fehlende Kontierung Kostenrechnung"
                                     StundenView.Rows.Add(dr)
                                 End If
@@ -474,7 +474,7 @@ Public Class Data
             sqlStdSatz &= " AND TYP='M'"
             sqlStdSatz &= " AND JAHR='" & strJahr & "'"
 
-            strStdSatz = runtime.DataLayer.GetSingleStringValue(sqlStdSatz, Nothing, connectString, pt)
+            strStdSatz = gecko.runtime.DataLayer.GetSingleStringValue(sqlStdSatz, Nothing, connectString, pt)
             If Validation.IsSingle(strStdSatz) Then ansatz = System.Convert.ToSingle(strStdSatz)
         End If
 
@@ -486,7 +486,7 @@ Public Class Data
         sqlSatz &= " WHERE ID='" & SqlText(mitarbeiterID) & "'"
         sqlSatz &= " AND TYP='M'"
 
-        strStdSatz = runtime.DataLayer.GetSingleStringValue(sqlSatz, Nothing, connectString, pt)
+        strStdSatz = gecko.runtime.DataLayer.GetSingleStringValue(sqlSatz, Nothing, connectString, pt)
         If Validation.IsSingle(strStdSatz) Then ansatz = System.Convert.ToSingle(strStdSatz)
 
         Return ansatz
@@ -520,21 +520,21 @@ Public Class Data
                 sqlSatz &= " And AUFTRAG='" & SqlText(pAuftrag) & "'"
                 sqlSatz &= " And JAHR='" & strJahr & "'"
 
-                Dim str As String = runtime.DataLayer.GetSingleStringValue(sqlSatz, Nothing, connectString, pt)
+                Dim str As String = gecko.runtime.DataLayer.GetSingleStringValue(sqlSatz, Nothing, connectString, pt)
                 If Validation.IsSingle(str) = True Then
                     resStdSatz = System.Convert.ToSingle(str)
                 End If
             End If
 
             ' ProjRessource is queried only when the table exists and StdSatz gave no rate.
-            If resStdSatz = 0.0! AndAlso runtime.DataLayer.DbTableExists("ProjRessource", connectString, pt, "LC") Then
+            If resStdSatz = 0.0! AndAlso gecko.runtime.DataLayer.DbTableExists("ProjRessource", connectString, pt, "LC") Then
                 Dim sqlProjRes As String
                 sqlProjRes = "SELECT VSATZ FROM ProjRessource"
                 sqlProjRes &= " WHERE RESSOURCE='" & SqlText(pMitarbeiter) & "'"
                 sqlProjRes &= " And BEREICH='" & SqlText(pBereich) & "'"
                 sqlProjRes &= " And AUFTRAG='" & SqlText(pAuftrag) & "'"
 
-                Dim str As String = runtime.DataLayer.GetSingleStringValue(sqlProjRes, Nothing, connectString, pt)
+                Dim str As String = gecko.runtime.DataLayer.GetSingleStringValue(sqlProjRes, Nothing, connectString, pt)
                 If Validation.IsSingle(str) = True Then
                     resStdSatz = System.Convert.ToSingle(str)
                 End If
@@ -551,7 +551,7 @@ Public Class Data
             sqlStdSatz &= " AND TYP='M'"
             sqlStdSatz &= " AND JAHR='" & strJahr & "'"
 
-            Dim str As String = runtime.DataLayer.GetSingleStringValue(sqlStdSatz, Nothing, connectString, pt)
+            Dim str As String = gecko.runtime.DataLayer.GetSingleStringValue(sqlStdSatz, Nothing, connectString, pt)
             If Validation.IsSingle(str) = True Then
                 resStdSatz = System.Convert.ToSingle(str)
             End If
@@ -564,7 +564,7 @@ Public Class Data
             sqlStdSatz &= " WHERE ID='" & SqlText(pMitarbeiter) & "'"
             sqlStdSatz &= " AND TYP='M'"
 
-            Dim str As String = runtime.DataLayer.GetSingleStringValue(sqlStdSatz, Nothing, connectString, pt)
+            Dim str As String = gecko.runtime.DataLayer.GetSingleStringValue(sqlStdSatz, Nothing, connectString, pt)
             If Validation.IsSingle(str) = True Then resStdSatz = System.Convert.ToSingle(str)
         End If
 
@@ -593,12 +593,12 @@ Public Class Data
         End If
 
         'Jahresabschluss ausgeführt
-        strJahr = runtime.Extract.DatePart(myDatum.ToString("dd.MM.yyyy"), "y")
+        strJahr = gecko.runtime.Extract.DatePart(myDatum.ToString("dd.MM.yyyy"), "y")
         strSql = "SELECT OPTION1"
         strSql &= " FROM MyInternCode"
         strSql &= " WHERE GRUPPE='BUCHJ'"
         strSql &= " AND ID='" & strJahr & "'"
-        isClosed = runtime.DataLayer.GetSingleStringValue(strSql, Nothing, connectString, pt)
+        isClosed = gecko.runtime.DataLayer.GetSingleStringValue(strSql, Nothing, connectString, pt)
         ' The year is closed when OPTION1 is "J" in either case. Any other value, including empty,
         ' leaves it open.
         If isClosed.ToUpper = "J" Then Return True
@@ -631,7 +631,7 @@ Public Class Data
 
         'JahresPensum
         strSql = Zeitsaldo.SqlMitarbeiterJahresSoll(mitarbeiterId, jahr, True)
-        dtJahresPensum = runtime.DataLayer.GetData(strSql, Nothing, connectString, pt)
+        dtJahresPensum = gecko.runtime.DataLayer.GetData(strSql, Nothing, connectString, pt)
         If dtJahresPensum Is Nothing Then Return 0
 
         Dim wDtJahresPensum As DataTable
@@ -887,7 +887,7 @@ Public Class Data
         If parameter.RappRangeKtoKorrGLZminus.Length <> 0 Then strSql &= " And KONTO NOT IN " & parameter.RappRangeKtoKorrGLZminus
         If parameter.RappRangeKtoNichtBezahlt.Length <> 0 Then strSql &= " And KONTO NOT IN " & parameter.RappRangeKtoNichtBezahlt
 
-        dtFrom = runtime.DataLayer.GetData(strSql, Nothing, connectString, pt)
+        dtFrom = gecko.runtime.DataLayer.GetData(strSql, Nothing, connectString, pt)
         If dtFrom IsNot Nothing Then
             For Each row As DataRow In dtFrom.Rows
                 retIstStd = retIstStd + Validation.ToSingle(row("IST"))
@@ -903,7 +903,7 @@ Public Class Data
             strSql &= " And DATSORT>='" & datumVon & "'"
             strSql &= " And DATSORT<='" & datumBis & "'"
             strSql &= " And KONTO IN " & parameter.RappRangeKtoKorrGLZminus
-            dtFrom = runtime.DataLayer.GetData(strSql, Nothing, connectString, pt)
+            dtFrom = gecko.runtime.DataLayer.GetData(strSql, Nothing, connectString, pt)
             If dtFrom IsNot Nothing Then
                 For Each row As DataRow In dtFrom.Rows
                     retReduzierung = retReduzierung + Validation.ToSingle(row("IST"))
@@ -971,7 +971,7 @@ Public Class Data
                     ' of a leap year.
                     xTag = Date.DaysInMonth(CInt(periode), iMonth + 1)
                     myDatum = xTag.ToString & "." & (iMonth + 1).ToString & "." & periode
-                    myDatum = runtime.Format.Datum(myDatum)
+                    myDatum = gecko.runtime.Format.Datum(myDatum)
                     myStdItem.BelegID = ""
                     myStdItem.RessourceID = ressourceID
                     myStdItem.BereichID = bereich
@@ -1030,7 +1030,7 @@ Public Class Data
         strSql &= ", Stamm.GRUPPE3"
         strSql &= " ORDER BY Stunden.RESSOURCE"
 
-        dtStMit = runtime.DataLayer.GetData(strSql, Nothing, connectString, pt)
+        dtStMit = gecko.runtime.DataLayer.GetData(strSql, Nothing, connectString, pt)
         If dtStMit Is Nothing Then Return Nothing
 
         For Each row As DataRow In dtStMit.Rows
@@ -1107,7 +1107,7 @@ Public Class Data
         strSql &= " INNER JOIN StammJahr ON (Stamm.ID=StammJahr.ID AND Stamm.TYP='M')"
         strSql &= " WHERE StammJahr.JAHR='" & SqlText(vJahr) & "'"
 
-        tbStJahr = runtime.DataLayer.GetData(strSql, Nothing, connectString, pt)
+        tbStJahr = gecko.runtime.DataLayer.GetData(strSql, Nothing, connectString, pt)
         If tbStJahr Is Nothing Then Return retTb
 
         For Each rowStjahr As DataRow In tbStJahr.Rows

@@ -187,7 +187,7 @@ Namespace Rapport
                 Dim k As DateTime = CDate(pKommen)
                 Dim g As DateTime = CDate(pGehen)
                 If g > k Then
-                    If g.Subtract(k).Minutes >= 1 Then
+                    If g.Subtract(k).TotalMinutes >= 1 Then
                         Return True
                     End If
                 End If
@@ -404,11 +404,13 @@ Namespace Rapport
 
                         If lastAdjustID.Length <> 0 Then
                             'get last diff
-                            diff = summeModified - totalMenge
+                            diff = currentStd - (totalMenge - totalMengeVerteilen) - summeModified
                             updateCmd = "UPDATE Stunden"
-                            updateCmd &= " SET MENGE=MENGE" & diff.ToString("#,##0.00")
+                            updateCmd &= " SET MENGE=MENGE+(" & diff.ToString("0.00", System.Globalization.CultureInfo.InvariantCulture) & ")"
                             updateCmd &= " WHERE ID='" & lastAdjustID & "'"
                             updateCmd &= " AND RESSOURCE='" & SqlText(mitarbeiterID) & "'"
+                            Dim tLast As DataLayer.DbOperationResult = DataLayer.ExecuteSqlCommand(updateCmd, connectString, pt)
+                            If tLast.ErrorMessage.Length <> 0 Then Return tLast.ErrorMessage
                         End If
 
                     End If

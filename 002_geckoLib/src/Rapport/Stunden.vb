@@ -65,7 +65,7 @@ Public Class Stunden
     Public Const FlagÜberzeit As String = "1"
     Public Const FlagVerbucht As String = "J"
 
-    Private Shared pt As DataLayer.ProviderType = DataLayer.ProviderType.SqlClient
+    Private Shared pt As DataLayer.ProviderType = DataLayer.ProviderType.SqlServer
 
     ''' <summary>
     ''' Doubles single quotes so the value fits inside a quoted SQL literal. Nothing becomes an

@@ -32,11 +32,11 @@ Public Class Akte
             If modulID = "BAKO" Then
                 result = gecko.lib.Bau.Dossier.Bezeichnung(pFallID, pFallZNR, connectString)
             ElseIf modulID = "PEKO" Then
-                result = gecko.lib.Karteien.Geschaeft.Bezeichnung(pFallID, pFallZNR, pFallBereichID, connectString)
+                result = gecko.lib.Registerkontrolle.Geschäft.Bezeichnung(pFallID, pFallZNR, pFallBereichID, connectString)
             ElseIf modulID = "QMS" Then
                 result = gecko.lib.Karteien.Handbuch.Bezeichnung(pFallID, connectString)
             ElseIf modulID = "ANBU" Then
-                result = gecko.lib.Inventar.Anlage.Bezeichnung(pFallID, pFallID, areaID, connectString)
+                result = gecko.lib.Inventar.Anlage.Bezeichnung(pFallID, pFallZNR, areaID, connectString)
             ElseIf modulID = "RAPP" Then
                 result = gecko.lib.Karteien.Auftrag.Bezeichnung(pFallID, pFallBereichID, connectString)
             ElseIf modulID = "RES" Then

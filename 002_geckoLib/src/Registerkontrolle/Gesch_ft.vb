@@ -3390,6 +3390,22 @@ Public Class Geschäft
                 End Get
             End Property
 
+            Sub New()
+                Me._id = String.Empty
+                Me._bereich = String.Empty
+                Me._fallID = String.Empty
+                Me._fallZNR = String.Empty
+                Me._datum = String.Empty
+                Me._datumBis = String.Empty
+                Me._mutiertAm = String.Empty
+                Me._mutiertDurch = String.Empty
+                Me._fallName = String.Empty
+            End Sub
+            Friend Sub New(ByVal dr As System.Data.DataRow, ByVal joinLeistungserbringer As Boolean)
+                Me.New()
+                CollectData(dr, joinLeistungserbringer)
+            End Sub
+
             Private Sub CollectData(ByVal dr As System.Data.DataRow, ByVal joinLeistungserbringer As Boolean)
                 Me._id = Check.IsVar(dr.Item("ID"))
 

@@ -5,7 +5,7 @@ Namespace Schlüssel
 
     Public Class DB
 
-        Private Shared pt As DataLayer.ProviderType = DataLayer.ProviderType.SqlOleDb
+        Private Shared pt As DataLayer.ProviderType = DataLayer.ProviderType.SqlServer
 
         Shared Function GetSchliessplan(ByVal connectString As String,
                                    Optional ByVal pIncludeEmptySelection As Boolean = False) As DataTable
@@ -134,7 +134,7 @@ Namespace Schlüssel
 
         Private Const cTableName As String = "KeyPlan"
 
-        Private Shared pt As DataLayer.ProviderType = DataLayer.ProviderType.SqlOleDb
+        Private Shared pt As DataLayer.ProviderType = DataLayer.ProviderType.SqlServer
 
         Public Shared ReadOnly Property ID(ByVal pSchliessplanNr As String,
                                   ByVal connectString As String) As String
@@ -402,7 +402,7 @@ Namespace Schlüssel
 
         Private Const cTableName As String = "KeyPlanGebRel"
 
-        Private Shared pt As DataLayer.ProviderType = DataLayer.ProviderType.SqlOleDb
+        Private Shared pt As DataLayer.ProviderType = DataLayer.ProviderType.SqlServer
 
         Public Structure DefTbl
             Dim dummy As String

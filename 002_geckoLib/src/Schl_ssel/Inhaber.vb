@@ -436,7 +436,7 @@ Namespace Schlüssel
     End Function
 
     Private Const cTableName As String = "KeyInhaber"
-    Private Shared pt As DataLayer.ProviderType = DataLayer.ProviderType.Access
+    Private Shared pt As DataLayer.ProviderType = DataLayer.ProviderType.SqlServer
 
   End Class
 End Namespace

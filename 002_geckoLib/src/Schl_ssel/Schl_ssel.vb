@@ -786,7 +786,7 @@ Public Class Schlüssel
 #Region "Datenstrukturen (privat)"
 
   Private Const cTableName As String = "KeyNr"
-  Private Shared pt As DataLayer.ProviderType = COLTypes.pt
+  Private Shared pt As DataLayer.ProviderType = DataLayer.ProviderType.SqlServer
 
   ''' <summary>
   ''' Doubles single quotes so a value can sit inside a quoted SQL or filter literal. Nothing

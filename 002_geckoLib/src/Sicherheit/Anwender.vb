@@ -8,7 +8,7 @@ Namespace Sicherheit
         ''' <summary>
         ''' Every query in this class uses this one provider type.
         ''' </summary>
-        Private Shared pt As ProviderType = ProviderType.CData
+        Private Shared pt As ProviderType = ProviderType.SqlServer
 
         ''' <summary>
         ''' The account is looked up by e-mail first and by user name (BEZ) only when the e-mail

@@ -19,7 +19,7 @@ Public Class ZugriffRapporte
         Public Const AREAID As String = "AREAID"
     End Structure
 
-    Private Shared pt As DataLayer.ProviderType = DataLayer.ProviderType.OleDb
+    Private Shared pt As DataLayer.ProviderType = DataLayer.ProviderType.SqlServer
     ''' <summary>
     ''' Replaces all access rows of mitarbeiterID: first deletes, then inserts one row per list
     ''' entry. An empty list leaves none. If an insert fails, the old set is already gone and only
@@ -89,7 +89,7 @@ End Class
 ''' </summary>
 Public Class ZugriffDokumente
 
-    Private Shared pt As DataLayer.ProviderType = DataLayer.ProviderType.OleDb
+    Private Shared pt As DataLayer.ProviderType = DataLayer.ProviderType.SqlServer
     ''' <summary>
     ''' Same replace pattern for ZugriffDokument: delete every row of userID, then add one DOKGRUPPE
     ''' row per item.

@@ -12,7 +12,7 @@ Partial Public Class Zugriff
     ''' Provider type passed to every data-layer call in this class, including those of the nested
     ''' Item class.
     ''' </summary>
-    Private Shared pt As gecko.runtime.DataLayer.ProviderType = gecko.runtime.DataLayer.ProviderType.OLE
+    Private Shared pt As gecko.runtime.DataLayer.ProviderType = gecko.runtime.DataLayer.ProviderType.SqlServer
 
     ''' <summary>
     ''' Doubles single quotes so a value can sit inside a '...' SQL literal; for example, a'b
@@ -359,7 +359,7 @@ Partial Public Class Zugriff
                         Dim regs() As String = GetDependingRegistergruppen("")
                         Dim regID As String, found As Boolean
                         For Each row As DataRow In dt.Rows
-                            regID = runtime.Format.ToString(row("ID"))
+                            regID = gecko.runtime.Format.ToString(row("ID"))
                             found = False
                             For i As Integer = 0 To regs.Length - 1
                                 If regID = regs(i) Then
@@ -370,7 +370,7 @@ Partial Public Class Zugriff
                                 ' Register-group rights are keyed by "pRegister" plus the group
                                 ' ID; for example, group ABC becomes "pRegisterABC".
                                 entries.Add(New WindowsClientFunktion With {
-                                                .ID = "pRegister" & regID, .BEZ = runtime.Format.ToString(row("BEZ")), .Parent = parent})
+                                                .ID = "pRegister" & regID, .BEZ = gecko.runtime.Format.ToString(row("BEZ")), .Parent = parent})
                             End If
                         Next
                     End If
@@ -818,7 +818,7 @@ Partial Public Class Zugriff
 
         End If
 
-        Dim dt = runtime.DataLayer.GetData(sql, Nothing, connectString, pt, "", Nothing)
+        Dim dt = gecko.runtime.DataLayer.GetData(sql, Nothing, connectString, pt, "", Nothing)
         ' No matching row, or more than one, counts as not locked.
         If dt Is Nothing Then
             Return String.Empty
@@ -829,7 +829,7 @@ Partial Public Class Zugriff
         Dim r = dt.Rows(0)
 
         If (tableName <> "Akte") Then
-            Dim verbucht = runtime.Format.ToString(r("VERBUCHT"))
+            Dim verbucht = gecko.runtime.Format.ToString(r("VERBUCHT"))
             ' Only "J", in either case, counts as booked.
             If (verbucht.ToUpper = "J") Then
                 Return "Datensatz verbucht."
@@ -842,7 +842,7 @@ Partial Public Class Zugriff
             Return ""
         End If
 
-        Dim datum = runtime.Format.ToString(r("DATUM"))
+        Dim datum = gecko.runtime.Format.ToString(r("DATUM"))
         ' Time-sheet, attendance and invoice records are checked against their own date. For other
         ' tables a valid date moves to the last day of its year; for example, a DATUM in year N is
         ' checked as 31.12.N.
@@ -852,7 +852,7 @@ Partial Public Class Zugriff
             tableName = "Faktura") Then
         Else
             ' A value that is not a date goes to the period check unchanged.
-            If runtime.Validation.IsDate(datum) Then
+            If gecko.runtime.Validation.IsDate(datum) Then
                 datum = "31.12." & Convert.ToDateTime(datum).ToString("yyyy")
             End If
         End If
@@ -861,7 +861,7 @@ Partial Public Class Zugriff
         End If
 
         If tableName = "Stunden" Then
-            Dim abs = runtime.Format.ToString(r("ABSCHLUSS"))
+            Dim abs = gecko.runtime.Format.ToString(r("ABSCHLUSS"))
             ' ABSCHLUSS "1" marks a closed balance.
             If abs.ToUpper = "1" Then
                 Return "Saldo abgeschlossen."
@@ -871,7 +871,7 @@ Partial Public Class Zugriff
                 Dim config = New gecko.lib.Karteien.Mandant.CurrentParameter(gecko.lib.Karteien.Mandant.GruppeCd.RAPP, connectString, False)
                 Dim systemKtoID As String = config.RappKtoVerfallGLZ
                 If systemKtoID.Length <> 0 Then
-                    Dim ktoID As String = runtime.Format.ToString(r("KONTO"))
+                    Dim ktoID As String = gecko.runtime.Format.ToString(r("KONTO"))
                     If systemKtoID = ktoID Then
                         Return "Systembuchung gesperrt"
                     End If
@@ -879,7 +879,7 @@ Partial Public Class Zugriff
                 ' When RappKontierungAbwGesperrt is set, accounts whose VCODE (compared in upper
                 ' case) is one of the listed letters are locked.
                 If (config.RappKontierungAbwGesperrt = True) Then
-                    Dim verCode = runtime.Format.ToString(r("VCODE"))
+                    Dim verCode = gecko.runtime.Format.ToString(r("VCODE"))
                     If verCode.ToUpper = "F" Or
                         verCode.ToUpper = "U" Or
                         verCode.ToUpper = "C" Or
@@ -1260,7 +1260,7 @@ Partial Public Class Zugriff
             sql &= ", Zugriff.XEDIT As [Edit]"
             sql &= ", Zugriff.XDEL As [Del]"
             sql &= ", Zugriff.XEXEC As [Exec]"
-            sql &= " FROM Zugriff, " & usersTable
+            sql &= " FROM Zugriff"
             sql &= " INNER JOIN " & usersTable & " ON (Zugriff.UserID=" & usersTable & ".ID)"
             If pPrintUserGroups Then
                 sql &= " WHERE " & usersTable & ".GRUPPE='ROLLE'"

@@ -52,7 +52,7 @@ Public Class Allgemein
 
   End Function
   ''' <summary>
-  ''' An empty pFallBereichID checks every entry from GetKontoUsage. The check stops at the first
+  ''' An empty pFallBereichID checks every Sozialhilfe case area (WSH, ALBV, MBH). The check stops at the first
   ''' entry missing an account.
   ''' </summary>
   Public Shared Function CheckParameter(ByVal pFallBereichID As String, ByVal connectString As String) As ParameterResult
@@ -64,13 +64,13 @@ Public Class Allgemein
     Dim arr() As String
     Dim SHK As New Buchhaltung.sh_kontierung
     If pFallBereichID.Length = 0 Then
-      arr = Buchhaltung.GetKontoUsage
+      arr = gecko.lib.Sicherheit.Zugriff.GetDependingRegistergruppen(gecko.lib.Sicherheit.Zugriff.Gruppe.FallSozialhilfe)
     Else
       ReDim arr(0)
       arr(0) = pFallBereichID
     End If
     For i As Integer = 0 To arr.Length - 1
-      SHK = Buchhaltung.get_Kontierung(arr(i), connectString)
+      SHK = Buchhaltung.Kontierung(arr(i), connectString)
       If SHK.Konto_Zahlung.Length = 0 Or SHK.Gegenkonto.Length = 0 Then
         Dim strMsg As String
         strMsg = "Um Zahlungen (WSH, ALBV) zu übernehmen, muss das Finanzkonto bekannt sein."
@@ -101,6 +101,16 @@ Public Class Allgemein
     Dim HasGeburtsdatum As Boolean
     Dim Geburtsdatum As Date
   End Structure
+
+  ''' <summary>
+  ''' GEBDATUM as read (dd.MM.yyyy text, or "" for NULL): HasGeburtsdatum only for a valid date.
+  ''' </summary>
+  Friend Shared Function CollectGeburtsdatum(ByVal gebDatum As String) As CollectGeburtsDatumResult
+    Dim result As New CollectGeburtsDatumResult
+    result.HasGeburtsdatum = gecko.lib.Runtime.Check.IsDate(gebDatum)
+    If result.HasGeburtsdatum Then result.Geburtsdatum = CDate(gebDatum)
+    Return result
+  End Function
 
 End Class
 End Namespace

@@ -395,7 +395,7 @@ Public Class Buchhaltung
 		Dim referenzen As String()
 
 		msg = ""
-		Dim item As New Karteien.InternCode.Basiscodes(userLogin, connectString)
+		Dim item As New gecko.Lib.Karteien.InternCode.Basiscodes(userLogin, connectString)
 		Dim j As Integer = 0
 		' The first non-empty message stops the run. The accounts are only created when all four
 		' codes succeeded.
@@ -409,9 +409,9 @@ Public Class Buchhaltung
 			kontonummern = {"1041", "3660.00", "366.01", "366.02", "366.03", "366.04", "4360.00"}
 			bezeichnungen = {"Abrechnungskonto", "Zahlungen", "Unterstützung Ortsbürger", "Unterstützung Kantonsbürger", "Unterstützung ausserkantonale Bürger", "Unterstützung Ausländer", "Rückerstattungen"}
 			referenzen = {"", "sh_zahlung", "", "", "", "", "sh_einnahme"}
-			Dim obj As Karteien.Finanzkonto.Item
+			Dim obj As gecko.Lib.Karteien.Finanzkonto.Item
 			For j = 0 To kontonummern.Length - 1
-				obj = New Karteien.Finanzkonto.Item
+				obj = New gecko.Lib.Karteien.Finanzkonto.Item
 				obj.ID = kontonummern(j)
 				obj.Bezeichnung = bezeichnungen(j)
 				obj.SollHaben = "S"
@@ -492,7 +492,7 @@ Public Class Buchhaltung
 				Dim neueItem As Finanzbuchhaltung.Buchung.Item
 				Dim buchdt As Date
 				Dim errMsg As String
-				For Each item In items.IList
+				For Each item In items.items
 					neueItem = New Finanzbuchhaltung.Buchung.Item
 					neueItem = item
 					buchdt = item.BuchungsDatum

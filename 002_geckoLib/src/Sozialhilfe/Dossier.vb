@@ -539,7 +539,7 @@ Namespace Sozialhilfe
             ' Datum letzte Zahlung eintragen
             If lczahlung.Length <> 0 Then
                 sql = "UPDATE sh_Personen"
-                sql &= " SET DAT_LETZTE_ZAHLUNG='" & req.LetzteZahlungAm & "'"
+                sql &= " SET DAT_LETZTE_ZAHLUNG='" & lczahlung & "'"
                 sql &= " WHERE ID='" & req.DossierID & "'"
                 sql &= " AND PERSON_TYP IN ('AP','UE')"
                 MyError = Db.DbsExecuteNoneQuery(sql, connectString)
@@ -899,7 +899,7 @@ Namespace Sozialhilfe
 
         Public Shared Function Add(ByVal pDossierJahr As String, ByVal pBereichID As String,
                                    ByVal pFallID As String, ByVal pFallZNR As String, ByVal pAdressIdAntragsteller As String,
-                                   ByVal pDossierID As String, ByVal pParams As Karteien.Mandant.CurrentParameter,
+                                   ByVal pDossierID As String, ByVal pParams As gecko.Lib.Karteien.Mandant.CurrentParameter,
                                    ByVal userLogin As String, ByVal connectString As String) As String
 
             If pDossierID.Length = 0 Then pDossierID = Db.GetNewID()
@@ -2529,7 +2529,7 @@ Namespace Sozialhilfe
 
                 'collect allg. persdaten and resolve strasse/nummer
                 MyAPItem.VersichertenNr = Check.IsVar(dr("VERSICHERTENNR"))
-                MyArr = Karteien.Adresse.ResolveStrasse(Check.IsVar(dr("STRASSE")))
+                MyArr = gecko.Lib.Karteien.Adresse.ResolveStrasse(Check.IsVar(dr("STRASSE")))
                 MyAPItem.WohnsitzStrasseName = MyArr(0)
                 MyAPItem.WohnsitzStrasseNr = MyArr(1)
                 MyAPItem.WohnsitzPLZ = Check.IsVar(dr("PLZ"))

@@ -1804,7 +1804,7 @@ Public Class Person
             End If
             _versichertenNr = Check.IsVar(dr("VERSICHERTENNR"))
 
-            parts = Karteien.Adresse.ResolveStrasse(Check.IsVar(dr("STRASSE")))
+            parts = gecko.Lib.Karteien.Adresse.ResolveStrasse(Check.IsVar(dr("STRASSE")))
             _adrStrasseName = parts(0)
             _adrStrasseNr = parts(1)
             _adrPLZ = Check.IsVar(dr("PLZ"))

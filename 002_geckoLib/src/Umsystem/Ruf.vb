@@ -858,7 +858,7 @@ Namespace Umsystem
                 End If
 
                 errTxt = adrItem.Save(m_BenutzerID, m_ConnectGecko)
-                If errTxt.Length <> 0 Then
+                If errTxt.Length = 0 Then
                     Dim herkunftItem = New Karteien.Adresse.Item.ClassHerkunft
 
                     If colName.SubjektNation.Length <> 0 Then

@@ -49,7 +49,7 @@ Public Class Basis
 
     Friend Const cTableName As String = "Verfahren"
 
-    Friend Shared pt As gecko.runtime.DataLayer.ProviderType = gecko.runtime.DataLayer.ProviderType.VisualFoxPro
+    Friend Shared pt As gecko.runtime.DataLayer.ProviderType = gecko.runtime.DataLayer.ProviderType.SqlServer
 
     ''' <summary>alle Actions (deep read)</summary>
     Public Shared Function GetItems(
@@ -72,7 +72,7 @@ Public Class Basis
         adrItems.Read("", connectString, False)
 
         'VERFAHRESKARTE noch nicht erstellt
-        If adrItems.LIST.Count = 0 Then
+        If adrItems.cq.Count = 0 Then
             Dim dt As DataTable = gecko.lib.Karteien.Verfahrensschritt.ToTable(modulID, bereichID, connectString, "", "")
             If dt IsNot Nothing Then
                 Dim pos As Integer = 1
@@ -101,7 +101,7 @@ Public Class Basis
             End If
         Else
             Dim pos As Integer = 1
-            For Each li As Item In adrItems.LIST
+            For Each li As Item In adrItems.cq
                 If folgeNr.Length = 0 Then
                     Dim name As String = pos.ToString.PadLeft(2, "0"c) & "  " & li.KpunktName
                     If modulID = "BAKO" Then
@@ -196,7 +196,7 @@ Public Class Basis
             adrItems.Read("", connectString, False)
 
             'VERFAHRESKARTE noch nicht erstellt
-            If adrItems.LIST.Count = 0 Then
+            If adrItems.cq.Count = 0 Then
                 Dim dt As DataTable = gecko.lib.Karteien.Verfahrensschritt.ToTable(modulID, bereichID, connectString, "", "")
                 If dt IsNot Nothing Then
                     For Each dr As DataRow In dt.Rows
@@ -209,7 +209,7 @@ Public Class Basis
                     Next
                 End If
             Else
-                For Each li As Item In adrItems.LIST
+                For Each li As Item In adrItems.cq
                     If li.KpunktFolgeNr > currentFolgeNr Then
                         al.Add(New gecko.runtime.myItems(li.KpunktID, li.KpunktName))
                     End If
@@ -233,8 +233,8 @@ Public Class Basis
             Dim adrItems As New Items(modulID, bereichID, fallID, fallZNR)
             adrItems.Read("", connectString, False)
 
-            If adrItems.LIST.Count Then
-                For Each li As Item In adrItems.LIST
+            If adrItems.cq.Count Then
+                For Each li As Item In adrItems.cq
                     If li.KpunktFolgeNr > currentFolgeNr Then
                         If li.KpunktProzessNr.Length Then
                             res = li.KpunktID
@@ -287,7 +287,7 @@ Public Class Basis
         Dim orderby As String = "Verfahren.VIEWORDER DESC"
         InfoItems.Read(orderby, connectString, False)
 
-        If InfoItems.LIST.Count Then
+        If InfoItems.cq.Count Then
             Dim ConnectKalenderFahrplan As List(Of String) = gecko.lib.Karteien.Verfahrensschritt.GetKalenderConnectedItems(pModulID, pBereichID, connectString)
             Dim PrevDatumPer As String = ""
             'SITZUNGSDATEN für aktuelles Jahr. Man geht aber von Minimum 99 Sitzungen der MILESTONES VER/GRES/KR aus
@@ -300,7 +300,7 @@ Public Class Basis
             Dim dDaysOff As ArrayList = gecko.lib.Karteien.Kalender.FerienUndFeiertage(PeriodeJahr, connectString, 99)
             Dim dvSitzungen As DataView = gecko.lib.Karteien.Kalender.GetSitzungen(connectString, "")
 
-            For Each li As Item In InfoItems.LIST
+            For Each li As Item In InfoItems.cq
                 If li.ViewOrder <= itemStart Then
 
 
@@ -321,7 +321,7 @@ Public Class Basis
                         End If
                         sql &= " AND ID='" & li.KpunktID & "'"
 
-                        Dim err As gecko.runtime.DataLayer.DbOperationResult = runtime.DataLayer.ExecuteSqlCommand(sql, connectString, pt)
+                        Dim err As gecko.runtime.DataLayer.DbOperationResult = gecko.runtime.DataLayer.ExecuteSqlCommand(sql, connectString, pt)
                         If err.ErrorMessage.Length Then Exit Sub
                         li.DatumPer = pDatumPer
 
@@ -357,7 +357,7 @@ Public Class Basis
                                 End If
                                 sql &= " AND ID='" & li.KpunktID & "'"
 
-                                Dim err As gecko.runtime.DataLayer.DbOperationResult = runtime.DataLayer.ExecuteSqlCommand(sql, connectString, pt)
+                                Dim err As gecko.runtime.DataLayer.DbOperationResult = gecko.runtime.DataLayer.ExecuteSqlCommand(sql, connectString, pt)
                                 If err.ErrorMessage.Length Then Exit Sub
                                 li.DatumPer = sDatumPer
                             End If
@@ -815,7 +815,7 @@ Public Class Basis
         If kPunktID.Length Then
             sql &= " AND ID='" & kPunktID & "'"
         End If
-        Dim err As gecko.runtime.DataLayer.DbOperationResult = runtime.DataLayer.ExecuteSqlCommand(sql, connectString, pt)
+        Dim err As gecko.runtime.DataLayer.DbOperationResult = gecko.runtime.DataLayer.ExecuteSqlCommand(sql, connectString, pt)
 
         Return err.ErrorMessage
     End Function

@@ -791,7 +791,7 @@ namespace gecko.runtime
         /// empty string. In the else branch every module helper is tried, and each returns an empty
         /// string for a table it does not define, so the results can simply be joined.
         /// </summary>
-        private static string DbTableColumnList(string strTableName, DataLayer.ProviderType pt)
+        public static string DbTableColumnList(string strTableName, DataLayer.ProviderType pt)
         {
             string strRC = string.Empty;
             if (strTableName == "Journal")

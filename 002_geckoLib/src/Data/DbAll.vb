@@ -980,23 +980,19 @@ Public Class DbAll
             'Gebaeude      
             '----------------------------------------------------------------------------------------------------
         ElseIf strTableName.ToUpper = "Gebaeude".ToUpper Then
-            ' This column list comes from DbTableGetColumnList, always with ProviderType.OLEDB,
-            ' whatever backend connectString names. Its text sits between " (" and the shared
-            ' tail, so it has to end with a column separator and must not close the parenthesis
-            ' itself.
-            s = s & " (" & DbTableGetColumnList("Gebaeude", ProviderType.OLEDB)
+            ' This column list comes from DbTableColumnList, for the backend connectString names.
+            ' Its text sits between " (" and the shared tail, so it has to end with a column
+            ' separator and must not close the parenthesis itself.
+            s = s & " (" & DbTableColumnList("Gebaeude", If(Check.IsSqlServer(connectString), ProviderType.SqlServer, ProviderType.OLEDB))
         ElseIf strTableName.ToUpper = "GebEingang".ToUpper Then
-            ' Same rule as Gebaeude: the provider type is always OLEDB, and the returned list must
-            ' end ready for the shared tail.
-            s = s & " (" & DbTableGetColumnList("GebEingang", ProviderType.OLEDB)
+            ' Same rule as Gebaeude: the returned list must end ready for the shared tail.
+            s = s & " (" & DbTableColumnList("GebEingang", If(Check.IsSqlServer(connectString), ProviderType.SqlServer, ProviderType.OLEDB))
         ElseIf strTableName.ToUpper = "Wohnung".ToUpper Then
-            ' Same rule as Gebaeude: the provider type is always OLEDB, and the returned list must
-            ' end ready for the shared tail.
-            s = s & " (" & DbTableGetColumnList("Wohnung", ProviderType.OLEDB)
+            ' Same rule as Gebaeude: the returned list must end ready for the shared tail.
+            s = s & " (" & DbTableColumnList("Wohnung", If(Check.IsSqlServer(connectString), ProviderType.SqlServer, ProviderType.OLEDB))
         ElseIf strTableName.ToUpper = "Strasse".ToUpper Then
-            ' Same rule as Gebaeude: the provider type is always OLEDB, and the returned list must
-            ' end ready for the shared tail.
-            s = s & " (" & DbTableGetColumnList("Strasse", ProviderType.OLEDB)
+            ' Same rule as Gebaeude: the returned list must end ready for the shared tail.
+            s = s & " (" & DbTableColumnList("Strasse", If(Check.IsSqlServer(connectString), ProviderType.SqlServer, ProviderType.OLEDB))
         ElseIf strTableName.ToUpper = "GebKataster".ToUpper Then
             s = s & " (ID " & sVarChar & "(40)" & ", GEBID " & sVarChar & "(40)" & ","
             s = s & " PARZNR " & sVarChar & "(20)" & ","

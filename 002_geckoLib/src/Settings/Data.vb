@@ -18,7 +18,7 @@ Public Class Data
     ''' <summary>
     ''' Every call in this class goes through the OLE DB provider.
     ''' </summary>
-    Private Shared pt As DataLayer.ProviderType = DataLayer.ProviderType.OleDb
+    Private Shared pt As DataLayer.ProviderType = DataLayer.ProviderType.SqlServer
 
 
     ''' <summary>

@@ -75,7 +75,7 @@ Public Class Web
             sql += " And REGISTER='WebUserSets'"
             sql += " Order By EINTRAG"
 
-            dt = DataLayer.GetData(sql, Nothing, connectString, DataLayer.ProviderType.OleDb, "", Nothing)
+            dt = DataLayer.GetData(sql, Nothing, connectString, DataLayer.ProviderType.SqlServer, "", Nothing)
             If Not dt Is Nothing Then
                 For Each dr As DataRow In dt.Rows
                     key = Format.ToString(dr("EINTRAG"))
@@ -191,7 +191,7 @@ Public Class Web
             Dim strSql As String = "DELETE FROM Settings"
             strSql += " Where REGISTER='Current'"
 
-            result = DataLayer.ExecuteSqlCommand(strSql, connectString, DataLayer.ProviderType.OleDb)
+            result = DataLayer.ExecuteSqlCommand(strSql, connectString, DataLayer.ProviderType.SqlServer)
             Return result.ErrorMessage
         End Function
 
@@ -209,7 +209,7 @@ Public Class Web
             strSql += " And REGISTER='Current'"
             strSql += " And EINTRAG='" & Replace(keyNameEintrag, "'", "''") & "'"
 
-            value = DataLayer.GetSingleStringValue(strSql, Nothing, connectString, DataLayer.ProviderType.OleDb, "", Nothing)
+            value = DataLayer.GetSingleStringValue(strSql, Nothing, connectString, DataLayer.ProviderType.SqlServer, "", Nothing)
             Return value
         End Function
 

@@ -108,7 +108,7 @@ Public Class Windows
         strSql += " And REGISTER='" & Replace(vRegister, "'", "''") & "'"
         strSql += " And EINTRAG='" & Replace(vKey, "'", "''") & "'"
 
-        value = DataLayer.GetSingleStringValue(strSql, Nothing, connectString, DataLayer.ProviderType.OleDb, "", Nothing)
+        value = DataLayer.GetSingleStringValue(strSql, Nothing, connectString, DataLayer.ProviderType.SqlServer, "", Nothing)
         Return value
     End Function
 End Class

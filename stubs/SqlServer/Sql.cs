@@ -1,0 +1,525 @@
+// Stand-in for SQL Server, used only for running and testing gecko here.
+// T-SQL tokens, statement splitting and the expression rewrites that SQLite needs.
+using System.Globalization;
+using System.Text;
+
+namespace SqlServerStandIn;
+
+enum K { Id, QId, Str, Num, Par, Op, Hex }
+
+sealed class T
+{
+    public K K; public string V;
+    public T(K k, string v) { K = k; V = v; }
+    public bool Is(string kw) => K == K.Id && string.Equals(V, kw, StringComparison.OrdinalIgnoreCase);
+    public bool IsOp(string o) => K == K.Op && V == o;
+    public bool IsName => K == K.Id || K == K.QId;
+    public override string ToString() => Lex.Render(this);
+}
+
+static class Lex
+{
+    public static List<T> Tokenize(string s)
+    {
+        var r = new List<T>(); int i = 0, n = s.Length;
+        while (i < n)
+        {
+            char c = s[i];
+            if (char.IsWhiteSpace(c)) { i++; continue; }
+            if (c == '-' && i + 1 < n && s[i + 1] == '-') { while (i < n && s[i] != '\n') i++; continue; }
+            if (c == '/' && i + 1 < n && s[i + 1] == '*')
+            {
+                int d = 0;
+                do
+                {
+                    if (s[i] == '/' && i + 1 < n && s[i + 1] == '*') { d++; i += 2; }
+                    else if (s[i] == '*' && i + 1 < n && s[i + 1] == '/') { d--; i += 2; }
+                    else i++;
+                } while (d > 0 && i < n);
+                continue;
+            }
+            if ((c == 'N' || c == 'n') && i + 1 < n && s[i + 1] == '\'') { i++; c = '\''; }
+            if (c == '\'' || c == '[' || c == '"')
+            {
+                char close = c == '[' ? ']' : c; var sb = new StringBuilder(); i++;
+                while (i < n)
+                {
+                    if (s[i] == close) { if (i + 1 < n && s[i + 1] == close) { sb.Append(close); i += 2; } else { i++; break; } }
+                    else sb.Append(s[i++]);
+                }
+                r.Add(new T(c == '\'' ? K.Str : K.QId, sb.ToString())); continue;
+            }
+            if (c == '@')
+            {
+                int j = i + 1; if (j < n && s[j] == '@') j++;
+                while (j < n && (char.IsLetterOrDigit(s[j]) || s[j] == '_' || s[j] == '#' || s[j] == '$' || s[j] == '@')) j++;
+                r.Add(new T(K.Par, s[i..j])); i = j; continue;
+            }
+            if (c == '0' && i + 1 < n && (s[i + 1] == 'x' || s[i + 1] == 'X'))
+            {
+                int j = i + 2; while (j < n && Uri.IsHexDigit(s[j])) j++;
+                string h = s[(i + 2)..j]; if (h.Length % 2 == 1) h = "0" + h;
+                r.Add(new T(K.Hex, h)); i = j; continue;
+            }
+            if (char.IsDigit(c) || (c == '.' && i + 1 < n && char.IsDigit(s[i + 1])))
+            {
+                int j = i; while (j < n && (char.IsDigit(s[j]) || s[j] == '.')) j++;
+                if (j < n && (s[j] == 'e' || s[j] == 'E') && j + 1 < n && (char.IsDigit(s[j + 1]) || ((s[j + 1] == '-' || s[j + 1] == '+') && j + 2 < n && char.IsDigit(s[j + 2]))))
+                { j += 2; while (j < n && char.IsDigit(s[j])) j++; }
+                r.Add(new T(K.Num, s[i..j])); i = j; continue;
+            }
+            if (char.IsLetter(c) || c == '_' || c == '#')
+            {
+                int j = i; while (j < n && (char.IsLetterOrDigit(s[j]) || s[j] == '_' || s[j] == '#' || s[j] == '$')) j++;
+                r.Add(new T(K.Id, s[i..j])); i = j; continue;
+            }
+            string two = i + 1 < n ? s.Substring(i, 2) : "";
+            if (two is "<>" or "!=" or "<=" or ">=" or "!<" or "!>" or "||") { r.Add(new T(K.Op, two)); i += 2; continue; }
+            r.Add(new T(K.Op, c.ToString())); i++;
+        }
+        return r;
+    }
+
+    public static string Render(T t) => t.K switch
+    {
+        K.Str => "'" + t.V.Replace("'", "''") + "'",
+        K.QId => "\"" + t.V.Replace("\"", "\"\"") + "\"",
+        K.Id => t.V.All(ch => char.IsLetterOrDigit(ch) || ch == '_') ? t.V : "\"" + t.V + "\"",
+        K.Hex => "X'" + t.V + "'",
+        _ => t.V
+    };
+
+    public static string Emit(IList<T> ts)
+    {
+        var sb = new StringBuilder(); T prev = null;
+        foreach (var t in ts)
+        {
+            bool tight = prev == null || t.IsOp(".") || prev.IsOp(".") || t.IsOp(",") || t.IsOp(")") || prev.IsOp("(") || (t.IsOp("(") && prev.K == K.Id && !IsKeyword(prev.V));
+            if (!tight) sb.Append(' ');
+            sb.Append(Render(t)); prev = t;
+        }
+        return sb.ToString();
+    }
+
+    static readonly HashSet<string> Kw = new(StringComparer.OrdinalIgnoreCase) {
+        "SELECT","FROM","WHERE","AND","OR","NOT","IN","ON","AS","JOIN","INNER","LEFT","RIGHT","FULL","OUTER","CROSS","ORDER","GROUP","BY",
+        "HAVING","UNION","ALL","EXCEPT","INTERSECT","SET","VALUES","INTO","INSERT","UPDATE","DELETE","LIMIT","IS","NULL","LIKE","BETWEEN",
+        "EXISTS","CASE","WHEN","THEN","ELSE","END","DISTINCT","ASC","DESC","WITH","TABLE","VIEW","INDEX","CREATE","DROP","ALTER","ADD",
+        "COLUMN","PRIMARY","KEY","UNIQUE","DEFAULT","CONSTRAINT","REFERENCES","CHECK","FOREIGN","COLLATE","ESCAPE","OFFSET","TOP","USING","OVER","PARTITION" };
+    public static bool IsKeyword(string w) => Kw.Contains(w);
+
+    // index of the token closing the paren opened at i
+    public static int Close(IList<T> ts, int i)
+    {
+        int d = 0;
+        for (int k = i; k < ts.Count; k++)
+        {
+            if (ts[k].IsOp("(")) d++;
+            else if (ts[k].IsOp(")") && --d == 0) return k;
+        }
+        return ts.Count - 1;
+    }
+
+    public static int Open(IList<T> ts, int i)
+    {
+        int d = 0;
+        for (int k = i; k >= 0; k--)
+        {
+            if (ts[k].IsOp(")")) d++;
+            else if (ts[k].IsOp("(") && --d == 0) return k;
+        }
+        return 0;
+    }
+
+    // split tokens [from,to) at top-level commas
+    public static List<List<T>> SplitCommas(IList<T> ts, int from, int to)
+    {
+        var r = new List<List<T>>(); var cur = new List<T>(); int d = 0;
+        for (int k = from; k < to; k++)
+        {
+            var t = ts[k];
+            if (t.IsOp("(")) d++; else if (t.IsOp(")")) d--;
+            if (d == 0 && t.IsOp(",")) { r.Add(cur); cur = new List<T>(); continue; }
+            cur.Add(t);
+        }
+        if (cur.Count > 0 || r.Count > 0) r.Add(cur);
+        return r;
+    }
+
+    static readonly HashSet<string> ObjKinds = new(StringComparer.OrdinalIgnoreCase) { "TABLE", "VIEW", "INDEX", "DATABASE", "PROCEDURE", "PROC", "FUNCTION", "TRIGGER", "SCHEMA", "STATISTICS" };
+
+    // split a batch into statements; BEGIN / ELSE / END (blocks) come out as statements of their own
+    public static List<List<T>> Split(List<T> ts)
+    {
+        var res = new List<List<T>>(); var cur = new List<T>(); int depth = 0, cases = 0;
+        void Flush() { if (cur.Count > 0) res.Add(cur); cur = new List<T>(); cases = 0; }
+        for (int i = 0; i < ts.Count; i++)
+        {
+            var t = ts[i]; var next = i + 1 < ts.Count ? ts[i + 1] : null;
+            if (depth == 0 && t.IsOp(";")) { Flush(); continue; }
+            if (depth == 0 && t.Is("GO")) { Flush(); continue; }
+            if (depth == 0 && cur.Count > 0 && StartsNew(cur, t, next, cases)) Flush();
+            if (t.IsOp("(")) depth++; else if (t.IsOp(")")) depth = Math.Max(0, depth - 1);
+            if (t.Is("CASE")) cases++;
+            bool endCase = t.Is("END") && cases > 0;
+            if (endCase) cases--;
+            cur.Add(t);
+            if (depth == 0 && cur.Count == 1 && (t.Is("ELSE") || (t.Is("END") && !endCase) ||
+                (t.Is("BEGIN") && !(next != null && (next.Is("TRAN") || next.Is("TRANSACTION") || next.Is("DISTRIBUTED"))))))
+                Flush();
+            if (depth == 0 && (t.Is("TRY") || t.Is("CATCH")) && cur.Count == 2 && (cur[0].Is("BEGIN") || cur[0].Is("END"))) Flush();
+        }
+        Flush();
+        return res;
+    }
+
+    static bool StartsNew(List<T> cur, T t, T next, int cases)
+    {
+        if (t.K != K.Id) return false;
+        var prev = cur[^1]; string first = cur[0].K == K.Id ? cur[0].V.ToUpperInvariant() : "";
+        switch (t.V.ToUpperInvariant())
+        {
+            case "SELECT":
+                if (prev.IsOp("(") || prev.Is("UNION") || prev.Is("ALL") || prev.Is("EXCEPT") || prev.Is("INTERSECT")) return false;
+                return first is not ("INSERT" or "CREATE" or "ALTER" or "WITH" or "DECLARE");
+            case "INSERT": case "UPDATE": case "DELETE":
+                return !(prev.Is("ON") || prev.Is("OF") || prev.IsOp(",") || prev.Is("INSTEAD") || prev.Is("GRANT"));
+            case "SET":
+                return first != "UPDATE" && first != "ALTER" && !prev.Is("DELETE") && !prev.Is("UPDATE");
+            case "CREATE": return true;
+            case "ALTER": return !prev.Is("OR") && next != null && ObjKinds.Contains(next.V);
+            case "DROP": return first != "ALTER" && next != null && ObjKinds.Contains(next.V);
+            case "IF": return !(prev.Is("TABLE") || prev.Is("VIEW") || prev.Is("INDEX") || prev.Is("COLUMN") || prev.Is("CONSTRAINT") || prev.Is("DATABASE") || prev.Is("SCHEMA"));
+            case "ELSE": case "END": return cases == 0;
+            case "BEGIN": case "DECLARE": case "EXEC": case "EXECUTE": case "COMMIT": case "ROLLBACK": case "BACKUP":
+            case "TRUNCATE": case "PRINT": case "USE": case "RETURN": case "RAISERROR": case "DBCC": case "CHECKPOINT": case "WHILE":
+                return true;
+        }
+        return false;
+    }
+}
+
+// per-statement schema knowledge for the rewrites
+interface ISchema
+{
+    Dictionary<string, string> Columns(string schema, string table); // column -> declared type, or null if no such table
+    string DateFormat { get; }
+}
+
+sealed class Xlator
+{
+    readonly ISchema sc; readonly IDictionary<string, object> pars;
+    readonly Dictionary<string, (string s, string t)> alias = new(StringComparer.OrdinalIgnoreCase);
+    readonly List<(string s, string t)> tables = new();
+    public Xlator(ISchema sc, IDictionary<string, object> pars) { this.sc = sc; this.pars = pars; }
+
+    static readonly Dictionary<string, string> Fn = new(StringComparer.OrdinalIgnoreCase)
+    {
+        ["LEFT"] = "tsql_left", ["RIGHT"] = "tsql_right", ["LEN"] = "tsql_len", ["ISNULL"] = "ifnull", ["GETDATE"] = "tsql_getdate",
+        ["SYSDATETIME"] = "tsql_getdate", ["GETUTCDATE"] = "tsql_getutcdate", ["SYSUTCDATETIME"] = "tsql_getutcdate", ["NEWID"] = "tsql_newid",
+        ["CHARINDEX"] = "tsql_charindex", ["SUBSTRING"] = "substr", ["DATALENGTH"] = "tsql_datalength", ["YEAR"] = "tsql_year",
+        ["MONTH"] = "tsql_month", ["DAY"] = "tsql_day", ["ISNUMERIC"] = "tsql_isnumeric", ["ISDATE"] = "tsql_isdate", ["CEILING"] = "ceil", ["ROUND"] = "tsql_round", ["CONCAT"] = "tsql_concat", ["COUNT_BIG"] = "count",
+        ["DB_NAME"] = "tsql_db_name", ["SCOPE_IDENTITY"] = "last_insert_rowid", ["USER_NAME"] = "tsql_user", ["SUSER_SNAME"] = "tsql_user",
+        ["SUSER_NAME"] = "tsql_user", ["DATEPART"] = "tsql_datepart", ["DATEADD"] = "tsql_dateadd",
+        ["DATEDIFF"] = "tsql_datediff", ["ASCII"] = "unicode", ["UNICODE"] = "unicode", ["NCHAR"] = "char", ["TRIM"] = "trim",
+    };
+    static readonly Dictionary<string, string> SysVars = new(StringComparer.OrdinalIgnoreCase)
+    {
+        ["@@IDENTITY"] = "last_insert_rowid()", ["@@ROWCOUNT"] = "changes()", ["@@VERSION"] = "tsql_version()", ["@@SPID"] = "51",
+        ["@@TRANCOUNT"] = "tsql_trancount()", ["@@ERROR"] = "0", ["@@SERVERNAME"] = "'127.0.0.1'", ["@@DATEFIRST"] = "7",
+        ["@@LANGUAGE"] = "'us_english'", ["@@MAX_PRECISION"] = "38",
+    };
+    static readonly HashSet<string> SysViews = new(StringComparer.OrdinalIgnoreCase) { "objects", "tables", "views", "columns", "types", "indexes", "schemas", "index_columns", "all_objects", "all_columns", "systypes", "sysobjects", "syscolumns" };
+    static readonly HashSet<string> Hints = new(StringComparer.OrdinalIgnoreCase) { "NOLOCK", "READUNCOMMITTED", "ROWLOCK", "UPDLOCK", "HOLDLOCK", "TABLOCK", "TABLOCKX", "PAGLOCK", "READPAST", "XLOCK", "NOWAIT", "SERIALIZABLE", "READCOMMITTED", "REPEATABLEREAD", "INDEX", "FORCESEEK" };
+    static readonly HashSet<string> NotAlias = new(StringComparer.OrdinalIgnoreCase) {
+        "WHERE","ON","INNER","LEFT","RIGHT","FULL","CROSS","OUTER","JOIN","ORDER","GROUP","HAVING","SET","VALUES","UNION","LIMIT","AND","OR",
+        "WITH","SELECT","INTO","FROM","AS","NOT","IS","IN","LIKE","BETWEEN","EXCEPT","INTERSECT","OUTPUT","DEFAULT","OPTION","WHEN","THEN","ELSE","END","USING","NATURAL" };
+
+    // names in front of '.': dbo (dropped), db.dbo, sys, INFORMATION_SCHEMA
+    public static List<T> Names(List<T> ts)
+    {
+        var r = new List<T>(ts.Count);
+        for (int i = 0; i < ts.Count; i++)
+        {
+            var t = ts[i];
+            bool dotNext = i + 1 < ts.Count && ts[i + 1].IsOp(".");
+            if (t.IsName && dotNext && i + 2 < ts.Count)
+            {
+                var n2 = ts[i + 2];
+                if (t.V.Equals("dbo", StringComparison.OrdinalIgnoreCase) && n2.IsName) { i++; continue; }
+                if (n2.IsOp(".") && i + 3 < ts.Count && ts[i + 3].IsName) { i += 2; continue; }        // db..t
+                if (n2.IsName && n2.V.Equals("dbo", StringComparison.OrdinalIgnoreCase) && i + 3 < ts.Count && ts[i + 3].IsOp(".")) { i += 3; continue; } // db.dbo.t
+                if (t.V.Equals("sys", StringComparison.OrdinalIgnoreCase) && n2.IsName && SysViews.Contains(n2.V)) { r.Add(new T(K.Id, "sys_" + n2.V.ToLowerInvariant())); i += 2; continue; }
+                if (t.V.Equals("INFORMATION_SCHEMA", StringComparison.OrdinalIgnoreCase) && n2.IsName) { r.Add(new T(K.Id, "INFORMATION_SCHEMA_" + n2.V.ToUpperInvariant())); i += 2; continue; }
+            }
+            if (t.IsName && (t.V.Equals("sysobjects", StringComparison.OrdinalIgnoreCase) || t.V.Equals("syscolumns", StringComparison.OrdinalIgnoreCase)) && !(i > 0 && ts[i - 1].IsOp(".")))
+            { r.Add(new T(K.Id, "sys_" + t.V.ToLowerInvariant())); continue; }
+            r.Add(t);
+        }
+        return r;
+    }
+
+    public List<T> Expr(List<T> src)
+    {
+        var ts = Names(src);
+        ts = Odbc(ts);
+        ts = Funcs(ts);
+        ts = Top(ts);
+        CollectTables(ts);
+        for (int pass = 0; pass < 3 && Plus(ts); pass++) { }
+        Dates(ts);
+        return ts;
+    }
+
+    static List<T> Odbc(List<T> ts)
+    {
+        var r = new List<T>();
+        for (int i = 0; i < ts.Count; i++)
+        {
+            if (ts[i].IsOp("{") && i + 1 < ts.Count && ts[i + 1].K == K.Id)
+            {
+                string w = ts[i + 1].V.ToLowerInvariant();
+                if ((w is "d" or "ts" or "t") && i + 3 < ts.Count && ts[i + 2].K == K.Str && ts[i + 3].IsOp("}"))
+                {
+                    string v = ts[i + 2].V;
+                    if (w != "t" && Conv.TryDate(v, "ymd", out var dt)) v = Conv.Canon(dt);
+                    r.Add(new T(K.Str, v)); i += 3; continue;
+                }
+                if (w == "fn")
+                {
+                    int close = -1, d = 0;
+                    for (int k = i + 2; k < ts.Count; k++) { if (ts[k].IsOp("(")) d++; else if (ts[k].IsOp(")")) d--; else if (d == 0 && ts[k].IsOp("}")) { close = k; break; } }
+                    if (close > 0) { r.AddRange(Odbc(ts.GetRange(i + 2, close - i - 2))); i = close; continue; }
+                }
+            }
+            r.Add(ts[i]);
+        }
+        return r;
+    }
+
+    static List<T> Funcs(List<T> ts)
+    {
+        var r = new List<T>();
+        for (int i = 0; i < ts.Count; i++)
+        {
+            var t = ts[i]; bool call = i + 1 < ts.Count && ts[i + 1].IsOp("(") && t.K == K.Id && !(i > 0 && ts[i - 1].IsOp("."));
+            if (t.K == K.Par && t.V.StartsWith("@@")) { if (SysVars.TryGetValue(t.V, out var sv)) { r.AddRange(Lex.Tokenize(sv)); continue; } }
+            if (t.Is("CURRENT_TIMESTAMP")) { r.AddRange(Lex.Tokenize("tsql_getdate()")); continue; }
+            if (t.Is("WITH") && i + 2 < ts.Count && ts[i + 1].IsOp("(") && ts[i + 2].K == K.Id && Hints.Contains(ts[i + 2].V)) { i = Lex.Close(ts, i + 1); continue; }
+            if (t.IsOp("(") && i + 2 < ts.Count && ts[i + 1].K == K.Id && Hints.Contains(ts[i + 1].V) && ts[i + 2].IsOp(")") && i > 0 && ts[i - 1].IsName && !ts[i + 1].Is("INDEX")) { i += 2; continue; }
+            if (t.Is("OPTION") && i + 1 < ts.Count && ts[i + 1].IsOp("(")) { i = Lex.Close(ts, i + 1); continue; }
+            if (!call) { r.Add(t); continue; }
+            int close = Lex.Close(ts, i + 1);
+            var inner = ts.GetRange(i + 2, close - i - 2);
+            string u = t.V.ToUpperInvariant();
+            if (u is "CAST" or "TRY_CAST")
+            {
+                int asAt = -1, d = 0;
+                for (int k = 0; k < inner.Count; k++) { if (inner[k].IsOp("(")) d++; else if (inner[k].IsOp(")")) d--; else if (d == 0 && inner[k].Is("AS")) asAt = k; }
+                if (asAt > 0)
+                {
+                    r.Add(new T(K.Id, "tsql_cast")); r.Add(new T(K.Op, "("));
+                    r.AddRange(Funcs(inner.GetRange(0, asAt))); r.Add(new T(K.Op, ","));
+                    r.Add(new T(K.Str, TypeText(inner, asAt + 1, inner.Count))); r.Add(new T(K.Op, ")"));
+                    i = close; continue;
+                }
+            }
+            if (u is "CONVERT" or "TRY_CONVERT")
+            {
+                var args = Lex.SplitCommas(inner, 0, inner.Count);
+                if (args.Count >= 2)
+                {
+                    r.Add(new T(K.Id, "tsql_convert")); r.Add(new T(K.Op, "(")); r.Add(new T(K.Str, TypeText(args[0], 0, args[0].Count)));
+                    for (int a = 1; a < args.Count; a++) { r.Add(new T(K.Op, ",")); r.AddRange(Funcs(args[a])); }
+                    r.Add(new T(K.Op, ")")); i = close; continue;
+                }
+            }
+            if (u is "OBJECT_ID" or "OBJECT_NAME")
+            {
+                var args = Lex.SplitCommas(inner, 0, inner.Count);
+                string q = u == "OBJECT_ID" ? "(SELECT object_id FROM sys_objects WHERE name = tsql_objname(" : "(SELECT name FROM sys_objects WHERE object_id = (";
+                r.AddRange(Lex.Tokenize(q)); r.AddRange(Funcs(args[0])); r.Add(new T(K.Op, ")")); r.Add(new T(K.Op, ")"));
+                i = close; continue;
+            }
+            if (u is "DATEPART" or "DATEADD" or "DATEDIFF" && inner.Count > 0 && inner[0].K == K.Id)
+                inner[0] = new T(K.Str, inner[0].V);
+            r.Add(Fn.TryGetValue(t.V, out var fn) ? new T(K.Id, fn) : t);
+            r.Add(ts[i + 1]); r.AddRange(Funcs(inner)); r.Add(ts[close]);
+            i = close;
+        }
+        return r;
+    }
+
+    // type tokens -> declared type text, e.g. VarChar ( max ) -> varchar(-1)
+    public static string TypeText(IList<T> ts, int from, int to)
+    {
+        var sb = new StringBuilder();
+        for (int k = from; k < to; k++)
+        {
+            var t = ts[k];
+            if (t.Is("max")) sb.Append("-1");
+            else if (t.IsOp("(") || t.IsOp(")") || t.IsOp(",")) sb.Append(t.V);
+            else { if (sb.Length > 0 && !sb.ToString().EndsWith("(") && !sb.ToString().EndsWith(",")) sb.Append(' '); sb.Append(t.V); }
+        }
+        return sb.ToString().Replace(" (", "(");
+    }
+
+    static List<T> Top(List<T> ts)
+    {
+        for (int i = ts.Count - 1; i >= 0; i--)
+        {
+            if (!ts[i].Is("SELECT")) continue;
+            int j = i + 1;
+            if (j < ts.Count && (ts[j].Is("DISTINCT") || ts[j].Is("ALL"))) j++;
+            if (j >= ts.Count || !ts[j].Is("TOP")) continue;
+            List<T> lim; int endTop;
+            if (j + 1 < ts.Count && ts[j + 1].IsOp("(")) { int c = Lex.Close(ts, j + 1); lim = ts.GetRange(j + 1, c - j); endTop = c + 1; }
+            else { lim = new List<T> { ts[j + 1] }; endTop = j + 2; }
+            if (endTop < ts.Count && ts[endTop].Is("PERCENT")) endTop++;
+            if (endTop + 1 < ts.Count && ts[endTop].Is("WITH") && ts[endTop + 1].Is("TIES")) endTop += 2;
+            ts.RemoveRange(j, endTop - j);
+            int end = ts.Count, d = 0;
+            for (int k = i + 1; k < ts.Count; k++)
+            {
+                if (ts[k].IsOp("(")) d++;
+                else if (ts[k].IsOp(")")) { if (d == 0) { end = k; break; } d--; }
+            }
+            ts.Insert(end, new T(K.Id, "LIMIT")); ts.InsertRange(end + 1, lim);
+        }
+        return ts;
+    }
+
+    void CollectTables(List<T> ts)
+    {
+        for (int i = 0; i < ts.Count; i++)
+        {
+            var t = ts[i];
+            if (!t.IsName || (i + 1 < ts.Count && (ts[i + 1].IsOp("(") || ts[i + 1].IsOp(".")))) continue;
+            string schema = null;
+            if (i >= 2 && ts[i - 1].IsOp(".")) { if (!ts[i - 2].IsName || (i >= 3 && ts[i - 3].IsOp("."))) continue; schema = ts[i - 2].V; }
+            if (sc.Columns(schema, t.V) == null) continue;
+            var key = (schema, t.V);
+            if (!tables.Contains(key)) tables.Add(key);
+            alias[t.V] = key;
+            int a = i + 1;
+            if (a < ts.Count && ts[a].Is("AS")) a++;
+            if (a < ts.Count && ts[a].IsName && !(ts[a].K == K.Id && NotAlias.Contains(ts[a].V)) && (a + 1 >= ts.Count || !ts[a + 1].IsOp(".")))
+                alias[ts[a].V] = key;
+        }
+    }
+
+    // declared type of a column reference ending at index i (c or q.c)
+    public string ColType(List<T> ts, int i)
+    {
+        if (i < 0 || i >= ts.Count || !ts[i].IsName) return null;
+        if (i + 1 < ts.Count && ts[i + 1].IsOp("(")) return null;
+        string c = ts[i].V;
+        if (i >= 2 && ts[i - 1].IsOp(".") && ts[i - 2].IsName)
+        {
+            var cols = alias.TryGetValue(ts[i - 2].V, out var tb) ? sc.Columns(tb.s, tb.t) : null;
+            return cols != null && cols.TryGetValue(c, out var d1) ? d1 ?? "" : null;
+        }
+        if (ts[i].K == K.Id && Lex.IsKeyword(c)) return null;
+        foreach (var tb in tables) { var cols = sc.Columns(tb.s, tb.t); if (cols != null && cols.TryGetValue(c, out var d2)) return d2 ?? ""; }
+        return null;
+    }
+
+    static readonly HashSet<string> StrFn = new(StringComparer.OrdinalIgnoreCase) { "tsql_left", "tsql_right", "substr", "replace", "upper", "lower", "ltrim", "rtrim", "trim", "tsql_newid", "tsql_db_name", "tsql_concat", "char", "tsql_user", "tsql_version" };
+    static readonly HashSet<string> NumFn = new(StringComparer.OrdinalIgnoreCase) { "count", "sum", "avg", "tsql_len", "tsql_charindex", "abs", "tsql_round", "tsql_year", "tsql_month", "tsql_day", "tsql_datepart", "tsql_datediff", "tsql_datalength", "last_insert_rowid", "changes", "unicode", "tsql_isnumeric", "length" };
+
+    // 'S' string, 'N' number, 'U' unknown
+    char DeclClass(string d) => d == null ? 'U' : Types.IsText(d) ? 'S' : Types.IsNumber(d) ? 'N' : 'U';
+
+    char GroupClass(List<T> ts, int open, int close)
+    {
+        string fn = open > 0 && ts[open - 1].K == K.Id ? ts[open - 1].V : null;
+        if (fn != null && StrFn.Contains(fn)) return 'S';
+        if (fn != null && NumFn.Contains(fn)) return 'N';
+        if (fn != null && (fn.Equals("tsql_cast", StringComparison.OrdinalIgnoreCase) || fn.Equals("tsql_convert", StringComparison.OrdinalIgnoreCase)))
+        {
+            var typ = fn.Equals("tsql_cast", StringComparison.OrdinalIgnoreCase) ? ts[close - 1] : ts[open + 1];
+            return typ.K == K.Str ? DeclClass(typ.V) : 'U';
+        }
+        if (fn != null && (fn.Equals("ifnull", StringComparison.OrdinalIgnoreCase) || fn.Equals("coalesce", StringComparison.OrdinalIgnoreCase)))
+            return RightClass(ts, open + 1);
+        if (fn != null && !Lex.IsKeyword(fn)) return 'U';
+        for (int k = open + 1; k < close; k++) if (ts[k].IsOp("||")) return 'S';
+        if (close - open == 2) return RightClass(ts, open + 1);
+        return 'U';
+    }
+
+    char ParClass(string name) => pars != null && pars.TryGetValue(name, out var v) ? (v is string ? 'S' : v is null ? 'U' : v is byte[] ? 'U' : 'N') : 'U';
+
+    char LeftClass(List<T> ts, int i)
+    {
+        var t = ts[i];
+        switch (t.K)
+        {
+            case K.Str: return 'S';
+            case K.Num: return 'N';
+            case K.Par: return ParClass(t.V);
+            case K.Op when t.IsOp(")"): return GroupClass(ts, Lex.Open(ts, i), i);
+            case K.Id: case K.QId: return DeclClass(ColType(ts, i));
+        }
+        return 'U';
+    }
+
+    char RightClass(List<T> ts, int i)
+    {
+        if (i >= ts.Count) return 'U';
+        var t = ts[i];
+        switch (t.K)
+        {
+            case K.Str: return 'S';
+            case K.Num: return 'N';
+            case K.Par: return ParClass(t.V);
+            case K.Op when t.IsOp("-") && i + 1 < ts.Count && ts[i + 1].K == K.Num: return 'N';
+            case K.Op when t.IsOp("("): return GroupClass(ts, i, Lex.Close(ts, i));
+            case K.Id: case K.QId:
+                if (i + 1 < ts.Count && ts[i + 1].IsOp("(")) return GroupClass(ts, i + 1, Lex.Close(ts, i + 1));
+                if (i + 2 < ts.Count && ts[i + 1].IsOp(".") && ts[i + 2].IsName) return DeclClass(ColType(ts, i + 2));
+                return DeclClass(ColType(ts, i));
+        }
+        return 'U';
+    }
+
+    bool Plus(List<T> ts)
+    {
+        bool changed = false;
+        for (int i = 1; i < ts.Count - 1; i++)
+        {
+            if (!ts[i].IsOp("+")) continue;
+            var p = ts[i - 1];
+            bool binary = p.K is K.Id or K.QId or K.Str or K.Num or K.Par or K.Hex || p.IsOp(")");
+            if (!binary || (p.K == K.Id && Lex.IsKeyword(p.V) && !p.Is("END"))) continue;
+            char l = LeftClass(ts, i - 1), r = RightClass(ts, i + 1);
+            if ((l == 'S' && r != 'N') || (r == 'S' && l != 'N')) { ts[i] = new T(K.Op, "||"); changed = true; }
+        }
+        return changed;
+    }
+
+    static readonly HashSet<string> Cmp = new() { "=", "<>", "!=", "<", ">", "<=", ">=" };
+
+    void Fix(List<T> ts, int k)
+    {
+        if (k >= 0 && k < ts.Count && ts[k].K == K.Str && Conv.TryDate(ts[k].V, sc.DateFormat, out var dt)) ts[k] = new T(K.Str, Conv.Canon(dt));
+    }
+
+    // date literals next to a datetime column get the stored form
+    void Dates(List<T> ts)
+    {
+        for (int i = 0; i < ts.Count; i++)
+        {
+            if (!ts[i].IsName) continue;
+            var d = ColType(ts, i);
+            if (d == null || !Types.IsDate(d)) continue;
+            int a = i + 1;
+            if (a < ts.Count && ts[a].K == K.Op && Cmp.Contains(ts[a].V)) Fix(ts, a + 1);
+            if (a < ts.Count && ts[a].Is("NOT")) a++;
+            if (a < ts.Count && ts[a].Is("BETWEEN")) { Fix(ts, a + 1); Fix(ts, a + 3); }
+            if (a + 1 < ts.Count && ts[a].Is("IN") && ts[a + 1].IsOp("(")) for (int k = a + 2; k < Lex.Close(ts, a + 1); k++) Fix(ts, k);
+            int s = i >= 2 && ts[i - 1].IsOp(".") ? i - 2 : i;
+            if (s >= 2 && ts[s - 1].K == K.Op && Cmp.Contains(ts[s - 1].V)) Fix(ts, s - 2);
+        }
+    }
+}

@@ -740,6 +740,7 @@ namespace gecko.runtime
                             {
                                 return rcRC.ErrorMessage;
                             }
+                            strRC = string.Empty;
                         }
                         else
                         {
@@ -1344,6 +1345,10 @@ namespace gecko.runtime
                 strRC = strRC + "ID VarChar(40),";
                 strRC = strRC + " MELDUNG_ID VarChar(40), ADRESS_ID VarChar(40),";
             }
+            else if (strTableName == "GebKataster")
+            {
+                strRC = strRC + "ID VarChar(40), GEBID VarChar(40), PARZNR VarChar(20),";
+            }
             else if (strTableName == "Gebaeude")
             {
                 strRC = strRC + "ID VarChar(40), GEBNR VarChar(20),";
@@ -1374,7 +1379,7 @@ namespace gecko.runtime
                 strRC = strRC + " GWAERZW1 VarChar(4), GENW1 VarChar(4),";
                 strRC = strRC + " GHEIZ1 " + DataLayerSchema.MapDataType(DataLayer.FieldType.Int16, pt) + ",";
                 strRC = strRC + " GWW1 " + DataLayerSchema.MapDataType(DataLayer.FieldType.Int16, pt) + ",";
-                strRC = strRC + " GWAERSCEZ1 VarChar(4), GWAERDATZ1 VarChar(10),";
+                strRC = strRC + " GWAERSCEH1 VarChar(4), GWAERDATH1 VarChar(10),";
                 strRC = strRC + " GWAERSCEW1 VarChar(4), GWAERDATW1 VarChar(10),";
                 strRC = strRC + " GWAERZ2 VarChar(4), GHEN2 VarChar(4),";
                 strRC = strRC + " GWAERZW2 VarChar(4), GENW2 VarChar(4),";
@@ -2469,8 +2474,6 @@ namespace gecko.runtime
                     return strRC;
                 }
             }
-            // GebKataster has no entry in the column lists, so DbTableGetColumnList returns an
-            // empty string for it.
             tableName = "GebKataster";
             if (!DataLayer.DbTableExists(tableName, connectString, dbProvider, DataLayerSchema.ColumnGesperrt.LC.ToString()))
             {

@@ -67,9 +67,9 @@ namespace gecko.runtime
                         int colCounter = 0;
                         foreach (XmlNode cell in children)
                         {
-                            if ((cell.Name == "Data") && (colCounter == i))
+                            if (cell.Name == "Data")
                             {
-                                newRow[i] = cell.InnerText;
+                                if (colCounter == i) newRow[i] = cell.InnerText;
                                 colCounter++;
                             }
                         }
@@ -102,7 +102,7 @@ namespace gecko.runtime
             string sql = sqlSelectCmd;
             sql = sql.Substring(7).ToString();
             int iCmdLen = sql.ToUpper().IndexOf("FROM", 0);
-            if (iCmdLen == -1) { return null; }
+            if (iCmdLen == -1) { result.ErrorMessage = Messages.cNullTable; return result; }
             string tableName = sql.Substring(0, iCmdLen - 1).Trim();
             //Columns
             string cols = tableName;

@@ -208,13 +208,7 @@ namespace gecko.runtime
         /// <returns></returns>
         public static byte[] ToByte(object value)
         {
-            byte result;
-            bool isByte = byte.TryParse(value.ToString(), out result);
-            if (isByte)
-            {
-                return (byte[])value;
-            }
-            return null;
+            return value as byte[];
         }
 
         public static long ToLong(object value)

@@ -1794,6 +1794,7 @@ Public Class DbAll
             s = s & " INSTALLATION " & CDtype(Db.DbType.dbDouble) & ","
             s = s & " VERS " & sVarChar & "(30)" & ", VERSNR " & sVarChar & "(30)" & ","
             s = s & " KLASSE " & sVarChar & "(20)" & ", KOST " & sVarChar & "(20)" & ","
+            s = s & " KATEGORIE " & sVarChar & "(20)" & ","
             s = s & " TYP " & sVarChar & "(2)" & ", BPER " & sVarChar & "(10)" & ","
             s = s & " BWERT " & CDtype(Db.DbType.dbDouble) & ","
             s = s & " SALDO " & sVarChar & "(2)" & ", APER " & sVarChar & "(10)" & ","

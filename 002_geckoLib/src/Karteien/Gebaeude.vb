@@ -196,9 +196,10 @@ Namespace Karteien
 				If gebäudeID.Length = 0 Then Return eingang
 
 				Dim strSql As String = "SELECT GebEingang.ID, GebEingang.GEBID, GebEingang.STRID, "
-				strSql &= "GebEingang.GSTR, GebEingang.GEINR, GebEingang.GPLZ"
+				strSql &= "GebEingang.GSTR, GebEingang.GEINR, Strasse.SPLZ AS GPLZ"
 				strSql &= " FROM GebEingang"
 				strSql &= " INNER JOIN Gebaeude ON (GebEingang.GEBID=Gebaeude.ID)"
+				strSql &= " LEFT JOIN Strasse ON (GebEingang.STRID=Strasse.ID)"
 				strSql &= " WHERE GebEingang.LC<>'J'"
 				strSql &= " And GebEingang.DSTAT Not In ('2007','2009')"
 				strSql &= " And GebEingang.GEBID='" & Replace(gebäudeID, "'", "''") & "'"
@@ -469,7 +470,7 @@ Namespace Karteien
 				If gebäudeID.Length = 0 Then Return ""
 				Dim strSql As String
 
-				strSql = "SELECT GebEingang.GSTR, GebEingang.GEINR, GebEingang.GPLZ,Strasse.SPLZNAME"
+				strSql = "SELECT GebEingang.GSTR, GebEingang.GEINR, Strasse.SPLZ AS GPLZ,Strasse.SPLZNAME"
 				strSql &= " FROM GebEingang"
 				' The INNER JOIN to Strasse means entrances without a street link are never used
 				' for the address.

@@ -797,10 +797,6 @@ Public Class Data
                     End If
 
                     monthlySoll += tagesSoll
-
-                    Using sw As System.IO.StreamWriter = System.IO.File.AppendText("C:\Users\benutzer\OneDrive\Dokumente\stdsoll.txt")
-                        sw.WriteLine(datMonat.ToString("dd.MM.yyyy") & ": " & tagesSoll.ToString)
-                    End Using
                 End If
             Next
         Next

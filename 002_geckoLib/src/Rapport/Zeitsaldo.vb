@@ -1,5 +1,3 @@
-Imports gecko.Lib.Karteien.Mandant
-
 Namespace Rapport
 ''' <summary>
 ''' Flexitime (GLZ) balance of an employee per month, as Data.BucheVerfallGLZ reads it:
@@ -37,7 +35,7 @@ Public Class Zeitsaldo
         Return s
     End Function
 
-    Public Shared Function Read(ressourceID As String, jahr As String, params As CurrentParameter, connectString As String) As MitarbeiterSaldo
+    Public Shared Function Read(ressourceID As String, jahr As String, params As Karteien.Mandant.CurrentParameter, connectString As String) As MitarbeiterSaldo
         Dim saldo As New MitarbeiterSaldo
         Dim keys As DataColumn() = {gecko.runtime.DataLayer.CreateDataColumn("ID", ressourceID), gecko.runtime.DataLayer.CreateDataColumn("JAHR", jahr)}
 

@@ -994,8 +994,7 @@ Public Class DbAll
             ' Same rule as Gebaeude: the returned list must end ready for the shared tail.
             s = s & " (" & DbTableColumnList("Strasse", If(Check.IsSqlServer(connectString), ProviderType.SqlServer, ProviderType.OLEDB))
         ElseIf strTableName.ToUpper = "GebKataster".ToUpper Then
-            s = s & " (ID " & sVarChar & "(40)" & ", GEBID " & sVarChar & "(40)" & ","
-            s = s & " PARZNR " & sVarChar & "(20)" & ","
+            s = s & " (" & DbTableColumnList("GebKataster", If(Check.IsSqlServer(connectString), ProviderType.SqlServer, ProviderType.OLEDB))
             '----------------------------------------------------------------------------------------------------
             'Grundstücke      
             '----------------------------------------------------------------------------------------------------

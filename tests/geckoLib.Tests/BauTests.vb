@@ -4,21 +4,6 @@ Imports gecko.Lib.Bau
 Public Class BauTests
 
     ' ---- test data helpers (SQL only for rows the jobs read, never for what they write) ----
-    Private Shared Function Rows(cs As String, sql As String) As DataTable
-        Dim dt As New DataTable
-        Using c As New System.Data.SqlClient.SqlConnection(gecko.Lib.Data.Db.RemoveProviderFromConnectString(cs))
-            c.Open()
-            Using a As New System.Data.SqlClient.SqlDataAdapter(sql, c)
-                a.Fill(dt)
-            End Using
-        End Using
-        Return dt
-    End Function
-    Private Shared Function One(cs As String, sql As String) As String
-        Dim dt = Rows(cs, sql)
-        If dt.Rows.Count = 0 Then Return Nothing
-        Return Convert.ToString(dt.Rows(0)(0)).Trim()
-    End Function
     Private Shared Function Params() As gecko.Lib.Karteien.Mandant.CurrentParameter
         Return New gecko.Lib.Karteien.Mandant.CurrentParameter With {.BakoBauEingang = "01", .BakoBauBewilligung = "05", .BakoBauBeginn = "08", .BakoBauEnde = "09"}
     End Function

@@ -7,17 +7,6 @@ Public Class InventarTests
     Private Shared ReadOnly RappTables As String() = {"Stunden", "Stamm", "StammJahr", "StammMonat", "SollStd", "SollStdDt", "Mandant", "MyInternCode", "ZeitKarte", "StdZuschlag"}
 
     ''' <summary>INSERT one row (LC 'N'); vals is the SQL value list.</summary>
-    Friend Sub Ins(cs As String, table As String, cols As String, vals As String)
-        TestDb.Exec(cs, "INSERT INTO " & table & " (" & cols & ", LC) VALUES (" & vals & ", 'N')")
-    End Sub
-
-    Friend Function Q(cs As String, sql As String) As DataTable
-        Return gecko.runtime.DataLayer.GetData(sql, Nothing, cs, gecko.runtime.DataLayer.ProviderType.SqlServer)
-    End Function
-
-    Friend Function V(cs As String, sql As String) As String
-        Return gecko.runtime.DataLayer.GetSingleStringValue(sql, Nothing, cs, gecko.runtime.DataLayer.ProviderType.SqlServer)
-    End Function
 
     Private Sub Std(cs As String, id As String, ma As String, konto As String, datum As Date, menge As Double, Optional bereich As String = "B1")
         Ins(cs, "Stunden", "ID, RESSOURCE, BEREICH, KONTO, DATUM, MENGE, VERRECH, MEHRZEIT, DATSORT, JAHR, MONAT, TAG",
@@ -107,9 +96,9 @@ Public Class InventarTests
         items.Read("RESSOURCE='M1'", "DATSORT", cs)
         Assert.Equal(2, items.cl.Count)
         Assert.Equal(36, items.cl(0).BelegID.Length)
-        Assert.Equal("2025.03.03", V(cs, "SELECT DATSORT FROM Stunden WHERE ID='" & items.cl(0).BelegID & "'"))
+        Assert.Equal("2025.03.03", Value(cs, "SELECT DATSORT FROM Stunden WHERE ID='" & items.cl(0).BelegID & "'"))
         Assert.Equal("", Rapport.Stunden.Storniere(items.cl(0).BelegID, "M1", cs))
-        Assert.Equal("J", V(cs, "SELECT LC FROM Stunden WHERE ID='" & items.cl(0).BelegID & "'"))
+        Assert.Equal("J", Value(cs, "SELECT LC FROM Stunden WHERE ID='" & items.cl(0).BelegID & "'"))
         Assert.Equal("ID nicht definiert", Rapport.Stunden.Storniere("", "M1", cs))
     End Sub
 
@@ -155,14 +144,14 @@ Public Class InventarTests
         Assert.Equal(191.0F, saldo.IST_LP_Monat_Std(0))
         Assert.Equal(184.0F, saldo.SOLL_LP_Monat_Std(0))
         Assert.Equal("", Rapport.Data.BucheVerfallGLZ("M1", "B1", "2025", "1", False, p, cs))
-        Dim dt = Q(cs, "SELECT DATUM, MENGE, BUCHTXT FROM Stunden WHERE KONTO='KV'")
+        Dim dt = Rows(cs, "SELECT DATUM, MENGE, BUCHTXT FROM Stunden WHERE KONTO='KV'")
         Assert.Equal(1, dt.Rows.Count)
         Assert.Equal("31.01.2025", dt.Rows(0)("DATUM"))
         Assert.Equal(5.0, Math.Round(CDbl(dt.Rows(0)("MENGE")), 2))
         Assert.Equal("Autom. Buchung Verfall GLZ-Saldo", dt.Rows(0)("BUCHTXT"))
         ' the expiry booking lowers the balance, so a second run books nothing more
         Assert.Equal("", Rapport.Data.BucheVerfallGLZ("M1", "B1", "2025", "1", False, p, cs))
-        Assert.Equal("1", V(cs, "SELECT COUNT(LC) FROM Stunden WHERE KONTO='KV'"))
+        Assert.Equal("1", Value(cs, "SELECT COUNT(LC) FROM Stunden WHERE KONTO='KV'"))
         Finally
             p.RappKtoVerfallGLZ = oldKto
         End Try
@@ -202,7 +191,7 @@ Public Class InventarTests
         Assert.Equal("", Rapport.Stempelung.AutoStempel("M1", False, "u", cs, "07:30")(0))
         Assert.Equal("Erneutes Kommen ohne vorhergendes Gehen nicht möglich.", Rapport.Stempelung.AutoStempel("M1", False, "u", cs, "07:40")(0))
         Assert.Equal("", Rapport.Stempelung.AutoStempel("M1", True, "u", cs, "11:45")(0))
-        Dim dt = Q(cs, "SELECT ID, VON, BIS, LFNR, ZIST FROM ZeitKarte WHERE RESSOURCE='M1'")
+        Dim dt = Rows(cs, "SELECT ID, VON, BIS, LFNR, ZIST FROM ZeitKarte WHERE RESSOURCE='M1'")
         Assert.Equal(1, dt.Rows.Count)
         Assert.Equal("07:30", dt.Rows(0)("VON"))
         Assert.Equal("11:45", dt.Rows(0)("BIS"))
@@ -214,7 +203,7 @@ Public Class InventarTests
         Assert.Equal(2, items.ck.Count)
         Assert.Equal("11:45", New Rapport.Stempelung.Item().GetLastEntry("M1", Date.Today.ToString("dd.MM.yyyy"), cs).Geht)
         Assert.Equal("", Rapport.Stempelung.Delete(dt.Rows(0)("ID").ToString, "M1", cs)(0))
-        Assert.Equal("1", V(cs, "SELECT COUNT(LC) FROM ZeitKarte"))
+        Assert.Equal("1", Value(cs, "SELECT COUNT(LC) FROM ZeitKarte"))
     End Sub
 
     <Fact>
@@ -253,8 +242,8 @@ Public Class InventarTests
         Dim p As New CurrentParameter()
         p.LoadParameterRappKonten(cs)
         Assert.Equal("", Rapport.Stempelung.Verteilen("M1", #3/3/2025#, p, cs))
-        Assert.Equal(3.2, Math.Round(CDbl(V(cs, "SELECT MENGE FROM Stunden WHERE ID='a'")), 4))
-        Assert.Equal(4.8, Math.Round(CDbl(V(cs, "SELECT MENGE FROM Stunden WHERE ID='b'")), 4))
+        Assert.Equal(3.2, Math.Round(CDbl(Value(cs, "SELECT MENGE FROM Stunden WHERE ID='a'")), 4))
+        Assert.Equal(4.8, Math.Round(CDbl(Value(cs, "SELECT MENGE FROM Stunden WHERE ID='b'")), 4))
     End Sub
 
     <Fact>
@@ -266,11 +255,11 @@ Public Class InventarTests
         Dim p As New CurrentParameter()
         p.LoadParameterRappKonten(cs)
         Assert.Equal("", Rapport.Stempelung.Verteilen("M1", #3/3/2025#, p, cs))
-        Assert.Equal(8.0, Math.Round(CDbl(V(cs, "SELECT SUM(MENGE) FROM Stunden")), 6))
+        Assert.Equal(8.0, Math.Round(CDbl(Value(cs, "SELECT SUM(MENGE) FROM Stunden")), 6))
         ' a difference of 2 hours or more is not spread
         TestDb.Exec(cs, "UPDATE ZeitKarte SET ZIST=12")
         Assert.Equal("", Rapport.Stempelung.Verteilen("M1", #3/3/2025#, p, cs))
-        Assert.Equal(8.0, Math.Round(CDbl(V(cs, "SELECT SUM(MENGE) FROM Stunden")), 6))
+        Assert.Equal(8.0, Math.Round(CDbl(Value(cs, "SELECT SUM(MENGE) FROM Stunden")), 6))
     End Sub
 
     '---------------------------------------------------------------- I11
@@ -294,7 +283,7 @@ Public Class InventarTests
         Next
         Dim imp As New Stempelung.Presento()
         Assert.Equal("", imp.ImportiereStempelungen("M1", "1017", #3/4/2025#, ObjektDef(), pz, cs))
-        Dim dt = Q(cs, "SELECT DATUM, VON, BIS, FZ, BUCHCODE FROM ZeitKarte WHERE RESSOURCE='M1' ORDER BY DATSORT")
+        Dim dt = Rows(cs, "SELECT DATUM, VON, BIS, FZ, BUCHCODE FROM ZeitKarte WHERE RESSOURCE='M1' ORDER BY DATSORT")
         Assert.Equal(2, dt.Rows.Count)
         Assert.Equal("03.03.2025", dt.Rows(0)("DATUM"))
         Assert.Equal("07:30", dt.Rows(0)("VON"))
@@ -323,7 +312,7 @@ Public Class InventarTests
         Assert.Equal(Stempelung.Umsystem.FirmaID.Presento, Stempelung.Umsystem.GetFirmaID(""))
         Dim imp As New Stempelung.Umsystem()
         Assert.Equal("", imp.GetStempelungen("M1", "17", "2025", "3", "u", cs))
-        Dim dt = Q(cs, "SELECT DATUM, VON, BIS, FZ, BUCHCODE FROM ZeitKarte WHERE RESSOURCE='M1' ORDER BY DATSORT")
+        Dim dt = Rows(cs, "SELECT DATUM, VON, BIS, FZ, BUCHCODE FROM ZeitKarte WHERE RESSOURCE='M1' ORDER BY DATSORT")
         Assert.Equal(2, dt.Rows.Count)
         Assert.Equal("07:30", dt.Rows(0)("VON"))
         Assert.Equal("12:00", dt.Rows(0)("BIS"))
@@ -353,10 +342,10 @@ Public Class InventarTests
         Assert.Equal("", Anlage("AN1", 10000).Save(True, False, "u", cs))
         Assert.Equal("", Anlage("AN2", 5000).Save(False, False, "u", cs))
         Assert.Equal("ID nicht definiert", Anlage("", 1).Save(True, False, "u", cs))
-        Dim dt = Q(cs, "SELECT ID, ZNR, SALDO FROM Inventar ORDER BY ID")
+        Dim dt = Rows(cs, "SELECT ID, ZNR, SALDO FROM Inventar ORDER BY ID")
         Assert.Equal(2, dt.Rows.Count)
         Assert.Equal("000", dt.Rows(0)("ZNR"))
-        Dim az = Q(cs, "SELECT ANLAGE, KONTO, HKTO, BETRAG FROM InventarBuch WHERE TYP='AZ'")
+        Dim az = Rows(cs, "SELECT ANLAGE, KONTO, HKTO, BETRAG FROM InventarBuch WHERE TYP='AZ'")
         Assert.Equal(1, az.Rows.Count)
         Assert.Equal("AN1", az.Rows(0)("ANLAGE"))
         Assert.Equal("1400", az.Rows(0)("KONTO"))
@@ -387,13 +376,13 @@ Public Class InventarTests
         Assert.Equal("", Anlage("AN1", 10000).Save(True, False, "u", cs))
         Dim cb As New Inventar.Buchung.CreateBuchungen("A1", "u", cs)
         Assert.Equal("", cb.Execute("AN1", "000", 2024, 2024, 10000, 0, "1400", Inventar.Anlage.TYP.MitSaldoführung))
-        Dim af = Q(cs, "SELECT KONTO, HKTO, BETRAG, BUCHDT FROM InventarBuch WHERE TYP='AF'")
+        Dim af = Rows(cs, "SELECT KONTO, HKTO, BETRAG, BUCHDT FROM InventarBuch WHERE TYP='AF'")
         Assert.Equal(1, af.Rows.Count)
         Assert.Equal(2500.0, CDbl(af.Rows(0)("BETRAG")))
         Assert.Equal("3300", af.Rows(0)("KONTO"))
         Assert.Equal("1400", af.Rows(0)("HKTO"))
         Assert.Equal("31.12.2024", af.Rows(0)("BUCHDT"))
-        Dim ak = Q(cs, "SELECT KONTO, HKTO, BETRAG FROM InventarBuch WHERE TYP='AK'")
+        Dim ak = Rows(cs, "SELECT KONTO, HKTO, BETRAG FROM InventarBuch WHERE TYP='AK'")
         Assert.Equal(1, ak.Rows.Count)
         Assert.Equal(2500.0, CDbl(ak.Rows(0)("BETRAG")))
         Assert.Equal("3301", ak.Rows(0)("KONTO"))
@@ -410,19 +399,19 @@ Public Class InventarTests
         Assert.Equal("", h1.Save("u", cs))
         Assert.Equal("", h2.Save("u", cs))
         Assert.Equal("TYP Historybuchung nicht definiert.", New Inventar.History.Item With {.AreaID = "A1", .InventarNR = "AN1", .InventarZNR = "0"}.Save("u", cs))
-        Dim dt = Q(cs, "SELECT ID, ZNR, JAHR FROM InventarHist ORDER BY DATSORT")
+        Dim dt = Rows(cs, "SELECT ID, ZNR, JAHR FROM InventarHist ORDER BY DATSORT")
         Assert.Equal(2, dt.Rows.Count)
         Assert.Equal("000", dt.Rows(0)("ZNR"))
         Assert.Equal("2025", dt.Rows(0)("JAHR"))
         Assert.Equal("", Inventar.History.Delete(dt.Rows(0)("ID").ToString, "A1", cs))
-        Assert.Equal("1", V(cs, "SELECT COUNT(LC) FROM InventarHist"))
+        Assert.Equal("1", Value(cs, "SELECT COUNT(LC) FROM InventarHist"))
         Dim b As New Inventar.Buchung.Item With {.AreaID = "A1", .BuchungsTYP = "AF", .InventarNR = "AN1", .InventarZNR = "000", .BuchungsDatum = "31.12.2024", .KontoSoll = "3300", .KontoHaben = "1400", .Betrag = 100}
         Assert.Equal("", b.Save("u", cs))
         Dim items As New Inventar.Buchung.Items
         items.Read("ANLAGE='AN1'", "", cs)
         Assert.Equal(1, items.ItemList.Count)
         Assert.Equal("", Inventar.Buchung.Delete(items.ItemList(0).BuchungsID, "A1", cs))
-        Assert.Equal("0", V(cs, "SELECT COUNT(LC) FROM InventarBuch"))
+        Assert.Equal("0", Value(cs, "SELECT COUNT(LC) FROM InventarBuch"))
     End Sub
 
     <Fact>
@@ -448,8 +437,8 @@ Public Class InventarTests
         Ins(cs, "InventarKlasse", "AREAID, ID, BEZ, AART, KATEGORIE", "'A1','599','Sonstige','9',''")
         Dim r = New Inventar.Validierung(cs).Start()
         Assert.Equal("", r.ErrorMessage)
-        Assert.Equal("1400", V(cs, "SELECT KATEGORIE FROM InventarKlasse WHERE ID='500'"))
-        Assert.Equal("", V(cs, "SELECT KATEGORIE FROM InventarKlasse WHERE ID='599'"))
+        Assert.Equal("1400", Value(cs, "SELECT KATEGORIE FROM InventarKlasse WHERE ID='500'"))
+        Assert.Equal("", Value(cs, "SELECT KATEGORIE FROM InventarKlasse WHERE ID='599'"))
         Assert.True(r.HtmlBody.Contains("500 Hochbauten: Kategorie 1400"), r.HtmlBody)
     End Sub
 
@@ -462,7 +451,7 @@ Public Class InventarTests
         Assert.Equal("", b1.Save("u", cs))
         Assert.Equal("", b2.Save("u", cs))
         Assert.Equal("GEGENKONTO FibuBeleg nicht definiert.", New Finanzbuchhaltung.Buchung.Item With {.AreaID = "A1", .BuchungsTYP = "HB", .BuchungsDatum = "04.03.2025", .KontoSoll = "1000"}.Save("u", cs))
-        Dim dt = Q(cs, "SELECT BELEG, JAHR, MONAT FROM FibuBuchung ORDER BY BELEG")
+        Dim dt = Rows(cs, "SELECT BELEG, JAHR, MONAT FROM FibuBuchung ORDER BY BELEG")
         Assert.Equal(2, dt.Rows.Count)
         Assert.Equal("2025-1001", dt.Rows(0)("BELEG"))
         Assert.Equal("2025-1002", dt.Rows(1)("BELEG"))
@@ -474,7 +463,7 @@ Public Class InventarTests
         items.Read("FibuBuchung.AREAID='A1'", "FibuBuchung.BELEG", cs)
         Assert.Equal(2, items.items.Count)
         Assert.Equal("", Finanzbuchhaltung.Buchung.Storniere(items.items(0).BuchungsID, "A1", cs)(0))
-        Assert.Equal("J", V(cs, "SELECT LC FROM FibuBuchung WHERE BELEG='2025-1001'"))
+        Assert.Equal("J", Value(cs, "SELECT LC FROM FibuBuchung WHERE BELEG='2025-1001'"))
     End Sub
 
     '---------------------------------------------------------------- I20–I21
@@ -490,7 +479,7 @@ Public Class InventarTests
         Assert.Equal(4.0, Controlling.Karten.IstWert("Bau", "X", "2024", False, cs))
         Assert.Equal(8.0 / 12, Controlling.Karten.IstWert("Bau", "X", "2024", True, cs), 6)
         Assert.Equal("", Controlling.Karten.CopySollwerte("2024", "2025", cs))
-        Dim dt = Q(cs, "SELECT SOLL, IST FROM cfCockpitData WHERE JAHR='2025' AND CINDIKATOR='X'")
+        Dim dt = Rows(cs, "SELECT SOLL, IST FROM cfCockpitData WHERE JAHR='2025' AND CINDIKATOR='X'")
         Assert.Equal(1, dt.Rows.Count)
         Assert.Equal(50.0, CDbl(dt.Rows(0)("SOLL")))
         Assert.Equal(0.0, CDbl(dt.Rows(0)("IST")))
@@ -501,20 +490,20 @@ Public Class InventarTests
     Public Sub I21_CardLinesAndDefaultCards()
         Dim cs = TestDb.NewDb("cfCockpitData", "cfCockpitZeile", "MyInternCode", "Meldung")
         Assert.Equal("", Controlling.Karten.AddDefaultKarteBauamt("u", cs)(0))
-        Assert.Equal("Bau", V(cs, "SELECT ID FROM MyInternCode WHERE GRUPPE='QKARTE'"))
-        Dim z = Q(cs, "SELECT ID FROM cfCockpitZeile WHERE CKARTE='Bau' ORDER BY ID")
+        Assert.Equal("Bau", Value(cs, "SELECT ID FROM MyInternCode WHERE GRUPPE='QKARTE'"))
+        Dim z = Rows(cs, "SELECT ID FROM cfCockpitZeile WHERE CKARTE='Bau' ORDER BY ID")
         Assert.Equal(6, z.Rows.Count)
         Assert.Equal("LG7c:2.1", z.Rows(0)("ID"))
         Assert.Equal("LG7c:2.6.3", z.Rows(5)("ID"))
         Assert.Equal("", Controlling.Karten.AddDefaultKarteArbeitsamt("u", cs)(0))
-        Assert.Equal("1", V(cs, "SELECT COUNT(LC) FROM MyInternCode WHERE GRUPPE='QKARTE' AND ID='Arbeitsamt'"))
+        Assert.Equal("1", Value(cs, "SELECT COUNT(LC) FROM MyInternCode WHERE GRUPPE='QKARTE' AND ID='Arbeitsamt'"))
         Dim zi As New Controlling.Zeilen.Item With {.KarteID = "Bau", .ZeileID = "Z1", .Bezeichnung = "Neue Zeile"}
         Assert.Equal("", zi.Save("u", cs))
         Dim items As New Controlling.Zeilen.Items
         items.Read("CKARTE='Bau'", "ID", cs)
         Assert.Equal(7, items.ac.Count)
         Assert.Equal("", Controlling.Zeilen.Rename("Z1", "Z2", cs)(0))
-        Assert.Equal("1", V(cs, "SELECT COUNT(LC) FROM cfCockpitZeile WHERE ID='Z2'"))
+        Assert.Equal("1", Value(cs, "SELECT COUNT(LC) FROM cfCockpitZeile WHERE ID='Z2'"))
     End Sub
 
     '---------------------------------------------------------------- I22–I23
@@ -528,7 +517,7 @@ Public Class InventarTests
             Assert.Equal("", f.Save("u", cs))
         Next
         Assert.Equal("ModulID nicht definiert", New Basis.Faktura.Item With {.TYP = "E"}.Save("u", cs))
-        Dim dt = Q(cs, "SELECT ID, POS, TAXID FROM Faktura ORDER BY POS")
+        Dim dt = Rows(cs, "SELECT ID, POS, TAXID FROM Faktura ORDER BY POS")
         Assert.Equal("0001", dt.Rows(0)("POS"))
         Assert.Equal("0002", dt.Rows(1)("POS"))
         Assert.Equal("T8", dt.Rows(0)("TAXID"))
@@ -560,22 +549,22 @@ Public Class InventarTests
         Dim r As New Basis.Rechnung.Item With {.ModulID = "RES", .RechnungsNr = "R1", .DebitorID = "A7", .Datum = "03.03.2025", .BetragLeistung = 100}
         Assert.Equal("", r.Save("u", cs))
         Assert.Equal("DEBITOR nicht definiert", New Basis.Rechnung.Item With {.ModulID = "RES", .RechnungsNr = "R2"}.Save("u", cs))
-        Assert.Equal("0", V(cs, "SELECT STATUS FROM BuchRechnung WHERE ID='R1'"))
+        Assert.Equal("0", Value(cs, "SELECT STATUS FROM BuchRechnung WHERE ID='R1'"))
         For Each id In {"b1", "b2"}
             Dim b As New Basis.Buchung.Item With {.ModulID = "RES", .BelegTYP = "LE", .BuchungsID = id, .Beleg = id, .KontoSoll = "K1", .KontoHaben = "3400",
                 .BelegDatum = "03.03.2025", .Betrag = 50, .DebitorID = "A7", .RechnungsNr = "R1"}
             Assert.Equal("", b.Save("u", cs)(0))
         Next
-        Assert.Equal("2", V(cs, "SELECT COUNT(LC) FROM Buchung WHERE RECHNR='R1' AND HKTO='3400'"))
+        Assert.Equal("2", Value(cs, "SELECT COUNT(LC) FROM Buchung WHERE RECHNR='R1' AND HKTO='3400'"))
         Assert.Equal("", Basis.Rechnung.CreateFibuBuchung("", "R1", "03.03.2025", "Rg R1", "A1", "u", cs)(0))
-        Dim fb = Q(cs, "SELECT TYP, BELEG, KONTO, HKTO, BETRAG FROM FibuBuchung")
+        Dim fb = Rows(cs, "SELECT TYP, BELEG, KONTO, HKTO, BETRAG FROM FibuBuchung")
         Assert.Equal(1, fb.Rows.Count)
         Assert.Equal("DE", fb.Rows(0)("TYP"))
         Assert.Equal("2025-3001", fb.Rows(0)("BELEG"))
         Assert.Equal("1100", fb.Rows(0)("KONTO"))
         Assert.Equal(100.0, CDbl(fb.Rows(0)("BETRAG")))
         Assert.Equal("", Basis.Rechnung.SetStatus("RES", "R1", "", cs))
-        Assert.Equal("5", V(cs, "SELECT STATUS FROM BuchRechnung WHERE ID='R1'"))
+        Assert.Equal("5", Value(cs, "SELECT STATUS FROM BuchRechnung WHERE ID='R1'"))
         Assert.Equal(1, Basis.Rechnung.GetRechnungen("A7", cs).Count)
     End Sub
 

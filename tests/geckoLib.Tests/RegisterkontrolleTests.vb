@@ -5,21 +5,6 @@ Imports RK = gecko.Lib.Registerkontrolle
 Public Class RegisterkontrolleTests
 
     ' ---- test data helpers (SQL only for rows the jobs read, never for what they write) ----
-    Private Shared Function Rows(cs As String, sql As String) As DataTable
-        Dim dt As New DataTable
-        Using c As New System.Data.SqlClient.SqlConnection(gecko.Lib.Data.Db.RemoveProviderFromConnectString(cs))
-            c.Open()
-            Using a As New System.Data.SqlClient.SqlDataAdapter(sql, c)
-                a.Fill(dt)
-            End Using
-        End Using
-        Return dt
-    End Function
-    Private Shared Function One(cs As String, sql As String) As String
-        Dim dt = Rows(cs, sql)
-        If dt.Rows.Count = 0 Then Return Nothing
-        Return Convert.ToString(dt.Rows(0)(0)).Trim()
-    End Function
     Private Shared Function Fall(cs As String, bereich As String, id As String, bez As String, Optional datum1 As String = "01.02.2024") As String
         Dim it As New Geschäft.Item With {.ID = id, .ZNR = "0", .Bereich = bereich, .Bezeichnung = bez, .Datum1 = datum1}
         Return it.Save("u", cs)

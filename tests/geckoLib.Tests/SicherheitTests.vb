@@ -3,18 +3,6 @@ Imports gecko.Lib
 ' Jobs SI1–SI20 (shared/JOBS.md): Sicherheit, Schlüssel, Qms, Organisator, Projekte, Aufgaben, Auftragskontrolle, Policenverwaltung.
 Public Class SicherheitTests
 
-    Private Shared Sub Ins(cs As String, table As String, cols As String, vals As String)
-        TestDb.Exec(cs, "INSERT INTO " & table & " (" & cols & ", LC) VALUES (" & vals & ", 'N')")
-    End Sub
-
-    Private Shared Function Q(cs As String, sql As String) As DataTable
-        Return gecko.runtime.DataLayer.GetData(sql, Nothing, cs, gecko.runtime.DataLayer.ProviderType.SqlServer)
-    End Function
-
-    Private Shared Function V(cs As String, sql As String) As String
-        Return gecko.runtime.DataLayer.GetSingleStringValue(sql, Nothing, cs, gecko.runtime.DataLayer.ProviderType.SqlServer)
-    End Function
-
     '---------------------------------------------------------------- SI1
     <Fact>
     Public Sub SI1_RightsCatalogue()
@@ -105,14 +93,14 @@ Public Class SicherheitTests
         Ins(cs, "Stamm", "TYP, ID, BEZ, GULTIGVON, GULTIGBIS", "'M','M2','Zwei','-','-'")
         Ins(cs, "Stamm", "TYP, ID, BEZ, GULTIGVON, GULTIGBIS", "'M','M3','Drei','-','-'")
         Assert.Equal("", Sicherheit.ZugriffRapporte.SetNewTable("M1", New ArrayList From {"M2", "M3"}, "u", cs))
-        Assert.Equal("2", V(cs, "SELECT COUNT(LC) FROM StdZugriff WHERE ID='M1'"))
+        Assert.Equal("2", Value(cs, "SELECT COUNT(LC) FROM StdZugriff WHERE ID='M1'"))
         Dim dt = Sicherheit.ZugriffRapporte.LoadZugriffe("M1", "", cs)
         Assert.Equal(2, dt.Rows.Count)
         Assert.Equal("Zwei", dt.Rows(0)("BEZ"))
         Assert.Equal("", Sicherheit.ZugriffRapporte.SetNewTable("M1", New ArrayList From {"M3"}, "u", cs))
         Assert.Equal(1, Sicherheit.ZugriffRapporte.LoadZugriffe("M1", "", cs).Rows.Count)
         Assert.Equal("", Sicherheit.ZugriffDokumente.SetNewTable("U1", New ArrayList From {"D1", "D2"}, "u", cs))
-        Assert.Equal("2", V(cs, "SELECT COUNT(LC) FROM ZugriffDokument WHERE USERID='U1'"))
+        Assert.Equal("2", Value(cs, "SELECT COUNT(LC) FROM ZugriffDokument WHERE USERID='U1'"))
     End Sub
 
     '---------------------------------------------------------------- SI5
@@ -127,9 +115,9 @@ Public Class SicherheitTests
         Assert.Equal(2, Sicherheit.Anwender.GetUsers(True, cs).Rows.Count)
         Dim r = Sicherheit.Anwender.SetNewEmail("U1", "new@x", True, cs)
         Assert.Equal("", r(0))
-        Assert.Equal("new@x", V(cs, "SELECT EMAIL FROM Portal_Users WHERE ID='U1'"))
-        Assert.Equal("new@x", V(cs, "SELECT GRUPPE2 FROM Stamm WHERE ID='M1'"))
-        Assert.Equal("new@x", V(cs, "SELECT ANWENDER FROM Settings"))
+        Assert.Equal("new@x", Value(cs, "SELECT EMAIL FROM Portal_Users WHERE ID='U1'"))
+        Assert.Equal("new@x", Value(cs, "SELECT GRUPPE2 FROM Stamm WHERE ID='M1'"))
+        Assert.Equal("new@x", Value(cs, "SELECT ANWENDER FROM Settings"))
         Assert.False(Sicherheit.Anwender.UserIsUnique("u2@x", "", cs))
         Dim f = Path.Combine(Path.GetTempPath(), "u-" & Guid.NewGuid().ToString("N") & ".xml")
         Assert.Equal("", Sicherheit.Anwender.Publish(f, False, cs))
@@ -174,9 +162,9 @@ Public Class SicherheitTests
         Assert.Equal(36, id.Length)
         Assert.Equal("P1", Schlüssel.Schliessplan.PlanNr(id, cs))
         Assert.Equal("", Schlüssel.SchliessplanGebäudeZuweisung.SetSchliessplan("GEB1", id, "u", cs))
-        Assert.Equal(id, V(cs, "SELECT PLANID FROM KeyPlanGebRel WHERE GEBID='GEB1'"))
+        Assert.Equal(id, Value(cs, "SELECT PLANID FROM KeyPlanGebRel WHERE GEBID='GEB1'"))
         Assert.Equal("", Schlüssel.Schliessplan.Delete(Schlüssel.Schliessplan.ID("P2", cs), cs)(0))
-        Assert.Equal("1", V(cs, "SELECT COUNT(LC) FROM KeyPlan"))
+        Assert.Equal("1", Value(cs, "SELECT COUNT(LC) FROM KeyPlan"))
     End Sub
 
     Private Shared Function Plan(cs As String) As String
@@ -191,15 +179,15 @@ Public Class SicherheitTests
         Dim k1 As New Schlüssel.Schlüssel.Item With {.PlanID = p, .SchlüsselNr = "A1", .FachNr = "7", .Menge = 3, .Status = "Vorhanden"}
         Assert.Equal("", k1.Save("u", cs))
         Assert.Equal("", New Schlüssel.Schlüssel.Item With {.PlanID = p, .SchlüsselNr = "A2", .FachNr = "8", .Menge = 1, .Status = "Vorhanden"}.Save("u", cs))
-        Dim id = V(cs, "SELECT ID FROM KeyNr WHERE KEYNR='A1'")
-        Assert.Equal("0007", V(cs, "SELECT FACHNR FROM KeyNr WHERE ID='" & id & "'"))
+        Dim id = Value(cs, "SELECT ID FROM KeyNr WHERE KEYNR='A1'")
+        Assert.Equal("0007", Value(cs, "SELECT FACHNR FROM KeyNr WHERE ID='" & id & "'"))
         Assert.Equal(3, Schlüssel.Schlüssel.BestandVerfügbar(id, cs))
         Assert.Equal("0001", Schlüssel.Schlüssel.GetNextFreeFachNr(cs))
         Dim c = Schlüssel.Schlüssel.Copy(id, "u", cs)
         Assert.Equal("", c.ErrorMessage)
-        Assert.Equal("3", V(cs, "SELECT COUNT(LC) FROM KeyNr"))
+        Assert.Equal("3", Value(cs, "SELECT COUNT(LC) FROM KeyNr"))
         Assert.Equal("", Schlüssel.Schlüssel.Delete(id, cs)(0))
-        Assert.Equal("2", V(cs, "SELECT COUNT(LC) FROM KeyNr"))
+        Assert.Equal("2", Value(cs, "SELECT COUNT(LC) FROM KeyNr"))
     End Sub
 
     <Fact>
@@ -207,21 +195,21 @@ Public Class SicherheitTests
         Dim cs = TestDb.NewDb(KeyTables)
         Dim p = Plan(cs)
         Assert.Equal("", New Schlüssel.Schlüssel.Item With {.PlanID = p, .SchlüsselNr = "A1", .FachNr = "7", .Menge = 3, .Status = "Vorhanden"}.Save("u", cs))
-        Dim k = V(cs, "SELECT ID FROM KeyNr WHERE KEYNR='A1'")
+        Dim k = Value(cs, "SELECT ID FROM KeyNr WHERE KEYNR='A1'")
         For Each n In {"Muster", "Beispiel"}
             Assert.Equal("", New Schlüssel.Inhaber.Item With {.KeyID = k, .PersonBEZ = n, .PersonType = 1, .Menge = 1, .AusgabeAm = "1.3.2025"}.Save("u", cs))
         Next
-        Assert.Equal("2", V(cs, "SELECT COUNT(LC) FROM KeyInhaber WHERE RETOUR='-'"))
+        Assert.Equal("2", Value(cs, "SELECT COUNT(LC) FROM KeyInhaber WHERE RETOUR='-'"))
         Assert.Equal(1, Schlüssel.Schlüssel.BestandVerfügbar(k, cs))
         Dim items As New Schlüssel.Inhaber.Items
         items.Read("KeyInhaber.KEYID='" & k & "'", "KeyInhaber.BEZ", cs)
         Assert.Equal(2, items.cb.Count)
-        Dim id1 = V(cs, "SELECT ID FROM KeyInhaber WHERE BEZ='Muster'")
+        Dim id1 = Value(cs, "SELECT ID FROM KeyInhaber WHERE BEZ='Muster'")
         Assert.Equal("", Schlüssel.Schlüssel.Rückgabe(id1, "5.3.2025", "u", cs))
-        Assert.Equal("05.03.2025", V(cs, "SELECT RETOUR FROM KeyInhaber WHERE ID='" & id1 & "'"))
+        Assert.Equal("05.03.2025", Value(cs, "SELECT RETOUR FROM KeyInhaber WHERE ID='" & id1 & "'"))
         Assert.Equal(2, Schlüssel.Schlüssel.BestandVerfügbar(k, cs))
         Assert.Equal("", Schlüssel.Inhaber.Delete(id1, cs)(0))
-        Assert.Equal("1", V(cs, "SELECT COUNT(LC) FROM KeyInhaber"))
+        Assert.Equal("1", Value(cs, "SELECT COUNT(LC) FROM KeyInhaber"))
     End Sub
 
     '---------------------------------------------------------------- SI10
@@ -232,7 +220,7 @@ Public Class SicherheitTests
             Dim m As New Qms.Meldung.Item With {.TYP = "F", .Notiz = n, .Datum = "03.03.2025"}
             Assert.Equal("", m.Save("F", "u", cs))
         Next
-        Dim b = Q(cs, "SELECT BELEG FROM Meldung ORDER BY BELEG")
+        Dim b = Rows(cs, "SELECT BELEG FROM Meldung ORDER BY BELEG")
         Assert.Equal("2025-001", b.Rows(0)("BELEG"))
         Assert.Equal("2025-002", b.Rows(1)("BELEG"))
         Dim items As New Qms.Meldung.Items
@@ -242,7 +230,7 @@ Public Class SicherheitTests
         Ins(cs, "Meldung", "ID, TYP, BELEG, JAHR", "'x','F','2025-XYZ','2025'")
         Assert.Equal("2025-003", Qms.Meldung.GetNewBelegID("04.03.2025", cs))
         Assert.Equal("", New Qms.Vorschlag.Item With {.Idee = "Idee", .Datum = "03.03.2025"}.Save("u", cs))
-        Assert.Equal("2025-001", V(cs, "SELECT BELEG FROM MeldungIdee"))
+        Assert.Equal("2025-001", Value(cs, "SELECT BELEG FROM MeldungIdee"))
         Assert.Equal("", Qms.Meldung.Delete(items.bn(0).ID, cs)(0))
     End Sub
 
@@ -279,10 +267,10 @@ Public Class SicherheitTests
         Organe(cs)
         Dim s As New Organisator.Sitzungen.Item With {.ID = "S1", .OrganID = "O1", .Datum = "02.06.2025", .ZeitVon = "08:30", .ZeitBis = "11:00"}
         Assert.Equal("", s.Save("u", cs))
-        Assert.Equal(2.5, CDbl(V(cs, "SELECT MENGE1 FROM Sitzungen WHERE ID='S1'")))
+        Assert.Equal(2.5, CDbl(Value(cs, "SELECT MENGE1 FROM Sitzungen WHERE ID='S1'")))
         Assert.Equal("", Organisator.Teilnehmer.Add("S1", "P1", True, "02.06.2025", "08:30", "11:00", 2.5, "u", cs))
         Assert.Equal("", Organisator.Teilnehmer.Add("S1", "P2", True, "02.06.2025", "08:30", "11:00", 2.5, "u", cs))
-        Assert.Equal(80.0, CDbl(V(cs, "SELECT ANSATZ1 FROM SitzTeilnehmer WHERE PERSON='P1'")))
+        Assert.Equal(80.0, CDbl(Value(cs, "SELECT ANSATZ1 FROM SitzTeilnehmer WHERE PERSON='P1'")))
         Dim t As New Organisator.Teilnehmer.Items
         t.Read("SitzTeilnehmer.ID='S1'", "", cs)
         Assert.Equal(2, t.cd.Count)
@@ -376,7 +364,7 @@ Public Class SicherheitTests
         Dim items As New Aufgaben.FolgeTermine.Items("BAKO")
         items.Read("FALLID='24-1'", "", cs)
         Assert.Equal(2, items.p.Count)
-        Assert.Equal("0", V(cs, "SELECT COUNT(LC) FROM PenPos"))
+        Assert.Equal("0", Value(cs, "SELECT COUNT(LC) FROM PenPos"))
     End Sub
 
     <Fact>
@@ -387,7 +375,7 @@ Public Class SicherheitTests
         Ins(cs, "Faktura", "ID, TYP, KONTO, AUFTRAG, ZNR, BETRAG, AKONTO", "'f2','N','G1','24-1','00',80,'0'")
         Ins(cs, "PenAufgabe", "FALLID, ZNR, ID, BETRAG", "'24-1','00','A1',0")
         Assert.Equal("", Aufgaben.Ausführung.AktualisiereGebühren("BAKO", "24-1", "00", "", cs))
-        Assert.Equal(200.0, CDbl(V(cs, "SELECT BETRAG FROM PenAufgabe WHERE ID='A1'")))
+        Assert.Equal(200.0, CDbl(Value(cs, "SELECT BETRAG FROM PenAufgabe WHERE ID='A1'")))
         Assert.Equal("", Aufgaben.Ausführung.AktualisiereGebühren("PEKO", "24-1", "00", "", cs))
         Assert.Equal("ARA", Aufgaben.Ausführung.Kurzbezeichnung("kanal1"))
     End Sub
@@ -400,12 +388,12 @@ Public Class SicherheitTests
         Dim cs = TestDb.NewDb(PenTables)
         Assert.Equal("", Auftragskontrolle.Auftrag.AddFrist("", "", "BAKO", "24-1", "00", "Neubau", "B", "", "Prüfen", "1.3.2025", 10, "", "", "u", "", cs))
         Assert.Equal("", Auftragskontrolle.Auftrag.AddFrist("", "", "BAKO", "24-1", "00", "Neubau", "B", "", "Abnahme", "1.3.2025", 20, "", "", "u", "", cs))
-        Dim dt = Q(cs, "SELECT ID, FRIST, STATUS FROM QmsPendenz ORDER BY FRISTSORT")
+        Dim dt = Rows(cs, "SELECT ID, FRIST, STATUS FROM QmsPendenz ORDER BY FRISTSORT")
         Assert.Equal(2, dt.Rows.Count)
         Assert.Equal("11.03.2025", dt.Rows(0)("FRIST"))
         Assert.Equal("21.03.2025", dt.Rows(1)("FRIST"))
         Assert.Equal("", Auftragskontrolle.Auftrag.SetStatus(dt.Rows(0)("ID").ToString, True, cs))
-        Assert.Equal("J", V(cs, "SELECT STATUS FROM QmsPendenz WHERE ID='" & dt.Rows(0)("ID").ToString & "'"))
+        Assert.Equal("J", Value(cs, "SELECT STATUS FROM QmsPendenz WHERE ID='" & dt.Rows(0)("ID").ToString & "'"))
         Assert.Equal("ID nicht definiert", Auftragskontrolle.Auftrag.SetStatus("", True, cs))
     End Sub
 

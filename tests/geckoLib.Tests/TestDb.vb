@@ -32,4 +32,24 @@ Public Module TestDb
             End Using
         End Using
     End Sub
+
+    ''' <summary>INSERT one test row (LC 'N'); vals is the SQL value list.</summary>
+    Public Sub Ins(cs As String, table As String, cols As String, vals As String)
+        Exec(cs, "INSERT INTO " & table & " (" & cols & ", LC) VALUES (" & vals & ", 'N')")
+    End Sub
+
+    Public Function Rows(cs As String, sql As String) As DataTable
+        Return gecko.runtime.DataLayer.GetData(sql, Nothing, cs, gecko.runtime.DataLayer.ProviderType.SqlServer, "", Nothing)
+    End Function
+
+    ''' <summary>The first value of the first row as text, or Nothing without a row.</summary>
+    Public Function One(cs As String, sql As String) As String
+        Dim dt = Rows(cs, sql)
+        If dt.Rows.Count = 0 Then Return Nothing
+        Return Convert.ToString(dt.Rows(0)(0)).Trim()
+    End Function
+
+    Public Function Value(cs As String, sql As String) As String
+        Return gecko.runtime.DataLayer.GetSingleStringValue(sql, Nothing, cs, gecko.runtime.DataLayer.ProviderType.SqlServer)
+    End Function
 End Module

@@ -44,10 +44,6 @@ Public Class UmsystemTests
         Return f
     End Function
 
-    Private Shared Function Rows(cs As String, sql As String) As DataTable
-        Return gecko.runtime.DataLayer.GetData(sql, Nothing, cs, gecko.runtime.DataLayer.ProviderType.SqlServer, "", Nothing)
-    End Function
-
     ''' <summary>A gecko database with the tables the imports use and the module rows PEKO and BAKO.</summary>
     Private Shared Function GeckoDb() As String
         Dim cs = TestDb.NewDb(GeckoTables)

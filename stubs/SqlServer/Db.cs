@@ -173,7 +173,7 @@ sealed class Db : ISchema, IDisposable
             if (rc != raw.SQLITE_OK)
             {
                 string m = raw.sqlite3_errmsg(H).utf8_to_string();
-                if (attach && attempt < 3 && TryAttach(m)) continue;
+                if (attach && attempt < 3 && TryAttach(m, sql)) continue;
                 throw Map(m, sql);
             }
             if (st == null || st.IsInvalid) return new Res { Cmd = cmd };
@@ -235,12 +235,14 @@ sealed class Db : ISchema, IDisposable
         }
     }
 
-    bool TryAttach(string m)
+    bool TryAttach(string m, string sql)
     {
         string schema = null;
         if (m.StartsWith("unknown database ")) schema = m[17..].Trim().Trim('"');
         else if (m.StartsWith("no such table: ") && m.IndexOf('.') is int p && p > 15) schema = m[15..p];
         if (schema == null || schema is "main" or "temp" || raw.sqlite3_get_autocommit(H) == 0) return false;
+        // only a schema that names a table (FROM/JOIN/INTO/UPDATE/TABLE s.t), not a table alias
+        if (!System.Text.RegularExpressions.Regex.IsMatch(sql, @"(\bFROM|JOIN|INTO|UPDATE|TABLE)[\s(]*[\[""]?" + System.Text.RegularExpressions.Regex.Escape(schema) + @"[\]""]?\s*\.", System.Text.RegularExpressions.RegexOptions.IgnoreCase)) return false;
         foreach (var r in Query("PRAGMA database_list", null).Rows) if (string.Equals((string)r[1], schema, StringComparison.OrdinalIgnoreCase)) return false;
         Exec($"ATTACH DATABASE '{PathOf(Catalog, schema).Replace("'", "''")}' AS {Q(schema)}");
         return true;

@@ -66,6 +66,22 @@ Public Class DataTests
     End Sub
 
     <Fact>
+    Public Sub CreatesEveryCatalogueTableThenUpdates()
+        Dim src = File.ReadAllText(Path.Combine(Path.GetDirectoryName(GetType(DataTests).Assembly.Location), "../../../../../002_geckoLib/src/Data/DbAll.vb"))
+        Dim names = System.Text.RegularExpressions.Regex.Matches(src, "strTableName.ToUpper = ""(\w+)"".ToUpper").Cast(Of System.Text.RegularExpressions.Match).Select(Function(m) m.Groups(1).Value).Distinct().ToArray()
+        Assert.True(names.Length > 150)
+        Dim cs = TestDb.NewConnectString()
+        For Each t In names
+            Dim msg = Db.DbTableCreate(t, cs)
+            Assert.True(msg = "" OrElse msg.EndsWith("besteht bereits."), t & ": " & msg)
+        Next
+        Dim u As New Update(cs)
+        Assert.Equal("", u.SharedTabellen())
+        Assert.Equal("", u.Version82())
+        Assert.Equal("", u.UpdateTableBaustatistik())
+    End Sub
+
+    <Fact>
     Public Sub UpdatesSchemaAndVersion()
         Dim cs = TestDb.NewDb("Mandant", "v_plz")
         Db.DbFieldDelete("v_plz", "ORTSNAME_LANG", cs)

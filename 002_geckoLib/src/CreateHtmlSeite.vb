@@ -1264,7 +1264,7 @@ Public Class CreateHtmlSeite
 
     Dim title As String = "Grundstück " & parzelleID
     Dim searchCriteria As String
-    searchCriteria = "ID='" & SqlText(parzelleID) & "'"
+    searchCriteria = "Parzelle.ID='" & SqlText(parzelleID) & "'"
 
     Dim myItems As New Karteien.Parzelle.Items
     myItems.Read(searchCriteria, pCreateForWeb, "", connectString)

@@ -51,7 +51,7 @@ Public Class EventMembersDB
 		Private _kontaktEmail As String = String.Empty
 		Private _kontaktStrasse As String = ""
 		Private _kontaktPLZ As String = ""
-		Private _kontaktOrt As String
+		Private _kontaktOrt As String = ""
 
 		Public Property ID() As String
 			Get

@@ -1,0 +1,491 @@
+Imports gecko.Lib
+Imports gecko.Lib.Runtime
+
+' Runtime & top-level files (JOBS.md RU1–RU21). RU2 (shell), RU4 (registry) and the ACL checks of RU3 are traced only.
+Public Class RuntimeTests
+    Private Shared Function NewDir() As String
+        Dim d = Path.Combine(Path.GetTempPath(), "rt" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(d)
+        Return d
+    End Function
+
+    <Fact>
+    Public Sub RU1_ConfigFileAndSettings()
+        Dim d = NewDir()
+        File.WriteAllText(Path.Combine(d, "gecko.xml"), "<root><SYSTEM><id>pPathData</id><value>/data</value></SYSTEM><SYSTEM><id>pPathWeb</id><value> /web </value></SYSTEM></root>")
+        Umgebung.MyAppPath = d
+        Assert.Equal("", WinClient.SetCurrentConfigFile("u", ""))
+        Assert.Equal(d & "\gecko.xml", WinClient.CurrentConfigFile)
+        Assert.Equal("/data\", Umgebung.Path.Data)
+        Assert.Equal("/web\", Umgebung.Path.Web(False))
+        Assert.Equal("def", Umgebung.GetPrivateINIString("SYSTEM", "pNichtDa", "def"))
+        ' xpath.xml sends each login to its own file; a login not listed there is refused
+        File.WriteAllText(Path.Combine(d, "xpath.xml"), "<root><user><id>bau</id><verweis>bau</verweis></user></root>")
+        File.WriteAllText(Path.Combine(d, "bau.xml"), "<root><SYSTEM><id>pPathData</id><value>/bau</value></SYSTEM></root>")
+        Assert.Equal("", WinClient.SetCurrentConfigFile("bau", ""))
+        Assert.Equal("/bau\", Umgebung.Path.Data)
+        Assert.Contains("nicht eingetragen", WinClient.SetCurrentConfigFile("fremd", ""))
+        Assert.Equal(d & "\bau.xml", WinClient.CurrentConfigFile)
+        Assert.Contains("kann nicht gelesen werden", WinClient.SetCurrentConfigFile("u", d & "\fehlt.xml"))
+    End Sub
+
+    <Fact>
+    Public Sub RU2_HelpUrlAndMissingFolder()
+        Dim d = NewDir()
+        File.WriteAllText(Path.Combine(d, "a.xml"), "<root><SYSTEM><id>pUrlGecko</id><value>https://h.x/hilfe</value></SYSTEM></root>")
+        File.WriteAllText(Path.Combine(d, "b.xml"), "<root />")
+        Assert.Equal("", WinClient.SetCurrentConfigFile("u", d & "\a.xml"))
+        Assert.Equal("https://h.x/hilfe/", Runtime.myHelp.UrlHelp(False))
+        Assert.Equal("https://h.x/hilfe/hlp_copyright.htm", Runtime.myHelp.UrlCopyright)
+        Assert.Equal("", WinClient.SetCurrentConfigFile("u", d & "\b.xml"))
+        Assert.Equal("https://help.example/HelpFiles/", Runtime.myHelp.UrlHelp(False))
+        Assert.Equal("https://help.example/Help.aspx", Runtime.myHelp.UrlHelp(True))
+        Dim r = WinClient.StartExplorer("/nope")
+        Assert.StartsWith("Das Verzeichnis '/nope' existiert nicht", r(0))
+        Assert.Equal("", r(1))
+    End Sub
+
+    <Fact>
+    Public Sub RU3_FileUtilities()
+        Dim d = NewDir()
+        File.WriteAllText(Path.Combine(d, "a.csv"), "NAME;ORT" & vbCrLf & "Muster;Bern" & vbCrLf & "Beispiel;Thun" & vbCrLf)
+        Dim dt = Umgebung.ReadFromTextFileToDataTable(d & "\a.csv", True, "")
+        Assert.Equal({"NAME", "ORT"}, dt.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName).ToArray())
+        Assert.Equal(2, dt.Rows.Count)
+        Assert.Equal("Thun", dt.Rows(1)("ORT"))
+        File.WriteAllText(Path.Combine(d, "x.txt"), "1")
+        Assert.Equal(d & "\y.txt", Umgebung.GetFileToSave(d & "\y.txt"))
+        Assert.Equal(d & "\x(1).txt", Umgebung.GetFileToSave(d & "\x.txt"))
+        Assert.True(Umgebung.FileExists(d & "\x.txt"))
+        Directory.CreateDirectory(Path.Combine(d, "alt"))
+        Assert.Equal("", Umgebung.DirectoryRename(d & "/alt", d & "/neu"))
+        Assert.True(Directory.Exists(Path.Combine(d, "neu")))
+        Assert.NotEqual("", Umgebung.DirectoryRename(d & "/fehlt", d & "/neu2"))
+    End Sub
+
+    <Fact>
+    Public Sub RU5_ChecksAndFormats()
+        Assert.Equal("08:30", gFormat.FormatEingabeZeit("830"))
+        Assert.Equal(12.35, gFormat.RundeBetrag(12.37), 5)
+        Assert.Equal("", Check.IsVar(DBNull.Value))
+        Assert.Equal("abc", Check.IsVar(" abc "))
+        Assert.True(Check.IsDate("31.12.2025"))
+        Assert.False(Check.IsDate("31.13.2025"))
+        Assert.Equal("abc", Extrakt.QueryTag("Server=abc;Database=x", "Server"))
+        Assert.Equal("", Extrakt.QueryTag("Server=-;Database=x", "Server"))
+    End Sub
+
+    <Fact>
+    Public Sub RU7_HostName()
+        Assert.Equal("localhost", Network.GetHostName("localhost"))
+        Assert.Equal("", Network.GetHostName("no.such.host.invalid"))
+    End Sub
+
+    <Fact>
+    Public Sub RU8_OutlookMailFoldersAndContacts()
+        ' Outlook.vb creates "Outlook.Application" by CreateObject: stubs/Outlook (OutlookStandIn.dll beside gecko.lib.dll)
+        Dim ol As New Outlook()
+        Assert.Equal(Environment.UserName, ol.CurrentUserName)
+        Dim d = NewDir(), f = Path.Combine(d, "plan.pdf")
+        File.WriteAllText(f, "x")
+        Dim subj = "Baugesuch " & Guid.NewGuid().ToString("N")
+        ol.CreateMail("a@x.ch;b@y.ch", subj, "Guten Tag", "<p>x</p>", {f, ""}, False)
+        Dim app As Object = CreateObject("Outlook.Application")
+        Dim sent = CType(app.Session.GetDefaultFolder(5).Items, IEnumerable).Cast(Of Object)().Where(Function(m) m.Subject = subj).ToList()
+        Assert.Single(sent)
+        Assert.Equal("a@x.ch;b@y.ch", sent(0).To)
+        Assert.Equal("Guten Tag", sent(0).Body)
+        Assert.Equal(1, sent(0).Attachments.Count)
+        Assert.Equal("plan.pdf", sent(0).Attachments(1).FileName)
+        ' only the HTML body: it is taken; displayed mails stay open (drafts), not sent
+        ol.CreateMail("a@x.ch", subj & "H", "", "<p>x</p>", Nothing, True)
+        Dim draft = CType(app.Session.GetDefaultFolder(16).Items, IEnumerable).Cast(Of Object)().Single(Function(m) m.Subject = subj & "H")
+        Assert.Equal("<p>x</p>", draft.HTMLBody)
+        Assert.False(draft.Sent)
+        ' contacts: default folder and by folder name in the user's mailbox, filtered by last name
+        For Each n In {"Aebi", "Meier", "Zurbriggen"}
+            Dim c As Object = app.CreateItem(2)
+            c.LastName = n & subj
+            c.Save()
+        Next
+        Dim names = Function(items As Object) CType(items, IEnumerable).Cast(Of Object)().Select(Function(c) CStr(c.LastName)).Where(Function(s) s.EndsWith(subj)).ToList()
+        Assert.Equal(2, names(ol.ReadKontakteByFolderName("Kontakte", "M")).Count)
+        Assert.Equal(3, names(ol.ReadKontakteByFolderName("Kontakte", "")).Count)
+        Assert.Null(ol.ReadKontakteByFolderName("Gibtsnicht", ""))
+        ' ReadFolder hands back the whole folder (Outlook.vb resets the restricted list on purpose)
+        Assert.Equal(3, names(ol.ReadFolder(Outlook.FoldersID.Kontakte, "M")).Count)
+        Dim a As Object = app.CreateItem(1)
+        a.Subject = subj : a.Start = Date.Today.AddDays(-1) : a.Save()
+        Assert.Contains(CType(ol.ReadFolder(Outlook.FoldersID.Kalender, Date.Today.AddDays(-3).ToString("dd.MM.yyyy")), IEnumerable).Cast(Of Object)(), Function(x) x.Subject = subj)
+    End Sub
+
+    <Fact>
+    Public Sub RU9_GwrErrorText()
+        Assert.Equal("Es wurde kein Eintrag gemäss den Suchkriterien gefunden.", HousingStat.GetFehlerText(52))
+        Assert.Equal("Die Operation wurde korrekt ausgeführt.", HousingStat.GetFehlerText(0))
+    End Sub
+
+    <Fact>
+    Public Sub RU6_CaseFoldersAndCsv()
+        Dim d = NewDir()
+        Dim prm As New Karteien.Mandant.CurrentParameter() With {.PekoPfadDokumente = d}
+        Dim r = Dateien.GetCurrentFallDirectory("PEKO", "2023-0042", "VM", "", prm, True)
+        Assert.Equal("", r.ErrMessage)
+        Assert.Equal(d & "\VM\2023\2023-0042", r.Value)
+        Assert.True(Directory.Exists(Path.Combine(d, "VM", "2023", "2023-0042")))
+        Assert.Equal(d & "\VM\2023\2023-0043", Dateien.GetCurrentFallDirectory("PEKO", "2023-0043", "VM", "", prm, True).Value)
+        Assert.Equal(d & "\VM\AB12", Dateien.GetCurrentFallDirectory("PEKO", "AB12", "VM", "", prm, False).Value)
+        Assert.Equal("", Dateien.GetCurrentFallDirectory("XYZ", "1", "", "", prm, True).Value)
+        ' renumbering a case moves its files to the new number's folder and renames them
+        File.WriteAllText(Path.Combine(d, "VM", "2023", "2023-0042", "2023-0042_Brief.pdf"), "x")
+        File.WriteAllText(Path.Combine(d, "VM", "2023", "2023-0042", "~tmp.doc"), "x")
+        Assert.Equal({"", ""}, Dateien.RenameDokumente("PEKO", "2023-0042", "2023-0051", prm, "VM"))
+        Assert.True(File.Exists(Path.Combine(d, "VM", "2023", "2023-0051", "2023-0051_Brief.pdf")))
+        Assert.False(Directory.Exists(Path.Combine(d, "VM", "2023", "2023-0042")))
+        Dim dt As New DataTable()
+        dt.Columns.Add("NAME") : dt.Columns.Add("ORT")
+        dt.Rows.Add("Muster", "Bern") : dt.Rows.Add("Beispiel", DBNull.Value)
+        Assert.Equal("", Dateien.WriteDataTableToFile(d & "\a.csv", dt))
+        Assert.Equal({"NAME;ORT", """Muster"";""Bern""", """Beispiel"";"""""}, File.ReadAllLines(Path.Combine(d, "a.csv")))
+        Assert.Equal("", Dateien.WriteDataTableToFile(d & "\a.txt", dt, Nothing, False))
+        Assert.Equal("Muster" & vbTab & "Bern", File.ReadAllLines(Path.Combine(d, "a.txt"))(1))
+        Assert.NotEqual("", Dateien.WriteDataTableToFile(d & "/fehlt/a.csv", dt))
+    End Sub
+
+    <Fact>
+    Public Sub RU10_WebLoginAndProxy()
+        Dim cs = TestDb.NewDb("Settings", "Mandant")
+        Umgebung.MyAppPath = NewDir()
+        Dim w As New WebLogin("u", cs, False) With {.UserID = "wsuser", .UserKennwort = "pw1"}
+        Assert.Equal("", w.Save(WebLogin.KindOfLogin.WebLogin, "u", cs))
+        Dim w2 As New WebLogin("u2", cs, False) With {.UserID = "other"}
+        Assert.Equal("", w2.Save(WebLogin.KindOfLogin.WebLogin, "u2", cs))
+        Assert.Equal("wsuser", New WebLogin("u", cs, False).UserID)
+        Assert.Equal("other", New WebLogin("u2", cs, False).UserID)
+        Assert.False(New WebLogin("u", cs, False).UseProxy)
+        Assert.Null(WebLogin.GetProxy(New WebLogin("u", cs, False)))
+        w.UseProxy = True : w.ProxyServerName = "px" : w.ProxyPortNr = "3128" : w.ProxyUserName = "pu" : w.ProxyUserKennwort = "ppw"
+        Assert.Equal("", w.Save(WebLogin.KindOfLogin.Proxy, "u", cs))
+        Dim p = WebLogin.GetProxy(New WebLogin("u", cs, False))
+        Assert.Equal(New Uri("http://px:3128/"), p.Address)
+        Assert.Equal("pu", CType(p.Credentials, Net.NetworkCredential).UserName)
+        ' the client-wide proxy (Mandant PROXY) applies to every user
+        Assert.Equal("px", New WebLogin(cs).ProxyServerName)
+        ' proxyregistration.xml beside the program switches the proxy on and overrides server and port
+        File.WriteAllText(Umgebung.MyAppPath & "proxyregistration.xml", "<root><PROXY><id>ServerName</id><value>fx</value></PROXY><PROXY><id>PortNr</id><value>abc</value></PROXY></root>")
+        p = WebLogin.GetProxy(New WebLogin("u2", cs, True), True)
+        Assert.Equal("fx", p.Address.Host)
+        Assert.True(p.BypassProxyOnLocal)
+    End Sub
+
+    <Fact>
+    Public Sub RU11_SmtpServerChoice()
+        Umgebung.MyAppPath = NewDir()
+        Dim prm As New Karteien.Mandant.CurrentParameter()
+        File.WriteAllText(Umgebung.MyAppPath & "smtpRegistration.xml", "<root><SMTP><id>ServerName</id><value>mail.x</value></SMTP><SMTP><id>PortNr</id><value>587</value></SMTP><SMTP><id>EnableSSL</id><value>1</value></SMTP></root>")
+        Dim m As New MailConfigurationSMTP(prm)
+        Assert.Equal("mail.x", m.ServerName)
+        Assert.Equal(587, m.PortNr)
+        Assert.True(m.EnableSSL)
+        Assert.True(m.UseDefaultCredentials)
+        Assert.False(m.UseOutlook1)
+        m = New MailConfigurationSMTP("smtp.y", "user", "pw")
+        Assert.Equal("user", m.UserName)
+        Assert.Equal("pw", m.UserPwd)
+        Assert.Equal(25, m.PortNr)
+        ' without a file the client's mail settings apply; an empty server name means Outlook
+        File.Delete(Umgebung.MyAppPath & "smtpRegistration.xml")
+        prm.FirmaMailServer = "webservice"
+        Assert.True(New MailConfigurationSMTP(prm).UseWebservice)
+        prm.FirmaMailServer = ""
+        File.WriteAllText(Umgebung.MyAppPath & "leer.xml", "<root />")
+        Assert.Equal("", WinClient.SetCurrentConfigFile("u", Umgebung.MyAppPath & "leer.xml"))
+        Assert.True(New MailConfigurationSMTP(prm).UseOutlook1)
+    End Sub
+
+    <Fact>
+    Public Sub RU12_MailHistory()
+        Dim cs = TestDb.NewDb("MailVersand")
+        Assert.Equal("", New MailVersand("a@x;b@y", "me@z", "Verfügung", "Text").CreateDbEintrag("BAKO", "24-1", "?", "u", cs))
+        Dim dt = MailVersand.GetItems("BAKO", "24-1", "", cs)
+        Assert.Equal(2, dt.Rows.Count)
+        Assert.Equal("Verfügung", dt.Rows(0)("Betreff"))
+        Dim old As New MailVersand.Item With {.FallID = "24-1", .FallBereich = "BG", .Datum = "01.02.2020", .MailTo = "c@x", .Subject = "alt", .Body = New String("x"c, 3500)}
+        Assert.Equal("", old.Save("u", cs))
+        Dim its As New MailVersand.Items(True)
+        its.Read("FALLID='24-1'", "", cs)
+        Assert.Equal(3, its.bd.Count)
+        Assert.Equal("alt", its.bd(2).Subject)
+        Assert.Equal(3000, its.bd(2).Body.Length)
+        Assert.Equal("BG", its.bd(0).FallBereich)
+        Assert.Equal(0, MailVersand.GetItems("PEKO", "24-1", "VM", cs).Rows.Count)
+    End Sub
+
+    Private Shared Function NewEvent(title As String, datum As String, Optional publish As Boolean = True) As EventsDB.Item
+        Return New EventsDB.Item With {.ID1 = Guid.NewGuid().ToString(), .Title = title, .DatumVon = datum, .ZeitVon = "19:00", .ZeitBis = "21:30",
+            .Place = "Saal", .ModuleID = EventsDB.DefModuleIdEvent, .Publish = publish, .Freigegeben = publish, .StatusCd = EventsDB.Status.Reserviert}
+    End Function
+
+    ' The event tables belong to the web portal's schema, not to the library's catalogue (Data.DbAll):
+    ' made here with the columns the code reads and writes.
+    Private Shared Function EventDb() As String
+        Dim cs = TestDb.NewDb("MyInternCode", "Jumbo", "Adresse")
+        Dim t = " nvarchar(255) NULL", std = ", MDATUM datetime NULL, BENUTZER nvarchar(50) NULL, LC nvarchar(1) NULL)"
+        Dim txt = Function(cols As String) String.Join(",", cols.Split(" "c).Select(Function(c) c & t))
+        TestDb.Exec(cs, "CREATE TABLE Portal_Events (ItemID nvarchar(50) NOT NULL PRIMARY KEY, ModuleID int NULL, PUBLISH int NULL, FREIGABE int NULL, TEILNEHMER int NULL, " &
+            "PERSONEN1_GEBUCHT int NOT NULL DEFAULT 0, PERSONEN2_GEBUCHT int NOT NULL DEFAULT 0, ANSATZ float NULL, ANSATZ_GRP float NULL, PREIS1 float NULL, PREIS2 float NULL, BILD_CONTENT image NULL, BILD_CONTENTSIZE int NULL, Description nvarchar(255) NULL, " &
+            txt("Title WHEREPLACE DATUM DATUMBIS VON BIS ExpireDate RAUM_ID KUNDE URL DATSORT CreatedByUser CreatedDate NAME TEL EMAIL PWD K_STRASSE K_PLZ K_ORT LOKALNAME THEMA ADRESSID ANLASSNR RECHNR STATUS NOTIZ " &
+                "PREIS_EINHEIT1 PREIS_EINHEIT2 MOREINFO URL_TRAILER BILD_NAME ANMELDESCHLUSS FILENAME1 FILENAME2 VERANTW PROPAGANDIST PROGNAMMNR K_INSTITUTION BILD_COPYRIGHT INFO1 INFO2 INFO3 INFO4 INFO5 INFO6 SerieID") & std)
+        TestDb.Exec(cs, "CREATE TABLE Portal_EventMembers (ItemID nvarchar(50) NOT NULL PRIMARY KEY, Teilnehmer1 int NULL, Teilnehmer2 int NULL, STATUS int NULL, " & txt("EVENT_ID AdressID NOTIZ HINWEIS STATUS_CD CreatedDate CreatedByUser") & std)
+        TestDb.Exec(cs, "CREATE TABLE Portal_EventImport (ID nvarchar(50) NOT NULL PRIMARY KEY, " & txt("PROGRAMMNR BEZ") & std)
+        TestDb.Exec(cs, "CREATE TABLE Raum (ID nvarchar(50) NOT NULL PRIMARY KEY, " & txt("BEZ") & std)
+        TestDb.Exec(cs, "CREATE TABLE RaumBelegt (ID nvarchar(50) NULL, FREIGABE int NULL, " & txt("EVENT_ID IMPORT_ID") & std)
+        For Each n In {"Portal_EventContacts", "RaumMaterialBelegt", "RaumLeistungGebucht", "RaumBelegtGruppen", "Journal"}
+            TestDb.Exec(cs, "CREATE TABLE " & n & " (" & txt("ID MODUL EVENT_ID") & std)
+        Next
+        Return cs
+    End Function
+
+    Private Shared ReadOnly BauTables As String() = {"PenKopf", "QmsPendenz", "PenParz", "PenParzGeb", "PenAdr", "Adresse", "MyInternCode", "Parzelle", "Besitzer", "ParzRechte", "Gebaeude", "GebEingang", "Strasse", "Wohnung", "BauPRO", "MailVersand", "HeaderPen", "Stamm", "Mandant"}
+
+    <Fact>
+    Public Sub RU13_PermitListsAsHtml()
+        Dim cs = TestDb.NewDb(BauTables)
+        Dim bis = Date.Today.AddDays(10).ToString("dd.MM.yyyy")
+        TestDb.Exec(cs, "INSERT INTO PenKopf (ID, ZNR, BEZ2, OBJADR, EINGANG, AUFLVON, AUFLBIS, SUMME1, ABSCHLUSS, LC) VALUES ('2026-0001','00','Anbau Garage','Dorfstr. 1','01.03.2026','" & Date.Today.ToString("dd.MM.yyyy") & "','" & bis & "',120000,'N','N')")
+        TestDb.Exec(cs, "INSERT INTO PenKopf (ID, ZNR, BEZ2, OBJADR, EINGANG, AUFLBIS, ABSCHLUSS, LC) VALUES ('2026-0002','00','Wintergarten','Bachweg 3','02.03.2026','" & bis & "','N','N')")
+        TestDb.Exec(cs, "INSERT INTO PenKopf (ID, ZNR, BEZ2, AUFLBIS, ABSCHLUSS, LC) VALUES ('2025-0009','00','Abgelaufen','01.01.2025','N','N')")
+        Dim r = New CreateHtmlSeite().BauAusschreibungen(New Karteien.Mandant.CurrentParameter(), cs)
+        Assert.Equal("", r.ErrorString)
+        Assert.EndsWith("Gecko_Baugesuche.htm", r.Url)
+        Dim html = File.ReadAllText(r.Url.Replace("\", "/"))
+        Assert.Contains("Anbau Garage", html)
+        Assert.Contains("Wintergarten", html)
+        Assert.Contains("120'000", html)
+        Assert.DoesNotContain("Abgelaufen", html)
+        ' deadlines due within five days, the overdue one marked red
+        For Each q In {"q1;2026-0001;" & Date.Today.AddDays(-1).ToString("dd.MM.yyyy"), "q2;2026-0002;" & Date.Today.AddDays(3).ToString("dd.MM.yyyy"), "q3;2026-0002;" & Date.Today.AddDays(30).ToString("dd.MM.yyyy")}
+            Dim v = q.Split(";"c)
+            TestDb.Exec(cs, "INSERT INTO QmsPendenz (ID, RESSOURCE, MODUL, BETREFF, FRIST, FRISTSORT, STATUS, GENR, GEZNR, LC) VALUES ('" & v(0) & "','Fristenkontrolle','BAKO','Frist " & v(0) & "','" & v(2) & "','" & CDate(v(2)).ToString("yyyy.MM.dd") & "','N','" & v(1) & "','00','N')")
+        Next
+        Dim fr = New CreateHtmlSeite().Fristen("BAKO", "", True, New ArrayList(), cs)
+        Assert.EndsWith("Gecko_Fristen.htm", fr.Url)
+        html = File.ReadAllText(fr.Url.Replace("\", "/"))
+        Assert.Contains("2026-0001 00", html)
+        Assert.Contains("2026-0002 00", html)
+        Assert.Contains(Date.Today.AddDays(3).ToString("dd.MM.yyyy"), html)
+        Assert.DoesNotContain(Date.Today.AddDays(30).ToString("dd.MM.yyyy"), html)
+        Assert.Equal(1, System.Text.RegularExpressions.Regex.Matches(html, "<span class='bulletRed'>").Count)
+        Assert.Equal("Keine pendenten Aufgaben und Fristen vorhanden.", New CreateHtmlSeite().Fristen("PEKO", "", True, New ArrayList(), cs).Message)
+        TestDb.Exec(cs, "UPDATE PenKopf SET ABSCHLUSS='J'")
+        Assert.Equal("Keine Ausschreibungen vorhanden.", New CreateHtmlSeite().BauAusschreibungen(Nothing, cs).Message)
+    End Sub
+
+    <Fact>
+    Public Sub RU14_ParcelAndMailPages()
+        Dim cs = TestDb.NewDb(BauTables)
+        TestDb.Exec(cs, "ALTER TABLE Parzelle ADD STANDORT varchar(20)") ' added by Data.Update
+        TestDb.Exec(cs, "INSERT INTO Parzelle (ID, BEZ, HAUSNR, KATASTERWERT, EGRID, LC) VALUES ('123','Dorfstrasse','5',250000,'CH1234','N')")
+        For Each o In {"a1;Muster Hans", "a2;Beispiel Eva"}
+            TestDb.Exec(cs, "INSERT INTO Adresse (ID, TYP, BEZ, BEZ1, LC) VALUES ('" & o.Split(";"c)(0) & "','P','" & o.Split(";"c)(1) & "','" & o.Split(";"c)(1) & "','N')")
+            TestDb.Exec(cs, "INSERT INTO Besitzer (ID, ID2, ANTEILZAEHLER, ANTEILNENNER, GULTIGBIS, ART, LC) VALUES ('123','" & o.Split(";"c)(0) & "',1,2,'-','GE','N')")
+        Next
+        TestDb.Exec(cs, "INSERT INTO Gebaeude (ID, PARZNR, GEBNR, EGID, GBEZ, LC) VALUES ('g1','123','77','999','Wohnhaus','N')")
+        TestDb.Exec(cs, "INSERT INTO GebEingang (ID, GEBID, EDID, GEINR, LC) VALUES ('e1','g1','0','5','N')")
+        TestDb.Exec(cs, "INSERT INTO Wohnung (ID, GEBID, EINGID, EGID, EDID, EWID, AMTLWHGNR, WAZIM, LC) VALUES ('w1','g1','e1','999','0','1','1.01',4,'N')")
+        TestDb.Exec(cs, "INSERT INTO PenKopf (ID, ZNR, BEZ, PARZSTR1, EINGANG, ABSCHLUSS, LC) VALUES ('2026-0007','00','Dachausbau','123','01.02.2026','N','N')")
+        Dim r = New CreateHtmlSeite().StammblattParzelle("123", True, cs)
+        Assert.Equal("", r.ErrorString)
+        Assert.Contains("Dorfstrasse 5", r.BodyInnerText)
+        Assert.Contains("CH1234", r.BodyInnerText)
+        For Each part In {"Muster Hans", "Beispiel Eva", "<td>77</td><td>999</td>", ">1.01&nbsp;", ">Dachausbau&nbsp;"}
+            Assert.Contains(part, r.BodyInnerText)
+        Next
+        Dim f = New CreateHtmlSeite().StammblattParzelle("123", False, cs)
+        Assert.EndsWith("Gecko_StammblattParzelle.htm", f.Url)
+        Assert.Contains("<title>gecko.software</title>", File.ReadAllText(f.Url.Replace("\", "/")))
+        Assert.Equal("", New CreateHtmlSeite().StammblattParzelle("404", True, cs).BodyInnerText)
+        Assert.Equal("", New MailVersand("a@x;b@y", "me@z", "Verfügung", "Text").CreateDbEintrag("BAKO", "24-1", "", "u", cs))
+        Dim m = New CreateHtmlSeite().MailVersand("MailVersand", "24-1", "BG", New Karteien.Mandant.CurrentParameter(), cs)
+        Assert.Equal("", m.ErrorString)
+        Dim html = File.ReadAllText(m.Url.Replace("\", "/"))
+        Assert.Contains("a@x", html)
+        Assert.Contains("b@y", html)
+    End Sub
+
+    <Fact>
+    Public Sub RU15_TablesAsHtml()
+        Dim dt As New DataTable()
+        dt.Columns.Add("NAME") : dt.Columns.Add("BETRAG", GetType(Double))
+        dt.Rows.Add("Muster", 1234.5) : dt.Rows.Add("", DBNull.Value)
+        Dim t = CreateHtmlSeite.CreateTable(dt)
+        Assert.StartsWith("<table", t)
+        Assert.Equal(3, System.Text.RegularExpressions.Regex.Matches(t, "<tr").Count)
+        Assert.Contains(" align='right'>1'235</td>", t)
+        Assert.Contains(">&nbsp;</td>", t)
+        ' GWR comparison: the additional heating system shows its own info source (…_2)
+        Dim cs = TestDb.NewDb(BauTables)
+        TestDb.Exec(cs, "INSERT INTO Gebaeude (ID, PARZNR, GEBNR, EGID, GBEZ, LC) VALUES ('g1','123','77','999','Wohnhaus','N')")
+        Dim gwr As New Karteien.Gebäude.Item() With {.EidgGebIdentifikator = "999", .Bezeichnung = "Haus GWR", .HeizungInformationsQuelle_1 = "Q-EINS", .HeizungInformationsQuelle_2 = "Q-ZWEI"}
+        Dim r = New CreateHtmlSeite().GwrVergleichBuilding("999", New CreateHtmlSeite.ConvertGwrBuildingToItemResult() With {.Gebäude = gwr, .Eingänge = New List(Of CreateHtmlSeite.ConvertGwrBuildingEntranceToItemResult)}, New Karteien.Mandant.CurrentParameter(), cs)
+        Assert.Equal("", r.ErrorString)
+        Dim html = File.ReadAllText(r.Url.Replace("\", "/"))
+        Assert.Contains("<td>Wohnhaus</td><td>Haus GWR</td>", html)
+        Dim extra = html.Substring(html.IndexOf("Zusätzliches Heizsystem"))
+        Assert.Contains("<td>Q-ZWEI<br /></td>", extra.Substring(0, extra.IndexOf("Zusätzliches System für Warmwasser")))
+        Assert.Equal("Mind. eine Datenquelle hat den Wert null.", New CreateHtmlSeite().GwrVergleichBuilding("404", Nothing, Nothing, cs).ErrorString)
+    End Sub
+
+    <Fact>
+    Public Sub RU16_EventCatalogue()
+        Dim cs = EventDb()
+        Dim a = NewEvent("Konzert", "01.06.2026", False), b = NewEvent("Lesung", "02.06.2026")
+        a.BildName1 = "" : a.TeilnehmerMax = 40
+        Assert.Equal("", a.Save("u", cs))
+        Assert.Equal("", b.Save("u", cs))
+        Dim g = EventsDB.GetItem(a.ID1, cs)
+        Assert.Equal("Konzert", g.Title)
+        Assert.Equal("19:00", g.ZeitVon)
+        Assert.Equal(40, g.TeilnehmerMax)
+        Assert.False(g.Freigegeben)
+        Assert.Equal("", New EventsDB().SetFreigabe(a.ID1, False, cs))
+        Assert.True(EventsDB.GetItem(a.ID1, cs).Freigegeben)
+        Dim its As New EventsDB.Items()
+        its.Read("Portal_Events.DATSORT>='2026.06.01'", Nothing, "Portal_Events.DATSORT", cs)
+        Assert.Equal({"Konzert", "Lesung"}, its.af.Cast(Of EventsDB.Item).Select(Function(x) x.Title).ToArray())
+        Assert.True(EventsDB.IsExisting(b.ID1, cs))
+        Assert.Equal("", EventsDB.Delete(b.ID1, True, cs))
+        Assert.False(EventsDB.IsExisting(b.ID1, cs))
+        Assert.Null(EventsDB.GetItem(b.ID1, cs))
+        Dim noId As New EventsDB.Item With {.Title = "ohne"}
+        Assert.StartsWith("Schlüsselwert für ItemID nicht bekannt", noId.Save("u", cs))
+    End Sub
+
+    <Fact>
+    Public Sub RU17_EventBookings()
+        Dim cs = EventDb()
+        Dim e = NewEvent("Führung", "05.06.2026")
+        e.TeilnehmerMax = 5
+        Assert.Equal("", e.Save("u", cs))
+        Dim m1 As New EventMembersDB.Item With {.EventID = e.ID1, .KontaktNachname = "Muster", .KontaktVorname = "Eva", .TeilnehmerErwachsene = 2}
+        Dim m2 As New EventMembersDB.Item With {.EventID = e.ID1, .KontaktNachname = "Beispiel", .TeilnehmerErwachsene = 1, .TeilnehmerKinder = 1}
+        Assert.Equal("", m1.Save(True, "u", cs))
+        Assert.Equal("", m2.Save(True, "u", cs))
+        Dim ev = EventsDB.GetItem(e.ID1, cs)
+        Assert.Equal(3, ev.TeilnehmerGebuchtErwachsene)
+        Assert.Equal(1, ev.TeilnehmerGebuchtKinder)
+        Dim adr = Data.Db.GetDataRow("SELECT TYP, BEZ1 FROM Adresse WHERE ID='" & m1.KontaktAdressID & "'", cs)
+        Assert.Equal("R", adr("TYP"))
+        Dim its As New EventMembersDB.Items()
+        its.Read("Portal_EventMembers.EVENT_ID='" & e.ID1 & "'", "", cs)
+        Assert.Equal(2, its.Liste.Count)
+        Assert.True(EventMembersDB.KontaktForEventIsExisting(e.ID1, m2.KontaktAdressID, cs))
+        Assert.True(EventMembersDB.IstVerfügbar(e.ID1, cs))
+        Dim v = EventMembersDB.Verfügbar2(e.ID1, "", 2, cs)
+        Assert.Equal(1, v.Verfügbar)
+        Assert.Equal("Nur noch 1 Platz verfügbar.", v.Message)
+        Assert.Equal("", EventMembersDB.SetStatus(m1.ID, EventMembersDB.StatusCd.Storniert, "u", cs))
+        Assert.Equal("", EventMembersDB.Storniere(m1.ID, e.ID1, "u", cs))
+        Assert.Equal(1, EventsDB.GetItem(e.ID1, cs).TeilnehmerGebuchtErwachsene)
+        Assert.Equal("EventID darf nicht Null sein.", New EventMembersDB.Item With {.KontaktNachname = "X"}.Save(True, "u", cs))
+    End Sub
+
+    <Fact>
+    Public Sub RU18_ProgrammeAsIcsAndHtml()
+        Dim cs = EventDb()
+        Dim d = NewDir()
+        Assert.Equal("Abfrage enthält keine Resultate.", EventsDB.CreateICS(New vCalendar("a", "A", d), cs))
+        Dim a = NewEvent("Konzert", Date.Today.AddDays(10).ToString("dd.MM.yyyy")), b = NewEvent("Lesung", Date.Today.AddDays(20).ToString("dd.MM.yyyy"))
+        a.TeilnehmerMax = 50
+        Assert.Equal("", a.Save("u", cs))
+        Assert.Equal("", b.Save("u", cs))
+        Dim c = NewEvent("Intern", Date.Today.AddDays(5).ToString("dd.MM.yyyy"), False)
+        Assert.Equal("", c.Save("u", cs))
+        Assert.Equal("", EventsDB.CreateICS(New vCalendar("a", "A", d), cs))
+        Dim pub = File.ReadAllText(Path.Combine(d, "events.ics")), intern = File.ReadAllText(Path.Combine(d, "events_intern.ics"))
+        Assert.Contains("SUMMARY:Konzert", pub)
+        Assert.Contains("SUMMARY:Lesung", pub)
+        Assert.DoesNotContain("Intern", pub)
+        Assert.Contains("SUMMARY:Konzert [0/50]", intern)
+        Assert.Contains("SUMMARY:Intern", intern)
+        Dim html = EventsDB.Spielplan.CreateHtml(cs, EventsDB.Spielplan.TypeOfHtml.Spielplan_1, 30, True)
+        Assert.Contains("Konzert", html)
+        Assert.Contains("Lesung", html)
+        ' the info monitor lists today's public events (late enough not to be over yet)
+        Dim heute = NewEvent("Abendtour", Date.Today.ToString("dd.MM.yyyy"))
+        heute.ZeitVon = "23:58" : heute.ZeitBis = "23:59"
+        Assert.Equal("", heute.Save("u", cs))
+        Dim mon = EventsDB.Spielplan.CreateHtmlPageForInfoMonitor(False, "", cs)
+        Assert.Contains("<td class='spalte1'>23:58</td><td class='spalte2'>Abendtour</td>", mon)
+        Assert.DoesNotContain("Konzert", mon)
+    End Sub
+
+    <Fact>
+    Public Sub RU19_EventImportLog()
+        Dim cs = EventDb()
+        EventsDB.Import.CreateProtokolleintrag("P1", cs)
+        EventsDB.Import.CreateProtokolleintrag("P2", cs)
+        Dim dt = EventsDB.Import.ToTable(cs)
+        Assert.Equal(2, dt.Rows.Count)
+        Assert.Equal("Import vom " & Date.Today.ToString("dd.MM.yyyy"), dt.Rows(0)("BEZ"))
+        Dim id = CStr(dt.Rows(0)("ID"))
+        Assert.Equal("P1", EventsDB.Import.GetItem(id, cs).ProgrammNr)
+        Dim e1 = NewEvent("Import1", "01.07.2026"), e2 = NewEvent("Import2", "02.07.2026")
+        e1.ProgrammNr = "P1" : e2.ProgrammNr = "P1"
+        Assert.Equal("", e1.Save("u", cs))
+        Assert.Equal("", e2.Save("u", cs))
+        Assert.Equal("", New EventMembersDB.Item With {.EventID = e2.ID1, .KontaktNachname = "Muster", .TeilnehmerErwachsene = 1}.Save(True, "u", cs))
+        Assert.Equal("", EventsDB.Import.Delete(id, "P1", cs))
+        Assert.False(EventsDB.IsExisting(e1.ID1, cs))
+        Assert.True(EventsDB.IsExisting(e2.ID1, cs))
+        Assert.Equal(1, EventsDB.Import.ToTable(cs).Rows.Count)
+        Assert.Equal("PROGRAMMNR nicht definiert", EventsDB.Import.Delete(id, "", cs))
+    End Sub
+
+    <Fact>
+    Public Sub RU20_CalendarFiles()
+        Dim d = NewDir()
+        Dim v As New vCalendar("a", "A", d)
+        Dim p = v.MakeDayEvent("Ferien", "", New Date(2026, 7, 6), New Date(2026, 7, 11))
+        Dim t = File.ReadAllText(p)
+        Assert.EndsWith("Ferien.ics", p)
+        Assert.Contains("DTSTART;VALUE=DATE:20260706", t)
+        Assert.Contains("DTEND;VALUE=DATE:20260711", t)
+        t = File.ReadAllText(v.MakeHourEvent("Sitzung", "Saal", New Date(2026, 3, 2), "8:15", "10:00"))
+        Assert.Contains("DTSTART:20260302T081500", t)
+        Assert.Contains("DTEND:20260302T100000", t)
+        ' a subscription file: all-day (00:01–23:59) and timed entries, closed by SaveVCALENDAR
+        Assert.Equal("", v.OpenFile(vCalendar.FileContent.Veranstaltungen, New Date(2026, 1, 1), New Date(2026, 12, 31)))
+        v.WriteElement("e1", "Fest", "Platz", "Zeile1" & Environment.NewLine & "Zeile2", New Date(2026, 8, 1), "00:01", "23:59")
+        v.WriteElement("e2", "Konzert", "Saal", "", New Date(2026, 6, 1), "19:00", "")
+        Assert.Equal("", v.SaveVCALENDAR())
+        t = File.ReadAllText(Path.Combine(d, "events.ics"))
+        Assert.Contains("X-WR-CALNAME:A - Veranstaltungen", t)
+        Assert.Contains("DTEND;VALUE=DATE:20260802", t)
+        Assert.Contains("DESCRIPTION:Zeile1\nZeile2", t)
+        Assert.Contains("DTEND;TZID=Europe/Berlin:20260602T000000", t)
+        Assert.EndsWith("END:VCALENDAR", t.TrimEnd())
+        Assert.StartsWith("Ausgabeverzeichnis", New vCalendar("").OpenFile("x.ics", "X"))
+    End Sub
+
+    <Fact>
+    Public Sub RU21_PlannerEntries()
+        Dim cs = TestDb.NewDb("Jumbo")
+        For Each ol In {"X1", "X2"}
+            Dim it As New Jumbo.Item With {.UserID = "u1", .Datum = "15.12.2026", .ZeitVon = "08:00", .OutlookID = ol, .SerieID = "S", .Gruppe = Jumbo.GruppenCd.Veranstaltung}
+            Assert.Equal("", it.Save("u", cs, False))
+        Next
+        Dim id = Jumbo.GetID_ByEntryID("X1", cs)
+        Assert.Equal(36, id.Length)
+        Dim its As New Jumbo.Items()
+        its.Read("USER_ID='u1'", "", cs)
+        Assert.Equal(2, its.ItemList.Count)
+        Assert.Equal("00:00", its.ItemList(0).ZeitBis)
+        Assert.Equal("", Jumbo.Delete(id, cs))
+        Assert.Equal("", Jumbo.GetID_ByEntryID("X1", cs))
+        Assert.Equal("ID nicht definiert", Jumbo.Delete("", cs))
+        Assert.Equal("", Jumbo.Delete("u1", "15.12.2026", "08:00", cs))
+        Assert.Equal("", Jumbo.GetID_ByEntryID("X2", cs))
+        Assert.StartsWith("Mind. ein Wert", Jumbo.Delete("u1", "", "08:00", cs))
+    End Sub
+End Class

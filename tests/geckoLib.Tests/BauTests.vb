@@ -138,7 +138,7 @@ Public Class BauTests
         Dim docs = Path.Combine(Path.GetTempPath(), "b6-" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(Path.Combine(docs, "2024", "2024-002"))
         File.WriteAllText(Path.Combine(docs, "2024", "2024-002", "2024-002_Plan.txt"), "x")
-        Dim p = Params() : p.BakoPfadDokumente = docs
+        Dim p = Params() : p.BakoPfadDokumente = docs : p.PekoPfadDokumente = ""
         Dim rn = Dossier.Rename("2024-002", "2024-003", True, p, "", cs)
         p.BakoPfadDokumente = ""
         Assert.Equal("", rn(0))

@@ -164,8 +164,9 @@ namespace gecko.Tests
             var d = TempDir();
             var src = Path.Combine(d, "cfg.xml");
             File.WriteAllText(src, "<gecko><SYSTEM><id>pConnect</id><value>x</value></SYSTEM></gecko>");
-            // Encrypt writes cfg.txt, then zeroes its key through kernel32, which exists only on Windows (traced).
-            try { Encryption.XmlFile.Encrypt(src); } catch (EntryPointNotFoundException) { }
+            // Encrypt writes cfg.txt and FileDecrypted.xml, then zeroes its key through kernel32, which Mono lacks (README).
+            Assert.Throws<EntryPointNotFoundException>(() => Encryption.XmlFile.Encrypt(src));
+            Assert.Equal(File.ReadAllText(src), File.ReadAllText(Path.Combine(d, "FileDecrypted.xml")));
             var ds = Encryption.XmlFile.Decrypt(Path.Combine(d, "cfg.txt"));
             Assert.Equal("pConnect", ds.Tables["SYSTEM"].Rows[0]["id"]);
             Assert.Null(Encryption.XmlFile.Decrypt(src)); // not encrypted

@@ -114,9 +114,13 @@ Public Class DataTests
     End Sub
 
     <Fact>
-    Public Sub UpdateKumuleWidensColumns()
-        Dim cs = TestDb.NewDb("Settings", "Stamm")
+    Public Sub UpdateKumuleCorrectsEarlyDates()
+        Dim cs = TestDb.NewDb("Settings", "Stamm", "PenPos")
+        TestDb.Ins(cs, "PenPos", "FALLID, ZNR, FOLGE, DATUM, DATSORT", "'24-1', '1', '00', '31.12.1899', '1899.12.31'")
+        TestDb.Ins(cs, "PenPos", "FALLID, ZNR, FOLGE, DATUM, DATSORT", "'24-1', '2', '00', '03.03.2025', '2025.03.03'")
         Assert.Equal("", New UpdateKumule(cs).KumulativeÄnderungen())
+        Dim dt = TestDb.Rows(cs, "SELECT DATUM, DATSORT FROM PenPos ORDER BY ZNR")
+        Assert.Equal({"01.01.1900", "1900.01.01", "03.03.2025"}, {dt.Rows(0)("DATUM"), dt.Rows(0)("DATSORT"), dt.Rows(1)("DATUM")})
     End Sub
 
     <Fact>

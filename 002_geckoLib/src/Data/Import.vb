@@ -256,12 +256,19 @@ EndOfImport:
         If withNames Then sql &= ", BEZ1, NACHNAME, RUFNAME, PLZ"
         sql &= " FROM Adresse WHERE 1=1"
         If Not withNames Then sql &= " AND ADRNREXT IS NOT NULL AND ADRNREXT<>'' AND ADRNREXT<>'-'"
-        If inRangeAdressID.Length Then sql &= " AND ID IN " & inRangeAdressID
+        Dim inRange() As String = {}
+        If inRangeAdressID.Length Then
+            inRange = inRangeAdressID.Trim("("c, ")"c).Split(","c)
+            For i As Integer = 0 To inRange.Length - 1
+                inRange(i) = inRange(i).Trim("'"c).Replace("''", "'")
+            Next
+            sql &= DataLayer.CreateOperator(DataLayer.CreateWhereClauseRequest.And, DataLayer.CreateOperatorRequest.IN, "", "ID", "@", inRange)
+        End If
         If subjektID.Length Then
             sql &= " AND ADRNREXT=@ADRNREXT"
             keys.Add(DataLayer.CreateDataColumn("ADRNREXT", subjektID))
         End If
-        Dim dt As DataTable = DataLayer.GetData(sql, If(keys.Count, keys.ToArray, Nothing), connectString, DataLayer.ProviderType.SqlServer, "", Nothing)
+        Dim dt As DataTable = DataLayer.GetData(sql, If(keys.Count, keys.ToArray, Nothing), connectString, DataLayer.ProviderType.SqlServer, "ID", inRange)
         If dt Is Nothing Then
             dt = New DataTable("Adresse")
             dt.Columns.Add("ID", GetType(String))

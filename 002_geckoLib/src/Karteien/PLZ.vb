@@ -384,7 +384,7 @@ Public Class PLZ
 
         'Bei Firebird ohne QueryHint TOP abfragen
         Dim providerType As DataLayer.ProviderType = DataLayer.GetProviderType(connectString)
-        If providerType = DataLayer.ProviderType.SqlServer Then
+        If providerType.ToString() = "Firebird" Then
             isFirebird = True
         End If
 

@@ -631,7 +631,7 @@ Public Class Data
 
         'JahresPensum
         strSql = Zeitsaldo.SqlMitarbeiterJahresSoll(mitarbeiterId, jahr, True)
-        dtJahresPensum = gecko.runtime.DataLayer.GetData(strSql, Nothing, connectString, pt)
+        dtJahresPensum = gecko.runtime.DataLayer.GetData(strSql, {gecko.runtime.DataLayer.CreateDataColumn("ID", mitarbeiterId), gecko.runtime.DataLayer.CreateDataColumn("JAHR", jahr)}, connectString, pt)
         If dtJahresPensum Is Nothing Then Return 0
 
         Dim wDtJahresPensum As DataTable

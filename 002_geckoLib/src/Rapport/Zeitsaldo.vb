@@ -22,15 +22,14 @@ Public Class Zeitsaldo
 
     ''' <summary>
     ''' Yearly target rows of the employee (validity from Stamm, pensum from StammJahr, calendar and
-    ''' weekday hours from the work plan SollStd), as MonatsSollPer reads them.
+    ''' weekday hours from the work plan SollStd), as MonatsSollPer reads them, with parameters @ID and @JAHR.
     ''' </summary>
     Public Shared Function SqlMitarbeiterJahresSoll(mitarbeiterID As String, jahr As String, nurAktive As Boolean) As String
         Dim s As String = "SELECT Stamm.GULTIGVON, Stamm.GULTIGBIS, StammJahr.PENSUM, StammJahr.STDSOLL, SollStd.KALENDER,"
         s &= " SollStd.TAG1, SollStd.TAG2, SollStd.TAG3, SollStd.TAG4, SollStd.TAG5"
         s &= " FROM (StammJahr INNER JOIN Stamm ON (Stamm.ID=StammJahr.ID AND Stamm.TYP='M'))"
         s &= " LEFT JOIN SollStd ON (SollStd.ID=StammJahr.STDPLAN AND SollStd.JAHR=StammJahr.JAHR)"
-        s &= " WHERE StammJahr.TYP='M' AND StammJahr.ID='" & mitarbeiterID.Replace("'", "''") & "'"
-        s &= " AND StammJahr.JAHR='" & jahr.Replace("'", "''") & "'"
+        s &= " WHERE StammJahr.TYP='M' AND StammJahr.ID=@ID AND StammJahr.JAHR=@JAHR"
         If nurAktive Then s &= " AND StammJahr.LC<>'J'"
         Return s
     End Function

@@ -16,7 +16,7 @@ Public Class Data
     Const cTableName As String = "Settings"
 
     ''' <summary>
-    ''' Every call in this class goes through the OLE DB provider.
+    ''' Every call in this class goes to the gecko database on SQL Server.
     ''' </summary>
     Private Shared pt As DataLayer.ProviderType = DataLayer.ProviderType.SqlServer
 

@@ -1055,7 +1055,6 @@ Public Class CreateHtmlSeite
     selectString &= ", BauPRO.EPROID"
     selectString &= ", BauPRO.KONTROLLE"
 
-    selectString &= ", BauBuilding.PARZNR As PARZNR_STAMM"
     selectString &= " FROM BauBuilding"
     selectString &= " INNER JOIN Gebaeude ON (BauBuilding.GEBID=Gebaeude.ID)"
     selectString &= " INNER JOIN BauPRO ON (BauBuilding.FALLID=BauPRO.FALLID"

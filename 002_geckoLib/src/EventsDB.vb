@@ -3120,9 +3120,9 @@ Public Class EventsDB
 
 		''' <summary>
 		''' Only events of this programme whose cached counts PERSONEN1_GEBUCHT and
-		''' PERSONEN2_GEBUCHT are both 0 are deleted. Events with bookings, or with NULL in those
-		''' columns, stay. The counts are the ones written by UpdatePersonenGebucht, not a live sum
-		''' of Portal_EventMembers.
+		''' PERSONEN2_GEBUCHT are both 0 (the catalogue's default for a new event) are deleted.
+		''' Events with bookings stay. The counts are the ones written by UpdatePersonenGebucht, not
+		''' a live sum of Portal_EventMembers.
 		''' </summary>
 		Public Shared Function Delete(ByVal pItemID As String, ByVal pProgrammNr As String, ByVal connectString As String) As String
 			If pItemID.Length = 0 Then Return "ID nicht definiert"

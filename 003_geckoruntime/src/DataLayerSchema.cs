@@ -1929,8 +1929,8 @@ namespace gecko.runtime
                 strRC = strRC + " PWD VarChar(20), THEMA VarChar(20), LOKALNAME VarChar(50),";
                 strRC = strRC + " RECHNR VarChar(20), ANLASSNR VarChar(20), PROGNAMMNR VarChar(20),";
                 strRC = strRC + " TEILNEHMER " + DataLayerSchema.MapDataType(DataLayer.FieldType.Int16, pt) + ",";
-                strRC = strRC + " PERSONEN1_GEBUCHT " + DataLayerSchema.MapDataType(DataLayer.FieldType.Int16, pt) + ",";
-                strRC = strRC + " PERSONEN2_GEBUCHT " + DataLayerSchema.MapDataType(DataLayer.FieldType.Int16, pt) + ",";
+                strRC = strRC + " PERSONEN1_GEBUCHT " + DataLayerSchema.MapDataType(DataLayer.FieldType.Int16, pt) + " DEFAULT 0,";
+                strRC = strRC + " PERSONEN2_GEBUCHT " + DataLayerSchema.MapDataType(DataLayer.FieldType.Int16, pt) + " DEFAULT 0,";
                 strRC = strRC + " ANSATZ " + DataLayerSchema.MapDataType(DataLayer.FieldType.Single, pt) + ",";
                 strRC = strRC + " ANSATZ_GRP " + DataLayerSchema.MapDataType(DataLayer.FieldType.Single, pt) + ",";
                 strRC = strRC + " PREIS1 " + DataLayerSchema.MapDataType(DataLayer.FieldType.Single, pt) + ",";
@@ -1964,7 +1964,7 @@ namespace gecko.runtime
             else if (strTableName == "Portal_EventMembers")
             {
                 strRC = strRC + "ItemID VarChar(40), EVENT_ID VarChar(40),";
-                strRC = strRC + " ADRESSID VarChar(40), STATUS VarChar(1), STATUS_CD VarChar(20),";
+                strRC = strRC + " ADRESSID VarChar(40), STATUS " + DataLayerSchema.MapDataType(DataLayer.FieldType.Int16, pt) + ", STATUS_CD VarChar(20),";
                 strRC = strRC + " TEILNEHMER1 " + DataLayerSchema.MapDataType(DataLayer.FieldType.Int16, pt) + ",";
                 strRC = strRC + " TEILNEHMER2 " + DataLayerSchema.MapDataType(DataLayer.FieldType.Int16, pt) + ",";
                 strRC = strRC + " NOTIZ VarChar(255),";

@@ -226,22 +226,11 @@ Public Class RuntimeTests
             .Place = "Saal", .ModuleID = EventsDB.DefModuleIdEvent, .Publish = publish, .Freigegeben = publish, .StatusCd = EventsDB.Status.Reserviert}
     End Function
 
-    ' The event tables belong to the web portal's schema, not to the library's catalogue (Data.DbAll):
-    ' made here with the columns the code reads and writes.
+    ' The event and room tables come from gecko.runtime's catalogue (DataLayerSchema), the others from the library's (Data.DbAll).
     Private Shared Function EventDb() As String
-        Dim cs = TestDb.NewDb("MyInternCode", "Jumbo", "Adresse")
-        Dim t = " nvarchar(255) NULL", std = ", MDATUM datetime NULL, BENUTZER nvarchar(50) NULL, LC nvarchar(1) NULL)"
-        Dim txt = Function(cols As String) String.Join(",", cols.Split(" "c).Select(Function(c) c & t))
-        TestDb.Exec(cs, "CREATE TABLE Portal_Events (ItemID nvarchar(50) NOT NULL PRIMARY KEY, ModuleID int NULL, PUBLISH int NULL, FREIGABE int NULL, TEILNEHMER int NULL, " &
-            "PERSONEN1_GEBUCHT int NOT NULL DEFAULT 0, PERSONEN2_GEBUCHT int NOT NULL DEFAULT 0, ANSATZ float NULL, ANSATZ_GRP float NULL, PREIS1 float NULL, PREIS2 float NULL, BILD_CONTENT image NULL, BILD_CONTENTSIZE int NULL, Description nvarchar(255) NULL, " &
-            txt("Title WHEREPLACE DATUM DATUMBIS VON BIS ExpireDate RAUM_ID KUNDE URL DATSORT CreatedByUser CreatedDate NAME TEL EMAIL PWD K_STRASSE K_PLZ K_ORT LOKALNAME THEMA ADRESSID ANLASSNR RECHNR STATUS NOTIZ " &
-                "PREIS_EINHEIT1 PREIS_EINHEIT2 MOREINFO URL_TRAILER BILD_NAME ANMELDESCHLUSS FILENAME1 FILENAME2 VERANTW PROPAGANDIST PROGNAMMNR K_INSTITUTION BILD_COPYRIGHT INFO1 INFO2 INFO3 INFO4 INFO5 INFO6 SerieID") & std)
-        TestDb.Exec(cs, "CREATE TABLE Portal_EventMembers (ItemID nvarchar(50) NOT NULL PRIMARY KEY, Teilnehmer1 int NULL, Teilnehmer2 int NULL, STATUS int NULL, " & txt("EVENT_ID AdressID NOTIZ HINWEIS STATUS_CD CreatedDate CreatedByUser") & std)
-        TestDb.Exec(cs, "CREATE TABLE Portal_EventImport (ID nvarchar(50) NOT NULL PRIMARY KEY, " & txt("PROGRAMMNR BEZ") & std)
-        TestDb.Exec(cs, "CREATE TABLE Raum (ID nvarchar(50) NOT NULL PRIMARY KEY, " & txt("BEZ") & std)
-        TestDb.Exec(cs, "CREATE TABLE RaumBelegt (ID nvarchar(50) NULL, FREIGABE int NULL, " & txt("EVENT_ID IMPORT_ID") & std)
-        For Each n In {"Portal_EventContacts", "RaumMaterialBelegt", "RaumLeistungGebucht", "RaumBelegtGruppen", "Journal"}
-            TestDb.Exec(cs, "CREATE TABLE " & n & " (" & txt("ID MODUL EVENT_ID") & std)
+        Dim cs = TestDb.NewDb("MyInternCode", "Jumbo", "Adresse"), sql = gecko.runtime.DataLayer.ProviderType.SqlServer
+        For Each n In {"Portal_Events", "Portal_EventMembers", "Portal_EventImport", "Portal_EventContacts", "Raum", "RaumBelegt", "RaumMaterialBelegt", "RaumLeistungGebucht", "RaumBelegtGruppen", "Journal"}
+            Assert.Equal("", gecko.runtime.DataLayer.DbTableCreate(n, gecko.runtime.DataLayerSchema.DbTableGetColumnList(n, sql), cs, sql))
         Next
         Return cs
     End Function
@@ -283,7 +272,7 @@ Public Class RuntimeTests
 
     <Fact>
     Public Sub RU14_ParcelAndMailPages()
-        Dim cs = TestDb.NewDb(BauTables)
+        Dim cs = TestDb.NewDb(BauTables.Append("BauBuilding").ToArray())
         TestDb.Exec(cs, "ALTER TABLE Parzelle ADD STANDORT varchar(20)") ' added by Data.Update
         TestDb.Exec(cs, "INSERT INTO Parzelle (ID, BEZ, HAUSNR, KATASTERWERT, EGRID, LC) VALUES ('123','Dorfstrasse','5',250000,'CH1234','N')")
         For Each o In {"a1;Muster Hans", "a2;Beispiel Eva"}
@@ -311,6 +300,16 @@ Public Class RuntimeTests
         Dim html = File.ReadAllText(m.Url.Replace("\", "/"))
         Assert.Contains("a@x", html)
         Assert.Contains("b@y", html)
+        ' the building's applications (statistics), newest first
+        For Each p In {"2025-0003;Anbau Velounterstand", "2026-0007;Dachausbau Wohnhaus"}
+            TestDb.Ins(cs, "BauPRO", "FALLID, ZNR, EPROID, PROJBEZ, KONTROLLE", "'" & p.Split(";"c)(0) & "','00','1','" & p.Split(";"c)(1) & "','6702'")
+            TestDb.Ins(cs, "BauBuilding", "FALLID, ZNR, GEBID, EGID", "'" & p.Split(";"c)(0) & "','00','g1','999'")
+        Next
+        Dim v = New CreateHtmlSeite().VerbundeneBauprojekte("g1", New Karteien.Mandant.CurrentParameter(), cs)
+        Assert.EndsWith("Gecko_History.htm", v.Url)
+        html = File.ReadAllText(v.Url.Replace("\", "/"))
+        Assert.Contains("Gebäude-/Assekuranz-Nr. 77", html)
+        Assert.True(html.IndexOf("Dachausbau Wohnhaus") > 0 AndAlso html.IndexOf("Dachausbau Wohnhaus") < html.IndexOf("Anbau Velounterstand"))
     End Sub
 
     <Fact>
@@ -385,6 +384,9 @@ Public Class RuntimeTests
         Assert.Equal(1, v.Verfügbar)
         Assert.Equal("Nur noch 1 Platz verfügbar.", v.Message)
         Assert.Equal("", EventMembersDB.SetStatus(m1.ID, EventMembersDB.StatusCd.Storniert, "u", cs))
+        its = New EventMembersDB.Items()
+        its.Read("Portal_EventMembers.ItemID='" & m1.ID & "'", "", cs)
+        Assert.Equal(-1, its.Liste(0).Status)
         Assert.Equal("", EventMembersDB.Storniere(m1.ID, e.ID1, "u", cs))
         Assert.Equal(1, EventsDB.GetItem(e.ID1, cs).TeilnehmerGebuchtErwachsene)
         Assert.Equal("EventID darf nicht Null sein.", New EventMembersDB.Item With {.KontaktNachname = "X"}.Save(True, "u", cs))

@@ -1821,7 +1821,7 @@ namespace gecko.runtime
             {
                 strRC = strRC + "ID VarChar(40), PARENT_ID VarChar(40),";
                 strRC = strRC + " PROJEKT VarChar(20), ZNR VarChar(2),";
-                strRC = strRC + " ART VarChar(20),";
+                strRC = strRC + " ART VarChar(20), FOLGE VarChar(2),";
                 strRC = strRC + " LAUFNR " + DataLayerSchema.MapDataType(DataLayer.FieldType.Int32, pt) + ",";
                 strRC = strRC + " BEZ VarChar(50),";
                 strRC = strRC + " VERANTW VarChar(50), NOTIZ VarChar(255),";

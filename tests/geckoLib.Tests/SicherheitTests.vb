@@ -281,10 +281,13 @@ Public Class SicherheitTests
     End Sub
 
     '---------------------------------------------------------------- SI13–SI14
+    Private Const pt As gecko.runtime.DataLayer.ProviderType = gecko.runtime.DataLayer.ProviderType.SqlServer
+
     Private Shared Function ProjDb() As String
         Dim cs = TestDb.NewDb("KPunkt", "Stamm")
-        TestDb.Exec(cs, "CREATE TABLE ProjBuchung (ID varchar(40), TYP varchar(2), PROJEKT varchar(20), BUCHDT varchar(10), BELEGDT varchar(10), KONTO varchar(20), HKTO varchar(20), BETRAG float, BUCHTXT varchar(255), KOST varchar(20), KTR varchar(20), BELEG varchar(20), RECHNR varchar(20), ADRESSID varchar(40), MWST float, TAXID varchar(20), VERBUCHT varchar(1), DATSORT varchar(10), JAHR varchar(4), AREAID varchar(20), BENUTZER varchar(150), MDATUM varchar(10), LC varchar(1))")
-        TestDb.Exec(cs, "CREATE TABLE ProjTermin (PROJEKT varchar(20), ZNR varchar(2), ART varchar(20), ID varchar(20), FOLGE varchar(2), DATSTART varchar(10), DATENDE varchar(10), DATIST varchar(10), VERANTW varchar(20), NOTIZ varchar(255), BEZ varchar(100), SORTSTART varchar(10), SORTENDE varchar(10), SORTIST varchar(10), AREAID varchar(20), BENUTZER varchar(150), MDATUM varchar(10), LC varchar(1))")
+        For Each t In {"ProjBuchung", "ProjTermin"}
+            Assert.Equal("", gecko.runtime.DataLayer.DbTableCreate(t, gecko.runtime.DataLayerSchema.DbTableGetColumnList(t, pt), cs, pt))
+        Next
         Return cs
     End Function
 

@@ -4,6 +4,8 @@ Imports K = gecko.Lib.Karteien
 
 Public Class KarteienCTests
 
+    Private Const pt As gecko.runtime.DataLayer.ProviderType = gecko.runtime.DataLayer.ProviderType.SqlServer
+
     Private Shared Function Q(cs As String, sql As String) As String
         Using c As New System.Data.SqlClient.SqlConnection(gecko.Lib.Data.Db.RemoveProviderFromConnectString(cs))
             c.Open()
@@ -42,8 +44,8 @@ Public Class KarteienCTests
 
     <Fact>
     Public Sub KC1_CurrentParameter_OldTableWithoutFeld13_KeepsDefaults()
-        Dim cs = TestDb.NewConnectString()
-        TestDb.Exec(cs, "CREATE TABLE Mandant (ID varchar(20), MODUL varchar(20), FELD1 varchar(20), FELD2 varchar(20), FELD10 varchar(255), FELD11 varchar(255), FELD12 varchar(255), FLAG1 varchar(1), FLAG2 varchar(1), FLAG3 varchar(1), FLAG5 varchar(1), FLAG6 varchar(1), LC varchar(1))")
+        Dim cs = TestDb.NewDb("Mandant")
+        Assert.True(gecko.Lib.Data.Db.DbFieldDelete("Mandant", "FELD13", cs))
         TestDb.Exec(cs, "INSERT INTO Mandant (ID, MODUL, FELD12, LC) VALUES ('SYSTEM','PEKO','1','N')")
         Dim p As New K.Mandant.CurrentParameter(K.Mandant.GruppeCd.PEKO, cs, False)
         Assert.Equal("10,11,13,15,16", p.PekoObjektDef)
@@ -203,8 +205,7 @@ Public Class KarteienCTests
     ' ---- KC6 Objekt: building valuation and fee units -------------------------------------------
     <Fact>
     Public Sub KC6_Objekt_ReadAndSaveSchatzung()
-        Dim cs = TestDb.NewConnectString()
-        TestDb.Exec(cs, "CREATE TABLE GebDetail (GEBID varchar(20), GVZ_DATUM varchar(10), GVZ_SCHATZUNG float, GVZ_BASISWERT float, GVZ_VSSUMME float, GVZ_NOTIZ varchar(255), GEBR_WASSER int, GEBR_KEHRICHT1 int, GEBR_KEHRICHT2 int, GEBR_NOTIZ varchar(255), MDATUM varchar(10), BENUTZER varchar(20), LC varchar(1))")
+        Dim cs = TestDb.NewDb("GebDetail")
         TestDb.Exec(cs, "INSERT INTO GebDetail (GEBID, GVZ_SCHATZUNG, GEBR_WASSER, LC) VALUES ('G1', 450000, 3, 'N')")
         TestDb.Exec(cs, "INSERT INTO GebDetail (GEBID, GVZ_SCHATZUNG, GEBR_WASSER, LC) VALUES ('G2', 800000, 5, 'N')")
         Dim items As New K.Objekt.Items
@@ -272,7 +273,7 @@ Public Class KarteienCTests
         Assert.Equal(2, items.bh.Count)
         Assert.Equal("Dorfstrasse", items.bh(0).Strasse)
         Assert.Equal(123L, items.bh(0).KatasterNr)
-        TestDb.Exec(cs, "ALTER TABLE Parzelle ADD STANDORT varchar(20)") ' added by Data.Update
+        Assert.True(gecko.Lib.Data.Db.DbFieldAdd("Parzelle", "STANDORT", "Text", 20, cs)) ' added by Data.Update
         TestDb.Exec(cs, "INSERT INTO MyInternCode (GRUPPE, ID, BEZ, LC) VALUES ('GRDBUCHNR','0','Hauptbuch','N')")
         Dim web As New K.Parzelle.Items
         web.Read("Parzelle.ID='124'", True, "", cs)
@@ -361,7 +362,7 @@ Public Class KarteienCTests
     <Fact>
     Public Sub KC11_Projekt_CopyRenameCosts()
         Dim cs = TestDb.NewDb("Stamm", "Stunden", "Faktura")
-        TestDb.Exec(cs, "CREATE TABLE ProjSatz (PROJEKT varchar(20), RESSOURCE varchar(20), VSATZ float, MDATUM varchar(10), BENUTZER varchar(20), LC varchar(1))")
+        Assert.Equal("", gecko.runtime.DataLayer.DbTableCreate("ProjSatz", gecko.runtime.DataLayerSchema.DbTableGetColumnList("ProjSatz", pt), cs, pt))
         Dim p As New K.Projekt.Item
         p.ID = "P1" : p.Bezeichnung = "Schulhaus" : p.Gruppe = "VX" : p.Budget = 10000
         Assert.Equal("", p.Save("u", cs))

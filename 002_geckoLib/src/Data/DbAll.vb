@@ -971,6 +971,19 @@ Public Class DbAll
         ElseIf strTableName.ToUpper = "ParzGebäude".ToUpper Then
             s = s & " (ID " & sVarChar & "(20)" & ", GEBNR " & sVarChar & "(20)" & ","
             '----------------------------------------------------------------------------------------------------
+            'GebDetail      
+            '----------------------------------------------------------------------------------------------------
+        ElseIf strTableName.ToUpper = "GebDetail".ToUpper Then
+            s = s & " (GEBID " & sVarChar & "(40)" & ", GVZ_DATUM " & sVarChar & "(10)" & ","
+            s = s & " GVZ_SCHATZUNG " & CDtype(Db.DbType.dbInt64) & ","
+            s = s & " GVZ_BASISWERT " & CDtype(Db.DbType.dbInt64) & ","
+            s = s & " GVZ_VSSUMME " & CDtype(Db.DbType.dbInt64) & ","
+            s = s & " GVZ_NOTIZ " & sVarChar & "(255)" & ","
+            s = s & " GEBR_WASSER " & CDtype(Db.DbType.dbInt32) & ","
+            s = s & " GEBR_KEHRICHT1 " & CDtype(Db.DbType.dbInt32) & ","
+            s = s & " GEBR_KEHRICHT2 " & CDtype(Db.DbType.dbInt32) & ","
+            s = s & " GEBR_NOTIZ " & sVarChar & "(255)" & ","
+            '----------------------------------------------------------------------------------------------------
             'ParzMutation      
             '----------------------------------------------------------------------------------------------------
         ElseIf strTableName.ToUpper = "ParzMutation".ToUpper Then

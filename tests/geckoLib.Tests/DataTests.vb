@@ -161,6 +161,24 @@ Public Class DataTests
     End Sub
 
     <Fact>
+    Public Sub ImportsOwnersWithWholeShareByDefault()
+        Dim cs = TestDb.NewDb("Besitzer")
+        Dim dt As New DataTable
+        For Each c In {"ID", "ID2", "GULTIGBIS", "ANTEILZAEHLER", "ANTEILNENNER"}
+            dt.Columns.Add(c)
+        Next
+        dt.Rows.Add("123", "A1", "-", "", "")
+        dt.Rows.Add("123", "A2", "-", "1", "2")
+        Dim imp As New Import(dt, "Besitzer", True, "u", cs)
+        For Each dr As DataRow In dt.Rows
+            Assert.Equal("", imp.SaveDatensatz(dr, True))
+        Next
+        Dim r = Db.GetDataTable("SELECT ANTEILZAEHLER, ANTEILNENNER FROM Besitzer ORDER BY ID2", cs)
+        Assert.Equal("1/1", r.Rows(0)(0).ToString & "/" & r.Rows(0)(1).ToString)
+        Assert.Equal("1/2", r.Rows(1)(0).ToString & "/" & r.Rows(1)(1).ToString)
+    End Sub
+
+    <Fact>
     Public Sub NamesTables()
         Assert.Equal("Mitarbeitende", Tabellen.ObjectFriendlyName("M", , , True))
     End Sub

@@ -27,11 +27,6 @@ Namespace Data
             strUpperCOLUMN_NAME = strColumnName.ToUpper
             strUpperTABLE_NAME = strTableName.ToUpper
 
-            'Integer-Wert (DB_INTEGER) sind generell auf Null zu setzen
-            If IsNumericDbField(strTableName, strColumnName) Then
-                Return "0"
-            End If
-
             Select Case strUpperTABLE_NAME
                 ' Case labels are upper-cased to match the upper-cased table name.
                 Case "Mandant".ToUpper
@@ -59,6 +54,10 @@ Namespace Data
                     If strUpperCOLUMN_NAME = "ANTEILNENNER" Or strUpperCOLUMN_NAME = "ANTEILZAEHLER" Then Return "1"
 
             End Select
+            'Integer-Wert (DB_INTEGER) sind generell auf Null zu setzen
+            If IsNumericDbField(strTableName, strColumnName) Then
+                Return "0"
+            End If
             ' Other columns of the listed tables also fall through to the dash.
             Return "-"
 

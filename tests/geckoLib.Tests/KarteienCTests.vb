@@ -245,9 +245,8 @@ Public Class KarteienCTests
     <Fact>
     Public Sub KC7_PLZ_DeleteRefusedWhenDossierUsesIt()
         Dim cs = TestDb.NewDb("v_plz", "sh_Personen")
-        TestDb.Exec(cs, "CREATE TABLE sh_Dossier (ZVR_PLZ_ID varchar(20), UST_PLZ_ID varchar(20), AUF_PLZ_ID varchar(20), LC varchar(1))")
         Assert.Equal("", New K.PLZ.Item With {.PLZ = "3000", .OrtsName = "Bern", .PlzIdBfs = "351"}.Save("u", cs))
-        TestDb.Exec(cs, "INSERT INTO sh_Dossier (UST_PLZ_ID, LC) VALUES ('351','N')")
+        TestDb.Ins(cs, "sh_Personen", "ID, ADRESSID, UST_PLZ_ID", "'D1', 'A1', '351'")
         Dim r = K.PLZ.Delete("3000", "0", cs)
         Assert.Contains("Referenzen", r(0))
         Assert.False(K.PLZ.IsUnique("3000", "0", cs))

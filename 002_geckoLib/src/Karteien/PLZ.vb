@@ -398,9 +398,9 @@ Public Class PLZ
 
             ' Firebird does not accept TOP, so its query carries no row limit.
             If isFirebird Then
-                sQuery = "SELECT LC FROM sh_Dossier"
+                sQuery = "SELECT LC FROM sh_Personen"
             Else
-                sQuery = "SELECT TOP 1 LC FROM sh_Dossier"
+                sQuery = "SELECT TOP 1 LC FROM sh_Personen"
             End If
 
             ' The column name comes only from the fixed list above. Only the value is escaped and

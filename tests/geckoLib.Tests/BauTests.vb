@@ -74,6 +74,13 @@ Public Class BauTests
         Assert.Equal(0L, Dossier.GutschriftVernehmlassung("2024-001", "00", "02.02.2024", True, cs))
         TestDb.Exec(cs, "INSERT INTO PenEins (FALLID, ZNR, ID, STNAHME, ERLEDIGT, ERLEDIGTDT, LC) VALUES ('2024-001','00','E1','0','J','07.02.2024','N')")
         Assert.Equal(4L, Dossier.GutschriftVernehmlassung("2024-001", "00", "02.02.2024", True, cs))
+        ' with two dates the latest counts: Mon 10.03.2025 to Wed 19.03.2025
+        For Each dt In {"14.03.2025", "19.03.2025"}
+            TestDb.Ins(cs, "PenVern", "FALLID, ZNR, ID, TYP, RETOUR, RETOURDT", "'2025-001','00','A" & dt & "','E','J','" & dt & "'")
+            TestDb.Ins(cs, "PenEins", "FALLID, ZNR, ID, STNAHME, ERLEDIGT, ERLEDIGTDT", "'2025-001','00','E" & dt & "','0','J','" & dt & "'")
+        Next
+        Assert.Equal(8L, Dossier.GutschriftVernehmlassung("2025-001", "00", "10.03.2025", False, cs))
+        Assert.Equal(8L, Dossier.GutschriftVernehmlassung("2025-001", "00", "10.03.2025", True, cs))
     End Sub
 
     ' B4
@@ -294,7 +301,7 @@ Public Class BauTests
 
     ' B14
     <Fact> Public Sub B14_Parzellen_und_Gebaeude()
-        Dim cs = TestDb.NewDb("PenParz", "PenParzGeb", "PenKopf", "Gebaeude", "GebEingang", "Strasse", "Parzelle")
+        Dim cs = TestDb.NewDb("PenParz", "PenParzGeb", "PenKopf", "Gebaeude", "GebEingang", "Strasse", "Parzelle", "Stamm", "MyInternCode")
         NewDossier(cs, "2024-001", "EFH") : NewDossier(cs, "2024-002", "Garage")
         Assert.Equal("", Parzellen.Add("2024-001", "00", {"A1", "A2"}, "admin", cs))
         Assert.Equal("", Parzellen.Add("2024-002", "00", {"A1"}, "admin", cs))
@@ -310,6 +317,17 @@ Public Class BauTests
         Assert.Equal("12", t.Rows(0)("GEBNR").ToString)
         Assert.Equal("", Parzellen.Delete("2024-001", "00", "A2", cs))
         Assert.Equal(1, Parzellen.GetItems("2024-001", "00", cs).Count)
+        ' an empty parcel list takes the case's parcels (2024-002: A1), new buildings only for the product's work code
+        TestDb.Exec(cs, "UPDATE PenKopf SET PRODUKT='P1' WHERE ID='2024-002'")
+        TestDb.Ins(cs, "Stamm", "TYP, ID, BEREICH, GRUPPE1", "'C','P1','01','A4'")
+        TestDb.Ins(cs, "MyInternCode", "GRUPPE, ID, BEZ", "'BFSARBEIT','A4','4 - Neubau ohne Abbruch'")
+        TestDb.Ins(cs, "Gebaeude", "ID, PARZNR, GEBNR, EGID, GSTAT", "'G3','A1','13','0','1001'")
+        TestDb.Ins(cs, "Gebaeude", "ID, PARZNR, GEBNR, EGID, GSTAT", "'G4','A3','14','0','1001'")
+        For Each g In {"G1", "G2", "G3", "G4"}
+            TestDb.Ins(cs, "GebEingang", "ID, GEBID, EINGNR", "'E" & g & "','" & g & "','1'")
+        Next
+        Assert.Equal("", Gebäude.Add("2024-002", "00", New String() {}, "admin", cs))
+        Assert.Equal({"G1", "G3"}, Rows(cs, "SELECT GEBID FROM PenParzGeb WHERE FALLID='2024-002' ORDER BY GEBID").Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString.Trim).ToArray)
     End Sub
 
     ' B15

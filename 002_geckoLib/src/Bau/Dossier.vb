@@ -825,8 +825,8 @@ Namespace Bau
                     If IsDate(strREtd) Then
                         If strRES.Length = 0 Then
                             strRES = CDate(strREtd).ToString("yyyy.MM.dd")
-                        ElseIf strREtd > strRES Then
-                            strRES = strREtd
+                        ElseIf CDate(strREtd) > CDate(strRES) Then
+                            strRES = CDate(strREtd).ToString("yyyy.MM.dd")
                         End If
                     End If
                 Next
@@ -865,8 +865,8 @@ Namespace Bau
                     If IsDate(strREtd) Then
                         If strRES.Length = 0 Then
                             strRES = CDate(strREtd).ToString("yyyy.MM.dd")
-                        ElseIf strREtd > strRES Then
-                            strRES = strREtd
+                        ElseIf CDate(strREtd) > CDate(strRES) Then
+                            strRES = CDate(strREtd).ToString("yyyy.MM.dd")
                         End If
                     End If
                 Next

@@ -378,6 +378,9 @@ Public Class Gebäude
             ' Removes the trailing comma.
             myParzellenListe = myParzellenListe.Substring(0, myParzellenListe.Length - 1)
             myParzellenListe = "(" & myParzellenListe & ")"
+        Else
+            ' An empty list takes the case's parcels, as Statistik8.Gebäude.Add does.
+            myParzellenListe = Dossier.GetBauParzellen1(fallID, fallZNR, True, connectString)
         End If
 
         Dim myWhere As String = "Gebaeude.PARZNR IN " & myParzellenListe

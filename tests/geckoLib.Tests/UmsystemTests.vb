@@ -240,33 +240,34 @@ Public Class UmsystemTests
         Assert.Equal("Tabelle enthält keine Spalte 'Nummer'. Aktion abgebrochen.", New NewSystemPublic(False, Path.Combine(d, "leer.txt"), gecko).Start())
     End Sub
 
-    ' ---------- U8 FIBU bookings (entries are Friend: reached by reflection) ----------
-    Private Shared Function FibuGetData(t As Type, args As Object()) As BuchungenFIBU.ImportResult
-        Dim f = System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Instance
-        Dim o = Activator.CreateInstance(t, f, Nothing, args, Nothing)
-        Return CType(t.GetMethod("GetData", f).Invoke(o, {"", New BuchungenFIBU.ImportResult}), BuchungenFIBU.ImportResult)
-    End Function
-
+    ' ---------- U8 FIBU bookings through the system the PEKO row names (Mandant FELD2) ----------
     <Fact>
     Public Sub U8_Fibu_NestCsbAndNspTxt()
         Dim gecko = GeckoDb()
         TestDb.Exec(gecko, "INSERT INTO Adresse (ID, DEBITOR) VALUES ('A1', 'D1')")
+        TestDb.Exec(gecko, "UPDATE Mandant SET FELD2='Nest' WHERE MODUL='PEKO'")
         Dim d = TempDir()
         Dim line = Function(datum As String, konto As String, betrag As String, sh As String, deb As String) _
             "1,2," & datum & "," & konto & ",1000,Miete," & betrag & ",x," & sh & ",953000" & String.Concat(Enumerable.Repeat(",0", 17)) & "," & deb
         File.WriteAllLines(Path.Combine(d, "fibu.csb"), {line("15.03.2025", "3100", "50.00", "H", "D1"), line("16.03.2025", "4200", "80.00", "S", "D1"), line("17.03.2025", "3100", "9.00", "S", "D9")})
-        Dim r = FibuGetData(GetType(Nest.BuchungenFIBU), {Path.Combine(d, "fibu.csb"), gecko})
+        Dim r = New BuchungenFIBU(Path.Combine(d, "fibu.csb"), gecko).GetData("")
         Assert.Equal("", r.ErrorMessage)
         Assert.Equal({"-50", "-80"}, r.Buchungen.Rows.Cast(Of DataRow).Select(Function(x) x("Betrag").ToString).ToArray)
         Assert.Equal("15.03.2025", r.Buchungen.Rows(0)("Datum").ToString)
-        Assert.Equal("Exportieren Sie die Daten als csb-Datei. Andere Formate werden nicht unterstützt.", FibuGetData(GetType(Nest.BuchungenFIBU), {Path.Combine(d, "fibu.csv"), gecko}).ErrorMessage)
+        Assert.Equal("Exportieren Sie die Daten als csb-Datei. Andere Formate werden nicht unterstützt.", New BuchungenFIBU(Path.Combine(d, "fibu.csv"), gecko).GetData("").ErrorMessage)
         Dim t = vbTab
         File.WriteAllLines(Path.Combine(d, "fibu.txt"), {"Analyseansichtscode" & t & "Kontonr." & t & "Dimensionswertcode 1" & t & "Buchungsdatum" & t & "Sollbetrag" & t & "Habenbetrag",
             "WSH" & t & "3100" & t & "D1" & t & "15.03.2025" & t & "0" & t & "120.5", "WSH" & t & "4200" & t & "D1" & t & "16.03.2025" & t & "80" & t & "0"})
-        r = FibuGetData(GetType(NewSystemPublic.BuchungenFIBU), {Path.Combine(d, "fibu.txt")})
+        TestDb.Exec(gecko, "UPDATE Mandant SET FELD2='NSP' WHERE MODUL='PEKO'")
+        r = New BuchungenFIBU(Path.Combine(d, "fibu.txt"), gecko).GetData("")
         Assert.Equal("", r.ErrorMessage)
         Assert.Equal({"-120.5", "-80"}, r.Buchungen.Rows.Cast(Of DataRow).Select(Function(x) x("Betrag").ToString).ToArray)
         Assert.False(r.Buchungen.Columns.Contains("SOLL"))
+        ' a system Vars.Check refuses for bookings: its message, no rows
+        TestDb.Exec(gecko, "UPDATE Mandant SET FELD2='GemoWin' WHERE MODUL='PEKO'")
+        r = New BuchungenFIBU(Path.Combine(d, "fibu.csb"), gecko).GetData("")
+        Assert.Equal("Funktion für «GemoWin» nicht verfügbar.", r.ErrorMessage)
+        Assert.Equal(0, r.Buchungen.Rows.Count)
     End Sub
 
     ' ---------- U9 Vars ----------

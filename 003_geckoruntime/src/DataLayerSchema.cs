@@ -780,9 +780,9 @@ namespace gecko.runtime
             {
                 #region Tabelle Portal_Accounts
                 strRC = strRC + "ID VarChar(20), BEZ VarChar(50)";
-                strRC = strRC + ", GESPERRT(1)";
+                strRC = strRC + ", GESPERRT VarChar(1)";
                 strRC = strRC + ", FLAG " + DataLayerSchema.MapDataType(DataLayer.FieldType.Int16, pt);
-                strRC = strRC + ", CONNECTDB " + DataLayerSchema.MapDataType(DataLayer.FieldType.Memo1, pt);
+                strRC = strRC + ", CONNECTDB " + DataLayerSchema.MapDataType(DataLayer.FieldType.Memo1, pt) + ",";
                 #endregion
             }
             return strRC;
@@ -933,6 +933,7 @@ namespace gecko.runtime
             }
             else
             {
+                strRC = strRC + DbTablePortalColumnList(strTableName, pt);
                 strRC = strRC + DbTableColumnListPortfolio(strTableName, pt);
                 strRC = strRC + DbTableColumnListVerträge(strTableName, pt);
                 strRC = strRC + DbTableColumnListProjekte(strTableName, pt);
@@ -1051,6 +1052,10 @@ namespace gecko.runtime
                     strRC = strRC + " RECHINFO " + DataLayerSchema.MapDataType(DataLayer.FieldType.Memo1, pt) + ",";
                     strRC = strRC + " LEISTINFO " + DataLayerSchema.MapDataType(DataLayer.FieldType.Memo1, pt) + ",";
                 }
+            }
+            else if (strTableName == "RaumBelegtRelation")
+            {
+                strRC = strRC + "APPOINT_ID VarChar(40), TARIF_ID VarChar(20),";
             }
             else if (strTableName == "RaumBelegtSerien")
             {

@@ -19,13 +19,6 @@ namespace gecko.Tests
             Thread.CurrentThread.CurrentCulture = CultureInfo.CreateSpecificCulture("de-CH");
         }
 
-        static string LandDb()
-        {
-            var cs = NewConnectString();
-            Exec(cs, "CREATE TABLE Land (ID VarChar(20), BEZ VarChar(50), AREAID VarChar(20), BENUTZER VarChar(150), MDATUM VarChar(10), LC VarChar(1))");
-            return cs;
-        }
-
         static DataRow One(DataTable t)
         {
             Assert.Equal(1, t.Rows.Count);
@@ -62,21 +55,21 @@ namespace gecko.Tests
         [Fact]
         public void ReadsRowsValuesAndLogsErrors()
         {
-            var cs = LandDb();
-            Exec(cs, "INSERT INTO Land (ID, BEZ, LC) VALUES ('CH', 'Schweiz', 'N')");
-            Exec(cs, "INSERT INTO Land (ID, BEZ, LC) VALUES ('DE', 'Deutschland', 'N')");
-            const string sql = "SELECT ID,BEZ FROM Land WHERE ID=@ID";
+            var cs = NewDb("Tarif");
+            Exec(cs, "INSERT INTO Tarif (ID, BEZ, LC) VALUES ('CH', 'Schweiz', 'N')");
+            Exec(cs, "INSERT INTO Tarif (ID, BEZ, LC) VALUES ('DE', 'Deutschland', 'N')");
+            const string sql = "SELECT ID,BEZ FROM Tarif WHERE ID=@ID";
             var dt = DataLayer.GetData(sql, Key("ID", "CH"), cs, Sql);
             Assert.Equal("Schweiz", One(dt)["BEZ"]);
             Assert.Equal("Deutschland", DataLayer.GetDataRow(sql, Key("ID", "DE"), cs, Sql)["BEZ"]);
-            Assert.Null(DataLayer.GetDataRow("SELECT ID FROM Land", null, cs, Sql)); // exactMatch with 2 rows
-            Assert.Equal("Deutschland", DataLayer.GetSingleStringValue("SELECT BEZ FROM Land WHERE ID=@ID", Key("ID", "DE"), cs, Sql));
-            Assert.Equal(new[] { "Schweiz" }, DataLayer.GetValue("Land", "BEZ", new List<DataLayer.GetDataColumnResult> { DataLayer.GetDataColumn("ID", "CH") }, cs, Sql));
-            Assert.Equal(2, DataLayer.GetGenericList("SELECT BEZ FROM Land", null, cs, Sql).Count);
+            Assert.Null(DataLayer.GetDataRow("SELECT ID FROM Tarif", null, cs, Sql)); // exactMatch with 2 rows
+            Assert.Equal("Deutschland", DataLayer.GetSingleStringValue("SELECT BEZ FROM Tarif WHERE ID=@ID", Key("ID", "DE"), cs, Sql));
+            Assert.Equal(new[] { "Schweiz" }, DataLayer.GetValue("Tarif", "BEZ", new List<DataLayer.GetDataColumnResult> { DataLayer.GetDataColumn("ID", "CH") }, cs, Sql));
+            Assert.Equal(2, DataLayer.GetGenericList("SELECT BEZ FROM Tarif", null, cs, Sql).Count);
 
-            Exec(cs, "INSERT INTO Land (ID, BEZ, LC) VALUES ('41', 'Nummer', 'N')");
-            Assert.Equal("000042", DataLayer.GetNewID("Land", "ID", cs, Sql));
-            Assert.Equal("42", DataLayer.GetNewID("Land", "ID", cs, Sql, 0));
+            Exec(cs, "INSERT INTO Tarif (ID, BEZ, LC) VALUES ('41', 'Nummer', 'N')");
+            Assert.Equal("000042", DataLayer.GetNewID("Tarif", "ID", cs, Sql));
+            Assert.Equal("42", DataLayer.GetNewID("Tarif", "ID", cs, Sql, 0));
 
             var log = Path.Combine(Environment.CurrentDirectory, "GeckoErrLog.xml");
             Assert.Null(DataLayer.GetData("SELECT ID FROM NoSuchTable", null, cs, Sql));
@@ -87,31 +80,31 @@ namespace gecko.Tests
         [Fact]
         public void UpsertsWithAuditColumnsAndDeletes()
         {
-            var cs = LandDb();
+            var cs = NewDb("Tarif");
             var k = new[] { "ID" };
-            var r = DataLayer.UpdateRow("Land", k, new[] { "CH" }, new[] { "BEZ" }, new[] { "Schweiz" }, "u", cs, Sql);
+            var r = DataLayer.UpdateRow("Tarif", k, new[] { "CH" }, new[] { "BEZ" }, new[] { "Schweiz" }, "u", cs, Sql);
             Assert.Equal("", r.ErrorMessage);
-            var row = DataLayer.GetDataRow("SELECT * FROM Land WHERE ID=@ID", Key("ID", "CH"), cs, Sql);
+            var row = DataLayer.GetDataRow("SELECT * FROM Tarif WHERE ID=@ID", Key("ID", "CH"), cs, Sql);
             Assert.Equal(DateTime.Today.ToString("dd.MM.yyyy"), row["MDATUM"]);
             Assert.Equal("u", row["BENUTZER"]);
             Assert.Equal("N", row["LC"]);
-            Assert.True(DataLayer.RowIsAdded("Land", k, new[] { "CH" }, cs, Sql));
-            Assert.False(DataLayer.RowIsAdded("Land", k, new[] { "FR" }, cs, Sql));
+            Assert.True(DataLayer.RowIsAdded("Tarif", k, new[] { "CH" }, cs, Sql));
+            Assert.False(DataLayer.RowIsAdded("Tarif", k, new[] { "FR" }, cs, Sql));
 
-            r = DataLayer.UpdateRow("Land", k, new[] { "CH" }, new[] { "BEZ" }, new[] { "Suisse" }, "u", cs, Sql);
+            r = DataLayer.UpdateRow("Tarif", k, new[] { "CH" }, new[] { "BEZ" }, new[] { "Suisse" }, "u", cs, Sql);
             Assert.Equal("1 Zeile(n) betroffen.", r.MessageOK);
-            Assert.Equal("Suisse", DataLayer.GetSingleStringValue("SELECT BEZ FROM Land WHERE ID='CH'", null, cs, Sql));
+            Assert.Equal("Suisse", DataLayer.GetSingleStringValue("SELECT BEZ FROM Tarif WHERE ID='CH'", null, cs, Sql));
 
             // empty text is stored as "-", an apostrophe as ´
-            DataLayer.AddRow("Land", new[] { "ID", "BEZ" }, new[] { "IT", "" }, "u", cs, Sql);
-            Assert.Equal("-", DataLayer.GetDataRow("SELECT BEZ FROM Land WHERE ID='IT'", null, cs, Sql)["BEZ"]);
-            Assert.Equal("", DataLayer.GetSingleStringValue("SELECT BEZ FROM Land WHERE ID='IT'", null, cs, Sql)); // "-" reads back empty
-            DataLayer.UpdateRow("Land", k, new[] { "IT" }, new[] { "BEZ" }, new[] { "L'Italia" }, "u", cs, Sql);
-            Assert.Equal("L´Italia", DataLayer.GetSingleStringValue("SELECT BEZ FROM Land WHERE ID='IT'", null, cs, Sql));
+            DataLayer.AddRow("Tarif", new[] { "ID", "BEZ" }, new[] { "IT", "" }, "u", cs, Sql);
+            Assert.Equal("-", DataLayer.GetDataRow("SELECT BEZ FROM Tarif WHERE ID='IT'", null, cs, Sql)["BEZ"]);
+            Assert.Equal("", DataLayer.GetSingleStringValue("SELECT BEZ FROM Tarif WHERE ID='IT'", null, cs, Sql)); // "-" reads back empty
+            DataLayer.UpdateRow("Tarif", k, new[] { "IT" }, new[] { "BEZ" }, new[] { "L'Italia" }, "u", cs, Sql);
+            Assert.Equal("L´Italia", DataLayer.GetSingleStringValue("SELECT BEZ FROM Tarif WHERE ID='IT'", null, cs, Sql));
 
-            Assert.Equal("", DataLayer.DeleteRow("Land", k, new[] { "CH" }, cs, Sql).ErrorMessage);
-            Assert.False(DataLayer.RowIsAdded("Land", k, new[] { "CH" }, cs, Sql));
-            Assert.StartsWith("Schlüsselwert für ID", DataLayer.UpdateRow("Land", k, new[] { "" }, new[] { "BEZ" }, new[] { "x" }, "u", cs, Sql).ErrorMessage);
+            Assert.Equal("", DataLayer.DeleteRow("Tarif", k, new[] { "CH" }, cs, Sql).ErrorMessage);
+            Assert.False(DataLayer.RowIsAdded("Tarif", k, new[] { "CH" }, cs, Sql));
+            Assert.StartsWith("Schlüsselwert für ID", DataLayer.UpdateRow("Tarif", k, new[] { "" }, new[] { "BEZ" }, new[] { "x" }, "u", cs, Sql).ErrorMessage);
             Assert.NotEqual("", DataLayer.ExecuteSqlCommand("UPDATE NoSuch SET A=1", cs, Sql).ErrorMessage);
         }
 
@@ -119,8 +112,7 @@ namespace gecko.Tests
         [Fact]
         public void WritesBlobs()
         {
-            var cs = NewConnectString();
-            Exec(cs, "CREATE TABLE Portal_Users (ID VarChar(40), BEZ VarChar(50), CONTENT image, CONTENTTYPE VarChar(50), CONTENTSIZE Int, LC VarChar(1))");
+            var cs = NewDb("Portal_Users");
             Exec(cs, "INSERT INTO Portal_Users (ID, LC) VALUES ('x', 'N')");
             Exec(cs, "INSERT INTO Portal_Users (ID, LC) VALUES ('y', 'N')");
             foreach (var id in new[] { "x", "y" })
@@ -141,32 +133,32 @@ namespace gecko.Tests
         [Fact]
         public void ProbesAndChangesColumnsAndTables()
         {
-            var cs = LandDb();
-            Exec(cs, "INSERT INTO Land (ID, BEZ, LC) VALUES ('CH', '12', 'N')");
-            Assert.Equal("", DataLayer.DbFieldAdd("Land", "CODE", DataLayer.FieldType.Text, 5, cs, Sql));
-            Assert.Equal("", DataLayer.DbFieldAdd("Land", "NUM", DataLayer.FieldType.Int32, 0, cs, Sql));
-            Assert.Equal("", DataLayer.DbFieldAdd("Land", "NUM", DataLayer.FieldType.Int32, 0, cs, Sql)); // exists: no-op
-            Assert.True(DataLayer.DbFieldExists("Land", "CODE", cs, Sql));
-            Assert.False(DataLayer.DbFieldExists("Land", "NOPE", cs, Sql));
-            Assert.True(DataLayer.DbTableExists("Land", cs, Sql));
+            var cs = NewDb("Tarif");
+            Exec(cs, "INSERT INTO Tarif (ID, BEZ, LC) VALUES ('CH', '12', 'N')");
+            Assert.Equal("", DataLayer.DbFieldAdd("Tarif", "CODE", DataLayer.FieldType.Text, 5, cs, Sql));
+            Assert.Equal("", DataLayer.DbFieldAdd("Tarif", "NUM", DataLayer.FieldType.Int32, 0, cs, Sql));
+            Assert.Equal("", DataLayer.DbFieldAdd("Tarif", "NUM", DataLayer.FieldType.Int32, 0, cs, Sql)); // exists: no-op
+            Assert.True(DataLayer.DbFieldExists("Tarif", "CODE", cs, Sql));
+            Assert.False(DataLayer.DbFieldExists("Tarif", "NOPE", cs, Sql));
+            Assert.True(DataLayer.DbTableExists("Tarif", cs, Sql));
             Assert.False(DataLayer.DbTableExists("NoSuch", cs, Sql));
-            Assert.True(DataLayer.DbFieldTypeIsZahl("Land", "NUM", cs, Sql));
-            Assert.False(DataLayer.DbFieldTypeIsZahl("Land", "CODE", cs, Sql));
+            Assert.True(DataLayer.DbFieldTypeIsZahl("Tarif", "NUM", cs, Sql));
+            Assert.False(DataLayer.DbFieldTypeIsZahl("Tarif", "CODE", cs, Sql));
 
-            Assert.Equal("", DataLayer.DbTextFieldTo("Land", "BEZ", DataLayer.FieldType.Int32, cs, Sql));
-            Assert.True(DataLayer.DbFieldTypeIsZahl("Land", "BEZ", cs, Sql));
-            Assert.Equal("12", DataLayer.GetSingleStringValue("SELECT BEZ FROM Land WHERE ID='CH'", null, cs, Sql));
-            Assert.False(DataLayer.DbFieldExists("Land", "TempFeld", cs, Sql));
-            Assert.StartsWith("Es werden nur", DataLayer.DbTextFieldTo("Land", "BEZ", DataLayer.FieldType.Date, cs, Sql));
+            Assert.Equal("", DataLayer.DbTextFieldTo("Tarif", "BEZ", DataLayer.FieldType.Int32, cs, Sql));
+            Assert.True(DataLayer.DbFieldTypeIsZahl("Tarif", "BEZ", cs, Sql));
+            Assert.Equal("12", DataLayer.GetSingleStringValue("SELECT BEZ FROM Tarif WHERE ID='CH'", null, cs, Sql));
+            Assert.False(DataLayer.DbFieldExists("Tarif", "TempFeld", cs, Sql));
+            Assert.StartsWith("Es werden nur", DataLayer.DbTextFieldTo("Tarif", "BEZ", DataLayer.FieldType.Date, cs, Sql));
 
-            Exec(cs, "UPDATE Land SET CODE='ABCDE'");
-            Assert.Equal("", DataLayer.DbTextFieldResize("Land", "CODE", 10, cs, Sql)); // without the OLE DB size probe (D12)
-            Assert.Equal("ABCDE", DataLayer.GetSingleStringValue("SELECT CODE FROM Land", null, cs, Sql));
-            Assert.False(DataLayer.DbFieldExists("Land", "TempFeld", cs, Sql));
-            Assert.Equal("", DataLayer.DbFieldDelete("Land", "CODE", cs, Sql));
-            Assert.False(DataLayer.DbFieldExists("Land", "CODE", cs, Sql));
-            Assert.True(DataLayer.DbTableDelete("Land", cs, Sql));
-            Assert.False(DataLayer.DbTableExists("Land", cs, Sql));
+            Exec(cs, "UPDATE Tarif SET CODE='ABCDE'");
+            Assert.Equal("", DataLayer.DbTextFieldResize("Tarif", "CODE", 10, cs, Sql)); // without the OLE DB size probe (D12)
+            Assert.Equal("ABCDE", DataLayer.GetSingleStringValue("SELECT CODE FROM Tarif", null, cs, Sql));
+            Assert.False(DataLayer.DbFieldExists("Tarif", "TempFeld", cs, Sql));
+            Assert.Equal("", DataLayer.DbFieldDelete("Tarif", "CODE", cs, Sql));
+            Assert.False(DataLayer.DbFieldExists("Tarif", "CODE", cs, Sql));
+            Assert.True(DataLayer.DbTableDelete("Tarif", cs, Sql));
+            Assert.False(DataLayer.DbTableExists("Tarif", cs, Sql));
         }
 
         // RT6
@@ -203,20 +195,20 @@ namespace gecko.Tests
         {
             var cs = NewConnectString();
             Assert.Equal("", UpdateDB.AufgabenInitAutoPrüfung(cs)); // no QmsPendenz: nothing to do
-            Exec(cs, "CREATE TABLE QmsPendenz (ID VarChar(40), FRIST VarChar(10), FRISTSORT VarChar(10), MAHNUNG VarChar(10), STATUS VarChar(1), LC VarChar(1))");
+            Tables(cs, "QmsPendenz");
             var far = DateTime.Today.AddDays(10);
             var near = DateTime.Today.AddDays(1);
             foreach (var (id, d, st) in new[] { ("A", far, "N"), ("B", far, "N"), ("C", near, "N"), ("D", far, "J") })
-                Exec(cs, "INSERT INTO QmsPendenz VALUES ('" + id + "','" + d.ToString("dd.MM.yyyy") + "','" + d.ToString("yyyy.MM.dd") + "','-','" + st + "','N')");
+                Exec(cs, "INSERT INTO QmsPendenz (ID, FRIST, FRISTSORT, MAHNUNG, STATUS, LC) VALUES ('" + id + "','" + d.ToString("dd.MM.yyyy") + "','" + d.ToString("yyyy.MM.dd") + "','-','" + st + "','N')");
             Assert.Equal("", UpdateDB.AufgabenInitAutoPrüfung(cs));
             var dt = DataLayer.GetData("SELECT ID, MAHNUNG FROM QmsPendenz ORDER BY ID", null, cs, Sql);
             Assert.Equal(new object[] { far.ToString("dd.MM.yyyy"), far.ToString("dd.MM.yyyy"), "-", "-" },
                 new[] { dt.Rows[0]["MAHNUNG"], dt.Rows[1]["MAHNUNG"], dt.Rows[2]["MAHNUNG"], dt.Rows[3]["MAHNUNG"] });
 
-            Exec(cs, "CREATE TABLE RaumBelegt (ID VarChar(40), LC VarChar(1))");
-            Exec(cs, "CREATE TABLE RaumBelegtRelation (APPOINT_ID VarChar(40), TARIF_ID VarChar(20))");
-            Exec(cs, "INSERT INTO RaumBelegt VALUES ('b1','N')");
-            Exec(cs, "INSERT INTO RaumBelegtRelation VALUES ('b1','T7')");
+            Tables(cs, "RaumBelegt", "RaumBelegtRelation");
+            Assert.Equal("", DataLayer.DbFieldDelete("RaumBelegt", "TARIF_ID", cs, Sql)); // a RaumBelegt from before 2.1.0
+            Exec(cs, "INSERT INTO RaumBelegt (ID, LC) VALUES ('b1','N')");
+            Exec(cs, "INSERT INTO RaumBelegtRelation (APPOINT_ID, TARIF_ID) VALUES ('b1','T7')");
             Assert.Equal("", UpdateDB.Preistabelle(cs));
             Assert.Equal("T7", DataLayer.GetSingleStringValue("SELECT TARIF_ID FROM RaumBelegt WHERE ID='b1'", null, cs, Sql));
 
@@ -237,24 +229,24 @@ namespace gecko.Tests
         [Fact]
         public void SqlClientOnCallerHeldConnection()
         {
-            var cs = LandDb();
+            var cs = NewDb("Tarif");
             using (var conn = new SqlConnection(DataLayerSqlClient.AdjustProvider1(cs)))
             {
                 conn.Open();
                 var data = new[] { DataLayer.CreateDataColumn("BEZ", "Schweiz") };
-                Assert.Equal("", DataLayerSqlClient.UpdateTable("Land", Key("ID", "CH"), data, "u", conn).ErrorMessage);
+                Assert.Equal("", DataLayerSqlClient.UpdateTable("Tarif", Key("ID", "CH"), data, "u", conn).ErrorMessage);
                 data = new[] { DataLayer.CreateDataColumn("BEZ", "Suisse") };
-                Assert.Equal("", DataLayerSqlClient.UpdateTable("Land", Key("ID", "CH"), data, "u", conn).ErrorMessage);
-                var dt = DataLayerSqlClient.GetDataTable("SELECT BEZ, LC FROM Land", null, conn).Table;
+                Assert.Equal("", DataLayerSqlClient.UpdateTable("Tarif", Key("ID", "CH"), data, "u", conn).ErrorMessage);
+                var dt = DataLayerSqlClient.GetDataTable("SELECT BEZ, LC FROM Tarif", null, conn).Table;
                 Assert.Equal("Suisse", One(dt)["BEZ"]);
                 Assert.Equal("N", dt.Rows[0]["LC"]);
-                Assert.Equal("Suisse", DataLayerSqlClient.ExecuteScalar("SELECT BEZ FROM Land WHERE ID=@ID", Key("ID", "CH"), conn).Value);
+                Assert.Equal("Suisse", DataLayerSqlClient.ExecuteScalar("SELECT BEZ FROM Tarif WHERE ID=@ID", Key("ID", "CH"), conn).Value);
 
                 var miss = DataLayerSqlClient.ExecuteScalar("select top 1 LC from NoSuch", null, conn);
                 Assert.Equal("", miss.ErrorMessage);
                 Assert.Equal("", miss.Value);
                 Assert.NotEqual("", DataLayerSqlClient.ExecuteScalar("select LC from NoSuch", null, conn).ErrorMessage);
-                Assert.Equal("", DataLayerSqlClient.DeleteRow("Land", Key("ID", "CH"), conn).ErrorMessage);
+                Assert.Equal("", DataLayerSqlClient.DeleteRow("Tarif", Key("ID", "CH"), conn).ErrorMessage);
                 Assert.Equal(ConnectionState.Open, conn.State);
             }
         }

@@ -30,8 +30,7 @@ namespace gecko.Tests
         [Fact]
         public void AddsUsersLogsInAndChangesPassword()
         {
-            var cs = NewConnectString();
-            Exec(cs, "CREATE TABLE Portal_Users (ID VarChar(40), BEZ VarChar(50), EMAIL VarChar(100), KENNWORT VarChar(50), GRUPPE VarChar(20), ACCOUNT VarChar(20), AUTHUSER VarChar(1), WEBUSER VarChar(1), RoleID VarChar(40), AREAID VarChar(20), BENUTZER VarChar(150), MDATUM VarChar(10), LC VarChar(1))");
+            var cs = NewDb("Portal_Users");
             var max = Users.AddUser("max", "pw", "max@x.ch", "", cs, Sql);
             var eva = Users.AddUser("eva", "pw2", "eva@x.ch", "A1", cs, Sql, "", "Guest");
             Assert.Equal("", max.ErrorMessage);
@@ -84,15 +83,14 @@ namespace gecko.Tests
         [Fact]
         public void ReadsAccountConnectStringAndProxy()
         {
-            var cs = NewConnectString();
-            Exec(cs, "CREATE TABLE Portal_Accounts (ID VarChar(20), BEZ VarChar(50), CONNECTDB VarChar(max), LC VarChar(1))");
+            var cs = NewDb("Portal_Accounts");
             Exec(cs, "INSERT INTO Portal_Accounts (ID, BEZ, CONNECTDB, LC) VALUES ('acc', 'Konto', 'Data Source=db1', 'N')");
             Assert.Equal("Data Source=db1", Modelle.DatabaseConnectString("acc", cs));
             Assert.Equal("", Modelle.DatabaseConnectString("nope", cs));
 
-            Exec(cs, "CREATE TABLE Mandant (ID VarChar(20), MODUL VarChar(20), FLAG1 VarChar(1), FLAG2 VarChar(1), FELD0 VarChar(50), FELD1 VarChar(50), FELD2 VarChar(50), FELD10 VarChar(50), FELD11 VarChar(50), FELD12 VarChar(50), LC VarChar(1))");
+            Tables(cs, "Mandant");
             Assert.Null(Modelle.Proxy.Get(cs));
-            Exec(cs, "INSERT INTO Mandant VALUES ('SYSTEM', 'PROXY', '1', '0', 'px', '3128', '', 'u', 'k', '', 'N')");
+            Exec(cs, "INSERT INTO Mandant (ID, MODUL, FLAG1, FLAG2, FELD0, FELD1, FELD2, FELD10, FELD11, FELD12, LC) VALUES ('SYSTEM', 'PROXY', '1', '0', 'px', '3128', '', 'u', 'k', '', 'N')");
             var srv = Modelle.Proxy.Get(cs);
             Assert.Equal(3128, srv.Port);
             var wp = Modelle.Proxy.Set(srv);

@@ -21,16 +21,23 @@ namespace gecko.Tests
             if (r.ErrorMessage.Length != 0) throw new Exception(r.ErrorMessage + " / " + sql);
         }
 
-        /// <summary>A fresh database with the given tables, made by the runtime's own column lists.</summary>
+        /// <summary>A fresh database with the given tables (see Tables).</summary>
         public static string NewDb(params string[] tables)
         {
             var cs = NewConnectString();
+            Tables(cs, tables);
+            return cs;
+        }
+
+        /// <summary>Makes the tables by the runtime's own column lists, or by the library's catalogue (Data.DbAll) for a table the runtime does not list.</summary>
+        public static void Tables(string cs, params string[] tables)
+        {
             foreach (var t in tables)
             {
-                var err = DataLayer.DbTableCreate(t, DataLayerSchema.DbTableGetColumnList(t, Sql), cs, Sql);
+                var cols = DataLayerSchema.DbTableGetColumnList(t, Sql);
+                var err = cols.Length != 0 ? DataLayer.DbTableCreate(t, cols, cs, Sql) : gecko.Lib.Data.Db.DbTableCreate(t, cs);
                 if (err.Length != 0) throw new Exception(t + ": " + err);
             }
-            return cs;
         }
     }
 }

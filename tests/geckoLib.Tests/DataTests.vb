@@ -115,7 +115,7 @@ Public Class DataTests
 
     <Fact>
     Public Sub UpdateKumuleCorrectsEarlyDates()
-        Dim cs = TestDb.NewDb("Settings", "Stamm", "PenPos", "PenKopf")
+        Dim cs = TestDb.NewDb("Settings", "Stamm", "PenPos", "PenKopf", "BauPRO")
         TestDb.Ins(cs, "PenPos", "FALLID, ZNR, FOLGE, DATUM, DATSORT", "'24-1', '1', '00', '31.12.1899', '1899.12.31'")
         TestDb.Ins(cs, "PenPos", "FALLID, ZNR, FOLGE, DATUM, DATSORT", "'24-1', '2', '00', '03.03.2025', '2025.03.03'")
         Assert.Equal("", New UpdateKumule(cs).KumulativeÄnderungen())

@@ -492,8 +492,8 @@ Public Class KarteienATests
     End Sub
 
     <Fact> Public Sub KA19_SetBAGID_ReturnsEntranceError()
-        Dim cs = TestDb.NewConnectString()
-        TestDb.Exec(cs, "CREATE TABLE GebEingang (ID varchar(40), GEBID varchar(40), LC varchar(1))")
+        Dim cs = TestDb.NewDb("GebEingang")
+        Assert.True(gecko.Lib.Data.Db.DbFieldDelete("GebEingang", "DBADID", cs))
         TestDb.Exec(cs, "INSERT INTO GebEingang (ID, GEBID, LC) VALUES ('E1','G1','N')")
         Assert.NotEqual("", K.Gebäude.SetBAGID("G1", False, True, cs))
     End Sub
@@ -569,8 +569,8 @@ Public Class KarteienATests
         Assert.Equal("7610", Scalar(cs, "SELECT GWAERZW1 FROM Gebaeude WHERE ID='G2'"))
         Assert.Equal("7560", Scalar(cs, "SELECT GENW1 FROM Gebaeude WHERE ID='G2'"))
         Assert.Equal("7100", Scalar(cs, "SELECT GHEIZ FROM Gebaeude WHERE ID='G3'"))
-        Dim old = TestDb.NewConnectString()
-        TestDb.Exec(old, "CREATE TABLE Gebaeude (ID varchar(40), LC varchar(1))")
+        Dim old = TestDb.NewDb("Gebaeude")
+        Assert.True(gecko.Lib.Data.Db.DbFieldDelete("Gebaeude", "GVOL", old))
         Assert.Equal("Um die GWR Merkmale Version 4 zu ergänzen, müssen Sie vorgängig die Datenbank aktualisieren.", K.Gebäude.Migration.GwrMerkmaleVersion4(old))
     End Sub
 

@@ -451,8 +451,10 @@ Public Class KarteienBTests
     End Sub
 
     <Fact> Public Sub KB18_Land_Upgrade()
-        Dim cs = TestDb.NewDb("Adresse", "AdrKontakt", "v_plz", "MyInternCode")
-        TestDb.Exec(cs, "CREATE TABLE v_land (ID VarChar(5), BEZ VarChar(64), ALPHA_CODE VarChar(16), UMSYSTEM_CODE VarChar(20), GULTIGVON VarChar(10), GULTIGBIS VarChar(10), AREAID VarChar(20), BENUTZER VarChar(150), MDATUM VarChar(10), LC VarChar(1))")
+        Dim cs = TestDb.NewDb("Adresse", "AdrKontakt", "v_plz", "MyInternCode", "v_land")
+        ' the V8 layout: text ID, no CODE
+        Assert.Equal("", gecko.Lib.Data.Db.DbFieldChange("v_land", "ID", gecko.Lib.Data.Db.DbType.dbText, cs))
+        Assert.True(gecko.Lib.Data.Db.DbFieldDelete("v_land", "CODE", cs))
         TestDb.Exec(cs, "INSERT INTO v_land (ID, BEZ, LC) VALUES ('CH','Schweiz','N')")
         TestDb.Exec(cs, "INSERT INTO Adresse (ID, LAND, NATION, LC) VALUES ('A1','CH','DE','N')")
         TestDb.Exec(cs, "INSERT INTO AdrKontakt (ID, ID2, LAND, LC) VALUES ('A1','K','AT','N')")

@@ -273,7 +273,7 @@ Public Class RuntimeTests
     <Fact>
     Public Sub RU14_ParcelAndMailPages()
         Dim cs = TestDb.NewDb(BauTables.Append("BauBuilding").ToArray())
-        TestDb.Exec(cs, "ALTER TABLE Parzelle ADD STANDORT varchar(20)") ' added by Data.Update
+        Assert.True(gecko.Lib.Data.Db.DbFieldAdd("Parzelle", "STANDORT", "Text", 20, cs)) ' added by Data.Update
         TestDb.Exec(cs, "INSERT INTO Parzelle (ID, BEZ, HAUSNR, KATASTERWERT, EGRID, LC) VALUES ('123','Dorfstrasse','5',250000,'CH1234','N')")
         For Each o In {"a1;Muster Hans", "a2;Beispiel Eva"}
             TestDb.Exec(cs, "INSERT INTO Adresse (ID, TYP, BEZ, BEZ1, LC) VALUES ('" & o.Split(";"c)(0) & "','P','" & o.Split(";"c)(1) & "','" & o.Split(";"c)(1) & "','N')")

@@ -23,7 +23,7 @@ sealed class Db : ISchema, IDisposable
     public static string Folder;
     public string Catalog { get; private set; }
     public string DateFormat { get; set; } = "mdy";
-    public int TranCount; public bool NoCount, FmtOnly;
+    public bool NoCount, FmtOnly;
     SqliteConnection conn; sqlite3 H;
     readonly Dictionary<string, Dictionary<string, string>> colCache = new(StringComparer.OrdinalIgnoreCase);
     long cacheVer = -1;
@@ -40,7 +40,7 @@ sealed class Db : ISchema, IDisposable
         conn?.Dispose();
         Catalog = string.IsNullOrEmpty(catalog) ? "master" : catalog;
         conn = new SqliteConnection(new SqliteConnectionStringBuilder { DataSource = PathOf(Catalog, null), Pooling = false, DefaultTimeout = 60 }.ToString());
-        conn.Open(); H = conn.Handle; TranCount = 0; colCache.Clear();
+        conn.Open(); H = conn.Handle; colCache.Clear();
         raw.sqlite3_db_config(H, 1013, 0, out int _); raw.sqlite3_db_config(H, 1014, 0, out int _); // no "x" as string literal
         Funcs.Register(conn, this);
         Exec("PRAGMA busy_timeout=30000");
@@ -58,40 +58,20 @@ sealed class Db : ISchema, IDisposable
 
     public void Reset()
     {
-        if (raw.sqlite3_get_autocommit(H) == 0) try { Exec("ROLLBACK"); } catch (TsqlError) { }
-        TranCount = 0; NoCount = false; FmtOnly = false; DateFormat = "mdy";
+        NoCount = false; FmtOnly = false; DateFormat = "mdy";
         foreach (var r in Query("SELECT name FROM temp.sqlite_master WHERE type='table' AND name LIKE '#%'", null).Rows) Exec("DROP TABLE temp." + Q((string)r[0]));
     }
 
     void SysViews()
     {
-        const string objs = "FROM main.sqlite_master WHERE type IN ('table','view') AND substr(name,1,7) <> 'sqlite_'";
-        Exec($"CREATE TEMP VIEW sys_objects AS SELECT rowid AS object_id, name COLLATE SQLCI AS name, (CASE type WHEN 'table' THEN 'U' ELSE 'V' END) COLLATE SQLCI AS type, CASE type WHEN 'table' THEN 'USER_TABLE' ELSE 'VIEW' END AS type_desc, 1 AS schema_id, 0 AS parent_object_id, 0 AS is_ms_shipped {objs}");
-        Exec("CREATE TEMP VIEW sys_tables AS SELECT * FROM sys_objects WHERE type = 'U'");
-        Exec("CREATE TEMP VIEW sys_views AS SELECT * FROM sys_objects WHERE type = 'V'");
-        Exec("CREATE TEMP VIEW sys_all_objects AS SELECT * FROM sys_objects");
-        Exec("CREATE TEMP VIEW sys_sysobjects AS SELECT object_id AS id, name, type AS xtype, type, 1 AS uid FROM sys_objects");
-        Exec("CREATE TEMP VIEW sys_columns AS SELECT m.rowid AS object_id, p.name COLLATE SQLCI AS name, p.cid + 1 AS column_id, tsql_typeid(p.type) AS system_type_id, " +
-             "tsql_typeid(p.type) AS user_type_id, tsql_maxlen(p.type) AS max_length, tsql_prec(p.type) AS precision, tsql_scale(p.type) AS scale, " +
-             "CASE WHEN p.\"notnull\" OR p.pk > 0 THEN 0 ELSE 1 END AS is_nullable, CASE WHEN p.pk > 0 AND m.sql LIKE '%AUTOINCREMENT%' AND upper(p.type) = 'INTEGER' THEN 1 ELSE 0 END AS is_identity, " +
-             "0 AS is_computed FROM main.sqlite_master m JOIN pragma_table_info(m.name, 'main') p WHERE m.type IN ('table','view') AND substr(m.name,1,7) <> 'sqlite_'");
-        Exec("CREATE TEMP VIEW sys_all_columns AS SELECT * FROM sys_columns");
-        Exec("CREATE TEMP VIEW sys_syscolumns AS SELECT object_id AS id, name, system_type_id AS xtype, max_length AS length, column_id AS colid, is_nullable AS isnullable FROM sys_columns");
-        Exec("CREATE TEMP TABLE sys_types (system_type_id int, user_type_id int, name nvarchar(128) COLLATE SQLCI, max_length smallint, precision tinyint, scale tinyint, is_nullable bit, is_user_defined bit, schema_id int)");
-        foreach (var t in Types.SysTypes)
-            Exec($"INSERT INTO sys_types VALUES ({t.id}, {(t.name == "sysname" ? 256 : t.id)}, '{t.name}', {t.len}, {t.prec}, {t.scale}, 1, 0, 4)");
-        Exec("CREATE TEMP VIEW sys_systypes AS SELECT name, system_type_id AS xtype, user_type_id AS xusertype, max_length AS length FROM sys_types");
-        Exec("CREATE TEMP VIEW sys_schemas AS SELECT 1 AS schema_id, 'dbo' COLLATE SQLCI AS name UNION ALL SELECT 4, 'sys'");
+        Exec("CREATE TEMP VIEW sys_objects AS SELECT rowid AS object_id, name COLLATE SQLCI AS name, (CASE type WHEN 'table' THEN 'U' ELSE 'V' END) COLLATE SQLCI AS type " +
+             "FROM main.sqlite_master WHERE type IN ('table','view') AND substr(name,1,7) <> 'sqlite_'");
+        Exec("CREATE TEMP VIEW sys_columns AS SELECT m.rowid AS object_id, p.name COLLATE SQLCI AS name, tsql_typeid(p.type) AS system_type_id " +
+             "FROM main.sqlite_master m JOIN pragma_table_info(m.name, 'main') p WHERE m.type IN ('table','view') AND substr(m.name,1,7) <> 'sqlite_'");
+        Exec("CREATE TEMP TABLE sys_types (system_type_id int, name nvarchar(128) COLLATE SQLCI)");
+        foreach (var t in Types.SysTypes) Exec($"INSERT INTO sys_types VALUES ({t.id}, '{t.name}')");
         Exec("CREATE TEMP VIEW sys_indexes AS SELECT t.rowid AS object_id, (CASE WHEN substr(i.name, 1, length(t.name) + 1) = t.name || '$' THEN substr(i.name, length(t.name) + 2) ELSE i.name END) COLLATE SQLCI AS name, " +
-             "i.rowid AS index_id, 2 AS type, 'NONCLUSTERED' AS type_desc, CASE WHEN i.sql IS NULL OR i.sql LIKE 'CREATE UNIQUE%' THEN 1 ELSE 0 END AS is_unique, " +
-             "CASE WHEN i.sql IS NULL OR i.sql LIKE '%/*pk*/%' THEN 1 ELSE 0 END AS is_primary_key, 0 AS is_unique_constraint, 0 AS is_disabled " +
-             "FROM main.sqlite_master i JOIN main.sqlite_master t ON t.type = 'table' AND t.name = i.tbl_name WHERE i.type = 'index'");
-        Exec($"CREATE TEMP VIEW INFORMATION_SCHEMA_TABLES AS SELECT tsql_db_name() AS TABLE_CATALOG, 'dbo' AS TABLE_SCHEMA, name COLLATE SQLCI AS TABLE_NAME, CASE type WHEN 'table' THEN 'BASE TABLE' ELSE 'VIEW' END AS TABLE_TYPE {objs}");
-        Exec("CREATE TEMP VIEW INFORMATION_SCHEMA_COLUMNS AS SELECT tsql_db_name() AS TABLE_CATALOG, 'dbo' AS TABLE_SCHEMA, m.name COLLATE SQLCI AS TABLE_NAME, p.name COLLATE SQLCI AS COLUMN_NAME, " +
-             "p.cid + 1 AS ORDINAL_POSITION, p.dflt_value AS COLUMN_DEFAULT, CASE WHEN p.\"notnull\" OR p.pk > 0 THEN 'NO' ELSE 'YES' END AS IS_NULLABLE, tsql_typename(p.type) AS DATA_TYPE, " +
-             "CASE WHEN tsql_typeid(p.type) IN (167, 175, 165, 173) THEN tsql_maxlen(p.type) WHEN tsql_typeid(p.type) IN (231, 239) THEN tsql_maxlen(p.type) / 2 WHEN tsql_typeid(p.type) IN (35, 99, 34) THEN 2147483647 END AS CHARACTER_MAXIMUM_LENGTH, " +
-             "tsql_prec(p.type) AS NUMERIC_PRECISION, tsql_scale(p.type) AS NUMERIC_SCALE FROM main.sqlite_master m JOIN pragma_table_info(m.name, 'main') p WHERE m.type IN ('table','view') AND substr(m.name,1,7) <> 'sqlite_'");
-        Exec($"CREATE TEMP VIEW INFORMATION_SCHEMA_VIEWS AS SELECT tsql_db_name() AS TABLE_CATALOG, 'dbo' AS TABLE_SCHEMA, name COLLATE SQLCI AS TABLE_NAME, sql AS VIEW_DEFINITION FROM main.sqlite_master WHERE type = 'view'");
+             "i.rowid AS index_id FROM main.sqlite_master i JOIN main.sqlite_master t ON t.type = 'table' AND t.name = i.tbl_name WHERE i.type = 'index'");
     }
 
     // ---------- schema knowledge ----------
@@ -345,18 +325,6 @@ sealed class Db : ISchema, IDisposable
                     ps[d[0].V] = eq > 0 ? Scalar(d.GetRange(eq + 1, d.Count - eq - 1), ps) : null;
                 }
                 return Done();
-            case "BEGIN":
-                if (TranCount++ == 0 && raw.sqlite3_get_autocommit(H) != 0) Exec("BEGIN IMMEDIATE");
-                return Done();
-            case "SAVE": return Done();
-            case "COMMIT":
-                if (TranCount == 0) throw new TsqlError(3902, "The COMMIT TRANSACTION request has no corresponding BEGIN TRANSACTION.");
-                if (--TranCount == 0 && raw.sqlite3_get_autocommit(H) == 0) Exec("COMMIT");
-                return Done();
-            case "ROLLBACK":
-                if (TranCount == 0) throw new TsqlError(3903, "The ROLLBACK TRANSACTION request has no corresponding BEGIN TRANSACTION.");
-                TranCount = 0; if (raw.sqlite3_get_autocommit(H) == 0) Exec("ROLLBACK");
-                return Done();
             case "USE":
                 {
                     string old = Catalog; Open(s[1].V); CheckCache();
@@ -417,7 +385,7 @@ sealed class Db : ISchema, IDisposable
             return new Res { Cmd = INSERT, Count = r.Rows.Count };
         }
         var res = Query(Lex.Emit(ts), ps, SELECT);
-        res.Cols = Shape(res, Hints(ts, xl), ts.Any(t => t.K == K.Id && t.V.StartsWith("sys_")));
+        res.Cols = Shape(res, Hints(ts, xl));
         res.Count = res.Rows.Count;
         if (FmtOnly) res.Rows.Clear();
         return res;
@@ -432,14 +400,12 @@ sealed class Db : ISchema, IDisposable
     };
 
     // result column types: declared type, else a hint from the select list, else the values
-    Col[] Shape(Res r, (string decl, bool noName)[] hints, bool sysQuery = false)
+    Col[] Shape(Res r, (string decl, bool noName)[] hints)
     {
         var cols = r.Cols;
         for (int i = 0; i < cols.Length; i++)
         {
             string hint = hints != null && i < hints.Length ? hints[i].decl : null;
-            if (sysQuery && r.Decls[i] == null && hint == null)
-                hint = cols[i].Name.StartsWith("is_") ? "bit" : cols[i].Name is "system_type_id" or "precision" or "scale" ? "tinyint" : cols[i].Name == "max_length" ? "smallint" : null;
             var c = Types.FromDecl(r.Decls[i]) ?? Types.FromDecl(hint) ?? Types.Infer(r.Rows, i);
             c.Name = cols[i].Name;
             if (hints != null && i < hints.Length && hints[i].noName && !r.Origins[i]) c.Name = "";
@@ -453,9 +419,6 @@ sealed class Db : ISchema, IDisposable
         }
         return cols;
     }
-
-    static readonly HashSet<string> IntFn = new(StringComparer.OrdinalIgnoreCase) { "count", "tsql_len", "tsql_charindex", "tsql_datepart", "tsql_datediff", "tsql_year", "tsql_month", "tsql_day", "tsql_isnumeric", "tsql_isdate", "changes", "tsql_datalength", "unicode", "tsql_trancount" };
-    static readonly HashSet<string> DateFn = new(StringComparer.OrdinalIgnoreCase) { "tsql_getdate", "tsql_getutcdate", "tsql_dateadd" };
 
     static (string, bool)[] Hints(List<T> ts, Xlator xl)
     {
@@ -481,15 +444,11 @@ sealed class Db : ISchema, IDisposable
             {
                 string f = it[0].V.ToLowerInvariant(); int last = it.Count - 2;
                 string argType = (last == 2 || (last == 4 && it[3].IsOp("."))) ? xl.ColType(it, last) : null;
-                if (IntFn.Contains(f)) h = "int";
-                else if (DateFn.Contains(f)) h = "datetime";
+                if (f == "count") h = "int";
                 else if (f is "max" or "min") h = argType;
-                else if (f is "sum" or "avg" && argType != null)
+                else if (f == "sum" && argType != null)
                     h = Types.FromDecl(argType)?.T switch { TT.Int or TT.SmallInt or TT.TinyInt => "int", TT.BigInt => "bigint", TT.Real or TT.Float => "float", TT.Money => "money", TT.Decimal => "decimal(38," + Types.FromDecl(argType).Scale + ")", _ => null };
                 else if (f == "tsql_cast" && it[last].K == K.Str) h = it[last].V;
-                else if (f == "tsql_convert" && it[2].K == K.Str) h = it[2].V;
-                else if (f == "last_insert_rowid") h = "numeric(38,0)";
-                else if (f is "ifnull" or "coalesce" && (it[3].IsOp(",") || (it.Count > 5 && it[3].IsOp(".") && it[5].IsOp(",")))) h = xl.ColType(it, it[3].IsOp(",") ? 2 : 4);
             }
             res[i] = (h, !alias && !plainCol);
         }
@@ -751,7 +710,7 @@ sealed class Db : ISchema, IDisposable
                             int open = e.FindIndex(j, t => t.IsOp("("));
                             var cols = Lex.SplitCommas(e, open + 1, Lex.Close(e, open)).Select(c => Q(c[0].V));
                             cname ??= (e[j].Is("PRIMARY") ? "PK_" : "UQ_") + table;
-                            Exec($"CREATE UNIQUE INDEX {QN(schema, cname)} {(e[j].Is("PRIMARY") ? "/*pk*/ " : "")}ON {Q(table)} ({string.Join(", ", cols)})");
+                            Exec($"CREATE UNIQUE INDEX {QN(schema, cname)} ON {Q(table)} ({string.Join(", ", cols)})");
                         }
                         else if (e[j].Is("DEFAULT"))
                         {
@@ -822,7 +781,6 @@ sealed class Db : ISchema, IDisposable
         var cons = new List<string>();
         var pkLeft = pkRows.Where(p => defs.Any(d => d.Name.Equals(p, StringComparison.OrdinalIgnoreCase))).ToList();
         if (pkLeft.Count > 1 || (pkLeft.Count == 1 && !defs.Any(d => d.Pk))) cons.Add("PRIMARY KEY (" + string.Join(", ", pkLeft.Select(Q)) + ")");
-        bool inTx = raw.sqlite3_get_autocommit(H) == 0;
         Exec("PRAGMA legacy_alter_table=ON");
         Exec("SAVEPOINT rebuild");
         try
@@ -890,13 +848,6 @@ sealed class Db : ISchema, IDisposable
                     colCache.Clear();
                     return Done();
                 }
-            case "sp_executesql":
-                {
-                    var p = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase);
-                    foreach (var a in args.Skip(2)) if (a.name != null) p[a.name] = a.value;
-                    var r = Batch(Conv.Str(args[0].value), p); return r.Count > 0 ? r[^1] : Done();
-                }
-            case "sp_reset_connection": Reset(); return Done();
         }
         throw new TsqlError(2812, $"Could not find stored procedure '{proc}'.");
     }

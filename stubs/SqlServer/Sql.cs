@@ -164,8 +164,7 @@ static class Lex
             bool endCase = t.Is("END") && cases > 0;
             if (endCase) cases--;
             cur.Add(t);
-            if (depth == 0 && cur.Count == 1 && (t.Is("ELSE") || (t.Is("END") && !endCase) ||
-                (t.Is("BEGIN") && !(next != null && (next.Is("TRAN") || next.Is("TRANSACTION") || next.Is("DISTRIBUTED"))))))
+            if (depth == 0 && cur.Count == 1 && (t.Is("ELSE") || (t.Is("END") && !endCase) || t.Is("BEGIN")))
                 Flush();
             if (depth == 0 && (t.Is("TRY") || t.Is("CATCH")) && cur.Count == 2 && (cur[0].Is("BEGIN") || cur[0].Is("END"))) Flush();
         }
@@ -191,7 +190,7 @@ static class Lex
             case "DROP": return first != "ALTER" && next != null && ObjKinds.Contains(next.V);
             case "IF": return !(prev.Is("TABLE") || prev.Is("VIEW") || prev.Is("INDEX") || prev.Is("COLUMN") || prev.Is("CONSTRAINT") || prev.Is("DATABASE") || prev.Is("SCHEMA"));
             case "ELSE": case "END": return cases == 0;
-            case "BEGIN": case "DECLARE": case "EXEC": case "EXECUTE": case "COMMIT": case "ROLLBACK": case "BACKUP":
+            case "BEGIN": case "DECLARE": case "EXEC": case "EXECUTE": case "BACKUP":
             case "TRUNCATE": case "PRINT": case "USE": case "RETURN": case "RAISERROR": case "DBCC": case "CHECKPOINT": case "WHILE":
                 return true;
         }
@@ -213,29 +212,13 @@ sealed class Xlator
     readonly List<(string s, string t)> tables = new();
     public Xlator(ISchema sc, IDictionary<string, object> pars) { this.sc = sc; this.pars = pars; }
 
-    static readonly Dictionary<string, string> Fn = new(StringComparer.OrdinalIgnoreCase)
-    {
-        ["LEFT"] = "tsql_left", ["RIGHT"] = "tsql_right", ["LEN"] = "tsql_len", ["ISNULL"] = "ifnull", ["GETDATE"] = "tsql_getdate",
-        ["SYSDATETIME"] = "tsql_getdate", ["GETUTCDATE"] = "tsql_getutcdate", ["SYSUTCDATETIME"] = "tsql_getutcdate", ["NEWID"] = "tsql_newid",
-        ["CHARINDEX"] = "tsql_charindex", ["SUBSTRING"] = "substr", ["DATALENGTH"] = "tsql_datalength", ["YEAR"] = "tsql_year",
-        ["MONTH"] = "tsql_month", ["DAY"] = "tsql_day", ["ISNUMERIC"] = "tsql_isnumeric", ["ISDATE"] = "tsql_isdate", ["CEILING"] = "ceil", ["ROUND"] = "tsql_round", ["CONCAT"] = "tsql_concat", ["COUNT_BIG"] = "count",
-        ["DB_NAME"] = "tsql_db_name", ["SCOPE_IDENTITY"] = "last_insert_rowid", ["USER_NAME"] = "tsql_user", ["SUSER_SNAME"] = "tsql_user",
-        ["SUSER_NAME"] = "tsql_user", ["DATEPART"] = "tsql_datepart", ["DATEADD"] = "tsql_dateadd",
-        ["DATEDIFF"] = "tsql_datediff", ["ASCII"] = "unicode", ["UNICODE"] = "unicode", ["NCHAR"] = "char", ["TRIM"] = "trim",
-    };
-    static readonly Dictionary<string, string> SysVars = new(StringComparer.OrdinalIgnoreCase)
-    {
-        ["@@IDENTITY"] = "last_insert_rowid()", ["@@ROWCOUNT"] = "changes()", ["@@VERSION"] = "tsql_version()", ["@@SPID"] = "51",
-        ["@@TRANCOUNT"] = "tsql_trancount()", ["@@ERROR"] = "0", ["@@SERVERNAME"] = "'127.0.0.1'", ["@@DATEFIRST"] = "7",
-        ["@@LANGUAGE"] = "'us_english'", ["@@MAX_PRECISION"] = "38",
-    };
-    static readonly HashSet<string> SysViews = new(StringComparer.OrdinalIgnoreCase) { "objects", "tables", "views", "columns", "types", "indexes", "schemas", "index_columns", "all_objects", "all_columns", "systypes", "sysobjects", "syscolumns" };
-    static readonly HashSet<string> Hints = new(StringComparer.OrdinalIgnoreCase) { "NOLOCK", "READUNCOMMITTED", "ROWLOCK", "UPDLOCK", "HOLDLOCK", "TABLOCK", "TABLOCKX", "PAGLOCK", "READPAST", "XLOCK", "NOWAIT", "SERIALIZABLE", "READCOMMITTED", "REPEATABLEREAD", "INDEX", "FORCESEEK" };
+    static readonly Dictionary<string, string> Fn = new(StringComparer.OrdinalIgnoreCase) { ["RIGHT"] = "tsql_right" };
+    static readonly HashSet<string> SysViews = new(StringComparer.OrdinalIgnoreCase) { "objects", "columns", "types", "indexes" };
     static readonly HashSet<string> NotAlias = new(StringComparer.OrdinalIgnoreCase) {
         "WHERE","ON","INNER","LEFT","RIGHT","FULL","CROSS","OUTER","JOIN","ORDER","GROUP","HAVING","SET","VALUES","UNION","LIMIT","AND","OR",
         "WITH","SELECT","INTO","FROM","AS","NOT","IS","IN","LIKE","BETWEEN","EXCEPT","INTERSECT","OUTPUT","DEFAULT","OPTION","WHEN","THEN","ELSE","END","USING","NATURAL" };
 
-    // names in front of '.': dbo (dropped), db.dbo, sys, INFORMATION_SCHEMA
+    // names in front of '.': dbo (dropped), db.dbo, sys
     public static List<T> Names(List<T> ts)
     {
         var r = new List<T>(ts.Count);
@@ -250,10 +233,7 @@ sealed class Xlator
                 if (n2.IsOp(".") && i + 3 < ts.Count && ts[i + 3].IsName) { i += 2; continue; }        // db..t
                 if (n2.IsName && n2.V.Equals("dbo", StringComparison.OrdinalIgnoreCase) && i + 3 < ts.Count && ts[i + 3].IsOp(".")) { i += 3; continue; } // db.dbo.t
                 if (t.V.Equals("sys", StringComparison.OrdinalIgnoreCase) && n2.IsName && SysViews.Contains(n2.V)) { r.Add(new T(K.Id, "sys_" + n2.V.ToLowerInvariant())); i += 2; continue; }
-                if (t.V.Equals("INFORMATION_SCHEMA", StringComparison.OrdinalIgnoreCase) && n2.IsName) { r.Add(new T(K.Id, "INFORMATION_SCHEMA_" + n2.V.ToUpperInvariant())); i += 2; continue; }
             }
-            if (t.IsName && (t.V.Equals("sysobjects", StringComparison.OrdinalIgnoreCase) || t.V.Equals("syscolumns", StringComparison.OrdinalIgnoreCase)) && !(i > 0 && ts[i - 1].IsOp(".")))
-            { r.Add(new T(K.Id, "sys_" + t.V.ToLowerInvariant())); continue; }
             r.Add(t);
         }
         return r;
@@ -303,16 +283,11 @@ sealed class Xlator
         for (int i = 0; i < ts.Count; i++)
         {
             var t = ts[i]; bool call = i + 1 < ts.Count && ts[i + 1].IsOp("(") && t.K == K.Id && !(i > 0 && ts[i - 1].IsOp("."));
-            if (t.K == K.Par && t.V.StartsWith("@@")) { if (SysVars.TryGetValue(t.V, out var sv)) { r.AddRange(Lex.Tokenize(sv)); continue; } }
-            if (t.Is("CURRENT_TIMESTAMP")) { r.AddRange(Lex.Tokenize("tsql_getdate()")); continue; }
-            if (t.Is("WITH") && i + 2 < ts.Count && ts[i + 1].IsOp("(") && ts[i + 2].K == K.Id && Hints.Contains(ts[i + 2].V)) { i = Lex.Close(ts, i + 1); continue; }
-            if (t.IsOp("(") && i + 2 < ts.Count && ts[i + 1].K == K.Id && Hints.Contains(ts[i + 1].V) && ts[i + 2].IsOp(")") && i > 0 && ts[i - 1].IsName && !ts[i + 1].Is("INDEX")) { i += 2; continue; }
-            if (t.Is("OPTION") && i + 1 < ts.Count && ts[i + 1].IsOp("(")) { i = Lex.Close(ts, i + 1); continue; }
             if (!call) { r.Add(t); continue; }
             int close = Lex.Close(ts, i + 1);
             var inner = ts.GetRange(i + 2, close - i - 2);
             string u = t.V.ToUpperInvariant();
-            if (u is "CAST" or "TRY_CAST")
+            if (u == "CAST")
             {
                 int asAt = -1, d = 0;
                 for (int k = 0; k < inner.Count; k++) { if (inner[k].IsOp("(")) d++; else if (inner[k].IsOp(")")) d--; else if (d == 0 && inner[k].Is("AS")) asAt = k; }
@@ -324,25 +299,12 @@ sealed class Xlator
                     i = close; continue;
                 }
             }
-            if (u is "CONVERT" or "TRY_CONVERT")
+            if (u == "OBJECT_ID")
             {
                 var args = Lex.SplitCommas(inner, 0, inner.Count);
-                if (args.Count >= 2)
-                {
-                    r.Add(new T(K.Id, "tsql_convert")); r.Add(new T(K.Op, "(")); r.Add(new T(K.Str, TypeText(args[0], 0, args[0].Count)));
-                    for (int a = 1; a < args.Count; a++) { r.Add(new T(K.Op, ",")); r.AddRange(Funcs(args[a])); }
-                    r.Add(new T(K.Op, ")")); i = close; continue;
-                }
-            }
-            if (u is "OBJECT_ID" or "OBJECT_NAME")
-            {
-                var args = Lex.SplitCommas(inner, 0, inner.Count);
-                string q = u == "OBJECT_ID" ? "(SELECT object_id FROM sys_objects WHERE name = tsql_objname(" : "(SELECT name FROM sys_objects WHERE object_id = (";
-                r.AddRange(Lex.Tokenize(q)); r.AddRange(Funcs(args[0])); r.Add(new T(K.Op, ")")); r.Add(new T(K.Op, ")"));
+                r.AddRange(Lex.Tokenize("(SELECT object_id FROM sys_objects WHERE name = tsql_objname(")); r.AddRange(Funcs(args[0])); r.Add(new T(K.Op, ")")); r.Add(new T(K.Op, ")"));
                 i = close; continue;
             }
-            if (u is "DATEPART" or "DATEADD" or "DATEDIFF" && inner.Count > 0 && inner[0].K == K.Id)
-                inner[0] = new T(K.Str, inner[0].V);
             r.Add(Fn.TryGetValue(t.V, out var fn) ? new T(K.Id, fn) : t);
             r.Add(ts[i + 1]); r.AddRange(Funcs(inner)); r.Add(ts[close]);
             i = close;
@@ -424,8 +386,8 @@ sealed class Xlator
         return null;
     }
 
-    static readonly HashSet<string> StrFn = new(StringComparer.OrdinalIgnoreCase) { "tsql_left", "tsql_right", "substr", "replace", "upper", "lower", "ltrim", "rtrim", "trim", "tsql_newid", "tsql_db_name", "tsql_concat", "char", "tsql_user", "tsql_version" };
-    static readonly HashSet<string> NumFn = new(StringComparer.OrdinalIgnoreCase) { "count", "sum", "avg", "tsql_len", "tsql_charindex", "abs", "tsql_round", "tsql_year", "tsql_month", "tsql_day", "tsql_datepart", "tsql_datediff", "tsql_datalength", "last_insert_rowid", "changes", "unicode", "tsql_isnumeric", "length" };
+    static readonly HashSet<string> StrFn = new(StringComparer.OrdinalIgnoreCase) { "tsql_right", "replace" };
+    static readonly HashSet<string> NumFn = new(StringComparer.OrdinalIgnoreCase) { "count", "sum" };
 
     // 'S' string, 'N' number, 'U' unknown
     char DeclClass(string d) => d == null ? 'U' : Types.IsText(d) ? 'S' : Types.IsNumber(d) ? 'N' : 'U';
@@ -435,13 +397,8 @@ sealed class Xlator
         string fn = open > 0 && ts[open - 1].K == K.Id ? ts[open - 1].V : null;
         if (fn != null && StrFn.Contains(fn)) return 'S';
         if (fn != null && NumFn.Contains(fn)) return 'N';
-        if (fn != null && (fn.Equals("tsql_cast", StringComparison.OrdinalIgnoreCase) || fn.Equals("tsql_convert", StringComparison.OrdinalIgnoreCase)))
-        {
-            var typ = fn.Equals("tsql_cast", StringComparison.OrdinalIgnoreCase) ? ts[close - 1] : ts[open + 1];
-            return typ.K == K.Str ? DeclClass(typ.V) : 'U';
-        }
-        if (fn != null && (fn.Equals("ifnull", StringComparison.OrdinalIgnoreCase) || fn.Equals("coalesce", StringComparison.OrdinalIgnoreCase)))
-            return RightClass(ts, open + 1);
+        if (fn != null && fn.Equals("tsql_cast", StringComparison.OrdinalIgnoreCase))
+            return ts[close - 1].K == K.Str ? DeclClass(ts[close - 1].V) : 'U';
         if (fn != null && !Lex.IsKeyword(fn)) return 'U';
         for (int k = open + 1; k < close; k++) if (ts[k].IsOp("||")) return 'S';
         if (close - open == 2) return RightClass(ts, open + 1);

@@ -1,5 +1,5 @@
 // Stand-in for SQL Server, used only for running and testing gecko here.
-// TDS 7.4 server side: PRELOGIN, LOGIN7, SQL batch, RPC (sp_executesql, sp_rename), TM requests, attention.
+// TDS 7.4 server side: PRELOGIN, LOGIN7, SQL batch, RPC (sp_executesql, sp_rename), attention.
 using System.Net.Sockets;
 using System.Numerics;
 using System.Text;
@@ -50,12 +50,11 @@ sealed class Session
                         case 0x10: Login(data, w); break;
                         case 0x01: SqlBatch(data, w); break;
                         case 0x03: Rpc(data, w); break;
-                        case 0x0E: Tm(data, w); break;
                         case 0x06: Done(w, 0xFD, 0x20, 0, 0); break;
                         default: Error(w, 50000, $"TDS packet type {type} not supported by the stand-in."); Done(w, 0xFD, 0x02, 0, 0); break;
                     }
                 }
-                catch (Exception e) when (type is 0x01 or 0x03 or 0x0E)
+                catch (Exception e) when (type is 0x01 or 0x03)
                 {
                     w = new Wr(); Error(w, e is TsqlError te ? te.No : 50000, e.Message); Done(w, 0xFD, 0x02, 0, 0);
                 }
@@ -147,27 +146,6 @@ sealed class Session
         Results(w, db.Batch(sql, null), false);
     }
 
-    void Tm(byte[] d, Wr w)
-    {
-        int o = SkipHeaders(d), req = U16(d, o);
-        try
-        {
-            if (req == 5)
-            {
-                db.Batch("BEGIN TRAN", null).ForEach(r => { if (r.ErrNo != 0) throw new TsqlError(r.ErrNo, r.ErrMsg); });
-                w.B(0xE3); w.U16(11); w.B(8); w.B(8); w.I64(1); w.B(0);
-            }
-            else if (req is 7 or 8)
-            {
-                var r = db.Batch(req == 7 ? "COMMIT" : "ROLLBACK", null).FirstOrDefault(x => x.ErrNo != 0);
-                if (r != null) throw new TsqlError(r.ErrNo, r.ErrMsg);
-                w.B(0xE3); w.U16(11); w.B(req == 7 ? 9 : 10); w.B(0); w.B(8); w.I64(1);
-            }
-            Done(w, 0xFD, 0, 0, 0);
-        }
-        catch (TsqlError e) { Error(w, e.No, e.Message); Done(w, 0xFD, 0x02, 0, 0); }
-    }
-
     void Rpc(byte[] d, Wr w)
     {
         int p = SkipHeaders(d);
@@ -175,7 +153,7 @@ sealed class Session
         while (p < d.Length)
         {
             int nl = U16(d, p); p += 2; string name;
-            if (nl == 0xFFFF) { int id = U16(d, p); p += 2; name = id switch { 10 => "sp_executesql", 1 => "sp_cursor", 11 => "sp_prepare", 12 => "sp_execute", 13 => "sp_prepexec", 15 => "sp_unprepare", _ => "proc#" + id }; }
+            if (nl == 0xFFFF) { int id = U16(d, p); p += 2; name = id == 10 ? "sp_executesql" : "proc#" + id; }
             else { name = Encoding.Unicode.GetString(d, p, nl * 2); p += nl * 2; }
             p += 2; // option flags
             var args = new List<(string name, object value)>();

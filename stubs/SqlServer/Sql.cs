@@ -5,7 +5,7 @@ using System.Text;
 
 namespace SqlServerStandIn;
 
-enum K { Id, QId, Str, Num, Par, Op, Hex }
+enum K { Id, QId, Str, Num, Par, Op }
 
 sealed class T
 {
@@ -27,19 +27,8 @@ static class Lex
             char c = s[i];
             if (char.IsWhiteSpace(c)) { i++; continue; }
             if (c == '-' && i + 1 < n && s[i + 1] == '-') { while (i < n && s[i] != '\n') i++; continue; }
-            if (c == '/' && i + 1 < n && s[i + 1] == '*')
-            {
-                int d = 0;
-                do
-                {
-                    if (s[i] == '/' && i + 1 < n && s[i + 1] == '*') { d++; i += 2; }
-                    else if (s[i] == '*' && i + 1 < n && s[i + 1] == '/') { d--; i += 2; }
-                    else i++;
-                } while (d > 0 && i < n);
-                continue;
-            }
             if ((c == 'N' || c == 'n') && i + 1 < n && s[i + 1] == '\'') { i++; c = '\''; }
-            if (c == '\'' || c == '[' || c == '"')
+            if (c == '\'' || c == '[')
             {
                 char close = c == '[' ? ']' : c; var sb = new StringBuilder(); i++;
                 while (i < n)
@@ -51,30 +40,22 @@ static class Lex
             }
             if (c == '@')
             {
-                int j = i + 1; if (j < n && s[j] == '@') j++;
-                while (j < n && (char.IsLetterOrDigit(s[j]) || s[j] == '_' || s[j] == '#' || s[j] == '$' || s[j] == '@')) j++;
+                int j = i + 1;
+                while (j < n && (char.IsLetterOrDigit(s[j]) || s[j] == '_')) j++;
                 r.Add(new T(K.Par, s[i..j])); i = j; continue;
-            }
-            if (c == '0' && i + 1 < n && (s[i + 1] == 'x' || s[i + 1] == 'X'))
-            {
-                int j = i + 2; while (j < n && Uri.IsHexDigit(s[j])) j++;
-                string h = s[(i + 2)..j]; if (h.Length % 2 == 1) h = "0" + h;
-                r.Add(new T(K.Hex, h)); i = j; continue;
             }
             if (char.IsDigit(c) || (c == '.' && i + 1 < n && char.IsDigit(s[i + 1])))
             {
                 int j = i; while (j < n && (char.IsDigit(s[j]) || s[j] == '.')) j++;
-                if (j < n && (s[j] == 'e' || s[j] == 'E') && j + 1 < n && (char.IsDigit(s[j + 1]) || ((s[j + 1] == '-' || s[j + 1] == '+') && j + 2 < n && char.IsDigit(s[j + 2]))))
-                { j += 2; while (j < n && char.IsDigit(s[j])) j++; }
                 r.Add(new T(K.Num, s[i..j])); i = j; continue;
             }
-            if (char.IsLetter(c) || c == '_' || c == '#')
+            if (char.IsLetter(c) || c == '_')
             {
-                int j = i; while (j < n && (char.IsLetterOrDigit(s[j]) || s[j] == '_' || s[j] == '#' || s[j] == '$')) j++;
+                int j = i; while (j < n && (char.IsLetterOrDigit(s[j]) || s[j] == '_')) j++;
                 r.Add(new T(K.Id, s[i..j])); i = j; continue;
             }
             string two = i + 1 < n ? s.Substring(i, 2) : "";
-            if (two is "<>" or "!=" or "<=" or ">=" or "!<" or "!>" or "||") { r.Add(new T(K.Op, two)); i += 2; continue; }
+            if (two is "<>" or "<=" or ">=") { r.Add(new T(K.Op, two)); i += 2; continue; }
             r.Add(new T(K.Op, c.ToString())); i++;
         }
         return r;
@@ -84,8 +65,6 @@ static class Lex
     {
         K.Str => "'" + t.V.Replace("'", "''") + "'",
         K.QId => "\"" + t.V.Replace("\"", "\"\"") + "\"",
-        K.Id => t.V.All(ch => char.IsLetterOrDigit(ch) || ch == '_') ? t.V : "\"" + t.V + "\"",
-        K.Hex => "X'" + t.V + "'",
         _ => t.V
     };
 
@@ -102,10 +81,9 @@ static class Lex
     }
 
     static readonly HashSet<string> Kw = new(StringComparer.OrdinalIgnoreCase) {
-        "SELECT","FROM","WHERE","AND","OR","NOT","IN","ON","AS","JOIN","INNER","LEFT","RIGHT","FULL","OUTER","CROSS","ORDER","GROUP","BY",
-        "HAVING","UNION","ALL","EXCEPT","INTERSECT","SET","VALUES","INTO","INSERT","UPDATE","DELETE","LIMIT","IS","NULL","LIKE","BETWEEN",
-        "EXISTS","CASE","WHEN","THEN","ELSE","END","DISTINCT","ASC","DESC","WITH","TABLE","VIEW","INDEX","CREATE","DROP","ALTER","ADD",
-        "COLUMN","PRIMARY","KEY","UNIQUE","DEFAULT","CONSTRAINT","REFERENCES","CHECK","FOREIGN","COLLATE","ESCAPE","OFFSET","TOP","USING","OVER","PARTITION" };
+        "SELECT","FROM","WHERE","AND","OR","NOT","IN","ON","AS","JOIN","INNER","LEFT","ORDER","GROUP","BY","SET","VALUES","INTO","INSERT",
+        "UPDATE","DELETE","LIMIT","IS","NULL","LIKE","EXISTS","CASE","WHEN","THEN","ELSE","END","DISTINCT","ASC","DESC","WITH","TABLE","VIEW",
+        "INDEX","CREATE","DROP","ALTER","ADD","COLUMN","PRIMARY","KEY","DEFAULT","CONSTRAINT","TOP" };
     public static bool IsKeyword(string w) => Kw.Contains(w);
 
     // index of the token closing the paren opened at i
@@ -146,53 +124,32 @@ static class Lex
         return r;
     }
 
-    static readonly HashSet<string> ObjKinds = new(StringComparer.OrdinalIgnoreCase) { "TABLE", "VIEW", "INDEX", "DATABASE", "PROCEDURE", "PROC", "FUNCTION", "TRIGGER", "SCHEMA", "STATISTICS" };
+    static readonly HashSet<string> ObjKinds = new(StringComparer.OrdinalIgnoreCase) { "TABLE", "INDEX" };
 
-    // split a batch into statements; BEGIN / ELSE / END (blocks) come out as statements of their own
+    // split a batch into statements
     public static List<List<T>> Split(List<T> ts)
     {
-        var res = new List<List<T>>(); var cur = new List<T>(); int depth = 0, cases = 0;
-        void Flush() { if (cur.Count > 0) res.Add(cur); cur = new List<T>(); cases = 0; }
+        var res = new List<List<T>>(); var cur = new List<T>(); int depth = 0;
+        void Flush() { if (cur.Count > 0) res.Add(cur); cur = new List<T>(); }
         for (int i = 0; i < ts.Count; i++)
         {
             var t = ts[i]; var next = i + 1 < ts.Count ? ts[i + 1] : null;
-            if (depth == 0 && t.IsOp(";")) { Flush(); continue; }
-            if (depth == 0 && t.Is("GO")) { Flush(); continue; }
-            if (depth == 0 && cur.Count > 0 && StartsNew(cur, t, next, cases)) Flush();
+            if (depth == 0 && cur.Count > 0 && StartsNew(cur, t, next)) Flush();
             if (t.IsOp("(")) depth++; else if (t.IsOp(")")) depth = Math.Max(0, depth - 1);
-            if (t.Is("CASE")) cases++;
-            bool endCase = t.Is("END") && cases > 0;
-            if (endCase) cases--;
             cur.Add(t);
-            if (depth == 0 && cur.Count == 1 && (t.Is("ELSE") || (t.Is("END") && !endCase) || t.Is("BEGIN")))
-                Flush();
-            if (depth == 0 && (t.Is("TRY") || t.Is("CATCH")) && cur.Count == 2 && (cur[0].Is("BEGIN") || cur[0].Is("END"))) Flush();
         }
         Flush();
         return res;
     }
 
-    static bool StartsNew(List<T> cur, T t, T next, int cases)
+    static bool StartsNew(List<T> cur, T t, T next)
     {
         if (t.K != K.Id) return false;
-        var prev = cur[^1]; string first = cur[0].K == K.Id ? cur[0].V.ToUpperInvariant() : "";
+        string first = cur[0].K == K.Id ? cur[0].V.ToUpperInvariant() : "";
         switch (t.V.ToUpperInvariant())
         {
-            case "SELECT":
-                if (prev.IsOp("(") || prev.Is("UNION") || prev.Is("ALL") || prev.Is("EXCEPT") || prev.Is("INTERSECT")) return false;
-                return first is not ("INSERT" or "CREATE" or "ALTER" or "WITH" or "DECLARE");
-            case "INSERT": case "UPDATE": case "DELETE":
-                return !(prev.Is("ON") || prev.Is("OF") || prev.IsOp(",") || prev.Is("INSTEAD") || prev.Is("GRANT"));
-            case "SET":
-                return first != "UPDATE" && first != "ALTER" && !prev.Is("DELETE") && !prev.Is("UPDATE");
-            case "CREATE": return true;
-            case "ALTER": return !prev.Is("OR") && next != null && ObjKinds.Contains(next.V);
-            case "DROP": return first != "ALTER" && next != null && ObjKinds.Contains(next.V);
-            case "IF": return !(prev.Is("TABLE") || prev.Is("VIEW") || prev.Is("INDEX") || prev.Is("COLUMN") || prev.Is("CONSTRAINT") || prev.Is("DATABASE") || prev.Is("SCHEMA"));
-            case "ELSE": case "END": return cases == 0;
-            case "BEGIN": case "DECLARE": case "EXEC": case "EXECUTE": case "BACKUP":
-            case "TRUNCATE": case "PRINT": case "USE": case "RETURN": case "RAISERROR": case "DBCC": case "CHECKPOINT": case "WHILE":
-                return true;
+            case "INSERT": case "CREATE": return true;
+            case "ALTER": case "DROP": return first != "ALTER" && next != null && ObjKinds.Contains(next.V);
         }
         return false;
     }
@@ -202,7 +159,6 @@ static class Lex
 interface ISchema
 {
     Dictionary<string, string> Columns(string schema, string table); // column -> declared type, or null if no such table
-    string DateFormat { get; }
 }
 
 sealed class Xlator
@@ -215,10 +171,9 @@ sealed class Xlator
     static readonly Dictionary<string, string> Fn = new(StringComparer.OrdinalIgnoreCase) { ["RIGHT"] = "tsql_right" };
     static readonly HashSet<string> SysViews = new(StringComparer.OrdinalIgnoreCase) { "objects", "columns", "types", "indexes" };
     static readonly HashSet<string> NotAlias = new(StringComparer.OrdinalIgnoreCase) {
-        "WHERE","ON","INNER","LEFT","RIGHT","FULL","CROSS","OUTER","JOIN","ORDER","GROUP","HAVING","SET","VALUES","UNION","LIMIT","AND","OR",
-        "WITH","SELECT","INTO","FROM","AS","NOT","IS","IN","LIKE","BETWEEN","EXCEPT","INTERSECT","OUTPUT","DEFAULT","OPTION","WHEN","THEN","ELSE","END","USING","NATURAL" };
+        "WHERE","ON","INNER","LEFT","JOIN","ORDER","GROUP","SET","VALUES","LIMIT","AND","OR","WITH","SELECT","INTO","FROM","AS","NOT","IS","IN","LIKE" };
 
-    // names in front of '.': dbo (dropped), db.dbo, sys
+    // names in front of '.': dbo (dropped), sys
     public static List<T> Names(List<T> ts)
     {
         var r = new List<T>(ts.Count);
@@ -230,8 +185,6 @@ sealed class Xlator
             {
                 var n2 = ts[i + 2];
                 if (t.V.Equals("dbo", StringComparison.OrdinalIgnoreCase) && n2.IsName) { i++; continue; }
-                if (n2.IsOp(".") && i + 3 < ts.Count && ts[i + 3].IsName) { i += 2; continue; }        // db..t
-                if (n2.IsName && n2.V.Equals("dbo", StringComparison.OrdinalIgnoreCase) && i + 3 < ts.Count && ts[i + 3].IsOp(".")) { i += 3; continue; } // db.dbo.t
                 if (t.V.Equals("sys", StringComparison.OrdinalIgnoreCase) && n2.IsName && SysViews.Contains(n2.V)) { r.Add(new T(K.Id, "sys_" + n2.V.ToLowerInvariant())); i += 2; continue; }
             }
             r.Add(t);
@@ -251,26 +204,17 @@ sealed class Xlator
         return ts;
     }
 
+    // { d '…' }
     static List<T> Odbc(List<T> ts)
     {
         var r = new List<T>();
         for (int i = 0; i < ts.Count; i++)
         {
-            if (ts[i].IsOp("{") && i + 1 < ts.Count && ts[i + 1].K == K.Id)
+            if (ts[i].IsOp("{") && i + 3 < ts.Count && ts[i + 1].Is("d") && ts[i + 2].K == K.Str && ts[i + 3].IsOp("}"))
             {
-                string w = ts[i + 1].V.ToLowerInvariant();
-                if ((w is "d" or "ts" or "t") && i + 3 < ts.Count && ts[i + 2].K == K.Str && ts[i + 3].IsOp("}"))
-                {
-                    string v = ts[i + 2].V;
-                    if (w != "t" && Conv.TryDate(v, "ymd", out var dt)) v = Conv.Canon(dt);
-                    r.Add(new T(K.Str, v)); i += 3; continue;
-                }
-                if (w == "fn")
-                {
-                    int close = -1, d = 0;
-                    for (int k = i + 2; k < ts.Count; k++) { if (ts[k].IsOp("(")) d++; else if (ts[k].IsOp(")")) d--; else if (d == 0 && ts[k].IsOp("}")) { close = k; break; } }
-                    if (close > 0) { r.AddRange(Odbc(ts.GetRange(i + 2, close - i - 2))); i = close; continue; }
-                }
+                string v = ts[i + 2].V;
+                if (Conv.TryDate(v, out var dt)) v = Conv.Canon(dt);
+                r.Add(new T(K.Str, v)); i += 3; continue;
             }
             r.Add(ts[i]);
         }
@@ -332,13 +276,10 @@ sealed class Xlator
         {
             if (!ts[i].Is("SELECT")) continue;
             int j = i + 1;
-            if (j < ts.Count && (ts[j].Is("DISTINCT") || ts[j].Is("ALL"))) j++;
             if (j >= ts.Count || !ts[j].Is("TOP")) continue;
             List<T> lim; int endTop;
             if (j + 1 < ts.Count && ts[j + 1].IsOp("(")) { int c = Lex.Close(ts, j + 1); lim = ts.GetRange(j + 1, c - j); endTop = c + 1; }
             else { lim = new List<T> { ts[j + 1] }; endTop = j + 2; }
-            if (endTop < ts.Count && ts[endTop].Is("PERCENT")) endTop++;
-            if (endTop + 1 < ts.Count && ts[endTop].Is("WITH") && ts[endTop + 1].Is("TIES")) endTop += 2;
             ts.RemoveRange(j, endTop - j);
             int end = ts.Count, d = 0;
             for (int k = i + 1; k < ts.Count; k++)
@@ -447,7 +388,7 @@ sealed class Xlator
         {
             if (!ts[i].IsOp("+")) continue;
             var p = ts[i - 1];
-            bool binary = p.K is K.Id or K.QId or K.Str or K.Num or K.Par or K.Hex || p.IsOp(")");
+            bool binary = p.K is K.Id or K.QId or K.Str or K.Num or K.Par || p.IsOp(")");
             if (!binary || (p.K == K.Id && Lex.IsKeyword(p.V) && !p.Is("END"))) continue;
             char l = LeftClass(ts, i - 1), r = RightClass(ts, i + 1);
             if ((l == 'S' && r != 'N') || (r == 'S' && l != 'N')) { ts[i] = new T(K.Op, "||"); changed = true; }
@@ -455,14 +396,9 @@ sealed class Xlator
         return changed;
     }
 
-    static readonly HashSet<string> Cmp = new() { "=", "<>", "!=", "<", ">", "<=", ">=" };
+    static readonly HashSet<string> Cmp = new() { "=", "<>", "<", ">", "<=", ">=" };
 
-    void Fix(List<T> ts, int k)
-    {
-        if (k >= 0 && k < ts.Count && ts[k].K == K.Str && Conv.TryDate(ts[k].V, sc.DateFormat, out var dt)) ts[k] = new T(K.Str, Conv.Canon(dt));
-    }
-
-    // date literals next to a datetime column get the stored form
+    // date literals compared with a datetime column get the stored form
     void Dates(List<T> ts)
     {
         for (int i = 0; i < ts.Count; i++)
@@ -470,13 +406,8 @@ sealed class Xlator
             if (!ts[i].IsName) continue;
             var d = ColType(ts, i);
             if (d == null || !Types.IsDate(d)) continue;
-            int a = i + 1;
-            if (a < ts.Count && ts[a].K == K.Op && Cmp.Contains(ts[a].V)) Fix(ts, a + 1);
-            if (a < ts.Count && ts[a].Is("NOT")) a++;
-            if (a < ts.Count && ts[a].Is("BETWEEN")) { Fix(ts, a + 1); Fix(ts, a + 3); }
-            if (a + 1 < ts.Count && ts[a].Is("IN") && ts[a + 1].IsOp("(")) for (int k = a + 2; k < Lex.Close(ts, a + 1); k++) Fix(ts, k);
-            int s = i >= 2 && ts[i - 1].IsOp(".") ? i - 2 : i;
-            if (s >= 2 && ts[s - 1].K == K.Op && Cmp.Contains(ts[s - 1].V)) Fix(ts, s - 2);
+            int k = i + 2;
+            if (k < ts.Count && ts[k - 1].K == K.Op && Cmp.Contains(ts[k - 1].V) && ts[k].K == K.Str && Conv.TryDate(ts[k].V, out var dt)) ts[k] = new T(K.Str, Conv.Canon(dt));
         }
     }
 }

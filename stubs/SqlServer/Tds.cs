@@ -1,5 +1,5 @@
 // Stand-in for SQL Server, used only for running and testing gecko here.
-// TDS 7.4 server side: PRELOGIN, LOGIN7, SQL batch, RPC (sp_executesql, sp_rename), attention.
+// TDS 7.4 server side: PRELOGIN, LOGIN7, SQL batch, RPC (sp_executesql).
 using System.Net.Sockets;
 using System.Numerics;
 using System.Text;
@@ -28,7 +28,7 @@ sealed class Session
 
     readonly Socket sock; readonly NetworkStream ns;
     int packetSize = 4096; byte packetId = 1;
-    Db db; string loginDb;
+    Db db;
 
     public Session(Socket s) { sock = s; ns = new NetworkStream(s, true); }
 
@@ -41,7 +41,7 @@ sealed class Session
                 var (type, reset, data) = Read();
                 if (type < 0) break;
                 var w = new Wr();
-                if (reset && db != null) { db.Reset(); if (!string.Equals(db.Catalog, loginDb, StringComparison.OrdinalIgnoreCase)) db.Open(loginDb); EnvReset(w); }
+                if (reset && db != null) EnvReset(w);
                 try
                 {
                     switch (type)
@@ -50,7 +50,6 @@ sealed class Session
                         case 0x10: Login(data, w); break;
                         case 0x01: SqlBatch(data, w); break;
                         case 0x03: Rpc(data, w); break;
-                        case 0x06: Done(w, 0xFD, 0x20, 0, 0); break;
                         default: Error(w, 50000, $"TDS packet type {type} not supported by the stand-in."); Done(w, 0xFD, 0x02, 0, 0); break;
                     }
                 }
@@ -121,8 +120,7 @@ sealed class Session
     {
         string Str(int at) { int o = U16(d, at), n = U16(d, at + 2); return Encoding.Unicode.GetString(d, o, n * 2); }
         packetSize = Math.Clamp(I32(d, 8), 512, 32767);
-        string user = Str(40), database = Str(68);
-        loginDb = string.IsNullOrEmpty(database) ? "master" : database;
+        string database = Str(68), loginDb = string.IsNullOrEmpty(database) ? "master" : database;
         try { db = new Db(loginDb); }
         catch (Exception e) { Error(w, 4060, $"Cannot open database \"{loginDb}\" requested by the login. The login failed. ({e.Message})"); Done(w, 0xFD, 0x02, 0, 0); return; }
         EnvStr(w, 1, db.Catalog, "master");
@@ -146,40 +144,21 @@ sealed class Session
         Results(w, db.Batch(sql, null), false);
     }
 
+    // one sp_executesql call: statement, parameter declarations, then the named parameters
     void Rpc(byte[] d, Wr w)
     {
         int p = SkipHeaders(d);
-        var all = new List<Res>();
+        int nl = U16(d, p); p += 2 + (nl == 0xFFFF ? 2 : nl * 2) + 2; // procedure id or name, option flags
+        var args = new List<(string name, object value)>();
         while (p < d.Length)
         {
-            int nl = U16(d, p); p += 2; string name;
-            if (nl == 0xFFFF) { int id = U16(d, p); p += 2; name = id == 10 ? "sp_executesql" : "proc#" + id; }
-            else { name = Encoding.Unicode.GetString(d, p, nl * 2); p += nl * 2; }
-            p += 2; // option flags
-            var args = new List<(string name, object value)>();
-            while (p < d.Length && d[p] != 0xFF && d[p] != 0x80 && d[p] != 0xFE)
-            {
-                int n = d[p++]; string pn = n > 0 ? Encoding.Unicode.GetString(d, p, n * 2) : null; p += n * 2;
-                p++; // status
-                args.Add((pn, ReadValue(d, ref p)));
-            }
-            if (p < d.Length) p++;
-            string proc = name.Contains('.') ? name[(name.LastIndexOf('.') + 1)..].Trim('[', ']') : name;
-            if (proc.Equals("sp_executesql", StringComparison.OrdinalIgnoreCase))
-            {
-                var ps = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase);
-                foreach (var a in args.Skip(2)) if (a.name != null) ps[a.name] = a.value;
-                all.AddRange(db.Batch(Conv.Str(args[0].value), ps));
-            }
-            else
-            {
-                try { all.Add(db.Proc(proc, args)); }
-                catch (TsqlError e) { all.Add(new Res { ErrNo = e.No, ErrMsg = e.Message }); }
-                catch (Exception e) { all.Add(new Res { ErrNo = 50000, ErrMsg = e.Message }); }
-            }
-            if (all.Any(r => r.ErrNo != 0)) break;
+            int n = d[p++]; string pn = n > 0 ? Encoding.Unicode.GetString(d, p, n * 2) : null; p += n * 2;
+            p++; // status
+            args.Add((pn, ReadValue(d, ref p)));
         }
-        Results(w, all, true);
+        var ps = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase);
+        foreach (var a in args.Skip(2)) ps[a.name] = a.value;
+        Results(w, db.Batch(Conv.Str(args[0].value), ps), true);
     }
 
     // ---------- RPC parameter values ----------
@@ -187,22 +166,7 @@ sealed class Session
     {
         int t = d[p++];
         int Len1(ref int q) => d[q++];
-        switch (t)
-        {
-            case 0x1F: return null;
-            case 0x30: return (long)d[p++];
-            case 0x32: return d[p++] != 0;
-            case 0x34: { var v = (long)BitConverter.ToInt16(d, p); p += 2; return v; }
-            case 0x38: { var v = (long)I32(d, p); p += 4; return v; }
-            case 0x7F: { var v = BitConverter.ToInt64(d, p); p += 8; return v; }
-            case 0x3B: { var v = (double)BitConverter.ToSingle(d, p); p += 4; return v; }
-            case 0x3E: { var v = BitConverter.ToDouble(d, p); p += 8; return v; }
-            case 0x3D: { var v = DateTime8(d, p); p += 8; return v; }
-            case 0x3A: { var v = DateTime4(d, p); p += 4; return v; }
-            case 0x3C: { var v = Money(d, p, 8); p += 8; return v; }
-            case 0x7A: { var v = Money(d, p, 4); p += 4; return v; }
-        }
-        if (t is 0x26 or 0x68 or 0x6D or 0x6E or 0x6F or 0x24)
+        if (t is 0x26 or 0x68 or 0x6D or 0x6F)
         {
             p++; int n = Len1(ref p); if (n == 0) return null;
             int q = p; p += n;
@@ -211,12 +175,10 @@ sealed class Session
                 0x26 => n switch { 1 => (long)d[q], 2 => (long)BitConverter.ToInt16(d, q), 4 => (long)I32(d, q), _ => BitConverter.ToInt64(d, q) },
                 0x68 => d[q] != 0,
                 0x6D => n == 4 ? (double)BitConverter.ToSingle(d, q) : BitConverter.ToDouble(d, q),
-                0x6E => Money(d, q, n),
-                0x6F => n == 8 ? DateTime8(d, q) : DateTime4(d, q),
-                _ => new Guid(d.AsSpan(q, 16)).ToString().ToUpperInvariant()
+                _ => DateTime8(d, q)
             };
         }
-        if (t is 0x6A or 0x6C or 0x37 or 0x3F)
+        if (t == 0x6C)
         {
             p++; p++; int scale = d[p++]; int n = Len1(ref p); if (n == 0) return null;
             bool pos = d[p] == 1; var mag = new BigInteger(d.AsSpan(p + 1, n - 1), isUnsigned: true); p += n;
@@ -224,21 +186,10 @@ sealed class Session
             return pos ? v : -v;
         }
         if (t == 0x28) { int n = Len1(ref p); if (n == 0) return null; var v = new DateTime(1, 1, 1).AddDays(d[p] | d[p + 1] << 8 | d[p + 2] << 16); p += n; return v; }
-        if (t is 0x29 or 0x2A or 0x2B)
-        {
-            int scale = d[p++]; int n = Len1(ref p); if (n == 0) return null;
-            int tl = t == 0x2A ? n - 3 : t == 0x2B ? n - 5 : n;
-            long ticks = 0; for (int i = tl - 1; i >= 0; i--) ticks = ticks * 256 + d[p + i];
-            for (int i = scale; i < 7; i++) ticks *= 10;
-            DateTime v = new DateTime(1900, 1, 1);
-            if (t != 0x29) v = new DateTime(1, 1, 1).AddDays(d[p + tl] | d[p + tl + 1] << 8 | d[p + tl + 2] << 16);
-            p += n;
-            return t == 0x29 ? (object)new TimeSpan(ticks).ToString(@"hh\:mm\:ss") : v.AddTicks(ticks);
-        }
-        if (t is 0xA7 or 0xAF or 0xE7 or 0xEF or 0xA5 or 0xAD)
+        if (t is 0xA7 or 0xE7 or 0xA5 or 0xAD)
         {
             int max = U16(d, p); p += 2;
-            bool text = t is 0xA7 or 0xAF or 0xE7 or 0xEF, uni = t is 0xE7 or 0xEF;
+            bool text = t is 0xA7 or 0xE7, uni = t == 0xE7;
             if (text) p += 5;
             byte[] raw;
             if (max == 0xFFFF) raw = Plp(d, ref p);
@@ -246,14 +197,13 @@ sealed class Session
             if (raw == null) return null;
             return !text ? raw : uni ? Encoding.Unicode.GetString(raw) : Ansi.GetString(raw);
         }
-        if (t is 0x23 or 0x63 or 0x22)
+        if (t == 0x22)
         {
-            p += 4; if (t != 0x22) p += 5;
+            p += 4;
             int n = I32(d, p); p += 4; if (n == -1) return null;
             var raw = d.AsSpan(p, n).ToArray(); p += n;
-            return t == 0x22 ? raw : t == 0x63 ? Encoding.Unicode.GetString(raw) : Ansi.GetString(raw);
+            return raw;
         }
-        if (t == 0xF1) { if (d[p++] != 0) { p += 1 + d[p] * 2; p += 1 + d[p] * 2; p += 2 + U16(d, p) * 2; } var raw = Plp(d, ref p); return raw == null ? null : Encoding.Unicode.GetString(raw); }
         throw new TsqlError(8016, $"The incoming RPC has a parameter of TDS type 0x{t:X2} that the stand-in does not read.");
     }
 
@@ -267,8 +217,6 @@ sealed class Session
     }
 
     static DateTime DateTime8(byte[] d, int p) => new DateTime(1900, 1, 1).AddDays(I32(d, p)).AddMilliseconds(Math.Round((uint)I32(d, p + 4) * 10 / 3.0));
-    static DateTime DateTime4(byte[] d, int p) => new DateTime(1900, 1, 1).AddDays(U16(d, p)).AddMinutes(U16(d, p + 2));
-    static decimal Money(byte[] d, int p, int n) => (n == 4 ? I32(d, p) : ((long)I32(d, p) << 32) | (uint)I32(d, p + 4)) / 10000m;
 
     // ---------- responses ----------
     void Results(Wr w, List<Res> rs, bool rpc)
@@ -279,9 +227,8 @@ sealed class Session
         {
             var r = rs[i]; bool last = i == rs.Count - 1 && !rpc;
             if (r.ErrNo != 0) { Error(w, r.ErrNo, r.ErrMsg); err = true; if (!rpc) Done(w, 0xFD, 0x02, 0, 0); continue; }
-            if (r.NewDb != null) EnvStr(w, 1, r.NewDb, r.OldDb);
             if (r.Cols != null) ResultSet(w, r);
-            int st = (last ? 0 : 1) | (r.Count >= 0 && !(db.NoCount && r.Cmd != 0xC1) ? 0x10 : 0);
+            int st = (last ? 0 : 1) | (r.Count >= 0 ? 0x10 : 0);
             Done(w, doneTok, st, r.Cmd, r.Count < 0 ? 0 : r.Count);
         }
         if (rpc)
@@ -311,18 +258,13 @@ sealed class Session
             {
                 case TT.Int: w.B(0x26); w.B(4); break;
                 case TT.SmallInt: w.B(0x26); w.B(2); break;
-                case TT.TinyInt: w.B(0x26); w.B(1); break;
                 case TT.BigInt: w.B(0x26); w.B(8); break;
                 case TT.Real: w.B(0x6D); w.B(4); break;
                 case TT.Float: w.B(0x6D); w.B(8); break;
-                case TT.Bit: w.B(0x68); w.B(1); break;
                 case TT.DateTime: w.B(0x6F); w.B(8); break;
-                case TT.SmallDateTime: w.B(0x6F); w.B(4); break;
-                case TT.Date: w.B(0x28); break;
-                case TT.Money: w.B(0x6E); w.B(8); break;
                 case TT.Decimal: w.B(0x6A); w.B(17); w.B(c.Prec); w.B(c.Scale); break;
                 case TT.NVarChar: w.B(0xE7); w.U16(c.Len < 0 ? 0xFFFF : c.Len * 2); w.Bytes(Collation); break;
-                case TT.VarBinary: w.B(0xA5); w.U16(c.Len < 0 ? 0xFFFF : c.Len); break;
+                case TT.VarBinary: w.B(0xA5); w.U16(0xFFFF); break;
             }
             w.BVar(c.Name);
         }
@@ -337,11 +279,11 @@ sealed class Session
     {
         switch (c.T)
         {
-            case TT.Int: case TT.SmallInt: case TT.TinyInt: case TT.BigInt:
+            case TT.Int: case TT.SmallInt: case TT.BigInt:
                 {
-                    var l = Conv.Lng(v); int n = c.T switch { TT.Int => 4, TT.SmallInt => 2, TT.TinyInt => 1, _ => 8 };
+                    var l = Conv.Lng(v); int n = c.T switch { TT.Int => 4, TT.SmallInt => 2, _ => 8 };
                     if (l == null) { w.B(0); return; }
-                    w.B(n); if (n == 1) w.B((int)l.Value); else if (n == 2) w.U16((int)l.Value); else if (n == 4) w.I32((int)l.Value); else w.I64(l.Value);
+                    w.B(n); if (n == 2) w.U16((int)l.Value); else if (n == 4) w.I32((int)l.Value); else w.I64(l.Value);
                     return;
                 }
             case TT.Real: case TT.Float:
@@ -350,21 +292,13 @@ sealed class Session
                     if (c.T == TT.Real) { w.B(4); w.Bytes(BitConverter.GetBytes((float)x.Value)); } else { w.B(8); w.Bytes(BitConverter.GetBytes(x.Value)); }
                     return;
                 }
-            case TT.Bit: { var x = Conv.Dbl(v); if (x == null) { w.B(0); return; } w.B(1); w.B(x.Value != 0 ? 1 : 0); return; }
-            case TT.DateTime: case TT.SmallDateTime: case TT.Date:
+            case TT.DateTime:
                 {
                     var dt = Conv.ToDate(v); if (dt == null) { w.B(0); return; }
                     var t = dt.Value;
-                    if (c.T == TT.Date) { int days = (t.Date - DateTime.MinValue).Days; w.B(3); w.B(days); w.B(days >> 8); w.B(days >> 16); return; }
-                    if (c.T == TT.SmallDateTime) { w.B(4); w.U16((t.Date - new DateTime(1900, 1, 1)).Days); w.U16((int)Math.Round(t.TimeOfDay.TotalMinutes)); return; }
                     int dd = (t.Date - new DateTime(1900, 1, 1)).Days; long ticks = (long)Math.Round(t.TimeOfDay.TotalMilliseconds * 0.3);
                     if (ticks >= 25920000) { dd++; ticks = 0; }
                     w.B(8); w.I32(dd); w.I32((int)ticks); return;
-                }
-            case TT.Money:
-                {
-                    var x = Conv.Dbl(v); if (x == null) { w.B(0); return; }
-                    long m = (long)Math.Round((decimal)x.Value * 10000m); w.B(8); w.I32((int)(m >> 32)); w.I32((int)m); return;
                 }
             case TT.Decimal:
                 {
@@ -384,9 +318,7 @@ sealed class Session
                 }
             case TT.VarBinary:
                 {
-                    byte[] b = v switch { null => null, byte[] x => x, _ => Encoding.UTF8.GetBytes(Conv.Str(v)) };
-                    if (b == null) { if (c.Len < 0) w.I64(-1); else w.U16(0xFFFF); return; }
-                    if (c.Len < 0) Plp(w, b); else { w.U16(b.Length); w.Bytes(b); }
+                    if (v is byte[] b) Plp(w, b); else w.I64(-1);
                     return;
                 }
         }

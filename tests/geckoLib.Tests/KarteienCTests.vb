@@ -6,16 +6,6 @@ Public Class KarteienCTests
 
     Private Const pt As gecko.runtime.DataLayer.ProviderType = gecko.runtime.DataLayer.ProviderType.SqlServer
 
-    Private Shared Function Q(cs As String, sql As String) As String
-        Using c As New System.Data.SqlClient.SqlConnection(gecko.Lib.Data.Db.RemoveProviderFromConnectString(cs))
-            c.Open()
-            Using cmd As New System.Data.SqlClient.SqlCommand(sql, c)
-                Dim o = cmd.ExecuteScalar()
-                Return If(o Is Nothing OrElse IsDBNull(o), "", o.ToString())
-            End Using
-        End Using
-    End Function
-
     Private Shared Sub Ok(r() As String)
         Assert.Equal("", r(0) & r(1))
     End Sub
@@ -65,7 +55,7 @@ Public Class KarteienCTests
         p.FirmaKanton = "LU"
         p.FirmaAccountID = "ACC1"
         Assert.Equal("", p.Save("ADRESSE", "u", cs))
-        Assert.Equal("Gemeinde Muster", Q(cs, "SELECT FELD10 FROM Mandant WHERE ID='SYSTEM' AND MODUL='ADRESSE'"))
+        Assert.Equal("Gemeinde Muster", TestDb.One(cs, "SELECT FELD10 FROM Mandant WHERE ID='SYSTEM' AND MODUL='ADRESSE'"))
         ' single-value reads go to the database each time
         Assert.Equal("LU", K.Mandant.FirmaKanton(cs))
         Assert.Equal("ACC1", K.Mandant.AccountID(cs))
@@ -74,9 +64,9 @@ Public Class KarteienCTests
         Assert.True(K.Mandant.RappKorePflichtig(cs))
         ' reversal stores the previous year; a non-year is refused without writing
         Assert.Equal("", K.Mandant.SaveAnbuLastBuchjahr("2025", True, cs))
-        Assert.Equal("2024", Q(cs, "SELECT FELD0 FROM Mandant WHERE MODUL='ANBU'"))
+        Assert.Equal("2024", TestDb.One(cs, "SELECT FELD0 FROM Mandant WHERE MODUL='ANBU'"))
         Assert.Equal("", K.Mandant.SaveAnbuLastBuchjahr("20x5", False, cs))
-        Assert.Equal("2024", Q(cs, "SELECT FELD0 FROM Mandant WHERE MODUL='ANBU'"))
+        Assert.Equal("2024", TestDb.One(cs, "SELECT FELD0 FROM Mandant WHERE MODUL='ANBU'"))
         Assert.Equal("", K.Mandant.SaveBuchDatumGesperrtBis("5.3.2025", cs))
         Assert.Equal("05.03.2025", K.Mandant.BuchDatumGesperrtBis(cs))
     End Sub
@@ -108,14 +98,14 @@ Public Class KarteienCTests
         TestDb.Exec(cs, "INSERT INTO StammJahr (TYP, ID, JAHR, LC) VALUES ('M','MB','2025','N')")
         Ok(K.Mitarbeiter.Rename("MX", "MB", cs))
         Assert.True(K.Mitarbeiter.IsExisting("MX", cs))
-        Assert.Equal("MX", Q(cs, "SELECT ID FROM StammJahr WHERE JAHR='2025'"))
+        Assert.Equal("MX", TestDb.One(cs, "SELECT ID FROM StammJahr WHERE JAHR='2025'"))
 
         ' an employee with bookings can't be deleted
         TestDb.Exec(cs, "INSERT INTO Stunden (RESSOURCE, LC) VALUES ('MM','N')")
         Assert.Contains("Referenzen", K.Mitarbeiter.Delete("MM", cs)(0))
         Ok(K.Mitarbeiter.Delete("MX", cs))
         Assert.False(K.Mitarbeiter.IsExisting("MX", cs))
-        Assert.Equal("0", Q(cs, "SELECT COUNT(*) FROM StammJahr"))
+        Assert.Equal("0", TestDb.One(cs, "SELECT COUNT(*) FROM StammJahr"))
     End Sub
 
     <Fact>
@@ -124,7 +114,7 @@ Public Class KarteienCTests
         Dim m = NewMa("MA", "Alt", "")
         m.Austritt = "31.1.2020"
         Assert.Equal("", m.Save("u", cs))
-        Assert.Equal("1", Q(cs, "SELECT STATUS FROM Stamm WHERE ID='MA'"))
+        Assert.Equal("1", TestDb.One(cs, "SELECT STATUS FROM Stamm WHERE ID='MA'"))
         Assert.Equal("31.01.2020", K.Mitarbeiter.AustrittPer("MA", cs))
         Assert.True(K.Mitarbeiter.IstInaktiv("MA", cs))
         Assert.Equal("ID Mitarbeiter nicht definiert.", NewMa("", "x", "").Save("u", cs))
@@ -192,11 +182,11 @@ Public Class KarteienCTests
         Assert.Equal("", K.Mitarbeiter.CreateAutoMitarbeiter("RAPP", "asmith", cs))
         Assert.Equal("jdoe", K.Mitarbeiter.MitarbeiterID("jdoe", False, cs))
         Assert.Equal("asmith", K.Mitarbeiter.MitarbeiterID("asmith", False, cs))
-        Assert.Equal("1", Q(cs, "SELECT COUNT(*) FROM Bereich WHERE ID='X-STUNDENLEISTUNGEN'"))
-        Assert.Equal("1", Q(cs, "SELECT COUNT(*) FROM Stamm WHERE TYP='K' AND ID='999.xx'"))
-        Assert.Equal("999.xx", Q(cs, "SELECT KONTO3 FROM Bereich WHERE ID='ADM'"))
-        Assert.Equal("2", Q(cs, "SELECT COUNT(*) FROM Zugriff WHERE FUNKTION='rRapport'"))
-        Assert.Equal("0", Q(cs, "SELECT COUNT(*) FROM Stunden")) ' created on the way
+        Assert.Equal("1", TestDb.One(cs, "SELECT COUNT(*) FROM Bereich WHERE ID='X-STUNDENLEISTUNGEN'"))
+        Assert.Equal("1", TestDb.One(cs, "SELECT COUNT(*) FROM Stamm WHERE TYP='K' AND ID='999.xx'"))
+        Assert.Equal("999.xx", TestDb.One(cs, "SELECT KONTO3 FROM Bereich WHERE ID='ADM'"))
+        Assert.Equal("2", TestDb.One(cs, "SELECT COUNT(*) FROM Zugriff WHERE FUNKTION='rRapport'"))
+        Assert.Equal("0", TestDb.One(cs, "SELECT COUNT(*) FROM Stunden")) ' created on the way
         ' a login without a user account is refused
         Assert.Contains("konnte nicht ermittelt werden", K.Mitarbeiter.CreateAutoMitarbeiter("RAPP", "nobody", cs))
         Assert.False(K.Mitarbeiter.IsExisting("nobody", cs))
@@ -217,9 +207,9 @@ Public Class KarteienCTests
         o.GVZ_Schätzwert = 500000
         o.GVZ_Datum = "01.04.2025"
         Assert.Equal("", o.SaveSchatzung("u", cs))
-        Assert.Equal("500000", Q(cs, "SELECT GVZ_SCHATZUNG FROM GebDetail WHERE GEBID='G1'"))
-        Assert.Equal("01.04.2025", Q(cs, "SELECT GVZ_DATUM FROM GebDetail WHERE GEBID='G1'"))
-        Assert.Equal("800000", Q(cs, "SELECT GVZ_SCHATZUNG FROM GebDetail WHERE GEBID='G2'"))
+        Assert.Equal("500000", TestDb.One(cs, "SELECT GVZ_SCHATZUNG FROM GebDetail WHERE GEBID='G1'"))
+        Assert.Equal("01.04.2025", TestDb.One(cs, "SELECT GVZ_DATUM FROM GebDetail WHERE GEBID='G1'"))
+        Assert.Equal("800000", TestDb.One(cs, "SELECT GVZ_SCHATZUNG FROM GebDetail WHERE GEBID='G2'"))
         Assert.Equal("ID Gebäude nicht definiert.", New K.Objekt.Item().SaveSchatzung("u", cs))
     End Sub
 
@@ -262,7 +252,7 @@ Public Class KarteienCTests
         Assert.Equal("", p2.Save(K.Parzelle.Item.FremdsystemID.Nest, "u", cs))
         p1.Strasse = "Dorfstrasse"
         Assert.Equal("", p1.Save(K.Parzelle.Item.FremdsystemID.Nest, "u", cs)) ' upsert
-        Assert.Equal("2", Q(cs, "SELECT COUNT(*) FROM Parzelle"))
+        Assert.Equal("2", TestDb.One(cs, "SELECT COUNT(*) FROM Parzelle"))
         Assert.True(K.Parzelle.IsExisting("123", cs))
         Assert.False(K.Parzelle.IsExisting("999", cs))
         Assert.Contains("Grundbuch-Nr. nicht numerisch", New K.Parzelle.Item With {.ID = "125", .GrundbuchNr = "x"}.Save(K.Parzelle.Item.FremdsystemID.Nest, "u", cs))
@@ -282,9 +272,9 @@ Public Class KarteienCTests
         TestDb.Exec(cs, "INSERT INTO PenParz (ID, LC) VALUES ('124','N')")
         Assert.Contains("bereits vorhanden", K.Parzelle.Rename("124", "123", "", "", cs))
         Assert.Equal("", K.Parzelle.Rename("124", "125", "", "", cs))
-        Assert.Equal("125", Q(cs, "SELECT ID FROM Besitzer"))
-        Assert.Equal("125", Q(cs, "SELECT ID FROM PenParz"))
-        Assert.Equal("125", Q(cs, "SELECT PARZNR FROM Parzelle WHERE ID='125'"))
+        Assert.Equal("125", TestDb.One(cs, "SELECT ID FROM Besitzer"))
+        Assert.Equal("125", TestDb.One(cs, "SELECT ID FROM PenParz"))
+        Assert.Equal("125", TestDb.One(cs, "SELECT PARZNR FROM Parzelle WHERE ID='125'"))
         ' referenced parcels stay; free ones go
         Assert.Contains("Referenzen", K.Parzelle.Delete("125", cs)(0))
         Ok(K.Parzelle.Delete("123", cs))
@@ -350,7 +340,7 @@ Public Class KarteienCTests
         TestDb.Exec(cs, "INSERT INTO PenKopf (ID, BEREICH, PRODUKT, LC) VALUES ('D1','B','P2','N')")
         Assert.Contains("besteht bereits", K.Produkt.Rename("P2", "P1", "B", cs)(0))
         Ok(K.Produkt.Rename("P2", "P3", "B", cs))
-        Assert.Equal("P3", Q(cs, "SELECT PRODUKT FROM PenKopf WHERE ID='D1'"))
+        Assert.Equal("P3", TestDb.One(cs, "SELECT PRODUKT FROM PenKopf WHERE ID='D1'"))
         Assert.True(K.Produkt.IsExisting("P3", "B", cs))
         Assert.Contains("Referenzen", K.Produkt.Delete("P3", "B", cs)(0))
         Ok(K.Produkt.Delete("P1", "B", cs))
@@ -365,7 +355,7 @@ Public Class KarteienCTests
         Dim p As New K.Projekt.Item
         p.ID = "P1" : p.Bezeichnung = "Schulhaus" : p.Gruppe = "VX" : p.Budget = 10000
         Assert.Equal("", p.Save("u", cs))
-        Assert.Equal("V", Q(cs, "SELECT VCODE FROM Stamm WHERE ID='P1'"))
+        Assert.Equal("V", TestDb.One(cs, "SELECT VCODE FROM Stamm WHERE ID='P1'"))
         Assert.Equal("1", K.Projekt.StatusAktuell("P1", cs))
         Ok(K.Projekt.Copy("P1", "P2", "u", cs))
         Assert.Equal("Schulhaus", K.Projekt.Bezeichnung("P2", cs))
@@ -376,7 +366,7 @@ Public Class KarteienCTests
         TestDb.Exec(cs, "INSERT INTO Faktura (PROJEKT, BETRAG, VCODE, VERBUCHT, LC) VALUES ('P2', 200, 'V', 'N', 'N')")
         Ok(K.Projekt.Rename("P2", "P3", cs))
         Assert.True(K.Projekt.IsExisting("P3", cs))
-        Assert.Equal("P3", Q(cs, "SELECT PROJEKT FROM Faktura"))
+        Assert.Equal("P3", TestDb.One(cs, "SELECT PROJEKT FROM Faktura"))
         Dim kosten = K.Projekt.GetKostenIST(cs)
         Dim sum = kosten.Rows.Cast(Of DataRow).Where(Function(r) r("PROJEKT").ToString = "P3").Sum(Function(r) Convert.ToDouble(r("KOSTEN")))
         Assert.Equal(500.0, sum, 3)
@@ -478,7 +468,7 @@ Public Class KarteienCTests
         TestDb.Exec(cs, "INSERT INTO GebEingang (ID, STRID, LC) VALUES ('E1','" & bahnhof & "','N')")
         Assert.Contains("GebEingang", K.Strasse.Delete(bahnhof, True, cs)(0))
         Ok(K.Strasse.Delete(seeweg, True, cs))
-        Assert.Equal("J", Q(cs, "SELECT LC FROM Strasse WHERE ID='" & seeweg & "'"))
+        Assert.Equal("J", TestDb.One(cs, "SELECT LC FROM Strasse WHERE ID='" & seeweg & "'"))
         Dim after As New K.Strasse.Items
         after.Read("", "", cs)
         Assert.Equal(2, after.an.Count)
@@ -540,8 +530,8 @@ Public Class KarteienCTests
         Assert.Contains("stimmt nicht", K.Verfahrensschritt.Rename("BAKO", "B1", "S2", "S1", "S9", False, cs)(0))
         Assert.Contains("besteht bereits", K.Verfahrensschritt.Rename("BAKO", "B1", "S1", "S1", "S2", False, cs)(0))
         Ok(K.Verfahrensschritt.Rename("BAKO", "B1", "S1", "S1", "S9", False, cs))
-        Assert.Equal("S9", Q(cs, "SELECT ID FROM PenPos"))
-        Assert.Equal("S9", Q(cs, "SELECT ID FROM Verfahren"))
+        Assert.Equal("S9", TestDb.One(cs, "SELECT ID FROM PenPos"))
+        Assert.Equal("S9", TestDb.One(cs, "SELECT ID FROM Verfahren"))
         Assert.Equal("Schritt S1", K.Verfahrensschritt.Bezeichnung("BAKO", "B1", "S9", cs))
         ' renumber a step; a number named in the client settings (BAKO FELD1 = Baueingang) stays
         TestDb.Exec(cs, "INSERT INTO Mandant (ID, MODUL, FELD1, FELD2, FELD3, FELD4, LC) VALUES ('SYSTEM','BAKO','1','20','21','22','N')")
@@ -551,9 +541,9 @@ Public Class KarteienCTests
 
         Assert.Contains("Referenzen", K.Verfahrensschritt.Delete("BAKO", "B1", "S9", cs)(0))
         Ok(K.Verfahrensschritt.Aufheben("BAKO", "B1", "S9", "S2", cs))
-        Assert.Equal("S2", Q(cs, "SELECT ID FROM PenPos"))
-        Assert.Equal("05", Q(cs, "SELECT FOLGE FROM PenPos"))
-        Assert.Equal("S2", Q(cs, "SELECT ID FROM Verfahren"))
+        Assert.Equal("S2", TestDb.One(cs, "SELECT ID FROM PenPos"))
+        Assert.Equal("05", TestDb.One(cs, "SELECT FOLGE FROM PenPos"))
+        Assert.Equal("S2", TestDb.One(cs, "SELECT ID FROM Verfahren"))
         Assert.False(K.Verfahrensschritt.IsExisting("BAKO", "S9", "B1", False, cs))
     End Sub
 
@@ -586,7 +576,7 @@ Public Class KarteienCTests
         Assert.Equal("3", K.Wohnung.NextWhgNrGecko("G1", cs))
 
         Assert.Equal("", K.Wohnung.UpdateStatus(w2.WohnungsID, K.Wohnung.Status.Aufgehoben, cs, 2024))
-        Assert.Equal("2024", Q(cs, "SELECT WABBJ FROM Wohnung WHERE ID='" & w2.WohnungsID & "'"))
+        Assert.Equal("2024", TestDb.One(cs, "SELECT WABBJ FROM Wohnung WHERE ID='" & w2.WohnungsID & "'"))
         Assert.Equal(1, K.Wohnung.GetItems("G1", cs).Rows.Count) ' Aufgehoben no longer listed
         Ok(K.Wohnung.Deaktivieren(w1.WohnungsID, cs))
         Assert.Equal(0, K.Wohnung.GetItems("G1", cs).Rows.Count)

@@ -502,9 +502,19 @@ sealed class Db : ISchema, IDisposable
     }
 
     // ALTER TABLE t ADD c type | ADD CONSTRAINT pk PRIMARY KEY (c) | DROP COLUMN c | DROP CONSTRAINT pk | ALTER COLUMN c type
+    // ALTER INDEX i ON t REORGANIZE | REBUILD [WITH (...)]: SQLite's REINDEX of that index
     Res Alter(List<T> s0, Dictionary<string, object> ps)
     {
         var s = Xlator.Names(s0);
+        if (W(s, 1) == "INDEX")
+        {
+            string tname = s[4].V;
+            if (Columns(null, tname) == null) throw new TsqlError(1088, $"Cannot find the object \"{tname}\" because it does not exist or you do not have permissions.");
+            if (IndexName(tname, s[2].V) is not string real) throw new TsqlError(2727, $"Cannot find index '{s[2].V}'.");
+            if (W(s, 5) is not ("REORGANIZE" or "REBUILD")) throw new TsqlError(102, $"Incorrect syntax near '{(s.Count > 5 ? s[5].V : tname)}'.");
+            Exec("REINDEX " + Q(real));
+            return Done();
+        }
         var (schema, table, k) = ObjName(s, 2);
         if (Columns(schema, table) == null) throw new TsqlError(4902, $"Cannot find the object \"{table}\" because it does not exist or you do not have permissions.");
         string qt = QN(schema, table);

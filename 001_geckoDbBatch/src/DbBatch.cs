@@ -31,6 +31,7 @@ namespace gecko.DbBatch
 		private System.Timers.Timer aTimerMain;
 		private System.ComponentModel.IContainer components;
 		private string mstrTimeDaily = "08:00";
+		private DateTime mdtLastRunDaily = DateTime.MinValue;
 		private int mintDaysMutationBack = -365;
 		private DataLayer.ProviderType mDbProvider = DataLayer.ProviderType.SqlServer;
 
@@ -249,6 +250,12 @@ namespace gecko.DbBatch
 						// returne bis Start-Zeitbereich errreicht ist
 						return;
 					}
+					// nur ein Lauf pro Tag im Start-Zeitbereich
+					if (mdtLastRunDaily == DateTime.Today)
+					{
+						return;
+					}
+					mdtLastRunDaily = DateTime.Today;
 
 				}
 				else

@@ -214,7 +214,7 @@ namespace gecko.runtime
                 }
                 else if (feldTYP == FieldType.Int16)
                 {
-                    returnValue = " Byte";
+                    returnValue = " Short";
                 }
                 else if (feldTYP == FieldType.Int32)
                 {
@@ -384,7 +384,9 @@ namespace gecko.runtime
                 //sql-server-syntax
                 strCom = "SELECT TOP 1 [" + columName + "] FROM " + tableName;
             }
-            GetDataResult result = DataLayerSqlClient.GetData(strCom, null, connectString);
+            GetDataResult result = dbProvider == ProviderType.OleDB
+                ? DataLayerOleDb.GetData(strCom, null, connectString, "", null)
+                : DataLayerSqlClient.GetData(strCom, null, connectString);
             if (result.ErrorMessage.Length == 0 && result.Table != null)
             {
                 fieldExists = true;
@@ -886,6 +888,7 @@ namespace gecko.runtime
             strCom = "UPDATE " + tableName;
             strCom += " SET TempFeld=" + strFeldName;
             strCom += " WHERE " + strFeldName + " IS NOT NULL";
+            strCom += " AND " + strFeldName + " NOT IN ('-','--','---')";
             result = ExecuteSqlCommand(strCom, connectString, dbProvider);
             if (result.ErrorMessage.Length != 0)
             {
@@ -1185,6 +1188,10 @@ namespace gecko.runtime
                 if (dbProvider == ProviderType.SqlServer)
                 {
                     result = DataLayerSqlClient.ExecuteSqlCommand(sqlCommand, connectString);
+                }
+                else
+                {
+                    result = ExecuteSqlCommand(sqlCommand, connectString, dbProvider);
                 }
 
                 if (result.ErrorMessage.Length == 0)
@@ -2162,7 +2169,7 @@ namespace gecko.runtime
         {
             var stampString = datum.Year.ToString() + "-" + datum.Month.ToString().PadLeft(2, '0') + "-" +
                               datum.Day.ToString().PadLeft(2, '0')
-                              + " " + datum.Hour.ToString().PadLeft(2, '0') + ":" +
+                              + "T" + datum.Hour.ToString().PadLeft(2, '0') + ":" +
                               datum.Minute.ToString().PadLeft(2, '0') + ":" +
                               datum.Second.ToString().PadLeft(2, '0');
 

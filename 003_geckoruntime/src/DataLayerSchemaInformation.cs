@@ -153,7 +153,7 @@ namespace gecko.runtime
                 // For unlisted type codes, the name depends only on the size marker and the
                 // provider.
                 default:
-                    if (ColumnSize == "-1" || ColumnSize == "0") 
+                    if (ColumnSize == "-1" || ColumnSize == "0" || ColumnSize == "-3") 
                     {
                         if (dbProvider == DataLayer.ProviderType.SqlServer)
                         { return "VarChar(max)"; }

@@ -36,8 +36,12 @@ namespace gecko.runtime
       {
         // Removes from the start of the key up to, but not including, the next ';'. "Data
         // Source=s;Provider=sqloledb;User ID=u" becomes "Data Source=s;;User ID=u". If Provider is
-        // the last entry and has no trailing ';', the string is returned unchanged.
+        // the last entry and has no trailing ';', it is removed up to the end of the string.
         idx1 = connectString.IndexOf(";", idx);
+        if (idx1 == -1)
+        {
+          idx1 = connectString.Length;
+        }
         if (idx1 != -1)
         {
           if (idx1 > idx)
@@ -820,7 +824,7 @@ namespace gecko.runtime
     {
       DataLayer.DbOperationResult result = DataLayer.InitOperationResult();
 
-      string sqlCommand = "SELECT LC FROM " + tableName;
+      string sqlCommand = "SELECT 1 FROM " + tableName;
       string sqlWhere = DataLayer.GetSqlWhereCommandText(keyColumn, DataLayer.ProviderType.SqlServer);
       sqlCommand = sqlCommand + sqlWhere;
       // With this overload, an error from a "select top 1" query would be silent. This query has

@@ -41,7 +41,7 @@ namespace gecko.runtime
             DataLayer.DbOperationResult result = DataLayer.ExecuteSqlCommand(sql, connectString, pt);
             sql = "CREATE VIEW [dbo].[v_Haupteingang]";
             sql = sql + " AS SELECT ";
-            sql = sql + " TOP 1 GebEingang.GSTR + ' ' + REPLACE(GebEingang.GEINR, '-', '') AS STRASSE";
+            sql = sql + " GebEingang.GSTR + ' ' + REPLACE(GebEingang.GEINR, '-', '') AS STRASSE";
             sql = sql + ", GebEingang.GSTR";
             sql = sql + ", REPLACE(GebEingang.GEINR,'-', '') AS GEINR";
             sql = sql + ", GebEingang.GEBID";
@@ -49,7 +49,8 @@ namespace gecko.runtime
             sql = sql + ", Strasse.SPLZNAME AS ORT";
             sql = sql + " FROM GebEingang";
             sql = sql + " LEFT JOIN Strasse ON GebEingang.STRID=Strasse.ID";
-            sql = sql + " WHERE GebEingang.LC<>'J'";
+            sql = sql + " WHERE GebEingang.EINGNR='00'";
+            sql = sql + " AND GebEingang.LC<>'J'";
             sql = sql + " GROUP BY GebEingang.GEBID, GebEingang.GSTR";
             sql = sql + ", GebEingang. GEINR";
             sql = sql + ", GebEingang. STRID";

@@ -114,7 +114,8 @@ namespace gecko.runtime
             /// <param name="fileNameSource">Xml-file</param>
             public static void Encrypt(string fileNameSource)
             {
-                GCHandle gch = GCHandle.Alloc(sSecretKey, GCHandleType.Pinned);
+                string keyCopy = new string(sSecretKey.ToCharArray());
+                GCHandle gch = GCHandle.Alloc(keyCopy, GCHandleType.Pinned);
                 string f = Extract.FileNameWithoutExtension(fileNameSource);
                 string p = Extract.FilePath(fileNameSource);
 
@@ -125,8 +126,8 @@ namespace gecko.runtime
                     using (FileStream fsOut = new FileStream(fileNameEncrypted, FileMode.Create, FileAccess.Write))
                     {
                         DESCryptoServiceProvider desCSP = new DESCryptoServiceProvider();
-                        desCSP.Key = System.Text.ASCIIEncoding.ASCII.GetBytes(sSecretKey);
-                        desCSP.IV = System.Text.ASCIIEncoding.ASCII.GetBytes(sSecretKey);
+                        desCSP.Key = System.Text.ASCIIEncoding.ASCII.GetBytes(keyCopy);
+                        desCSP.IV = System.Text.ASCIIEncoding.ASCII.GetBytes(keyCopy);
                         ICryptoTransform iCryptoTransform = desCSP.CreateEncryptor();
                         using (CryptoStream csEncryptor = new CryptoStream(fsOut, iCryptoTransform, CryptoStreamMode.Write))
                         {
@@ -138,8 +139,8 @@ namespace gecko.runtime
                 }
 
                 string sOutput = System.IO.Path.Combine(p, "FileDecrypted.xml");
-                DecryptToXml(fileNameEncrypted, sOutput, sSecretKey);
-                ZeroMemory(gch.AddrOfPinnedObject(), sSecretKey.Length * 2);
+                DecryptToXml(fileNameEncrypted, sOutput, keyCopy);
+                ZeroMemory(gch.AddrOfPinnedObject(), keyCopy.Length * 2);
                 gch.Free();
             }
 

@@ -478,9 +478,9 @@ namespace gecko.runtime
             dRund = Convert.ToDouble(sBetrag);
           }
           else if (sBetrag.EndsWith("8"))
-            dRund = pBetrag + 0.02;
+            dRund = Math.Round(Convert.ToDouble(sBetrag) + 0.02, 2);
           else if (sBetrag.EndsWith("9"))
-            dRund = pBetrag + 0.01;
+            dRund = Math.Round(Convert.ToDouble(sBetrag) + 0.01, 2);
         }
       }
       catch
@@ -514,7 +514,7 @@ namespace gecko.runtime
           lRund = Convert.ToInt64(str);
         }
         else
-          lRund = Convert.ToInt64(dRund);
+          lRund = Convert.ToInt64(Math.Truncate(dRund));
 
         lRund *= einheit;
       }

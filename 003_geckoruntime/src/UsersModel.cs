@@ -346,11 +346,10 @@ namespace gecko.runtime
                 /// <returns></returns>
                 public string Save(bool isWindowsUser, string benutzerID, string connectUserDb)
                 {
-                    // The provider is fixed to SqlServer regardless of which database
-                    // connectUserDb points to. The other methods receive the provider from their
-                    // caller.
+                    // The provider is detected from connectUserDb itself. The other methods
+                    // receive the provider from their caller.
                     string connectString = connectUserDb;
-                    DataLayer.ProviderType dbProvider = DataLayer.ProviderType.SqlServer;
+                    DataLayer.ProviderType dbProvider = DataLayer.GetProviderType(connectUserDb);
 
                     string id = _id;
                     bool isNew = false;

@@ -184,7 +184,7 @@ namespace gecko.runtime
 
     /// <summary>
     /// Writes the table comma-separated without quoting. Commas inside values are replaced by
-    /// spaces in every column but the last, where they stay and shift the columns on reading back.
+    /// spaces in every column.
     /// Existing files are overwritten.
     /// </summary>
     public static void WriteDataTableFile(DataTable source, string toFile, bool writeHeader=true)
@@ -215,7 +215,7 @@ namespace gecko.runtime
             string s = array[i].ToString().Replace(',', ' ');
             writer.Write(s + ",");
           }
-          writer.WriteLine(array[array.Length - 1].ToString());
+          writer.WriteLine(array[array.Length - 1].ToString().Replace(',', ' '));
         }
       }
     }

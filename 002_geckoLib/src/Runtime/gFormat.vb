@@ -277,10 +277,10 @@ Public Class gFormat
                         RundeBetrag = sBetrag
                     ElseIf sBetrag.EndsWith("8") Then
                         '8 -> 8 auf 10 aufrunden
-                        RundeBetrag = pBetrag + 0.02
+                        RundeBetrag = Math.Round(CDbl(sBetrag) + 0.02, 2)
                     ElseIf sBetrag.EndsWith("9") Then
                         '9 -> 9 auf 10 aufrunden
-                        RundeBetrag = pBetrag + 0.01
+                        RundeBetrag = Math.Round(CDbl(sBetrag) + 0.01, 2)
                     End If
                 End If
             End If
@@ -308,7 +308,7 @@ Public Class gFormat
                 Dim gerundeteDbl As String = fValue.ToString.Substring(0, PunktPos)
                 RundeBetrag = CLng(gerundeteDbl)
             Else
-                RundeBetrag = CLng(fValue)
+                RundeBetrag = CLng(Fix(fValue))
             End If
             RundeBetrag = RundeBetrag * einheit
         Catch

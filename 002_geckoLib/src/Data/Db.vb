@@ -410,6 +410,7 @@ Partial Public Class Db
         Dim beginIndex As Integer = connectString.IndexOf("PROVIDER", StringComparison.OrdinalIgnoreCase)
         If beginIndex <> -1 Then
             Dim endIndex As Integer = connectString.IndexOf(";", beginIndex)
+            If endIndex = -1 Then endIndex = connectString.Length
             If endIndex <> -1 And endIndex > beginIndex Then
             connectString = connectString.Remove(beginIndex, (endIndex - beginIndex))
                 If connectString.StartsWith(";") Then

@@ -94,6 +94,10 @@ namespace gecko.runtime
             if (p1 != -1)
             {
                 var p2 = connectString.IndexOf(";", p1);
+                if (p2 == -1)
+                {
+                    p2 = connectString.Length;
+                }
                 if (p2 != -1 && p2 > p1)
                 {
                     var providerValue = connectString.Substring(p1, p2 - p1);

@@ -48,6 +48,7 @@ namespace gecko.Tests
             Assert.Equal("Data Source=s;", DataLayerSqlClient.RemovePartString("Data Source=s;Password=p;User ID=u"));
             Assert.Equal("", DataLayerSqlClient.RemovePartString("Data Source=s"));
             Assert.Equal("Data Source=s;User ID=u", DataLayerSqlClient.AdjustProvider1("Provider=SQLOLEDB;Data Source=s;User ID=u"));
+            Assert.Equal("Data Source=s;", DataLayerSqlClient.AdjustProvider1("Data Source=s;Provider=SQLOLEDB"));
             Assert.Equal("Verbindungsparameter nicht definiert.", DataLayer.CheckConnectString("", Sql));
         }
 
@@ -221,8 +222,9 @@ namespace gecko.Tests
             Assert.Equal("Hauptgasse 1a", One(v)["STRASSE"]);
             Assert.Equal("Bern", v.Rows[0]["ORT"]);
             Assert.Equal("", DataLayerViews.CreateViewBuildingEntrance(cs2, Sql)); // again: dropped and made anew
+            Exec(cs2, "INSERT INTO GebEingang (ID, GEBID, EINGNR, GSTR, GEINR, STRID, LC) VALUES ('E3','G2','00','Hauptgasse','3','S1','N')");
             Assert.Equal("", DataLayerViews.CreateViewGebäudeHaupteingang(cs2, Sql));
-            Assert.Single(DataLayer.GetData("SELECT GEBID FROM v_Haupteingang", null, cs2, Sql).Rows);
+            Assert.Equal(2, DataLayer.GetData("SELECT GEBID FROM v_Haupteingang", null, cs2, Sql).Rows.Count);
         }
 
         // RT9
@@ -241,6 +243,10 @@ namespace gecko.Tests
                 Assert.Equal("Suisse", One(dt)["BEZ"]);
                 Assert.Equal("N", dt.Rows[0]["LC"]);
                 Assert.Equal("Suisse", DataLayerSqlClient.ExecuteScalar("SELECT BEZ FROM Tarif WHERE ID=@ID", Key("ID", "CH"), conn).Value);
+                Exec(cs, "UPDATE Tarif SET LC=NULL");
+                data = new[] { DataLayer.CreateDataColumn("BEZ", "Svizzera") };
+                Assert.Equal("", DataLayerSqlClient.UpdateTable("Tarif", Key("ID", "CH"), data, "u", conn).ErrorMessage);
+                Assert.Equal("Svizzera", One(DataLayerSqlClient.GetDataTable("SELECT BEZ FROM Tarif", null, conn).Table)["BEZ"]);
 
                 var miss = DataLayerSqlClient.ExecuteScalar("select top 1 LC from NoSuch", null, conn);
                 Assert.Equal("", miss.ErrorMessage);

@@ -9,13 +9,14 @@ namespace gecko.Tests
 {
     /// <summary>
     /// The service as mono-service runs it: its own App.config settings (written to a config file
-    /// of a separate AppDomain), OnStart, then one tick of its timer handler inside the pTime window.
+    /// of a separate AppDomain), OnStart, then two ticks of its timer handler inside the pTime window,
+    /// of which only the first runs the daily sync.
     /// </summary>
     public class DbBatchTests
     {
         public class Service : gecko.DbBatch.DbBatch
         {
-            public void Run() { OnStart(new string[0]); OnTimedEventMain(null, null); OnStop(); }
+            public void Run() { OnStart(new string[0]); OnTimedEventMain(null, null); OnTimedEventMain(null, null); OnStop(); }
         }
 
         public class Runner : MarshalByRefObject
@@ -83,6 +84,7 @@ namespace gecko.Tests
             Assert.Contains("Verarbeitung Verbindung_1 beendet.", log);
             Assert.Contains("Verarbeitung Verbindung_2: Connection to gecko DB not defined.", log);
             Assert.Contains("ConfigFile_3 not defined.", log);
+            Assert.Single(Regex.Matches(log, "Verbindungen gestartet"));
             Assert.Equal(2, DataLayer.GetData("SELECT ID FROM Adresse", null, geckoDb, TestDb.Sql, "", null).Rows.Count);
             Assert.Equal(1, DataLayer.GetData("SELECT ID FROM Besitzer WHERE ID='123'", null, geckoDb, TestDb.Sql, "", null).Rows.Count);
         }

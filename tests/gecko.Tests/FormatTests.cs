@@ -40,6 +40,7 @@ namespace gecko.Tests
             Assert.Equal(12.35, Format.RundeBetrag(12.33), 2);
             Assert.Equal(12.35, Format.RundeBetrag(12.36), 2);
             Assert.Equal(12.40, Format.RundeBetrag(12.38), 2);
+            Assert.Equal(12.40, Format.RundeBetrag(12.378), 3);
             Assert.Equal("08:00", Format.Zeit("8"));
             Assert.Equal("00:00", Format.Zeit("1:2:3"));
             Assert.Equal("03.04.2024", Format.Datum("3.4.2024"));

@@ -7,6 +7,7 @@ Public Class DataTests
         Assert.Equal(" Like '%abc'", Db.CreateSearchLike("*abc"))
         Assert.Equal(" Like '%abc%'", Db.CreateSearchLike("*abc*"))
         Assert.DoesNotContain("Provider", Db.RemoveProviderFromConnectString("Provider=SQLOLEDB;Data Source=127.0.0.1,1;Initial Catalog=x"))
+        Assert.DoesNotContain("Provider", Db.RemoveProviderFromConnectString("Data Source=127.0.0.1,1;Initial Catalog=x;Provider=SQLOLEDB"))
     End Sub
 
     <Fact>

@@ -67,6 +67,7 @@ Public Class RuntimeTests
     Public Sub RU5_ChecksAndFormats()
         Assert.Equal("08:30", gFormat.FormatEingabeZeit("830"))
         Assert.Equal(12.35, gFormat.RundeBetrag(12.37), 5)
+        Assert.Equal(12.4, gFormat.RundeBetrag(12.378), 5)
         Assert.Equal("", Check.IsVar(DBNull.Value))
         Assert.Equal("abc", Check.IsVar(" abc "))
         Assert.True(Check.IsDate("31.12.2025"))

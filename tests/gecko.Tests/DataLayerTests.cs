@@ -28,7 +28,6 @@ namespace gecko.Tests
         static DataColumn[] Key(string col, string val) =>
             DataLayer.CollectKeyColumns(new List<DataLayer.GetDataColumnResult> { DataLayer.GetDataColumn(col, val) });
 
-        // RT1
         [Fact]
         public void ProviderDetectionConnectionCheckAndStringParts()
         {
@@ -52,7 +51,6 @@ namespace gecko.Tests
             Assert.Equal("Verbindungsparameter nicht definiert.", DataLayer.CheckConnectString("", Sql));
         }
 
-        // RT2
         [Fact]
         public void ReadsRowsValuesAndLogsErrors()
         {
@@ -77,7 +75,6 @@ namespace gecko.Tests
             Assert.Contains("NoSuchTable", File.ReadAllText(log));
         }
 
-        // RT3
         [Fact]
         public void UpsertsWithAuditColumnsAndDeletes()
         {
@@ -109,7 +106,6 @@ namespace gecko.Tests
             Assert.NotEqual("", DataLayer.ExecuteSqlCommand("UPDATE NoSuch SET A=1", cs, Sql).ErrorMessage);
         }
 
-        // RT4
         [Fact]
         public void WritesBlobs()
         {
@@ -130,7 +126,6 @@ namespace gecko.Tests
             Assert.False(DataLayer.IsBlobField("Portal_Users", "BEZ"));
         }
 
-        // RT5
         [Fact]
         public void ProbesAndChangesColumnsAndTables()
         {
@@ -153,7 +148,7 @@ namespace gecko.Tests
             Assert.StartsWith("Es werden nur", DataLayer.DbTextFieldTo("Tarif", "BEZ", DataLayer.FieldType.Date, cs, Sql));
 
             Exec(cs, "UPDATE Tarif SET CODE='ABCDE'");
-            Assert.Equal("", DataLayer.DbTextFieldResize("Tarif", "CODE", 10, cs, Sql)); // without the OLE DB size probe (D12)
+            Assert.Equal("", DataLayer.DbTextFieldResize("Tarif", "CODE", 10, cs, Sql)); // without the OLE DB size probe
             Assert.Equal("ABCDE", DataLayer.GetSingleStringValue("SELECT CODE FROM Tarif", null, cs, Sql));
             Assert.False(DataLayer.DbFieldExists("Tarif", "TempFeld", cs, Sql));
             Assert.Equal("", DataLayer.DbFieldDelete("Tarif", "CODE", cs, Sql));
@@ -162,7 +157,6 @@ namespace gecko.Tests
             Assert.False(DataLayer.DbTableExists("Tarif", cs, Sql));
         }
 
-        // RT6
         [Fact]
         public void SchemaCatalogueEditableTableAndUpgrade()
         {
@@ -190,7 +184,6 @@ namespace gecko.Tests
             Assert.True(DataLayer.DbTableExists("Journal", cs, Sql));
         }
 
-        // RT7
         [Fact]
         public void UpgradeStepsAndViews()
         {
@@ -227,7 +220,6 @@ namespace gecko.Tests
             Assert.Equal(2, DataLayer.GetData("SELECT GEBID FROM v_Haupteingang", null, cs2, Sql).Rows.Count);
         }
 
-        // RT9
         [Fact]
         public void SqlClientOnCallerHeldConnection()
         {

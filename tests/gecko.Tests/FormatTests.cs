@@ -32,7 +32,7 @@ namespace gecko.Tests
             Assert.Equal("Zeitangabe Von..Bis nicht plausibel.", Validation.ValidateZeitVonBis1("08:00", "07:00"));
         }
 
-        // RT11: rounding branches, short forms, config file
+        // Rounding branches, short forms, config file
         [Fact]
         public void RoundsParsesAndReadsConfig()
         {
@@ -60,7 +60,7 @@ namespace gecko.Tests
             Assert.NotEqual(FormatValue.NewGUID(), FormatValue.NewGUID());
         }
 
-        // RT12: validity ranges, e-mail, time messages, bytes
+        // Validity ranges, e-mail, time messages, bytes
         [Fact]
         public void ChecksValidityMailTimesAndBytes()
         {
@@ -90,7 +90,6 @@ namespace gecko.Tests
             Assert.Null(Validation.ToByte("5"));
         }
 
-        // RT19
         [Fact]
         public void NamesModulesAndBillingBases()
         {

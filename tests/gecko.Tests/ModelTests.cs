@@ -26,7 +26,6 @@ namespace gecko.Tests
             return d;
         }
 
-        // RT14
         [Fact]
         public void AddsUsersLogsInAndChangesPassword()
         {
@@ -58,7 +57,6 @@ namespace gecko.Tests
             Assert.Equal("Datenbankverbindung konnte nicht korrekt ermittelt werden.", Users.AddUser("a", "b", "c", "", "", Sql).ErrorMessage);
         }
 
-        // RT15
         [Fact]
         public void CreatesAndReadsGuestActions()
         {
@@ -79,7 +77,6 @@ namespace gecko.Tests
             Assert.Equal(0, GuestActions.GetAction("nope", cs).ActionID);
         }
 
-        // RT16
         [Fact]
         public void ReadsAccountConnectStringAndProxy()
         {
@@ -100,7 +97,6 @@ namespace gecko.Tests
             Assert.Null(Modelle.Proxy.Set(srv));
         }
 
-        // RT17
         [Fact]
         public void FindsPlaceNameForPostcode()
         {
@@ -116,7 +112,6 @@ namespace gecko.Tests
             Assert.Equal("", KarteienModel.PLZ.OrtsnameForPlz("8000", ""));
         }
 
-        // RT10
         [Fact]
         public void XmlFileAsTableAndExcelXml()
         {
@@ -149,7 +144,6 @@ namespace gecko.Tests
             Assert.Equal(3, DataLayerXml.OpenFile(xls, new[] { "A", "B", "C" }, false).Rows.Count);
         }
 
-        // RT13
         [Fact]
         public void EncryptsStringsPasswordsAndXmlFiles()
         {
@@ -170,7 +164,6 @@ namespace gecko.Tests
             Assert.Null(Encryption.XmlFile.Decrypt(src)); // not encrypted
         }
 
-        // RT18
         [Fact]
         public void ReadsAndWritesTextFiles()
         {

@@ -1,4 +1,4 @@
-' Tests of the Bau area (JOBS.md B1–B21) against the SQL Server stand-in.
+' Tests of the Bau area against the SQL Server stand-in.
 Imports gecko.Lib.Bau
 
 Public Class BauTests
@@ -18,8 +18,7 @@ Public Class BauTests
         Assert.Equal("", Parzellen.Add(fall, "00", ids, "admin", cs))
     End Sub
 
-    ' B1
-    <Fact> Public Sub B1_Dossier_Save_GetItem()
+    <Fact> Public Sub Dossier_Save_GetItem()
         Dim cs = TestDb.NewDb("PenKopf", "BauPRO")
         Assert.Equal({"", ""}, NewDossier(cs, "2024-001", "EFH Muster"))
         Assert.Equal({"", ""}, NewDossier(cs, "2024-002", "MFH Beispiel"))
@@ -43,8 +42,7 @@ Public Class BauTests
         Assert.Equal("EFH Neu", Dossier.Bezeichnung("2024-001", "00", cs))
     End Sub
 
-    ' B2
-    <Fact> Public Sub B2_Dossier_Listendaten()
+    <Fact> Public Sub Dossier_Listendaten()
         Dim cs = TestDb.NewDb("PenKopf", "PenParz", "PenParzGeb", "PenEins")
         NewDossier(cs, "2024-001", "EFH")
         Parz(cs, "2024-001", "A1", "A2")
@@ -62,8 +60,7 @@ Public Class BauTests
         Assert.Equal(2, CInt(Dossier.AnzahlEinsprachen("2024-001", "00", cs)))
     End Sub
 
-    ' B3
-    <Fact> Public Sub B3_Dossier_Fristgutschrift()
+    <Fact> Public Sub Dossier_Fristgutschrift()
         Dim cs = TestDb.NewDb("PenVern", "PenEins", "SollStdDt")
         ' only returned consultations count: AMT2 has a date but is not back
         TestDb.Exec(cs, "INSERT INTO PenVern (FALLID, ZNR, ID, TYP, RETOUR, RETOURDT, LC) VALUES ('2024-001','00','AMT1','E','J','09.02.2024','N')")
@@ -83,8 +80,7 @@ Public Class BauTests
         Assert.Equal(8L, Dossier.GutschriftVernehmlassung("2025-001", "00", "10.03.2025", True, cs))
     End Sub
 
-    ' B4
-    <Fact> Public Sub B4_Dossier_Verfahren_einrichten()
+    <Fact> Public Sub Dossier_Verfahren_einrichten()
         Dim cs = TestDb.NewDb("PenKopf", "PenPos", "PenPosFolge", "PenVern", "PenAufgabe", "KPunkt", "Baurecht", "Adresse", "MyInternCode")
         NewDossier(cs, "2024-001", "EFH")
         TestDb.Exec(cs, "INSERT INTO KPunkt (MODUL, BEREICH, ID, FOLGE, BEZ, VERANTW, LC) VALUES ('BAKO','01','K02','02','Vorprüfung','admin','N')")
@@ -105,8 +101,7 @@ Public Class BauTests
         Assert.Equal("GEB1", One(cs, "SELECT ID FROM PenAufgabe WHERE FALLID='2024-001'"))
     End Sub
 
-    ' B5
-    <Fact> Public Sub B5_Dossier_Statuskontrolle()
+    <Fact> Public Sub Dossier_Statuskontrolle()
         Dim cs = TestDb.NewDb("PenKopf", "PenPos", "BauPRO", "PenStatus", "Akte", "AkteFlow", "AkteJour", "PenAufgabe", "KPunkt")
         NewDossier(cs, "2024-001", "EFH") : NewDossier(cs, "2024-002", "MFH")
         TestDb.Exec(cs, "UPDATE PenKopf SET ABSCHLUSS='E' WHERE ID='2024-001'")
@@ -127,8 +122,7 @@ Public Class BauTests
         Assert.Equal("E", Dossier.StatusAktuell("2024-002", "00", cs))
     End Sub
 
-    ' B6
-    <Fact> Public Sub B6_Dossier_Kopieren_Rename_Delete()
+    <Fact> Public Sub Dossier_Kopieren_Rename_Delete()
         Dim cs = TestDb.NewDb("PenKopf", "PenPos", "PenParz", "PenParzGeb", "PenAdr", "BauPRO", "Notiz", "Verfahren", "TraktandenPos", "Faktura")
         NewDossier(cs, "2024-001", "EFH")
         Parz(cs, "2024-001", "A1")
@@ -166,8 +160,7 @@ Public Class BauTests
         Assert.StartsWith("Es können nur eingegangene", Dossier.Teilen("2024-001", "", Params(), "admin", cs).Message)
     End Sub
 
-    ' B7
-    <Fact> Public Sub B7_Dossier_CreateMail()
+    <Fact> Public Sub Dossier_CreateMail()
         Dim cs = TestDb.NewDb("PenKopf", "PenAdr", "PenParz", "PenParzGeb", "Adresse", "MyInternCode", "BauPRO", "v_land")
         For Each f In {"2024-001", "2024-002"}
             Assert.Equal({"", ""}, New Dossier.Item With {.Bereich = "01", .ID = f, .Bezeichnung = "B" & f, .Bauvorhaben = "Vorhaben " & f}.Save(True, "admin", cs))
@@ -181,8 +174,7 @@ Public Class BauTests
         Assert.Equal("Baugesuch 2024-002", m2(0)) : Assert.Contains("Vorhaben 2024-002", m2(1)) : Assert.DoesNotContain("Muster", m2(1))
     End Sub
 
-    ' B8
-    <Fact> Public Sub B8_DossierAdressen()
+    <Fact> Public Sub DossierAdressen_Save()
         Dim cs = TestDb.NewDb("PenAdr", "Adresse", "Besitzer")
         Adresse(cs, "A17", "Muster") : Adresse(cs, "A18", "Planer")
         Assert.Equal("", New DossierAdressen.Item With {.FallID = "2024-001", .FallZNR = "1", .AdressID = "A17", .Gruppe = "H"}.Save(True, "admin", cs))
@@ -199,8 +191,7 @@ Public Class BauTests
         Assert.Equal("", DossierAdressen.Planverfasser("2024-001", "01", cs))
     End Sub
 
-    ' B9
-    <Fact> Public Sub B9_Grundeigentuemer_Add()
+    <Fact> Public Sub Grundeigentuemer_Add()
         Dim cs = TestDb.NewDb("PenParz", "PenAdr", "Besitzer", "Adresse", "Parzelle", "ParzRechte")
         Parz(cs, "2024-001", "A1", "A2")
         For Each a In {"A17", "A18", "A19"}
@@ -222,8 +213,7 @@ Public Class BauTests
         Assert.Equal("", Grundeigentümer.Add("2024-009", "00", "admin", cs))
     End Sub
 
-    ' B10
-    <Fact> Public Sub B10_Anstoesser()
+    <Fact> Public Sub Anstoesser()
         Dim cs = TestDb.NewDb("PenParz", "PenVern", "Besitzer", "Adresse", "Anstoss", "Parzelle", "ParzRechte")
         Parz(cs, "2024-001", "A1")
         Adresse(cs, "A20", "Nachbar") : Adresse(cs, "A21", "Nachbarin")
@@ -251,8 +241,7 @@ Public Class BauTests
         Assert.Equal("2", One(cs, "SELECT COUNT(*) FROM PenVern WHERE TYP='A'"))
     End Sub
 
-    ' B11
-    <Fact> Public Sub B11_Vernehmlassung()
+    <Fact> Public Sub Vernehmlassung_Update()
         Dim cs = TestDb.NewDb("PenVern", "Adresse")
         Adresse(cs, "AMT1", "Bauamt") : Adresse(cs, "AMT2", "Feuerpolizei")
         Assert.Equal("", Vernehmlassung.Update("2024-001", "00", "AMT1", "01.02.2024", "", "-", "", "admin", cs))
@@ -266,8 +255,7 @@ Public Class BauTests
         Assert.Equal(1, Vernehmlassung.GetItems("2024-001", "00", cs).Rows.Count)
     End Sub
 
-    ' B12
-    <Fact> Public Sub B12_Einsprachen()
+    <Fact> Public Sub Einsprachen_Add()
         Dim cs = TestDb.NewDb("PenEins", "Adresse")
         Adresse(cs, "A17", "Muster") : Adresse(cs, "A18", "Meier")
         Assert.Equal("", Einsprachen.Add("2024-001", "00", "A17", "05.02.2024", "", "txt", False, "", "admin", cs))
@@ -282,8 +270,7 @@ Public Class BauTests
         Assert.Equal("1", One(cs, "SELECT COUNT(*) FROM PenEins"))
     End Sub
 
-    ' B13
-    <Fact> Public Sub B13_Auflagen()
+    <Fact> Public Sub Auflagen_Add()
         Dim cs = TestDb.NewDb("PenAufl", "Stamm")
         TestDb.Exec(cs, "INSERT INTO Stamm (TYP, ID, BEZ, VIEWORDER, LC) VALUES ('O','O12','Auflage X',1,'N')")
         TestDb.Exec(cs, "INSERT INTO Stamm (TYP, ID, BEZ, VIEWORDER, LC) VALUES ('O','O13','Auflage Y',2,'N')")
@@ -299,8 +286,7 @@ Public Class BauTests
         Assert.Equal(5, Auflagen.Fristencodes().Count)
     End Sub
 
-    ' B14
-    <Fact> Public Sub B14_Parzellen_und_Gebaeude()
+    <Fact> Public Sub Parzellen_und_Gebaeude()
         Dim cs = TestDb.NewDb("PenParz", "PenParzGeb", "PenKopf", "Gebaeude", "GebEingang", "Strasse", "Parzelle", "Stamm", "MyInternCode")
         NewDossier(cs, "2024-001", "EFH") : NewDossier(cs, "2024-002", "Garage")
         Assert.Equal("", Parzellen.Add("2024-001", "00", {"A1", "A2"}, "admin", cs))
@@ -330,8 +316,7 @@ Public Class BauTests
         Assert.Equal({"G1", "G3"}, Rows(cs, "SELECT GEBID FROM PenParzGeb WHERE FALLID='2024-002' ORDER BY GEBID").Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString.Trim).ToArray)
     End Sub
 
-    ' B15
-    <Fact> Public Sub B15_Basis_Meilensteine_und_Kosten()
+    <Fact> Public Sub Basis_Meilensteine_und_Kosten()
         Dim cs = TestDb.NewDb("PenPos", "PenAufgabe", "MyInternCode")
         Dim p = Params()
         Assert.True(gecko.Lib.Bau.Basis.FolgeNrNext("2024-001", "00", p.BakoBauEingang, p, cs))
@@ -357,8 +342,8 @@ Public Class BauTests
         Assert.Equal(2, gecko.Lib.Bau.Basis.GetBauAufaben1(cs).Count)
     End Sub
 
-    ' B16 (HeaderItem FOLGE1, FOLGE1_ID/_BEZ/_VERANTW)
-    <Fact> Public Sub B16_Basis_AddAkteToGeschaeftskontrolle()
+    ' HeaderItem FOLGE1, FOLGE1_ID/_BEZ/_VERANTW
+    <Fact> Public Sub Basis_AddAkteToGeschaeftskontrolle()
         Dim cs = TestDb.NewDb("HEADERPEN", "KPunkt", "Pendenz", "PendenzAdr", "PendenzParz", "PendenzAdrParz", "PenParz", "PenAdr", "PendenzPos", "Adresse", "Besitzer", "Parzelle", "v_land")
         TestDb.Exec(cs, "INSERT INTO HEADERPEN (BEREICH, HEAD_FOLGE1, LC) VALUES ('BG','01','N')")
         TestDb.Exec(cs, "INSERT INTO KPunkt (MODUL, BEREICH, ID, FOLGE, BEZ, VERANTW, LC) VALUES ('PEKO','BG','K1','01','Eingang Gesuch','chef','N')")
@@ -394,8 +379,7 @@ Public Class BauTests
         Assert.Equal("", Dossier.AddBaustatProject1(fall, "00", "4 - Neubau ohne Abbruch", Params(), "admin", cs))
     End Sub
 
-    ' B17
-    <Fact> Public Sub B17_Statistik8_Projekt()
+    <Fact> Public Sub Statistik8_Projekt()
         Dim cs = StatistikDb()
         NewProjekt(cs, "2024-001", 1250000) : NewProjekt(cs, "2024-002", 480000)
         Dim r = Rows(cs, "SELECT PROJKOST, VERBUCHT, BSJAHR FROM BauPRO WHERE FALLID='2024-001'")
@@ -409,8 +393,8 @@ Public Class BauTests
         Assert.Null(Statistik8.Projekt.GetItem("2024-002", "00", Params(), cs))
     End Sub
 
-    ' B18 (Gebäude/Wohnung Items y/aa, UnbindFromProject argument order)
-    <Fact> Public Sub B18_Statistik8_Gebaeude()
+    ' Gebäude/Wohnung Items y/aa, UnbindFromProject argument order
+    <Fact> Public Sub Statistik8_Gebaeude()
         Dim cs = StatistikDb()
         NewProjekt(cs, "2024-001", 1250000)
         Assert.Equal("", Statistik8.Gebäude.Add("2024-001", "00", "", "4 - Neubau ohne Abbruch", Params(), "admin", cs))
@@ -433,8 +417,7 @@ Public Class BauTests
         Assert.Equal("1", One(cs, "SELECT COUNT(*) FROM BauBuilding WHERE LC<>'J'"))
     End Sub
 
-    ' B19
-    <Fact> Public Sub B19_Statistik8_Status()
+    <Fact> Public Sub Statistik8_Status()
         Dim cs = StatistikDb()
         NewProjekt(cs, "2024-001", 1250000)
         Statistik8.Gebäude.Add("2024-001", "00", "", "4 - Neubau ohne Abbruch", Params(), "admin", cs)
@@ -457,8 +440,7 @@ Public Class BauTests
         Assert.Equal("2024", One(cs, "SELECT WBAUJ FROM Wohnung WHERE ID='WG6'"))
     End Sub
 
-    ' B20
-    <Fact> Public Sub B20_Statistik8_Export_und_Abschluss()
+    <Fact> Public Sub Statistik8_Export_und_Abschluss()
         Dim cs = StatistikDb()
         NewProjekt(cs, "2024-001", 1250000) : NewProjekt(cs, "2024-002", 480000)
         Statistik8.Gebäude.Add("2024-001", "00", "", "4 - Neubau ohne Abbruch", Params(), "admin", cs)
@@ -483,8 +465,7 @@ Public Class BauTests
         Assert.Equal("0000", One(cs, "SELECT JAHR FROM BauBuilding WHERE GEBID='G5'"))
     End Sub
 
-    ' B21
-    <Fact> Public Sub B21_Codelisten()
+    <Fact> Public Sub Codelisten()
         Assert.Equal("73 - Mehrfamilienhaus (Wohnungen)", Statistik8.Projekt.TypBauwerkToString("6273"))
         Assert.Equal("Projekt abgeschlossen", Statistik8.NameOfProjektStatus("6704"))
         Assert.Equal("", Statistik8.Projekt.TypBauwerkToString("9999"))

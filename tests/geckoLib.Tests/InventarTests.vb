@@ -1,7 +1,7 @@
 Imports gecko.Lib
 Imports gecko.Lib.Karteien.Mandant
 
-' Jobs I1–I23 (shared/JOBS.md): Rapport, Stempelung, Inventar, Finanzbuchhaltung, Controlling, Basis.
+' Tests of Rapport, Stempelung, Inventar, Finanzbuchhaltung, Controlling, Basis.
 Public Class InventarTests
 
     Private Shared ReadOnly RappTables As String() = {"Stunden", "Stamm", "StammJahr", "StammMonat", "SollStd", "SollStdDt", "Mandant", "MyInternCode", "ZeitKarte", "StdZuschlag"}
@@ -27,9 +27,8 @@ Public Class InventarTests
         Ins(cs, "SollStd", "ID, JAHR, KALENDER, TAG1, TAG2, TAG3, TAG4, TAG5", "'P1','2025','-'," & t & "," & t & "," & t & "," & t & "," & t)
     End Sub
 
-    '---------------------------------------------------------------- I1
     <Fact>
-    Public Sub I1_HourTotals()
+    Public Sub HourTotals()
         Dim cs = TestDb.NewDb(RappTables)
         Konto(cs, "K1", "V") : Konto(cs, "A1", "F")
         Std(cs, "s1", "M1", "K1", #3/3/2025#, 4) : Std(cs, "s2", "M1", "A1", #3/3/2025#, 2)
@@ -44,9 +43,8 @@ Public Class InventarTests
         Assert.Equal(2, dt.Rows.Count)
     End Sub
 
-    '---------------------------------------------------------------- I2
     <Fact>
-    Public Sub I2_CheckEingabe()
+    Public Sub CheckEingabe()
         Dim cs = TestDb.NewDb(RappTables)
         Konto(cs, "K1", "V", "B1", "S", "KS100")
         Ins(cs, "Stamm", "TYP, ID, BEZ, GULTIGVON, GULTIGBIS", "'S','KS100','Kostenstelle','-','-'")
@@ -64,9 +62,8 @@ Public Class InventarTests
         Assert.NotEqual("", Rapport.Prüfung.CheckEingabe(it, Nothing, "", True).ErrorMessage)
     End Sub
 
-    '---------------------------------------------------------------- I3
     <Fact>
-    Public Sub I3_LocksAndErrorList()
+    Public Sub LocksAndErrorList()
         Dim cs = TestDb.NewDb(RappTables)
         Ins(cs, "MyInternCode", "GRUPPE, ID, BEZ, OPTION1", "'BUCHJ','2024','Jahr 2024','J'")
         Assert.True(Rapport.Data.BuchPeriodeIsClosed("15.06.2024", False, cs))
@@ -82,9 +79,8 @@ Public Class InventarTests
         Assert.False(Rapport.Data.KontoIsGesperrt("K1", "B1", True, cs))
     End Sub
 
-    '---------------------------------------------------------------- I4
     <Fact>
-    Public Sub I4_HoursEntries()
+    Public Sub HoursEntries()
         Dim cs = TestDb.NewDb(RappTables)
         For Each d In {"03.03.2025", "04.03.2025"}
             Dim it As New Rapport.Stunden.Item With {.BereichID = "B1", .RessourceID = "M1", .KontoID = "K1", .BuchDatum = d, .Menge = "4", .ZeitVon = "08:00", .ZeitBis = "12:00"}
@@ -102,9 +98,8 @@ Public Class InventarTests
         Assert.Equal("ID nicht definiert", Rapport.Stunden.Storniere("", "M1", cs))
     End Sub
 
-    '---------------------------------------------------------------- I5
     <Fact>
-    Public Sub I5_HourlyRates()
+    Public Sub HourlyRates()
         Dim cs = TestDb.NewDb(RappTables)
         Ins(cs, "Stamm", "TYP, ID, BEZ, GULTIGVON, GULTIGBIS, VSATZ", "'M','M1','Muster','-','-',80")
         Ins(cs, "StammJahr", "JAHR, ID, TYP, VSATZ", "'2025','M1','M',95")
@@ -113,9 +108,8 @@ Public Class InventarTests
         Assert.Equal(110.0F, Rapport.Data.StdAnsatz("M2", "03.03.2025", "", cs))
     End Sub
 
-    '---------------------------------------------------------------- I6
     <Fact>
-    Public Sub I6_MonthlyTarget()
+    Public Sub MonthlyTarget()
         Dim cs = TestDb.NewDb(RappTables)
         Mitarbeiter(cs, 8.4)
         Dim p As New CurrentParameter()
@@ -125,9 +119,8 @@ Public Class InventarTests
         Assert.Equal(168.0F, Rapport.Data.RechneMonatssoll("P1", "", {8, 8, 8, 8, 8}, "03.2025", cs))
     End Sub
 
-    '---------------------------------------------------------------- I7
     <Fact>
-    Public Sub I7_BucheVerfallGLZ()
+    Public Sub BucheVerfallGLZ()
         Dim cs = TestDb.NewDb(RappTables)
         Mitarbeiter(cs, 8, 20, 18)
         Konto(cs, "K1", "V") : Konto(cs, "KV", "K")
@@ -183,9 +176,8 @@ Public Class InventarTests
         Assert.Equal(0.0F, s.IST_LP_Monat_Std(1))
     End Sub
 
-    '---------------------------------------------------------------- I8
     <Fact>
-    Public Sub I8_ClockInOut()
+    Public Sub ClockInOut()
         Dim cs = TestDb.NewDb(RappTables)
         Assert.Equal("Gehen ohne Kommen-Stempelung nicht möglich.", Rapport.Stempelung.AutoStempel("M1", True, "u", cs, "07:00")(0))
         Assert.Equal("", Rapport.Stempelung.AutoStempel("M1", False, "u", cs, "07:30")(0))
@@ -214,9 +206,8 @@ Public Class InventarTests
         Assert.False(Rapport.Stempelung.Validate("", "08:00"))
     End Sub
 
-    '---------------------------------------------------------------- I9
     <Fact>
-    Public Sub I9_DailyCheck()
+    Public Sub DailyCheck()
         Dim cs = TestDb.NewDb(RappTables)
         Ins(cs, "ZeitKarte", "ID, RESSOURCE, DATUM, DATSORT, LFNR, FZ, VON, BIS, ZIST", "'z1','M1','03.03.2025','2025.03.03','1','V','09:00','12:00',3")
         Ins(cs, "ZeitKarte", "ID, RESSOURCE, DATUM, DATSORT, LFNR, FZ, VON, BIS, ZIST", "'z2','M1','03.03.2025','2025.03.03','2','N','12:10','17:00',4.83")
@@ -232,9 +223,8 @@ Public Class InventarTests
         Assert.NotEqual("", Rapport.Stempelung.Kontrolle(Rapport.Stempelung.Kontrollliste(), "M1", "03.03.2025", plan, cs).ErrMessage)
     End Sub
 
-    '---------------------------------------------------------------- I10
     <Fact>
-    Public Sub I10_Verteilen()
+    Public Sub Verteilen()
         Dim cs = TestDb.NewDb(RappTables)
         Konto(cs, "P1", "P") : Konto(cs, "I1", "I")
         Ins(cs, "ZeitKarte", "ID, RESSOURCE, DATUM, DATSORT, LFNR, FZ, VON, BIS, ZIST", "'z1','M1','03.03.2025','2025.03.03','1','V','08:00','16:00',8")
@@ -262,7 +252,6 @@ Public Class InventarTests
         Assert.Equal(8.0, Math.Round(CDbl(Value(cs, "SELECT SUM(MENGE) FROM Stunden")), 6))
     End Sub
 
-    '---------------------------------------------------------------- I11
     Private Shared Function ObjektDef() As String
         Dim f = Path.Combine(Path.GetTempPath(), "objdef-" & Guid.NewGuid().ToString("N") & ".xml")
         File.WriteAllText(f, "<ObjektDef><stempelung><CODE>5</CODE><KONTO>F1</KONTO></stempelung></ObjektDef>")
@@ -270,7 +259,7 @@ Public Class InventarTests
     End Function
 
     <Fact>
-    Public Sub I11_PresentoImport()
+    Public Sub PresentoImport()
         Dim cs = TestDb.NewDb(RappTables)
         Ins(cs, "Stamm", "TYP, ID, BEREICH, BEZ, GULTIGVON, GULTIGBIS", "'M','M1','B1','Muster','-','-'")
         Dim pz = TestDb.NewConnectString()
@@ -294,9 +283,8 @@ Public Class InventarTests
         Assert.StartsWith("Presento: Personal-Nr. 999", imp.ImportiereStempelungen("M1", "999", #3/4/2025#, ObjektDef(), pz, cs))
     End Sub
 
-    '---------------------------------------------------------------- I12
     <Fact>
-    Public Sub I12_KrutecImport()
+    Public Sub KrutecImport()
         Dim cs = TestDb.NewDb(RappTables)
         Ins(cs, "Stamm", "TYP, ID, BEREICH, BEZ, GULTIGVON, GULTIGBIS", "'M','M1','B1','Muster','-','-'")
         Dim dir = Path.Combine(Path.GetTempPath(), "krutec-" & Guid.NewGuid().ToString("N"))
@@ -321,7 +309,6 @@ Public Class InventarTests
         Assert.Equal("N", dt.Rows(1)("FZ"))
     End Sub
 
-    '---------------------------------------------------------------- I13–I18
     Private Shared ReadOnly InvTables As String() = {"Inventar", "InventarBuch", "InventarHist", "InventarKlasse", "InventarDok", "Stamm", "MyInternCode", "Mandant", "Portal_Handbuch", "QmsPendenz"}
 
     Private Shared Function Klasse500(cs As String) As String
@@ -336,7 +323,7 @@ Public Class InventarTests
     End Function
 
     <Fact>
-    Public Sub I13_AssetMasterData()
+    Public Sub AssetMasterData()
         Dim cs = TestDb.NewDb(InvTables)
         Assert.Equal("", Klasse500(cs))
         Assert.Equal("", Anlage("AN1", 10000).Save(True, False, "u", cs))
@@ -357,7 +344,7 @@ Public Class InventarTests
     End Sub
 
     <Fact>
-    Public Sub I14_Valuation()
+    Public Sub Valuation()
         Dim cs = TestDb.NewDb(InvTables)
         Ins(cs, "InventarBuch", "ID, TYP, ANLAGE, ZNR, AREAID, BETRAG, JAHR, BUCHDT, DATSORT", "'b1','AZ','AN1','000','A1',10000,'2024','01.07.2024','2024.07.01'")
         Ins(cs, "InventarBuch", "ID, TYP, ANLAGE, ZNR, AREAID, BETRAG, JAHR, BUCHDT, DATSORT", "'b2','AF','AN1','000','A1',1000,'2024','31.12.2024','2024.12.31'")
@@ -369,7 +356,7 @@ Public Class InventarTests
     End Sub
 
     <Fact>
-    Public Sub I15_YearlyDepreciation()
+    Public Sub YearlyDepreciation()
         Dim cs = TestDb.NewDb(InvTables)
         Assert.Equal("", Klasse500(cs))
         Ins(cs, "Stamm", "TYP, ID, BEZ, FIBUKTO, GULTIGVON, GULTIGBIS", "'Y','3301','Kalk. Abschreibungen','3901','-','-'")
@@ -392,7 +379,7 @@ Public Class InventarTests
     End Sub
 
     <Fact>
-    Public Sub I16_EntriesAndHistory()
+    Public Sub EntriesAndHistory()
         Dim cs = TestDb.NewDb(InvTables)
         Dim h1 As New Inventar.History.Item With {.AreaID = "A1", .InventarNR = "AN1", .InventarZNR = "0", .Gruppe = "REP", .Datum = "03.03.2025", .Betrag = 500}
         Dim h2 As New Inventar.History.Item With {.AreaID = "A1", .InventarNR = "AN1", .InventarZNR = "0", .Gruppe = "REP", .Datum = "04.03.2025", .Betrag = 300}
@@ -415,7 +402,7 @@ Public Class InventarTests
     End Sub
 
     <Fact>
-    Public Sub I17_AssetClasses()
+    Public Sub AssetClasses()
         Dim cs = TestDb.NewDb(InvTables)
         Assert.Equal("", Klasse500(cs))
         Assert.Equal("", Inventar.Klasse.Copy("500", "501", "u", "A1", cs)(0))
@@ -428,7 +415,7 @@ Public Class InventarTests
     End Sub
 
     <Fact>
-    Public Sub I18_Hrm2AndRepair()
+    Public Sub Hrm2AndRepair()
         Assert.Equal("710", Inventar.HRM2.ExtraktFunktionFromKonto("", "503", "", True, ""))
         Assert.Equal("7200", Inventar.HRM2.ExtraktFunktionFromKonto("", "503", "", False, ""))
         Assert.Equal("090", Inventar.HRM2.ExtraktFunktionFromKonto("", "999", "", True, ""))
@@ -442,9 +429,8 @@ Public Class InventarTests
         Assert.True(r.HtmlBody.Contains("500 Hochbauten: Kategorie 1400"), r.HtmlBody)
     End Sub
 
-    '---------------------------------------------------------------- I19
     <Fact>
-    Public Sub I19_FibuEntries()
+    Public Sub FibuEntries()
         Dim cs = TestDb.NewDb("FibuBuchung", "Stamm", "Adresse")
         Dim b1 As New Finanzbuchhaltung.Buchung.Item With {.AreaID = "A1", .BuchungsTYP = "HB", .BuchungsDatum = "03.03.2025", .KontoSoll = "1000", .KontoHaben = "3000", .Betrag = 100}
         Dim b2 As New Finanzbuchhaltung.Buchung.Item With {.AreaID = "A1", .BuchungsTYP = "HB", .BuchungsDatum = "04.03.2025", .KontoSoll = "1000", .KontoHaben = "3000", .Betrag = 200}
@@ -466,9 +452,8 @@ Public Class InventarTests
         Assert.Equal("J", Value(cs, "SELECT LC FROM FibuBuchung WHERE BELEG='2025-1001'"))
     End Sub
 
-    '---------------------------------------------------------------- I20–I21
     <Fact>
-    Public Sub I20_CardFigures()
+    Public Sub CardFigures()
         Dim cs = TestDb.NewDb("cfCockpitData", "cfCockpitZeile", "MyInternCode", "Meldung")
         Dim k As New Controlling.Karten.Item With {.BuchJahr = "2024", .Controllingkarte = "Bau", .Indikator = "X", .WertSoll = 50}
         k.WertMonat(1) = 3 : k.WertMonat(3) = 5
@@ -487,7 +472,7 @@ Public Class InventarTests
     End Sub
 
     <Fact>
-    Public Sub I21_CardLinesAndDefaultCards()
+    Public Sub CardLinesAndDefaultCards()
         Dim cs = TestDb.NewDb("cfCockpitData", "cfCockpitZeile", "MyInternCode", "Meldung")
         Assert.Equal("", Controlling.Karten.AddDefaultKarteBauamt("u", cs)(0))
         Assert.Equal("Bau", Value(cs, "SELECT ID FROM MyInternCode WHERE GRUPPE='QKARTE'"))
@@ -506,9 +491,8 @@ Public Class InventarTests
         Assert.Equal("1", Value(cs, "SELECT COUNT(LC) FROM cfCockpitZeile WHERE ID='Z2'"))
     End Sub
 
-    '---------------------------------------------------------------- I22–I23
     <Fact>
-    Public Sub I22_InvoicePositions()
+    Public Sub InvoicePositions()
         Dim cs = TestDb.NewDb("Faktura", "Stamm", "MyInternCode", "Stunden")
         Ins(cs, "Stamm", "TYP, ID, BEREICH, BEZ, TAXID, GULTIGVON, GULTIGBIS", "'E','G1','VM','Gebühr','T8','-','-'")
         Ins(cs, "MyInternCode", "GRUPPE, ID, BEZ, OPTION1", "'TAXID','T8','MWST 8.1','8.1'")
@@ -543,7 +527,7 @@ Public Class InventarTests
     End Sub
 
     <Fact>
-    Public Sub I23_JournalAndInvoices()
+    Public Sub JournalAndInvoices()
         Dim cs = TestDb.NewDb("BuchRechnung", "Buchung", "FibuBuchung", "Adresse", "Stunden", "Faktura", "Stamm")
         Ins(cs, "Adresse", "ID, BEZ1, NACHNAME, VORNAME, KONTO", "'A7','Muster AG','Muster','Hans','1100'")
         Dim r As New Basis.Rechnung.Item With {.ModulID = "RES", .RechnungsNr = "R1", .DebitorID = "A7", .Datum = "03.03.2025", .BetragLeistung = 100}

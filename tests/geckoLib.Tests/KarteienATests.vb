@@ -1,4 +1,4 @@
-' Karteien part A (JOBS.md KA1–KA24): addresses, relations, neighbours, areas, Stamm cards,
+' Karteien part A: addresses, relations, neighbours, areas, Stamm cards,
 ' business areas, buildings, entrances, assignments and municipality codes, run through the
 ' library's own classes against the SQL Server stand-in.
 Imports K = gecko.Lib.Karteien
@@ -14,9 +14,9 @@ Public Class KarteienATests
         Return a
     End Function
 
-    ' ---------------------------------------------------------------- KA1–KA4 Adressen
+    ' ---------------------------------------------------------------- Adressen
 
-    <Fact> Public Sub KA1_AddressCard_SaveReadCopyDelete()
+    <Fact> Public Sub AddressCard_SaveReadCopyDelete()
         Dim cs = TestDb.NewDb("Adresse", "v_land", "AdrKontakt", "AdrGruppe", "AdresseDok")
         Assert.Equal("", NewAdresse("TEST1", "Muster", "Hans", "Herr").Save(U, cs))
         Assert.Equal("", NewAdresse("TEST2", "Beispiel", "Anna", "Frau").Save(U, cs))
@@ -32,7 +32,7 @@ Public Class KarteienATests
         Assert.Null(K.Adresse.GetItem("TEST2", cs))
     End Sub
 
-    <Fact> Public Sub KA1_Save_DerivesGeschlechtAndStopsMailForDeceased()
+    <Fact> Public Sub Save_DerivesGeschlechtAndStopsMailForDeceased()
         Dim cs = TestDb.NewDb("Adresse", "v_land")
         Dim a = NewAdresse("P1", "Muster", "Hans", "Herr")
         a.Todesdatum = "1.2.2020" : a.Versand = True
@@ -45,7 +45,7 @@ Public Class KarteienATests
         Assert.Equal("TYP nicht definiert", c.Save(U, cs))
     End Sub
 
-    <Fact> Public Sub KA2_RenameMovesReferences_VerbindenLinksPartners()
+    <Fact> Public Sub RenameMovesReferences_VerbindenLinksPartners()
         Dim cs = TestDb.NewDb("Adresse", "v_land", "Stamm", "Besitzer", "AdrGruppe")
         NewAdresse("ALT", "Muster", "Hans", "Herr").Save(U, cs)
         NewAdresse("B", "Muster", "Eva", "Frau").Save(U, cs)
@@ -64,7 +64,7 @@ Public Class KarteienATests
         Assert.Equal("-", TestDb.One(cs, "SELECT REFID FROM Adresse WHERE ID='B'"))
     End Sub
 
-    <Fact> Public Sub KA2_Rename_MergeDeletesUnreferencedOldCard()
+    <Fact> Public Sub Rename_MergeDeletesUnreferencedOldCard()
         Dim cs = TestDb.NewDb("Adresse", "v_land", "Besitzer")
         NewAdresse("A", "Muster", "Hans", "Herr").Save(U, cs)
         NewAdresse("A2", "Muster", "Hans", "Herr").Save(U, cs)
@@ -74,7 +74,7 @@ Public Class KarteienATests
         Assert.False(K.Adresse.IsExisting("A2", False, cs))
     End Sub
 
-    <Fact> Public Sub KA3_AddressAndSalutationTexts()
+    <Fact> Public Sub AddressAndSalutationTexts()
         Dim cs = TestDb.NewDb("Adresse", "v_land", "PenAdr")
         NewAdresse("TEST1", "Muster", "Hans", "Herr").Save(U, cs)
         NewAdresse("TEST2", "Muster-Keller", "Eva", "Frau").Save(U, cs)
@@ -96,7 +96,7 @@ Public Class KarteienATests
         End Try
     End Sub
 
-    <Fact> Public Sub KA4_FindAndLookUp()
+    <Fact> Public Sub FindAndLookUp()
         Dim cs = TestDb.NewDb("Adresse", "v_land", "PenAdr")
         NewAdresse("M1", "Muster", "Hans", "Herr").Save(U, cs)
         NewAdresse("M2", "Mustermann", "Max", "Herr").Save(U, cs)
@@ -112,9 +112,9 @@ Public Class KarteienATests
         Assert.False(K.Adresse.IsExisting("NONE", False, cs))
     End Sub
 
-    ' ---------------------------------------------------------------- KA5 AdressGruppen
+    ' ---------------------------------------------------------------- AdressGruppen
 
-    <Fact> Public Sub KA5_Relations_AddReadDelete()
+    <Fact> Public Sub Relations_AddReadDelete()
         Dim cs = TestDb.NewDb("Adresse", "v_land", "AdrGruppe", "MyInternCode")
         NewAdresse("P1", "Muster", "Hans", "Herr").Save(U, cs)
         NewAdresse("P2", "Muster", "Eva", "Frau").Save(U, cs)
@@ -134,7 +134,7 @@ Public Class KarteienATests
         Assert.Equal("Sohn", K.AdressGruppen.GetVerwandtschaftsgrad("K1", "P2", cs))
     End Sub
 
-    <Fact> Public Sub KA5_AddRelation_ReverseGroupFollowsGeschlecht()
+    <Fact> Public Sub AddRelation_ReverseGroupFollowsGeschlecht()
         Dim cs = TestDb.NewDb("Adresse", "v_land", "AdrGruppe")
         NewAdresse("T", "Muster", "Eva", "Frau").Save(U, cs)
         NewAdresse("S", "Muster", "Tim", "Herr").Save(U, cs)
@@ -150,9 +150,9 @@ Public Class KarteienATests
         Assert.Equal("Bruder", K.AdressGruppen.GetVerwandtschaftsgrad("T", "B", cs))
     End Sub
 
-    ' ---------------------------------------------------------------- KA6 AnstösserParzellen
+    ' ---------------------------------------------------------------- AnstösserParzellen
 
-    <Fact> Public Sub KA6_NeighbourParcels()
+    <Fact> Public Sub NeighbourParcels()
         Dim cs = TestDb.NewDb("Anstoss", "Parzelle")
         For Each p In {"1", "2", "3"}
             TestDb.Exec(cs, "INSERT INTO Parzelle (ID, BEZ, HAUSNR, LC) VALUES ('" & p & "','Dorfstrasse','" & p & "','N')")
@@ -170,7 +170,7 @@ Public Class KarteienATests
         Assert.Equal(1, K.AnstösserParzellen.GetItems("1", "Basisplan", cs).Rows.Count)
     End Sub
 
-    <Fact> Public Sub KA6_GetAnstösser_OwnersOfNeighbours()
+    <Fact> Public Sub GetAnstösser_OwnersOfNeighbours()
         Dim cs = TestDb.NewDb("Anstoss", "Parzelle", "Besitzer", "Adresse", "ParzRechte")
         TestDb.Exec(cs, "INSERT INTO Anstoss (ID, ANSTOSSPLAN, ID2, LC) VALUES ('1','Basisplan','2','N')")
         TestDb.Exec(cs, "INSERT INTO Besitzer (ID, ID2, GULTIGBIS, ANTEILNENNER, ANTEILZAEHLER, LC) VALUES ('2','A1','-','1','1','N')")
@@ -181,9 +181,9 @@ Public Class KarteienATests
         Assert.Equal("2", t.Rows(0)("GrundstueckRechte"))
     End Sub
 
-    ' ---------------------------------------------------------------- KA7 Areas
+    ' ---------------------------------------------------------------- Areas
 
-    <Fact> Public Sub KA7_PortalAreas()
+    <Fact> Public Sub PortalAreas()
         Dim cs = TestDb.NewDb("Portal_Areas")
         Assert.Equal("", New K.Areas.Item With {.ID = "A2", .Bezeichnung = "Zwei"}.Save(U, cs))
         Assert.Equal("", New K.Areas.Item With {.ID = "A1", .Bezeichnung = "Eins", .DefaultArea = True}.Save(U, cs))
@@ -199,9 +199,9 @@ Public Class KarteienATests
         Assert.True(items.m(0).DefaultArea)
     End Sub
 
-    ' ---------------------------------------------------------------- KA8 Auflage
+    ' ---------------------------------------------------------------- Auflage
 
-    <Fact> Public Sub KA8_Conditions()
+    <Fact> Public Sub Conditions()
         Dim cs = TestDb.NewDb("Stamm", "PenAufl")
         Assert.Equal("", New K.Auflage.Item With {.ID = "A1", .Bezeichnung = "Lärm"}.Save(U, cs))
         Assert.Equal("", New K.Auflage.Item With {.ID = "A2", .Bezeichnung = "Staub"}.Save(U, cs))
@@ -215,7 +215,7 @@ Public Class KarteienATests
         Assert.False(K.Auflage.IsExisting("A1", cs))
     End Sub
 
-    <Fact> Public Sub KA8_Delete_RefusedWhileReferenced_RenameFollows()
+    <Fact> Public Sub Delete_RefusedWhileReferenced_RenameFollows()
         Dim cs = TestDb.NewDb("Stamm", "PenAufl")
         Call New K.Auflage.Item With {.ID = "A1"}.Save(U, cs)
         TestDb.Exec(cs, "INSERT INTO PenAufl (ID, LC) VALUES ('A1','N')")
@@ -225,9 +225,9 @@ Public Class KarteienATests
         Assert.Equal("A1", K.Auflage.Bezeichnung("A9", cs))
     End Sub
 
-    ' ---------------------------------------------------------------- KA9 Auftrag, KA12 Basis
+    ' ---------------------------------------------------------------- Auftrag, Basis
 
-    <Fact> Public Sub KA9_WorkOrders()
+    <Fact> Public Sub WorkOrders()
         Dim cs = TestDb.NewDb("Stamm", "ProjRessource", "Stunden", "Faktura")
         For Each z In {"Z1", "Z2"}
             Dim it As New K.Auftrag.Item With {.ID = z, .Bereich = "B1", .Bezeichnung = "Auftrag " & z}
@@ -251,7 +251,7 @@ Public Class KarteienATests
         Assert.Equal(3, K.Auftrag.GetItems("B1", False, cs).Rows.Count)
     End Sub
 
-    <Fact> Public Sub KA9_OffeneArbeiten_SumsOpenHoursOfBillableCustomersAndOpenInvoices()
+    <Fact> Public Sub OffeneArbeiten_SumsOpenHoursOfBillableCustomersAndOpenInvoices()
         Dim cs = TestDb.NewDb("Stamm", "Stunden", "Faktura")
         TestDb.Exec(cs, "INSERT INTO Stamm (TYP, ID, BEREICH, VCODE, LC) VALUES ('K','K1','B1','V','N')")
         TestDb.Exec(cs, "INSERT INTO Stamm (TYP, ID, BEREICH, VCODE, LC) VALUES ('K','K2','B1','I','N')")
@@ -262,7 +262,7 @@ Public Class KarteienATests
         Assert.Equal(350.0, K.Auftrag.OffeneArbeiten("B1", "Z1", cs))
     End Sub
 
-    <Fact> Public Sub KA12_Basis_SqlSelectAndExistence()
+    <Fact> Public Sub Basis_SqlSelectAndExistence()
         Dim cs = TestDb.NewDb("Stamm", "Bereich")
         Assert.Equal("Select ID, BEZ, GULTIGVON, GULTIGBIS From Stamm Where TYP='Z' And BEREICH='B1' And LC<>'J' Order By ID", K.Basis.SqlSelect("Z", "B1"))
         Call New K.Auftrag.Item With {.ID = "Z1", .Bereich = "B1"}.Save(U, cs)
@@ -276,9 +276,9 @@ Public Class KarteienATests
         Assert.Equal("B1", K.Bereich.Name("B1", "RAPP", cs))
     End Sub
 
-    ' ---------------------------------------------------------------- KA10 Finanzkonto
+    ' ---------------------------------------------------------------- Finanzkonto
 
-    <Fact> Public Sub KA10_FinanceAccounts()
+    <Fact> Public Sub FinanceAccounts()
         Dim cs = TestDb.NewDb("Stamm", "Buchung", "FibuBuchung", "Adresse", "InventarKlasse")
         Assert.Equal("", New K.Finanzkonto.Item With {.ID = "3000", .Bezeichnung = "Löhne"}.Save(U, cs))
         Assert.Equal("", New K.Finanzkonto.Item With {.ID = "3100", .Bezeichnung = "Material"}.Save(U, cs))
@@ -300,9 +300,9 @@ Public Class KarteienATests
         Assert.False(K.Finanzkonto.IsExisting("3200", cs))
     End Sub
 
-    ' ---------------------------------------------------------------- KA11 Baurecht
+    ' ---------------------------------------------------------------- Baurecht
 
-    <Fact> Public Sub KA11_AmtsstellenPerModuleAndArea()
+    <Fact> Public Sub AmtsstellenPerModuleAndArea()
         Dim cs = TestDb.NewDb("Baurecht", "Adresse", "MyInternCode")
         TestDb.Exec(cs, "INSERT INTO Adresse (ID, BEZ1, LC) VALUES ('ADR1','Bauamt','N')")
         TestDb.Exec(cs, "INSERT INTO Adresse (ID, BEZ1, LC) VALUES ('ADR2','Amt für Umwelt','N')")
@@ -320,9 +320,9 @@ Public Class KarteienATests
         Assert.Equal("Prüfen", K.Baurecht.GetItems("BAKO", "B1", K.Baurecht.BaurechtCd.Aufgabe, cs).Rows(0)("BEZ"))
     End Sub
 
-    ' ---------------------------------------------------------------- KA13 Bereich
+    ' ---------------------------------------------------------------- Bereich
 
-    <Fact> Public Sub KA13_BusinessAreas()
+    <Fact> Public Sub BusinessAreas()
         Dim cs = TestDb.NewDb("Bereich", "Stamm", "Stunden", "Buchung", "Faktura", "ProjRessource", "StdSatz")
         Assert.Equal("", New K.Bereich.Item With {.ID = "B1", .ModulID = "RAPP", .Bezeichnung = "Eins"}.Save(U, cs))
         Assert.Equal("", New K.Bereich.Item With {.ID = "B2", .ModulID = "RAPP", .Bezeichnung = "Zwei"}.Save(U, cs))
@@ -341,9 +341,9 @@ Public Class KarteienATests
         Assert.False(K.Bereich.IsExisting("B2", "RAPP", cs))
     End Sub
 
-    ' ---------------------------------------------------------------- KA14 Codierung
+    ' ---------------------------------------------------------------- Codierung
 
-    <Fact> Public Sub KA14_TextEncodings()
+    <Fact> Public Sub TextEncodings()
         Dim l = K.Codierung.GetCodes()
         Assert.Equal(6, l.Count)
         Dim first = CType(l(0), gecko.Lib.Runtime.myItems)
@@ -351,7 +351,7 @@ Public Class KarteienATests
         Assert.Equal("Windows Default", first.strBEZ)
     End Sub
 
-    ' ---------------------------------------------------------------- KA15–KA23 Gebäude
+    ' ---------------------------------------------------------------- Gebäude
 
     ''' <summary>Tables from the library's catalogue; the GWR source/date fields of heating slot 1
     ''' (GWAERSCEH1, GWAERDATH1) are added as Data.Update does.</summary>
@@ -386,7 +386,7 @@ Public Class KarteienATests
         Return cs
     End Function
 
-    <Fact> Public Sub KA15_Entrances_SaveListDeactivate()
+    <Fact> Public Sub Entrances_SaveListDeactivate()
         Dim cs = BuildingDb()
         Assert.Equal("ID Gebäude nicht definiert.", New K.GebEingang.Item With {.EingangsID = "E9"}.Save(False, U, cs))
         Assert.Equal(2, K.GebEingang.GetItems("G1", "", True, cs).Rows.Count)
@@ -400,7 +400,7 @@ Public Class KarteienATests
         Assert.Equal("N", TestDb.One(cs, "SELECT LC FROM GebEingang WHERE ID='E2'"))
     End Sub
 
-    <Fact> Public Sub KA16_BuildingParcelLinks()
+    <Fact> Public Sub BuildingParcelLinks()
         Dim cs = ObjekteDb("GebKataster", "Parzelle", "Gebaeude")
         TestDb.Exec(cs, "INSERT INTO Gebaeude (ID, GEBNR, EGID, LC) VALUES ('G1','100','123','N')")
         For Each p In {"P1", "P2"}
@@ -417,7 +417,7 @@ Public Class KarteienATests
         Assert.False(K.GebParzelle.IsExisting("G1", "P1", cs))
     End Sub
 
-    <Fact> Public Sub KA17_ResidentsPerDwelling_Kostenmieten()
+    <Fact> Public Sub ResidentsPerDwelling_Kostenmieten()
         Dim cs = ObjekteDb("GwrZuweisung", "Wohnung", "Adresse", "Gebaeude", "Parzelle", "GebEingang", "KeyPlanGebRel", "KeyNr")
         TestDb.Exec(cs, "INSERT INTO Parzelle (ID, BEZ, HAUSNR, LC) VALUES ('P1','Dorfstrasse','1','N')")
         TestDb.Exec(cs, "INSERT INTO Gebaeude (ID, GEBNR, PARZNR, LC) VALUES ('G1','100','P1','N')")
@@ -450,7 +450,7 @@ Public Class KarteienATests
         Assert.False(K.GebZuweisung.IsExisting("G1", "A1", cs))
     End Sub
 
-    <Fact> Public Sub KA18_BuildingCard_CopyDeactivateRename()
+    <Fact> Public Sub BuildingCard_CopyDeactivateRename()
         Dim cs = BuildingDb()
         Assert.Equal({"", ""}, K.Gebäude.Copy("G1", "G2", "4711", "", U, cs))
         Dim g2 = K.Gebäude.GetItem("G2", cs)
@@ -468,7 +468,7 @@ Public Class KarteienATests
         Assert.Equal("123", K.Gebäude.GetItem("G7", cs).EidgGebIdentifikator)
     End Sub
 
-    <Fact> Public Sub KA19_BuildingLookups()
+    <Fact> Public Sub BuildingLookups()
         Dim cs = BuildingDb()
         Assert.Equal("G1", K.Gebäude.GetIdByEGID("123", cs))
         Assert.Equal("", K.Gebäude.GetIdByEGID("999", cs))
@@ -477,7 +477,7 @@ Public Class KarteienATests
         Assert.Equal({2600000.0, 1200000.0}, K.Gebäude.KoordinatenEN("G1", cs))
     End Sub
 
-    <Fact> Public Sub KA19_MainEntranceAndAddress_WithTwoEntrances()
+    <Fact> Public Sub MainEntranceAndAddress_WithTwoEntrances()
         Dim cs = BuildingDb()
         Dim h = K.Gebäude.GetHaupteingang("G1", "", cs)
         Assert.Equal("E1", h.GebäudeEingangID)
@@ -485,14 +485,14 @@ Public Class KarteienATests
         Assert.Equal("Dorfstrasse 1, 8000 Zürich", K.Gebäude.Adresse("G1", cs))
     End Sub
 
-    <Fact> Public Sub KA19_SetBAGID_ReturnsEntranceError()
+    <Fact> Public Sub SetBAGID_ReturnsEntranceError()
         Dim cs = TestDb.NewDb("GebEingang")
         Assert.True(gecko.Lib.Data.Db.DbFieldDelete("GebEingang", "DBADID", cs))
         TestDb.Exec(cs, "INSERT INTO GebEingang (ID, GEBID, LC) VALUES ('E1','G1','N')")
         Assert.NotEqual("", K.Gebäude.SetBAGID("G1", False, True, cs))
     End Sub
 
-    <Fact> Public Sub KA20_GwrChecks()
+    <Fact> Public Sub GwrChecks()
         Dim cs = BuildingDb()
         TestDb.Exec(cs, "DELETE FROM Wohnung")
         Dim p As New K.Mandant.CurrentParameter()
@@ -506,7 +506,7 @@ Public Class KarteienATests
         Assert.Equal("Gebäude 200: Kategorie zuweisen.", K.Gebäude.CheckQualiAnforderungMerkmalskatalog4("G2", p, cs))
     End Sub
 
-    <Fact> Public Sub KA20_PlausiWärmeerzeugerUndQuelle()
+    <Fact> Public Sub PlausiWärmeerzeugerUndQuelle()
         Assert.Equal("", K.Gebäude.PlausiWärmeerzeugerUndQuelle("", ""))
         Assert.Equal("", K.Gebäude.PlausiWärmeerzeugerUndQuelle("7400", "7500"))
         Assert.Equal("Angabe einer Energiequelle erforderlich.", K.Gebäude.PlausiWärmeerzeugerUndQuelle("7410", "7500"))
@@ -515,7 +515,7 @@ Public Class KarteienATests
         Assert.Equal("Angabe der Energiequelle für Heizkessel nicht möglich.", K.Gebäude.PlausiWärmeerzeugerUndQuelle("7430", "7570"))
     End Sub
 
-    <Fact> Public Sub KA21_ImportBfsFiles()
+    <Fact> Public Sub ImportBfsFiles()
         Dim cs = ObjekteDb("Gebaeude", "GebEingang", "Wohnung", "Strasse", "Parzelle", "ParzMutation", "v_plz")
         Dim dir = Path.Combine(Path.GetTempPath(), "kA21_" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
@@ -552,7 +552,7 @@ Public Class KarteienATests
         Directory.Delete(dir, True)
     End Sub
 
-    <Fact> Public Sub KA22_MigrationToMerkmalskatalog4()
+    <Fact> Public Sub MigrationToMerkmalskatalog4()
         Dim cs = ObjekteDb("Gebaeude")
         TestDb.Exec(cs, "INSERT INTO Gebaeude (ID, GHEIZ, GENHZ, GENWW, GWWV, LC) VALUES ('G1','7101','7201','7201','1','N')")
         TestDb.Exec(cs, "INSERT INTO Gebaeude (ID, GHEIZ, GENHZ, GENWW, GWWV, GWAERZ2, LC) VALUES ('G2','7101','7203','7204','1','7410','N')")
@@ -568,7 +568,7 @@ Public Class KarteienATests
         Assert.Equal("Um die GWR Merkmale Version 4 zu ergänzen, müssen Sie vorgängig die Datenbank aktualisieren.", K.Gebäude.Migration.GwrMerkmaleVersion4(old))
     End Sub
 
-    <Fact> Public Sub KA23_CodeListsAndLabels()
+    <Fact> Public Sub CodeListsAndLabels()
         Dim kat = K.Gebäude.Kategorien(True)
         Assert.True(kat.Any(Function(x) x.Key = "1020" AndAlso x.Value = "1020 - Gebäude mit ausschliesslicher Wohnnutzung"))
         Assert.False(kat.Any(Function(x) x.Key = "1021"))
@@ -579,9 +579,9 @@ Public Class KarteienATests
         Assert.Equal("Heizöl", K.Gebäude.EnergieträgerToList().Single(Function(x) x.Key = "7530").Value)
     End Sub
 
-    ' ---------------------------------------------------------------- KA24 Gemeinde
+    ' ---------------------------------------------------------------- Gemeinde
 
-    <Fact> Public Sub KA24_MunicipalityCodes()
+    <Fact> Public Sub MunicipalityCodes()
         Dim cs = TestDb.NewDb("v_gemeinde", "Adresse")
         Dim none = K.Gemeinde.Item.KindOfImport.KeinImport
         Assert.Equal("", New K.Gemeinde.Item With {.Gemeinde_ID = 261, .Gemeinde_Name = "Zürich", .Gemeinde_Kanton = "ZH", .Gemeinde_KantonID = 1}.Save(none, U, cs))

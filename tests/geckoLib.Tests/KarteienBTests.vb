@@ -1,4 +1,4 @@
-' Karteien part B (JOBS.md KB1–KB19): business cases, graves, owners, codes, calendars, cantons,
+' Karteien part B: business cases, graves, owners, codes, calendars, cantons,
 ' contacts, cost centres, countries and service types, each through the library's own classes
 ' against the SQL Server stand-in.
 Imports gecko.Lib.Karteien
@@ -6,8 +6,8 @@ Imports gecko.Lib.Karteien
 Public Class KarteienBTests
     Private Const U As String = "tester"
 
-    ' ---------------------------------------------------------------- KB1 Geschäft
-    <Fact> Public Sub KB1_Geschaeft_SaveRenameDelete()
+    ' ---------------------------------------------------------------- Geschäft
+    <Fact> Public Sub Geschaeft_SaveRenameDelete()
         Dim cs = TestDb.NewDb("Stamm", "QmsPendenz")
         Assert.Equal("", New Geschäft With {.ID = "G1", .Bezeichnung = "Test"}.Save(U, cs))
         Assert.Equal("", New Geschäft With {.ID = "G3"}.Save(U, cs))
@@ -24,7 +24,7 @@ Public Class KarteienBTests
         Assert.Equal("1", TestDb.One(cs, "SELECT COUNT(*) FROM Stamm"))
     End Sub
 
-    ' ---------------------------------------------------------------- KB2–KB4 Grab
+    ' ---------------------------------------------------------------- Grab
     Private Shared Function GrabDb() As String
         Dim cs = TestDb.NewDb("Grab", "MyInternCode", "PendenzAdr", "Pendenz", "GrabKonzession")
         Dim ef As New InternCode.Item With {.Gruppe = "GRABART", .ID = "EF", .Bezeichnung = "Erdgrab", .Option1 = "20", .Option2 = "n"}
@@ -38,7 +38,7 @@ Public Class KarteienBTests
         Return cs
     End Function
 
-    <Fact> Public Sub KB2_Grab_SaveFindStatusDelete()
+    <Fact> Public Sub Grab_SaveFindStatusDelete()
         Dim cs = GrabDb()
         Dim g12 = Grab.GetItemByGrabNr("12", cs)
         Assert.Equal("Erdgrab", g12.GrabartName)
@@ -65,7 +65,7 @@ Public Class KarteienBTests
         Assert.Equal("Grab-Nr. konnte nicht ermittelt werden.", Grab.Delete("nix", cs)(0))
     End Sub
 
-    <Fact> Public Sub KB2_Grab_Rename()
+    <Fact> Public Sub Grab_Rename()
         Dim cs = GrabDb()
         Dim id12 = Grab.ID("12", cs)
         TestDb.Exec(cs, "INSERT INTO PendenzAdr (BEREICH, FALLID, ZNR, ID, TYP, OBJEKT_ID, LC) VALUES ('TO','T1','01','A1','S','12','N')")
@@ -75,7 +75,7 @@ Public Class KarteienBTests
         Assert.Equal("12a", TestDb.One(cs, "SELECT OBJEKT_ID FROM PendenzAdr"))
     End Sub
 
-    <Fact> Public Sub KB3_Grab_Neuzuteilung()
+    <Fact> Public Sub Grab_Neuzuteilung()
         Dim cs = GrabDb()
         Dim id12 = Grab.ID("12", cs), id13 = Grab.ID("13", cs)
         TestDb.Exec(cs, "UPDATE Grab SET STATUS='B', BEZ='Muster Hans' WHERE GRABNR='12'")
@@ -92,7 +92,7 @@ Public Class KarteienBTests
         Assert.Equal("B|Muster Hans|Bisher Grab-Nr. 12", TestDb.One(cs, "SELECT STATUS + '|' + BEZ + '|' + NOTIZ FROM Grab WHERE GRABNR='13'"))
     End Sub
 
-    <Fact> Public Sub KB4_Grab_KoordinatenUndGrabesruhe()
+    <Fact> Public Sub Grab_KoordinatenUndGrabesruhe()
         Dim cs = GrabDb()
         Assert.Equal("", Grab.SetKoordinates("12", "10,20", "30,40", cs))
         Assert.Equal("", Grab.SetKoordinates("13", "50,60", "", cs))
@@ -109,7 +109,7 @@ Public Class KarteienBTests
         Assert.Equal(0, Grab.GetGrabesruhe("99", cs))
     End Sub
 
-    ' ---------------------------------------------------------------- KB5–KB7 Grundeigentümer
+    ' ---------------------------------------------------------------- Grundeigentümer
     Private Shared Function EigentumDb() As String
         Dim cs = TestDb.NewDb("Besitzer", "ParzRechte", "Adresse", "Parzelle")
         TestDb.Exec(cs, "INSERT INTO Parzelle (ID, BEZ, HAUSNR, PARZNR, LC) VALUES ('P1','Dorfstrasse','5',101,'N')")
@@ -126,7 +126,7 @@ Public Class KarteienBTests
         Return cs
     End Function
 
-    <Fact> Public Sub KB5_Grundeigentuemer_Read()
+    <Fact> Public Sub Grundeigentuemer_Read()
         Dim cs = EigentumDb()
         Dim items As New Grundeigentümer.Items
         items.Read("P1", False, "", cs)
@@ -151,7 +151,7 @@ Public Class KarteienBTests
         Assert.Equal("P1->P9", Grundeigentümer.Rechte.GetRechteStruktur1("P9", "A1", cs))
     End Sub
 
-    <Fact> Public Sub KB6_Grundeigentuemer_Change()
+    <Fact> Public Sub Grundeigentuemer_Change()
         Dim cs = EigentumDb()
         Assert.Equal("", Grundeigentümer.Eigentümer.ChangeEigentümer("P1", "B1", "A1", "F1", "1", "01.03.2024", 2, 1, "Miteigentum1", U, cs))
         Assert.Equal("01.03.2024|2024.03.01|F1|01|HSV", TestDb.One(cs, "SELECT GULTIGBIS + '|' + SORTBIS + '|' + FALLID + '|' + ZNR + '|' + BEREICH FROM Besitzer WHERE ID2='A1' AND ID='P1'"))
@@ -185,7 +185,7 @@ Public Class KarteienBTests
         Assert.Equal("1", TestDb.One(cs, "SELECT COUNT(*) FROM Besitzer WHERE ID='P9'"))
     End Sub
 
-    <Fact> Public Sub KB7_Grundeigentuemer_Eigentumsarten()
+    <Fact> Public Sub Grundeigentuemer_Eigentumsarten()
         Assert.Equal("Miteigentum1", Grundeigentümer.GetEigentumsart("NEST", "20"))
         Assert.Equal("Gesamteigentum2", Grundeigentümer.GetEigentumsart("NEST", "51"))
         Assert.Equal("Alleineigentum", Grundeigentümer.GetEigentumsart("NSP", "AlleinEigentum"))
@@ -199,8 +199,8 @@ Public Class KarteienBTests
         Assert.Equal("", Grundeigentümer.FormatAnteil("0", "2"))
     End Sub
 
-    ' ---------------------------------------------------------------- KB8 Handbuch
-    <Fact> Public Sub KB8_Handbuch_SaveContentRenameDelete()
+    ' ---------------------------------------------------------------- Handbuch
+    <Fact> Public Sub Handbuch_SaveContentRenameDelete()
         Dim cs = TestDb.NewDb("Portal_Handbuch", "QmsPendenz")
         Dim root = Path.Combine(Path.GetTempPath(), "kb8_" & Guid.NewGuid().ToString("N")) & "/"
         Directory.CreateDirectory(root & "src")
@@ -235,8 +235,8 @@ Public Class KarteienBTests
         Directory.Delete(root, True)
     End Sub
 
-    ' ---------------------------------------------------------------- KB9–KB11 InternCode
-    <Fact> Public Sub KB9_InternCode_AddListFind()
+    ' ---------------------------------------------------------------- InternCode
+    <Fact> Public Sub InternCode_AddListFind()
         Dim cs = TestDb.NewDb("MyInternCode")
         Assert.Equal("", InternCode.Add("BUCHJ", "2025", U, cs))
         Assert.Equal("", InternCode.Add("BUCHJ", "2026", U, cs))
@@ -257,7 +257,7 @@ Public Class KarteienBTests
         Assert.Equal("Datensatz 2026 besteht bereits.", New InternCode.Item With {.Gruppe = "BUCHJ", .ID = "2026"}.IsAdded(cs))
     End Sub
 
-    <Fact> Public Sub KB10_InternCode_RenameDelete()
+    <Fact> Public Sub InternCode_RenameDelete()
         Dim cs = TestDb.NewDb("MyInternCode", "Grab", "Stamm", "QmsPendenz")
         Assert.Equal("", New InternCode.Item With {.Gruppe = "GRABART", .ID = "EF"}.Save(U, cs))
         Assert.Equal("", New InternCode.Item With {.Gruppe = "GRABART", .ID = "UR"}.Save(U, cs))
@@ -279,7 +279,7 @@ Public Class KarteienBTests
         Assert.False(InternCode.IsExisting("LANDCD", "CH", cs))
     End Sub
 
-    <Fact> Public Sub KB11_InternCode_Basiscodes()
+    <Fact> Public Sub InternCode_Basiscodes()
         Dim cs = TestDb.NewDb("MyInternCode")
         Dim b As New InternCode.Basiscodes(U, cs)
         Assert.Equal("", b.Create("ZIVILSTAND"))
@@ -293,8 +293,8 @@ Public Class KarteienBTests
         Assert.Equal("In eingetragener Partnerschaft", InternCode.Bezeichnung("ZIVILSTAND", "6", cs))
     End Sub
 
-    ' ---------------------------------------------------------------- KB12–KB13 Kalender
-    <Fact> Public Sub KB12_Kalender_Defaults()
+    ' ---------------------------------------------------------------- Kalender
+    <Fact> Public Sub Kalender_Defaults()
         Dim cs = TestDb.NewDb("SollStdDt", "MyInternCode")
         Assert.Equal("", Kalender.SaveDefaults("ALLGEMEIN", "2025", "LU", U, cs))
         Assert.Equal("", Kalender.SaveDefaults("ALLGEMEIN", "2026", "LU", U, cs))
@@ -315,7 +315,7 @@ Public Class KarteienBTests
         Assert.Equal("SITZUNGEN", Kalender.Kalendergruppe("GR", "", cs))
     End Sub
 
-    <Fact> Public Sub KB13_Kalender_Arbeitstage()
+    <Fact> Public Sub Kalender_Arbeitstage()
         Dim dt As New DataTable : dt.Columns.Add("DATUM")
         dt.Rows.Add("09.05.2024") : dt.Rows.Add("20.05.2024") : dt.Rows.Add("25.05.2024")
         Assert.Equal(23, Kalender.Arbeitstage("2024", "05", "", "", Nothing))
@@ -343,8 +343,8 @@ Public Class KarteienBTests
         Assert.Equal({"", "GR"}, sk.Select(Function(p) p.Key).ToArray())
     End Sub
 
-    ' ---------------------------------------------------------------- KB14 Kanton
-    <Fact> Public Sub KB14_Kanton()
+    ' ---------------------------------------------------------------- Kanton
+    <Fact> Public Sub Kanton_Save()
         Dim cs = TestDb.NewDb("v_kanton", "v_gemeinde")
         Assert.Equal("", New Kanton.Item With {.Kanton_ID = 3, .Kanton_Kürzel = "LU", .Kanton_Name = "Luzern"}.Save(U, cs))
         Assert.Equal("", New Kanton.Item With {.Kanton_ID = 1, .Kanton_Kürzel = "ZH", .Kanton_Name = "Zürich"}.Save(U, cs))
@@ -363,8 +363,8 @@ Public Class KarteienBTests
         Assert.Equal(6, Kantone.GetKantone().Count)
     End Sub
 
-    ' ---------------------------------------------------------------- KB15 Kontakte
-    <Fact> Public Sub KB15_Kontakte()
+    ' ---------------------------------------------------------------- Kontakte
+    <Fact> Public Sub Kontakte_Save()
         Dim cs = TestDb.NewDb("AdrKontakt", "Adresse")
         TestDb.Exec(cs, "INSERT INTO Adresse (ID, BEZ1, POSTADR, LC) VALUES ('A1','Muster AG','-','N')")
         Dim post As New Kontakte.Item With {.AdressID = "A1", .KontaktID = Kontakte.ID2_Postadresse, .GruppeID = Kontakte.Gruppe.Postadresse,
@@ -387,8 +387,8 @@ Public Class KarteienBTests
         Assert.Equal("-", TestDb.One(cs, "SELECT POSTADR FROM Adresse WHERE ID='A1'"))
     End Sub
 
-    ' ---------------------------------------------------------------- KB16 KontoKore
-    <Fact> Public Sub KB16_KontoKore()
+    ' ---------------------------------------------------------------- KontoKore
+    <Fact> Public Sub KontoKore_Save()
         Dim cs = TestDb.NewDb("Stamm", "Buchung", "Stunden", "Inventar", "Settings", "MyInternCode", "Bereich", "Pendenz", "Meldung")
         Assert.Equal("", New KontoKore.Item(True) With {.ID = "100", .Bezeichnung = "Verwaltung"}.Save(U, cs))
         Assert.Equal("", New KontoKore.Item(False) With {.ID = "200", .Bezeichnung = "Friedhof"}.Save(U, cs))
@@ -414,8 +414,8 @@ Public Class KarteienBTests
         Assert.Equal("110", it.ba(0).ID)
     End Sub
 
-    ' ---------------------------------------------------------------- KB17–KB18 Land
-    <Fact> Public Sub KB17_Land()
+    ' ---------------------------------------------------------------- Land
+    <Fact> Public Sub Land_Save()
         Dim cs = TestDb.NewDb("v_land", "Adresse", "AdrKontakt", "v_plz")
         TestDb.Exec(cs, "INSERT INTO v_land (ID, LC) VALUES (1,'N')")
         TestDb.Exec(cs, "INSERT INTO v_land (ID, LC) VALUES (2,'N')")
@@ -440,7 +440,7 @@ Public Class KarteienBTests
         Assert.Contains("nicht gefunden", Land.Delete(1, cs)(0))
     End Sub
 
-    <Fact> Public Sub KB18_Land_Upgrade()
+    <Fact> Public Sub Land_Upgrade()
         Dim cs = TestDb.NewDb("Adresse", "AdrKontakt", "v_plz", "MyInternCode", "v_land")
         ' the V8 layout: text ID, no CODE
         Assert.Equal("", gecko.Lib.Data.Db.DbFieldChange("v_land", "ID", gecko.Lib.Data.Db.DbType.dbText, cs))
@@ -467,8 +467,8 @@ Public Class KarteienBTests
         Assert.Equal("", Land.Upgrade.GetAlphaCode("QQ"))
     End Sub
 
-    ' ---------------------------------------------------------------- KB19 Leistungsart
-    <Fact> Public Sub KB19_Leistungsart()
+    ' ---------------------------------------------------------------- Leistungsart
+    <Fact> Public Sub Leistungsart_Save()
         Dim cs = TestDb.NewDb("Stamm", "Stunden", "Buchung", "ZeitKarte", "MyInternCode", "Bereich", "Settings")
         Assert.Equal("", New Leistungsart.Item("ADM") With {.ID = "L1", .Bezeichnung = "Sitzung", .IstZeitart = True}.Save(U, cs))
         Assert.Equal("BEREICH nicht definiert", New Leistungsart.Item("") With {.ID = "L9"}.Save(U, cs))

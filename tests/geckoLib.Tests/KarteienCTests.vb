@@ -1,4 +1,4 @@
-' Karteien part C (JOBS.md KC1-KC17): client settings, staff, buildings, postcodes, parcels,
+' Karteien part C: client settings, staff, buildings, postcodes, parcels,
 ' products, projects, processes, master lists, streets, tariffs, procedure steps, dwellings.
 Imports K = gecko.Lib.Karteien
 
@@ -10,9 +10,9 @@ Public Class KarteienCTests
         Assert.Equal("", r(0) & r(1))
     End Sub
 
-    ' ---- KC1 Mandant: load client settings ------------------------------------------------------
+    ' ---- Mandant: load client settings ------------------------------------------------------
     <Fact>
-    Public Sub KC1_CurrentParameter_LoadsModulesAndAccountGroups()
+    Public Sub CurrentParameter_LoadsModulesAndAccountGroups()
         Dim cs = TestDb.NewDb("Mandant", "Stamm")
         TestDb.Exec(cs, "INSERT INTO Mandant (ID, MODUL, FLAG1, FLAG3, LC) VALUES ('SYSTEM','BAKO','1','0','N')")
         TestDb.Exec(cs, "INSERT INTO Mandant (ID, MODUL, FELD12, FELD13, LC) VALUES ('SYSTEM','PEKO','1','10,11','N')")
@@ -33,7 +33,7 @@ Public Class KarteienCTests
     End Sub
 
     <Fact>
-    Public Sub KC1_CurrentParameter_OldTableWithoutFeld13_KeepsDefaults()
+    Public Sub CurrentParameter_OldTableWithoutFeld13_KeepsDefaults()
         Dim cs = TestDb.NewDb("Mandant")
         Assert.True(gecko.Lib.Data.Db.DbFieldDelete("Mandant", "FELD13", cs))
         TestDb.Exec(cs, "INSERT INTO Mandant (ID, MODUL, FELD12, LC) VALUES ('SYSTEM','PEKO','1','N')")
@@ -42,9 +42,9 @@ Public Class KarteienCTests
         Assert.Equal("81,82,83", p.PekoExcludeEigentumsArt)
     End Sub
 
-    ' ---- KC2 Mandant: save settings, read single values ------------------------------------------
+    ' ---- Mandant: save settings, read single values ------------------------------------------
     <Fact>
-    Public Sub KC2_Mandant_SaveAndSingleValues()
+    Public Sub Mandant_SaveAndSingleValues()
         Dim cs = TestDb.NewDb("Mandant")
         TestDb.Exec(cs, "INSERT INTO Mandant (ID, MODUL, FELD0, FELD1, LC) VALUES ('SYSTEM','ALLE','8','9.1','N')")
         TestDb.Exec(cs, "INSERT INTO Mandant (ID, MODUL, FELD0, LC) VALUES ('SYSTEM','ANBU','2020','N')")
@@ -71,7 +71,7 @@ Public Class KarteienCTests
         Assert.Equal("05.03.2025", K.Mandant.BuchDatumGesperrtBis(cs))
     End Sub
 
-    ' ---- KC3 Mitarbeiter: employee card --------------------------------------------------------
+    ' ---- Mitarbeiter: employee card --------------------------------------------------------
     Private Shared Function NewMa(id As String, bez As String, login As String) As K.Mitarbeiter.Item
         Dim m As New K.Mitarbeiter.Item
         m.ID = id : m.Bezeichnung = bez : m.UserLogin = login
@@ -79,7 +79,7 @@ Public Class KarteienCTests
     End Function
 
     <Fact>
-    Public Sub KC3_Mitarbeiter_SaveFindRenameDelete()
+    Public Sub Mitarbeiter_SaveFindRenameDelete()
         Dim cs = TestDb.NewDb("Stamm", "StammJahr", "StammMonat", "StammWoche", "Stunden")
         Assert.Equal("", NewMa("MM", "Muster", "mmuster").Save("u", cs))
         Assert.Equal("", NewMa("MB", "", "").Save("u", cs))
@@ -109,7 +109,7 @@ Public Class KarteienCTests
     End Sub
 
     <Fact>
-    Public Sub KC3_Mitarbeiter_ExitDateSetsInactive()
+    Public Sub Mitarbeiter_ExitDateSetsInactive()
         Dim cs = TestDb.NewDb("Stamm")
         Dim m = NewMa("MA", "Alt", "")
         m.Austritt = "31.1.2020"
@@ -120,9 +120,9 @@ Public Class KarteienCTests
         Assert.Equal("ID Mitarbeiter nicht definiert.", NewMa("", "x", "").Save("u", cs))
     End Sub
 
-    ' ---- KC4 Mitarbeiter: yearly, monthly, weekly data; daily target ------------------------------
+    ' ---- Mitarbeiter: yearly, monthly, weekly data; daily target ------------------------------
     <Fact>
-    Public Sub KC4_Mitarbeiter_TagesSoll_FromWeekMonthYearPlan()
+    Public Sub Mitarbeiter_TagesSoll_FromWeekMonthYearPlan()
         Dim cs = TestDb.NewDb("Mandant", "Stamm", "StammJahr", "StammMonat", "StammWoche", "SollStd")
         Assert.Equal("", NewMa("MM", "Muster", "").Save("u", cs))
         Assert.Equal("", NewMa("MB", "Beispiel", "").Save("u", cs))
@@ -150,7 +150,7 @@ Public Class KarteienCTests
     End Sub
 
     <Fact>
-    Public Sub KC4_Mitarbeiter_JahresdatenVortragen()
+    Public Sub Mitarbeiter_JahresdatenVortragen()
         Dim cs = TestDb.NewDb("Stamm", "StammJahr")
         Assert.Equal("", NewMa("MM", "Muster", "").Save("u", cs))
         Dim old = NewMa("MO", "Ausgetreten", "")
@@ -171,9 +171,9 @@ Public Class KarteienCTests
         Assert.Equal(50.0!, K.Mitarbeiter.Pensum("MM", "2025", "", cs))
     End Sub
 
-    ' ---- KC5 Mitarbeiter: auto-create an employee for a login --------------------------------------
+    ' ---- Mitarbeiter: auto-create an employee for a login --------------------------------------
     <Fact>
-    Public Sub KC5_CreateAutoMitarbeiter()
+    Public Sub CreateAutoMitarbeiter()
         Dim cs = TestDb.NewDb("Stamm", "Bereich", "Zugriff", "Portal_Users")
         TestDb.Exec(cs, "INSERT INTO Portal_Users (ID, BEZ, EMAIL, LC) VALUES ('U1','jdoe','jdoe@x.ch','N')")
         TestDb.Exec(cs, "INSERT INTO Portal_Users (ID, BEZ, EMAIL, LC) VALUES ('U2','asmith','as@x.ch','N')")
@@ -192,9 +192,9 @@ Public Class KarteienCTests
         Assert.False(K.Mitarbeiter.IsExisting("nobody", cs))
     End Sub
 
-    ' ---- KC6 Objekt: building valuation and fee units -------------------------------------------
+    ' ---- Objekt: building valuation and fee units -------------------------------------------
     <Fact>
-    Public Sub KC6_Objekt_ReadAndSaveSchatzung()
+    Public Sub Objekt_ReadAndSaveSchatzung()
         Dim cs = TestDb.NewDb("GebDetail")
         TestDb.Exec(cs, "INSERT INTO GebDetail (GEBID, GVZ_SCHATZUNG, GEBR_WASSER, LC) VALUES ('G1', 450000, 3, 'N')")
         TestDb.Exec(cs, "INSERT INTO GebDetail (GEBID, GVZ_SCHATZUNG, GEBR_WASSER, LC) VALUES ('G2', 800000, 5, 'N')")
@@ -213,9 +213,9 @@ Public Class KarteienCTests
         Assert.Equal("ID Gebäude nicht definiert.", New K.Objekt.Item().SaveSchatzung("u", cs))
     End Sub
 
-    ' ---- KC7 PLZ: postcode register --------------------------------------------------------------
+    ' ---- PLZ: postcode register --------------------------------------------------------------
     <Fact>
-    Public Sub KC7_PLZ_SaveLookupDelete()
+    Public Sub PLZ_SaveLookupDelete()
         Dim cs = TestDb.NewDb("v_plz")
         Dim bern As New K.PLZ.Item With {.PLZ = "3000", .OrtsName = "Bern", .Kanton = "BE", .PlzIdBfs = "351"}
         Dim luzern As New K.PLZ.Item With {.PLZ = "6000", .OrtsName = "Luzern", .Kanton = "LU", .PlzIdBfs = "1061"}
@@ -233,7 +233,7 @@ Public Class KarteienCTests
     End Sub
 
     <Fact>
-    Public Sub KC7_PLZ_DeleteRefusedWhenDossierUsesIt()
+    Public Sub PLZ_DeleteRefusedWhenDossierUsesIt()
         Dim cs = TestDb.NewDb("v_plz", "sh_Personen")
         Assert.Equal("", New K.PLZ.Item With {.PLZ = "3000", .OrtsName = "Bern", .PlzIdBfs = "351"}.Save("u", cs))
         TestDb.Ins(cs, "sh_Personen", "ID, ADRESSID, UST_PLZ_ID", "'D1', 'A1', '351'")
@@ -242,9 +242,9 @@ Public Class KarteienCTests
         Assert.False(K.PLZ.IsUnique("3000", "0", cs))
     End Sub
 
-    ' ---- KC8 Parzelle: parcel card ------------------------------------------------------------------
+    ' ---- Parzelle: parcel card ------------------------------------------------------------------
     <Fact>
-    Public Sub KC8_Parzelle_SaveReadRenameDelete()
+    Public Sub Parzelle_SaveReadRenameDelete()
         Dim cs = TestDb.NewDb("Parzelle", "Besitzer", "PenParz", "ParzMutation", "MyInternCode")
         Dim p1 As New K.Parzelle.Item With {.ID = "123", .Strasse = "Dorfstr", .HausNr = "1", .Fläche = "500", .Ortsteil = "Nord"}
         Dim p2 As New K.Parzelle.Item With {.ID = "124", .Strasse = "Bachweg"}
@@ -281,9 +281,9 @@ Public Class KarteienCTests
         Assert.False(K.Parzelle.IsExisting("123", cs))
     End Sub
 
-    ' ---- KC9 Parzelle: IDs, mutation history, neighbours ---------------------------------------
+    ' ---- Parzelle: IDs, mutation history, neighbours ---------------------------------------
     <Fact>
-    Public Sub KC9_Parzelle_ConfigID_ConcatSplit()
+    Public Sub Parzelle_ConfigID_ConcatSplit()
         Dim p As New K.Mandant.CurrentParameter()
         p.BakoParzelleIdExtend = False
         p.BakoParzelleIdSeparator = "-"
@@ -307,7 +307,7 @@ Public Class KarteienCTests
     End Sub
 
     <Fact>
-    Public Sub KC9_Parzelle_HistoryAndNeighbours()
+    Public Sub Parzelle_HistoryAndNeighbours()
         Dim cs = TestDb.NewDb("Parzelle", "ParzMutation", "Anstoss")
         For Each id In {"123", "130", "131"}
             Assert.Equal("", New K.Parzelle.Item With {.ID = id, .Strasse = "Weg " & id}.Save(K.Parzelle.Item.FremdsystemID.Nest, "u", cs))
@@ -325,9 +325,9 @@ Public Class KarteienCTests
         Assert.Equal(2, K.Parzelle.Anstösser.GetItems("123", cs).Count)
     End Sub
 
-    ' ---- KC10 Produkt (Stamm TYP C per Bereich) ----------------------------------------------------
+    ' ---- Produkt (Stamm TYP C per Bereich) ----------------------------------------------------
     <Fact>
-    Public Sub KC10_Produkt_SaveRenameDelete()
+    Public Sub Produkt_SaveRenameDelete()
         Dim cs = TestDb.NewDb("Stamm", "PenKopf")
         Assert.Equal("", New K.Produkt With {.ID = "P1", .Bereich = "B", .Bezeichnung = "Neubau"}.Save("u", cs))
         Assert.Equal("", New K.Produkt With {.ID = "P2", .Bereich = "B", .codeBfsArbeit = "6011"}.Save("u", cs))
@@ -347,9 +347,9 @@ Public Class KarteienCTests
         Assert.False(K.Produkt.IsExisting("P1", "B", cs))
     End Sub
 
-    ' ---- KC11 Projekt: project card and hourly rates -----------------------------------------------
+    ' ---- Projekt: project card and hourly rates -----------------------------------------------
     <Fact>
-    Public Sub KC11_Projekt_CopyRenameCosts()
+    Public Sub Projekt_CopyRenameCosts()
         Dim cs = TestDb.NewDb("Stamm", "Stunden", "Faktura")
         Assert.Equal("", gecko.runtime.DataLayer.DbTableCreate("ProjSatz", gecko.runtime.DataLayerSchema.DbTableGetColumnList("ProjSatz", pt), cs, pt))
         Dim p As New K.Projekt.Item
@@ -380,9 +380,9 @@ Public Class KarteienCTests
         Assert.Equal(0.0!, K.Projekt.Ressourcen.Stundenansatz("P1", "MM", cs))
     End Sub
 
-    ' ---- KC12 Prozess: QMS process card with document -------------------------------------------
+    ' ---- Prozess: QMS process card with document -------------------------------------------
     <Fact>
-    Public Sub KC12_Prozess_SaveWithDocument()
+    Public Sub Prozess_SaveWithDocument()
         Dim cs = TestDb.NewDb("Prozess", "Portal_Handbuch", "KPunkt")
         Dim file = Path.Combine(Path.GetTempPath(), "kc12_" & Guid.NewGuid().ToString("N") & ".pdf")
         Dim bytes As Byte() = {37, 80, 68, 70, 0, 1, 2, 255}
@@ -415,9 +415,9 @@ Public Class KarteienCTests
         Assert.False(K.Prozess.IsExisting("QM3", cs))
     End Sub
 
-    ' ---- KC13 Stamm1: generic master data -------------------------------------------------------------
+    ' ---- Stamm1: generic master data -------------------------------------------------------------
     <Fact>
-    Public Sub KC13_Stamm1_SaveAndList()
+    Public Sub Stamm1_SaveAndList()
         Dim cs = TestDb.NewDb("Stamm")
         Dim a As New K.Stamm1 With {.TYP = "K", .BereichID = "B1", .ID = "L1", .Bezeichnung = "Sitzung"}
         Dim b As New K.Stamm1 With {.TYP = "K", .BereichID = "B1", .ID = "L2", .Bezeichnung = "Akten"}
@@ -435,9 +435,9 @@ Public Class KarteienCTests
         Assert.False(K.Stamm1.IsExisting("L1", "K", "B2", cs))
     End Sub
 
-    ' ---- KC14 Strasse: street register ---------------------------------------------------------------
+    ' ---- Strasse: street register ---------------------------------------------------------------
     <Fact>
-    Public Sub KC14_Strasse_ImportAndDelete()
+    Public Sub Strasse_ImportAndDelete()
         Dim cs = TestDb.NewDb("Strasse", "v_plz", "GebEingang")
         Assert.Equal("", New K.PLZ.Item With {.PLZ = "6000", .OrtsName = "Luzern"}.Save("u", cs))
         Dim file = Path.Combine(Path.GetTempPath(), "kc14_" & Guid.NewGuid().ToString("N") & ".txt")
@@ -474,7 +474,7 @@ Public Class KarteienCTests
         Assert.Equal(2, after.an.Count)
     End Sub
 
-    ' ---- KC15 Tarif: tariff positions -------------------------------------------------------------------
+    ' ---- Tarif: tariff positions -------------------------------------------------------------------
     Private Shared Function NewTarif(id As String, satz As String) As K.Tarif.Item
         Dim t As New K.Tarif.Item
         t.TYP = "E" : t.ID = id : t.BEREICH = "B1" : t.BASIS = "P" : t.VSATZ = satz
@@ -482,7 +482,7 @@ Public Class KarteienCTests
     End Function
 
     <Fact>
-    Public Sub KC15_Tarif_SaveGetRenameDelete()
+    Public Sub Tarif_SaveGetRenameDelete()
         Dim cs = TestDb.NewDb("Stamm", "Faktura")
         Assert.Equal("", NewTarif("T1", "120.5").Save("u", cs))
         Assert.Equal("", NewTarif("T2", "80").Save("u", cs))
@@ -506,7 +506,7 @@ Public Class KarteienCTests
         Assert.Null(K.Tarif.GetItem("E", "T1", "B1", cs))
     End Sub
 
-    ' ---- KC16 Verfahrensschritt: procedure steps -----------------------------------------------------
+    ' ---- Verfahrensschritt: procedure steps -----------------------------------------------------
     Private Shared Function NewStep(id As String, folge As String) As K.Verfahrensschritt.Item
         Dim v As New K.Verfahrensschritt.Item("BAKO")
         v.BereichID = "B1" : v.ID = id : v.FolgeNr = folge : v.Bezeichnung = "Schritt " & id
@@ -514,7 +514,7 @@ Public Class KarteienCTests
     End Function
 
     <Fact>
-    Public Sub KC16_Verfahrensschritt_SaveRenameAufhebenDelete()
+    Public Sub Verfahrensschritt_SaveRenameAufhebenDelete()
         Dim cs = TestDb.NewDb("KPunkt", "PenPos", "Verfahren", "Mandant")
         Assert.Equal("", NewStep("S1", "1").Save("u", cs))
         Assert.Equal("", NewStep("S2", "2").Save("u", cs))
@@ -547,7 +547,7 @@ Public Class KarteienCTests
         Assert.False(K.Verfahrensschritt.IsExisting("BAKO", "S9", "B1", False, cs))
     End Sub
 
-    ' ---- KC17 Wohnung: dwelling register ---------------------------------------------------------------
+    ' ---- Wohnung: dwelling register ---------------------------------------------------------------
     Private Shared Function NewWhg(nr As String, stock As String, zimmer As Integer) As K.Wohnung.Item
         Dim w As New K.Wohnung.Item
         w.GebäudeID = "G1" : w.EingangID = "E1" : w.WohnungsNrGecko = nr : w.Stockwerk = stock
@@ -556,7 +556,7 @@ Public Class KarteienCTests
     End Function
 
     <Fact>
-    Public Sub KC17_Wohnung_SaveListDeactivate()
+    Public Sub Wohnung_SaveListDeactivate()
         Dim cs = TestDb.NewDb("Wohnung", "GebEingang", "BauDwelling", "Gebaeude")
         TestDb.Exec(cs, "INSERT INTO Gebaeude (ID, EGID, GSTAT, LC) VALUES ('G1','100','1004','N')")
         TestDb.Exec(cs, "INSERT INTO GebEingang (ID, GEBID, EINGNR, LC) VALUES ('E1','G1','1','N')")

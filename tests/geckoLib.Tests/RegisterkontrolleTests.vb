@@ -1,4 +1,4 @@
-' Tests of the Registerkontrolle area (JOBS.md RK1–RK20) against the SQL Server stand-in.
+' Tests of the Registerkontrolle area against the SQL Server stand-in.
 Imports gecko.Lib.Registerkontrolle
 Imports RK = gecko.Lib.Registerkontrolle
 
@@ -13,8 +13,7 @@ Public Class RegisterkontrolleTests
         TestDb.Exec(cs, "INSERT INTO Adresse (ID, TYP, BEZ, BEZ1, NACHNAME, VORNAME, STRASSE, PLZ, ORT, LC) VALUES ('" & id & "','P','" & name & "','" & name & "','" & name & "','Hans','Weg 1','8000','Zürich','N')")
     End Sub
 
-    ' RK1
-    <Fact> Public Sub RK1_Geschaeft_Save_Read_IsExisting()
+    <Fact> Public Sub Geschaeft_Save_Read_IsExisting()
         Dim cs = TestDb.NewDb("Pendenz")
         Assert.Equal("", Fall(cs, "EX", "2024-0001", "Test"))
         Assert.Equal("", Fall(cs, "EX", "2024-0002", "Zweiter"))
@@ -35,8 +34,7 @@ Public Class RegisterkontrolleTests
         Assert.Equal("Neu", Geschäft.Bezeichnung("2024-0001", "00", "EX", cs))
     End Sub
 
-    ' RK2
-    <Fact> Public Sub RK2_Geschaeft_SingleFieldUpdates()
+    <Fact> Public Sub Geschaeft_SingleFieldUpdates()
         Dim cs = TestDb.NewDb("Pendenz", "MyInternCode")
         Fall(cs, "EX", "2024-0001", "Test") : Fall(cs, "EX", "2024-0002", "Zwei")
         Assert.Equal("", Geschäft.UpdateDatum("EX", "2024-0001", "0", 2, "15.03.2024", cs))
@@ -58,8 +56,7 @@ Public Class RegisterkontrolleTests
         Assert.Equal(1234.5, CDbl(One(cs, "SELECT INFO6 FROM Pendenz WHERE ID='2024-0001'")))
     End Sub
 
-    ' RK3
-    <Fact> Public Sub RK3_Geschaeft_Teilen_Kopieren_Rename_Delete()
+    <Fact> Public Sub Geschaeft_Teilen_Kopieren_Rename_Delete()
         Dim cs = TestDb.NewDb("Pendenz", "PendenzAdr", "PendenzPos", "PendenzParz", "PendenzAdrParz", "PendenzJahr", "Notiz")
         Fall(cs, "EX", "2024-0001", "Test") : Fall(cs, "EX", "2024-0002", "Zwei")
         TestDb.Exec(cs, "INSERT INTO PendenzParz (BEREICH, FALLID, ZNR, ID, LC) VALUES ('EX','2024-0001','00','P1','N')")
@@ -94,8 +91,8 @@ Public Class RegisterkontrolleTests
         Assert.False(Geschäft.IsExisting("2024-0002", "00", "EX", cs))
     End Sub
 
-    ' RK4 (also HeaderItem.Open and its DATUMn/INFOn labels)
-    <Fact> Public Sub RK4_Geschaeft_CreateMail()
+    ' Also HeaderItem.Open and its DATUMn/INFOn labels
+    <Fact> Public Sub Geschaeft_CreateMail()
         Dim cs = TestDb.NewDb("Pendenz", "PendenzAdr", "Adresse", "HEADERPEN", "KPunkt")
         TestDb.Exec(cs, "INSERT INTO HEADERPEN (BEREICH, HEAD_DATUM1, HEAD_DATUM2, HEAD_DATUM5, HEAD_INFO1, HEAD_INFO3, HEAD_FOLGE1, IDFORMAT, LC) VALUES ('EX','Eingang','Sitzung','Dringend','Antrag','-','01','y','N')")
         Dim it As New Geschäft.Item With {.ID = "2024-0001", .ZNR = "0", .Bereich = "EX", .Bezeichnung = "Test", .Datum1 = "01.02.2024", .Datum2 = "03.02.2024", .Option1 = True, .Info01 = "Bau", .Info03 = "nicht gezeigt"}
@@ -115,8 +112,7 @@ Public Class RegisterkontrolleTests
         Assert.Contains("Ohne", m3(1)) : Assert.DoesNotContain("Eingang", m3(1))
     End Sub
 
-    ' RK5
-    <Fact> Public Sub RK5_Bereichsregeln_und_Nachschlagen()
+    <Fact> Public Sub Bereichsregeln_und_Nachschlagen()
         Assert.True(Geschäft.HasRechtsmittel("BG"))
         Assert.False(Geschäft.HasRechtsmittel("EX"))
         Dim cs = TestDb.NewDb("MyInternCode", "Pendenz", "HEADERPEN")
@@ -138,8 +134,7 @@ Public Class RegisterkontrolleTests
         Assert.False(gecko.Lib.Karteien.Verfahrensschritt.FolgeHasReferenzHeaderPen("EX", "07", cs))
     End Sub
 
-    ' RK6
-    <Fact> Public Sub RK6_Adressen_Save_GetItem_Delete()
+    <Fact> Public Sub Adressen_Save_GetItem_Delete()
         Dim cs = TestDb.NewDb("Pendenz", "PendenzAdr", "Adresse", "v_land")
         Fall(cs, "EX", "2024-0001", "Test")
         Adresse(cs, "A1", "Muster") : Adresse(cs, "A2", "Meier")
@@ -156,8 +151,7 @@ Public Class RegisterkontrolleTests
         Assert.Equal("('A1')", Adressen.IdOfAdressen("EX", "2024-0001", "00", cs))
     End Sub
 
-    ' RK7
-    <Fact> Public Sub RK7_Eigentuemer_Add_Delete()
+    <Fact> Public Sub Eigentuemer_Add_Delete()
         Dim cs = TestDb.NewDb("PendenzAdrParz", "Besitzer", "Adresse", "Parzelle")
         Adresse(cs, "A1", "Muster")
         Assert.Equal("", Eigentümer.Add("HSV", "2024-0001", "0", "A1", "", {"P1", "P2", ""}, "u", cs))
@@ -172,8 +166,7 @@ Public Class RegisterkontrolleTests
         Assert.Equal(1, Eigentümer.GetItems("HSV", "2024-0001", "00", "N", cs).Rows.Count)
     End Sub
 
-    ' RK8
-    <Fact> Public Sub RK8_Parzellen_und_Parzellierung()
+    <Fact> Public Sub Parzellen_und_Parzellierung()
         Dim cs = TestDb.NewDb("Pendenz", "PendenzParz", "PendenzParzMut", "PendenzAdrParz", "Besitzer", "ParzRechte", "Adresse", "Parzelle", "Strasse", "Gebaeude", "GebEingang")
         Fall(cs, "HSV", "2024-0001", "Handänderung")
         Adresse(cs, "A1", "Muster") : Adresse(cs, "A2", "Meier")
@@ -196,8 +189,7 @@ Public Class RegisterkontrolleTests
         Assert.Equal(1, Parzellierung.GetItems("2024-0001", "00", "P1", cs).Rows.Count)
     End Sub
 
-    ' RK9
-    <Fact> Public Sub RK9_Graeber_AddBestattung()
+    <Fact> Public Sub Graeber_AddBestattung()
         Dim cs = TestDb.NewDb("Pendenz", "PendenzAdr", "Adresse", "Grab", "GrabKonzession", "v_land")
         Fall(cs, "TO", "2024-0010", "Todesfall Muster") : Fall(cs, "FR", "2024-0020", "Konzession")
         Fall(cs, "TO", "2024-0011", "Todesfall Meier")
@@ -224,8 +216,7 @@ Public Class RegisterkontrolleTests
         Assert.Equal(1, Gräber.GetGräber("2024-0020", "00", cs).Count)
     End Sub
 
-    ' RK10
-    <Fact> Public Sub RK10_Steuerregister()
+    <Fact> Public Sub Steuerregister()
         Dim cs = TestDb.NewDb("Pendenz", "PendenzSteuer")
         Fall(cs, "GGS", "2024-0001", "Steuer")
         For Each j In {"2023", "2024"}
@@ -241,8 +232,7 @@ Public Class RegisterkontrolleTests
         Assert.Equal(0.0, Geschäft.Steuerregister.GetRegisterInfo("GGS", "2024-0001", "00", "2023", cs).OP)
     End Sub
 
-    ' RK11
-    <Fact> Public Sub RK11_Tagebuch()
+    <Fact> Public Sub Tagebuch()
         Dim cs = TestDb.NewDb("PendenzTagebuch")
         For Each id In {"2024-0001", "2024-0002"}
             Assert.Equal("", New Geschäft.Tagebuch.Item With {.FallBereich = "HSV", .FallID = id, .FallZNR = "0", .Kaufpreis = 500000}.Save("u", cs))
@@ -257,8 +247,8 @@ Public Class RegisterkontrolleTests
         Assert.Equal("", Geschäft.Tagebuch.Data.GetItemID("2024-0001", "0", "HSV", cs))
     End Sub
 
-    ' RK12 (Pflegekosten.Item New() and New(dr, join))
-    <Fact> Public Sub RK12_Pflegekosten_und_Pflegestufen()
+    ' Pflegekosten.Item New() and New(dr, join)
+    <Fact> Public Sub Pflegekosten_und_Pflegestufen()
         Dim cs = TestDb.NewDb("Pendenz", "PendenzAdr", "PendenzPflege", "PendenzPflegeStufen")
         Fall(cs, "PF", "2024-0001", "Heim")
         Assert.Equal("", New Geschäft.Pflegekosten.Item With {.FallBereich = "PF", .FallID = "2024-0001", .FallZNR = "0", .DatumAb = "01.03.2024", .PflegeStufe = 3}.Save("u", cs))
@@ -282,8 +272,7 @@ Public Class RegisterkontrolleTests
         Assert.Equal(0.0F, Pflegestufen.Pflegeansatz("H1", "x", Nothing, cs))
     End Sub
 
-    ' RK13
-    <Fact> Public Sub RK13_Vernehmlassung()
+    <Fact> Public Sub Vernehmlassung()
         Dim cs = TestDb.NewDb("PendenzVern", "Baurecht", "Adresse")
         Adresse(cs, "AMT1", "Bauamt") : Adresse(cs, "AMT2", "Feuerpolizei")
         For Each a In {"AMT1", "AMT2"}
@@ -303,8 +292,7 @@ Public Class RegisterkontrolleTests
         Assert.Equal("1", One(cs, "SELECT COUNT(*) FROM PendenzVern"))
     End Sub
 
-    ' RK14
-    <Fact> Public Sub RK14_Inkasso_Forderung()
+    <Fact> Public Sub Inkasso_Forderung()
         Dim cs = TestDb.NewDb("Inkasso", "InkassoPos", "Pendenz")
         Dim ids As New List(Of String)
         For Each f In {"2024-0001", "2024-0002"}
@@ -325,8 +313,8 @@ Public Class RegisterkontrolleTests
         Assert.Equal("ID nicht definiert", RK.Inkasso.Forderung.Delete("", cs))
     End Sub
 
-    ' RK15 (updateAufgaben path: HeaderItem.FolgeNrIndex → Pendenz.DATUMn)
-    <Fact> Public Sub RK15_Inkasso_Verfahrensschritte()
+    ' updateAufgaben path: HeaderItem.FolgeNrIndex → Pendenz.DATUMn
+    <Fact> Public Sub Inkasso_Verfahrensschritte()
         Dim cs = TestDb.NewDb("Inkasso", "InkassoPos", "Pendenz", "KPunkt", "HEADERPEN", "PenAufgabe", "PendenzPos", "PenPos")
         Fall(cs, "IB", "2024-0001", "Forderung", "01.04.2024")
         Dim f As New RK.Inkasso.Forderung.Item With {.ForderungsTyp = "1", .FallID = "2024-0001", .FallZNR = "0", .FallBEREICH = "IB"}
@@ -353,8 +341,7 @@ Public Class RegisterkontrolleTests
         Assert.Equal("30.04.2024", One(cs, "SELECT DATUM FROM InkassoPos WHERE FOLGE='7'"))
     End Sub
 
-    ' RK16
-    <Fact> Public Sub RK16_Inkasso_Fristen()
+    <Fact> Public Sub Inkasso_Fristen()
         Dim cs = TestDb.NewDb("Inkasso", "InkassoPos", "Pendenz")
         Dim y = Date.Today.Year + 1
         For Each f In {"2024-0001", "2024-0002"}
@@ -375,8 +362,7 @@ Public Class RegisterkontrolleTests
         Assert.Equal(RK.Inkasso.Basis.Inkassoverfahren.VerwertungGrundpfand, RK.Inkasso.Basis.GetBetreibungsArt("1", RK.Inkasso.Basis.SchuldnerTyp.Kapitalgesellschaft, "4"))
     End Sub
 
-    ' RK17
-    <Fact> Public Sub RK17_Akte_Umlauf_Journal_Title()
+    <Fact> Public Sub Akte_Umlauf_Journal_Title()
         Dim cs = TestDb.NewDb("Akte", "AkteFlow", "AkteJour", "Pendenz", "Inventar")
         Fall(cs, "EX", "2024-0001", "Test")
         Assert.Equal("", RK.Akte.AddFlowPos("2024-0001", "00", "EX", "Bauamt", "", "", "u", cs))
@@ -393,8 +379,7 @@ Public Class RegisterkontrolleTests
         Assert.Equal("", RK.Akte.Title("XYZ", "I1", "00", "", "A", cs))
     End Sub
 
-    ' RK18
-    <Fact> Public Sub RK18_Berichtsablage()
+    <Fact> Public Sub Berichtsablage_Save()
         Dim cs = TestDb.NewDb("PendenzJahr")
         For Each d In {"31.12.2023", "31.12.2024"}
             Assert.Equal("", New Berichtsablage.Item With {.FallBereich = "VM", .FallID = "2024-0001", .FallZNR = "0", .Datum = d}.Save("u", cs))
@@ -408,8 +393,7 @@ Public Class RegisterkontrolleTests
         Assert.False(Berichtsablage.IsExisting("VM", "2024-0001", "0", "2023", cs))
     End Sub
 
-    ' RK19
-    <Fact> Public Sub RK19_Notizen()
+    <Fact> Public Sub Notizen_Save()
         Dim cs = TestDb.NewDb("Notiz")
         For Each d In {"01.02.2024", "02.02.2024"}
             Assert.Equal("", New Notizen.Item With {.ModulID = "PEKO", .Gruppe = "Pendenz", .ID = "2024-0001", .ID2 = "EX", .Datum = d, .Notiz = "Notiz " & d}.Save1("u", "", cs))
@@ -427,8 +411,7 @@ Public Class RegisterkontrolleTests
         Assert.Equal(1, Notizen.GetItems_ForWindows("PEKO", "2024-0001", "EX", "", cs).Rows.Count)
     End Sub
 
-    ' RK20
-    <Fact> Public Sub RK20_Traktanden()
+    <Fact> Public Sub Traktanden_Add()
         Dim cs = TestDb.NewDb("TraktandenKopf", "TraktandenPos", "Pendenz")
         Fall(cs, "EX", "2024-0001", "Erstes") : Fall(cs, "EX", "2024-0002", "Zweites")
         Assert.Equal("", Traktanden.Liste.Add("PEKO", "EX", "TL1", "Sitzung 1", "01.02.2024", "u", cs))

@@ -1,7 +1,7 @@
 Imports gecko.Lib
 Imports gecko.Lib.Runtime
 
-' Runtime & top-level files (JOBS.md RU1–RU21). RU2 (shell), RU4 (registry) and the ACL checks of RU3 are traced only.
+' Runtime & top-level files. The shell, registry and ACL checks are traced only.
 Public Class RuntimeTests
     Private Shared Function NewDir() As String
         Dim d = Path.Combine(Path.GetTempPath(), "rt" & Guid.NewGuid().ToString("N"))
@@ -10,7 +10,7 @@ Public Class RuntimeTests
     End Function
 
     <Fact>
-    Public Sub RU1_ConfigFileAndSettings()
+    Public Sub ConfigFileAndSettings()
         Dim d = NewDir()
         File.WriteAllText(Path.Combine(d, "gecko.xml"), "<root><SYSTEM><id>pPathData</id><value>/data</value></SYSTEM><SYSTEM><id>pPathWeb</id><value> /web </value></SYSTEM></root>")
         Umgebung.MyAppPath = d
@@ -30,7 +30,7 @@ Public Class RuntimeTests
     End Sub
 
     <Fact>
-    Public Sub RU2_HelpUrlAndMissingFolder()
+    Public Sub HelpUrlAndMissingFolder()
         Dim d = NewDir()
         File.WriteAllText(Path.Combine(d, "a.xml"), "<root><SYSTEM><id>pUrlGecko</id><value>https://h.x/hilfe</value></SYSTEM></root>")
         File.WriteAllText(Path.Combine(d, "b.xml"), "<root />")
@@ -46,7 +46,7 @@ Public Class RuntimeTests
     End Sub
 
     <Fact>
-    Public Sub RU3_FileUtilities()
+    Public Sub FileUtilities()
         Dim d = NewDir()
         File.WriteAllText(Path.Combine(d, "a.csv"), "NAME;ORT" & vbCrLf & "Muster;Bern" & vbCrLf & "Beispiel;Thun" & vbCrLf)
         Dim dt = Umgebung.ReadFromTextFileToDataTable(d & "\a.csv", True, "")
@@ -64,7 +64,7 @@ Public Class RuntimeTests
     End Sub
 
     <Fact>
-    Public Sub RU5_ChecksAndFormats()
+    Public Sub ChecksAndFormats()
         Assert.Equal("08:30", gFormat.FormatEingabeZeit("830"))
         Assert.Equal(12.35, gFormat.RundeBetrag(12.37), 5)
         Assert.Equal(12.4, gFormat.RundeBetrag(12.378), 5)
@@ -77,13 +77,13 @@ Public Class RuntimeTests
     End Sub
 
     <Fact>
-    Public Sub RU7_HostName()
+    Public Sub HostName()
         Assert.Equal("localhost", Network.GetHostName("localhost"))
         Assert.Equal("", Network.GetHostName("no.such.host.invalid"))
     End Sub
 
     <Fact>
-    Public Sub RU8_OutlookMailFoldersAndContacts()
+    Public Sub OutlookMailFoldersAndContacts()
         ' Outlook.vb creates "Outlook.Application" by CreateObject: stubs/Outlook (OutlookStandIn.dll beside gecko.lib.dll)
         Dim ol As New Outlook()
         Assert.Equal(Environment.UserName, ol.CurrentUserName)
@@ -121,13 +121,13 @@ Public Class RuntimeTests
     End Sub
 
     <Fact>
-    Public Sub RU9_GwrErrorText()
+    Public Sub GwrErrorText()
         Assert.Equal("Es wurde kein Eintrag gemäss den Suchkriterien gefunden.", HousingStat.GetFehlerText(52))
         Assert.Equal("Die Operation wurde korrekt ausgeführt.", HousingStat.GetFehlerText(0))
     End Sub
 
     <Fact>
-    Public Sub RU6_CaseFoldersAndCsv()
+    Public Sub CaseFoldersAndCsv()
         Dim d = NewDir()
         Dim prm As New Karteien.Mandant.CurrentParameter() With {.PekoPfadDokumente = d}
         Dim r = Dateien.GetCurrentFallDirectory("PEKO", "2023-0042", "VM", "", prm, True)
@@ -154,7 +154,7 @@ Public Class RuntimeTests
     End Sub
 
     <Fact>
-    Public Sub RU10_WebLoginAndProxy()
+    Public Sub WebLoginAndProxy()
         Dim cs = TestDb.NewDb("Settings", "Mandant")
         Umgebung.MyAppPath = NewDir()
         Dim w As New WebLogin("u", cs, False) With {.UserID = "wsuser", .UserKennwort = "pw1"}
@@ -180,7 +180,7 @@ Public Class RuntimeTests
     End Sub
 
     <Fact>
-    Public Sub RU11_SmtpServerChoice()
+    Public Sub SmtpServerChoice()
         Umgebung.MyAppPath = NewDir()
         Dim prm As New Karteien.Mandant.CurrentParameter()
         File.WriteAllText(Umgebung.MyAppPath & "smtpRegistration.xml", "<root><SMTP><id>ServerName</id><value>mail.x</value></SMTP><SMTP><id>PortNr</id><value>587</value></SMTP><SMTP><id>EnableSSL</id><value>1</value></SMTP></root>")
@@ -205,7 +205,7 @@ Public Class RuntimeTests
     End Sub
 
     <Fact>
-    Public Sub RU12_MailHistory()
+    Public Sub MailHistory()
         Dim cs = TestDb.NewDb("MailVersand")
         Assert.Equal("", New MailVersand("a@x;b@y", "me@z", "Verfügung", "Text").CreateDbEintrag("BAKO", "24-1", "?", "u", cs))
         Dim dt = MailVersand.GetItems("BAKO", "24-1", "", cs)
@@ -239,7 +239,7 @@ Public Class RuntimeTests
     Private Shared ReadOnly BauTables As String() = {"PenKopf", "QmsPendenz", "PenParz", "PenParzGeb", "PenAdr", "Adresse", "MyInternCode", "Parzelle", "Besitzer", "ParzRechte", "Gebaeude", "GebEingang", "Strasse", "Wohnung", "BauPRO", "MailVersand", "HeaderPen", "Stamm", "Mandant"}
 
     <Fact>
-    Public Sub RU13_PermitListsAsHtml()
+    Public Sub PermitListsAsHtml()
         Dim cs = TestDb.NewDb(BauTables)
         Dim bis = Date.Today.AddDays(10).ToString("dd.MM.yyyy")
         TestDb.Exec(cs, "INSERT INTO PenKopf (ID, ZNR, BEZ2, OBJADR, EINGANG, AUFLVON, AUFLBIS, SUMME1, ABSCHLUSS, LC) VALUES ('2026-0001','00','Anbau Garage','Dorfstr. 1','01.03.2026','" & Date.Today.ToString("dd.MM.yyyy") & "','" & bis & "',120000,'N','N')")
@@ -272,7 +272,7 @@ Public Class RuntimeTests
     End Sub
 
     <Fact>
-    Public Sub RU14_ParcelAndMailPages()
+    Public Sub ParcelAndMailPages()
         Dim cs = TestDb.NewDb(BauTables.Append("BauBuilding").ToArray())
         Assert.True(gecko.Lib.Data.Db.DbFieldAdd("Parzelle", "STANDORT", "Text", 20, cs)) ' added by Data.Update
         TestDb.Exec(cs, "INSERT INTO Parzelle (ID, BEZ, HAUSNR, KATASTERWERT, EGRID, LC) VALUES ('123','Dorfstrasse','5',250000,'CH1234','N')")
@@ -314,7 +314,7 @@ Public Class RuntimeTests
     End Sub
 
     <Fact>
-    Public Sub RU15_TablesAsHtml()
+    Public Sub TablesAsHtml()
         Dim dt As New DataTable()
         dt.Columns.Add("NAME") : dt.Columns.Add("BETRAG", GetType(Double))
         dt.Rows.Add("Muster", 1234.5) : dt.Rows.Add("", DBNull.Value)
@@ -337,7 +337,7 @@ Public Class RuntimeTests
     End Sub
 
     <Fact>
-    Public Sub RU16_EventCatalogue()
+    Public Sub EventCatalogue()
         Dim cs = EventDb()
         Dim a = NewEvent("Konzert", "01.06.2026", False), b = NewEvent("Lesung", "02.06.2026")
         a.BildName1 = "" : a.TeilnehmerMax = 40
@@ -362,7 +362,7 @@ Public Class RuntimeTests
     End Sub
 
     <Fact>
-    Public Sub RU17_EventBookings()
+    Public Sub EventBookings()
         Dim cs = EventDb()
         Dim e = NewEvent("Führung", "05.06.2026")
         e.TeilnehmerMax = 5
@@ -394,7 +394,7 @@ Public Class RuntimeTests
     End Sub
 
     <Fact>
-    Public Sub RU18_ProgrammeAsIcsAndHtml()
+    Public Sub ProgrammeAsIcsAndHtml()
         Dim cs = EventDb()
         Dim d = NewDir()
         Assert.Equal("Abfrage enthält keine Resultate.", EventsDB.CreateICS(New vCalendar("a", "A", d), cs))
@@ -424,7 +424,7 @@ Public Class RuntimeTests
     End Sub
 
     <Fact>
-    Public Sub RU19_EventImportLog()
+    Public Sub EventImportLog()
         Dim cs = EventDb()
         EventsDB.Import.CreateProtokolleintrag("P1", cs)
         EventsDB.Import.CreateProtokolleintrag("P2", cs)
@@ -446,7 +446,7 @@ Public Class RuntimeTests
     End Sub
 
     <Fact>
-    Public Sub RU20_CalendarFiles()
+    Public Sub CalendarFiles()
         Dim d = NewDir()
         Dim v As New vCalendar("a", "A", d)
         Dim p = v.MakeDayEvent("Ferien", "", New Date(2026, 7, 6), New Date(2026, 7, 11))
@@ -472,7 +472,7 @@ Public Class RuntimeTests
     End Sub
 
     <Fact>
-    Public Sub RU21_PlannerEntries()
+    Public Sub PlannerEntries()
         Dim cs = TestDb.NewDb("Jumbo")
         For Each ol In {"X1", "X2"}
             Dim it As New Jumbo.Item With {.UserID = "u1", .Datum = "15.12.2026", .ZeitVon = "08:00", .OutlookID = ol, .SerieID = "S", .Gruppe = Jumbo.GruppenCd.Veranstaltung}

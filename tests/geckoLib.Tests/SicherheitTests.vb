@@ -1,11 +1,10 @@
 Imports gecko.Lib
 
-' Jobs SI1–SI20 (shared/JOBS.md): Sicherheit, Schlüssel, Qms, Organisator, Projekte, Aufgaben, Auftragskontrolle, Policenverwaltung.
+' Tests of Sicherheit, Schlüssel, Qms, Organisator, Projekte, Aufgaben, Auftragskontrolle, Policenverwaltung.
 Public Class SicherheitTests
 
-    '---------------------------------------------------------------- SI1
     <Fact>
-    Public Sub SI1_RightsCatalogue()
+    Public Sub RightsCatalogue()
         Assert.False(Sicherheit.Zugriff.ActionIsRelevant("bReports", "XADD", False))
         Dim dt = Sicherheit.Zugriff.GetFunktionenWindowsClient("QMS", False, Nothing)
         Assert.Equal(3, dt.Rows.Count)
@@ -17,9 +16,8 @@ Public Class SicherheitTests
         Assert.Equal(3, lst.Count)
     End Sub
 
-    '---------------------------------------------------------------- SI2
     <Fact>
-    Public Sub SI2_StoreListCheckRights()
+    Public Sub StoreListCheckRights()
         Dim cs = TestDb.NewDb("Zugriff", "Portal_Users", "MyInternCode")
         Ins(cs, "Portal_Users", "ID, BEZ, EMAIL, GRUPPE", "'U1','Muster','u1@x','G1'")
         Ins(cs, "Portal_Users", "ID, BEZ, EMAIL, GRUPPE", "'U2','Beispiel','u2@x','G1'")
@@ -38,9 +36,8 @@ Public Class SicherheitTests
         Assert.Equal(1, Sicherheit.Zugriff.GetZugriffe("U1", cs).Rows.Count)
     End Sub
 
-    '---------------------------------------------------------------- SI3
     <Fact>
-    Public Sub SI3_BookingLock()
+    Public Sub BookingLock()
         Dim cs = TestDb.NewDb("Faktura", "Zugriff", "Portal_Users", "MyInternCode", "Mandant", "Stunden", "Stamm")
         Ins(cs, "Faktura", "ID, TYP, BUCHDT, VERBUCHT", "'f1','E','03.03.2025','J'")
         Ins(cs, "Faktura", "ID, TYP, BUCHDT, VERBUCHT", "'f2','E','03.03.2025','N'")
@@ -86,9 +83,8 @@ Public Class SicherheitTests
         Assert.Equal("", Sicherheit.Zugriff.BuchungIsGesperrt("Stunden", "s1", "M1", "u1@x", "", cs))
     End Sub
 
-    '---------------------------------------------------------------- SI4
     <Fact>
-    Public Sub SI4_VisibleStaffAndDocumentGroups()
+    Public Sub VisibleStaffAndDocumentGroups()
         Dim cs = TestDb.NewDb("StdZugriff", "Stamm", "ZugriffDokument")
         Ins(cs, "Stamm", "TYP, ID, BEZ, GULTIGVON, GULTIGBIS", "'M','M2','Zwei','-','-'")
         Ins(cs, "Stamm", "TYP, ID, BEZ, GULTIGVON, GULTIGBIS", "'M','M3','Drei','-','-'")
@@ -103,9 +99,8 @@ Public Class SicherheitTests
         Assert.Equal("2", Value(cs, "SELECT COUNT(LC) FROM ZugriffDokument WHERE USERID='U1'"))
     End Sub
 
-    '---------------------------------------------------------------- SI5
     <Fact>
-    Public Sub SI5_UserAccounts()
+    Public Sub UserAccounts()
         Dim cs = TestDb.NewDb("Portal_Users", "Stamm", "Settings", "MyInternCode", "QmsPendenz", "QmsPenZugriff", "JumboZugriff", "Jumbo",
                               "Portal_UserRoles", "Portal_UserAccounts", "Portal_Roles", "Zugriff", "ZugriffBereich", "ZugriffDokument")
         Ins(cs, "Portal_Users", "ID, BEZ, EMAIL, GRUPPE, WEBUSER, AUTHUSER", "'U1','Muster','u1@x','G1',1,0")
@@ -128,9 +123,8 @@ Public Class SicherheitTests
         Assert.False(New Sicherheit.Anwender().IsMainAdmin("hauptadmin", ""))
     End Sub
 
-    '---------------------------------------------------------------- SI6
     <Fact>
-    Public Sub SI6_RolesAndCurrentUser()
+    Public Sub RolesAndCurrentUser()
         Dim cs = TestDb.NewDb("Portal_Roles", "Portal_UserRoles", "Portal_Users")
         Ins(cs, "Portal_Users", "ID, BEZ, EMAIL", "'U1','Muster','u1@x'")
         Ins(cs, "Portal_Users", "ID, BEZ, EMAIL", "'U2','Beispiel','u2@x'")
@@ -150,11 +144,10 @@ Public Class SicherheitTests
         Assert.Equal("U1", New Sicherheit.CurrentUser("u1@x", cs).UserID)
     End Sub
 
-    '---------------------------------------------------------------- SI7–SI9
     Private Shared ReadOnly KeyTables As String() = {"KeyPlan", "KeyPlanGebRel", "KeyNr", "KeyInhaber", "Adresse", "Mandant"}
 
     <Fact>
-    Public Sub SI7_LockingPlans()
+    Public Sub LockingPlans()
         Dim cs = TestDb.NewDb(KeyTables)
         Assert.Equal("", New Schlüssel.Schliessplan.Item With {.PlanNr = "P1", .Bezeichnung = "Schulhaus"}.Save("u", cs))
         Assert.Equal("", New Schlüssel.Schliessplan.Item With {.PlanNr = "P2", .Bezeichnung = "Turnhalle"}.Save("u", cs))
@@ -173,7 +166,7 @@ Public Class SicherheitTests
     End Function
 
     <Fact>
-    Public Sub SI8_KeyInventory()
+    Public Sub KeyInventory()
         Dim cs = TestDb.NewDb(KeyTables)
         Dim p = Plan(cs)
         Dim k1 As New Schlüssel.Schlüssel.Item With {.PlanID = p, .SchlüsselNr = "A1", .FachNr = "7", .Menge = 3, .Status = "Vorhanden"}
@@ -191,7 +184,7 @@ Public Class SicherheitTests
     End Sub
 
     <Fact>
-    Public Sub SI9_IssueAndReturnKeys()
+    Public Sub IssueAndReturnKeys()
         Dim cs = TestDb.NewDb(KeyTables)
         Dim p = Plan(cs)
         Assert.Equal("", New Schlüssel.Schlüssel.Item With {.PlanID = p, .SchlüsselNr = "A1", .FachNr = "7", .Menge = 3, .Status = "Vorhanden"}.Save("u", cs))
@@ -212,9 +205,8 @@ Public Class SicherheitTests
         Assert.Equal("1", Value(cs, "SELECT COUNT(LC) FROM KeyInhaber"))
     End Sub
 
-    '---------------------------------------------------------------- SI10
     <Fact>
-    Public Sub SI10_QualityReports()
+    Public Sub QualityReports()
         Dim cs = TestDb.NewDb("Meldung", "MeldungIdee")
         For Each n In {"Defekt", "Verspätung"}
             Dim m As New Qms.Meldung.Item With {.TYP = "F", .Notiz = n, .Datum = "03.03.2025"}
@@ -234,7 +226,6 @@ Public Class SicherheitTests
         Assert.Equal("", Qms.Meldung.Delete(items.bn(0).ID, cs)(0))
     End Sub
 
-    '---------------------------------------------------------------- SI11–SI12
     Private Shared ReadOnly OrgTables As String() = {"Org_Organe", "SitzZugriff", "Org_Mitglieder", "Org_Rollen", "Org_RolleAnsatz", "Adresse", "Sitzungen", "SitzTeilnehmer"}
 
     Private Shared Function Organe(cs As String) As String
@@ -249,7 +240,7 @@ Public Class SicherheitTests
     End Function
 
     <Fact>
-    Public Sub SI11_BodiesAndRates()
+    Public Sub BodiesAndRates()
         Dim cs = TestDb.NewDb(OrgTables)
         Organe(cs)
         Dim dt = Organisator.DB.GetItems("", "Bau", True, cs)
@@ -262,7 +253,7 @@ Public Class SicherheitTests
     End Sub
 
     <Fact>
-    Public Sub SI12_MeetingsAndParticipants()
+    Public Sub MeetingsAndParticipants()
         Dim cs = TestDb.NewDb(OrgTables)
         Organe(cs)
         Dim s As New Organisator.Sitzungen.Item With {.ID = "S1", .OrganID = "O1", .Datum = "02.06.2025", .ZeitVon = "08:30", .ZeitBis = "11:00"}
@@ -280,7 +271,6 @@ Public Class SicherheitTests
         Assert.Equal(1, items.cc.Count)
     End Sub
 
-    '---------------------------------------------------------------- SI13–SI14
     Private Const pt As gecko.runtime.DataLayer.ProviderType = gecko.runtime.DataLayer.ProviderType.SqlServer
 
     Private Shared Function ProjDb() As String
@@ -292,7 +282,7 @@ Public Class SicherheitTests
     End Function
 
     <Fact>
-    Public Sub SI13_ProjectCosts()
+    Public Sub ProjectCosts()
         Dim cs = ProjDb()
         For Each b In {100.0, 50.0}
             Dim it As New Projekte.Buchung.Item With {.ProjektID = "P1", .BuchungsTYP = "RE", .KontoSoll = "4000", .KontoHaben = "999999", .Betrag = b, .BuchungsDatum = "1.1.2025"}
@@ -308,7 +298,7 @@ Public Class SicherheitTests
     End Sub
 
     <Fact>
-    Public Sub SI14_ProjectSchedule()
+    Public Sub ProjectSchedule()
         Dim cs = ProjDb()
         For Each k In {"K1", "K2"}
             Dim it As New Projekte.Termine1.Item With {.ProjektID = "P1", .ProjektZNR = "00", .ProjektArt = "A", .AufgabeID = k, .AufgabeFolge = k.Substring(1), .DatumStart = "1.2.2025"}
@@ -329,7 +319,6 @@ Public Class SicherheitTests
         Assert.Equal(2, Projekte.Termine1.GetTermine("P1", "00", "", cs).Rows.Count)
     End Sub
 
-    '---------------------------------------------------------------- SI15–SI17
     Private Shared Function CaseDb() As String
         Dim cs = TestDb.NewDb("PenPos", "PendenzPos", "PenPosFolge", "PendenzPosFolge", "PenAufgabe", "KPunkt", "Faktura", "Stamm", "MyInternCode")
         Ins(cs, "KPunkt", "MODUL, BEREICH, ID, BEZ, FOLGE", "'BAKO','B','K1','Profile stellen','01'")
@@ -338,7 +327,7 @@ Public Class SicherheitTests
     End Function
 
     <Fact>
-    Public Sub SI15_CaseTasks()
+    Public Sub CaseTasks()
         Dim cs = CaseDb()
         For Each k In {"K1", "K2"}
             Dim it As New Aufgaben.Termin.Item("BAKO") With {.FALLID = "24-1", .ZNR = "00", .Bereich = "B", .FolgeNr = k.Substring(1), .ID = k, .Datum = "2.2.2025"}
@@ -354,7 +343,7 @@ Public Class SicherheitTests
     End Sub
 
     <Fact>
-    Public Sub SI16_FollowUpDates()
+    Public Sub FollowUpDates()
         Dim cs = CaseDb()
         For Each d In {"3.3.2025", "10.3.2025"}
             Dim it As New Aufgaben.FolgeTermine.Item("BAKO") With {.ID = Guid.NewGuid().ToString(), .FALLID = "24-1", .ZNR = "00", .KPUNKT = "K1", .DATUM = d}
@@ -371,7 +360,7 @@ Public Class SicherheitTests
     End Sub
 
     <Fact>
-    Public Sub SI17_ConstructionTasks()
+    Public Sub ConstructionTasks()
         Dim cs = CaseDb()
         Ins(cs, "Stamm", "TYP, ID, BEZ, GRUPPE2, GULTIGVON, GULTIGBIS", "'N','G1','Gebühr','A1','-','-'")
         Ins(cs, "Faktura", "ID, TYP, KONTO, AUFTRAG, ZNR, BETRAG, AKONTO", "'f1','N','G1','24-1','00',120,'0'")
@@ -383,11 +372,10 @@ Public Class SicherheitTests
         Assert.Equal("ARA", Aufgaben.Ausführung.Kurzbezeichnung("kanal1"))
     End Sub
 
-    '---------------------------------------------------------------- SI18–SI19
     Private Shared ReadOnly PenTables As String() = {"QmsPendenz", "Pendenz", "Portal_Handbuch", "PenKopf", "Inventar", "MyInternCode", "QmsPenZugriff", "KPunkt", "PenPos"}
 
     <Fact>
-    Public Sub SI18_Deadlines()
+    Public Sub Deadlines()
         Dim cs = TestDb.NewDb(PenTables)
         Assert.Equal("", Auftragskontrolle.Auftrag.AddFrist("", "", "BAKO", "24-1", "00", "Neubau", "B", "", "Prüfen", "1.3.2025", 10, "", "", "u", "", cs))
         Assert.Equal("", Auftragskontrolle.Auftrag.AddFrist("", "", "BAKO", "24-1", "00", "Neubau", "B", "", "Abnahme", "1.3.2025", 20, "", "", "u", "", cs))
@@ -401,7 +389,7 @@ Public Class SicherheitTests
     End Sub
 
     <Fact>
-    Public Sub SI19_ListsAndPrintTable()
+    Public Sub ListsAndPrintTable()
         Dim cs = TestDb.NewDb(PenTables)
         Ins(cs, "PenKopf", "ID, ZNR, BEZ2", "'24-1','00','Neubau EFH'")
         For Each t In {"Prüfen", "Abnahme"}
@@ -416,9 +404,8 @@ Public Class SicherheitTests
         Assert.Equal(2, pr.Rows.Count)
     End Sub
 
-    '---------------------------------------------------------------- SI20
     <Fact>
-    Public Sub SI20_GpisSql()
+    Public Sub GpisSql()
         Dim s = Policenverwaltung.Sql.GpisInterneInfos()
         Assert.StartsWith("Select Adresse.BEZ1", s)
         Assert.EndsWith("Notiz.MODUL='GPIS' And Notiz.GRUPPE='AdrNotiz'", s.TrimEnd())

@@ -1,4 +1,4 @@
-' Tests of the Sozialhilfe, Fall, Akte and Verfahren jobs (JOBS.md S1–S17) against the SQL Server stand-in.
+' Tests of the Sozialhilfe, Fall, Akte and Verfahren jobs against the SQL Server stand-in.
 Imports gecko.Lib
 Imports SH = gecko.Lib.Sozialhilfe
 
@@ -47,10 +47,10 @@ Public Class SozialhilfeTests
         Return id
     End Function
 
-    ' ---------- S1 lookup cards ----------
+    ' ---------- lookup cards ----------
 
     <Fact>
-    Public Sub S1_Karteien_SaveFindDelete()
+    Public Sub Karteien_SaveFindDelete()
         Dim cs = TestDb.NewDb("sh_v_branche", "sh_v_beruf", "sh_v_sozialleistungstraeger", "sh_Personen", "sh_Dossier")
         Assert.Equal("", New SH.Karteien.Branche.Item With {.BrancheID = "01", .Name = "Landwirtschaft"}.Save(False, U, cs))
         Assert.Equal("", New SH.Karteien.Branche.Item With {.BrancheID = "02", .Name = "Industrie"}.Save(False, U, cs))
@@ -70,10 +70,10 @@ Public Class SozialhilfeTests
         Assert.Equal("Landwirtschaft", SH.Karteien.Branche.Bezeichnung("01", cs))
     End Sub
 
-    ' ---------- S2 dossier ----------
+    ' ---------- dossier ----------
 
     <Fact>
-    Public Sub S2_Dossier_AddReadListDelete()
+    Public Sub Dossier_AddReadListDelete()
         Dim cs = SozialDb()
         ' a child recorded on case 2 joins its support unit when the dossier is added
         TestDb.Exec(cs, "INSERT INTO PendenzAdr (BEREICH,FALLID,ZNR,ID,TYP,LC) VALUES ('WSH','2024-0002','00','ADR2','K','N')")
@@ -101,10 +101,10 @@ Public Class SozialhilfeTests
         Assert.Equal(0, Count(cs, "sh_Personen", "ID='" & d2 & "'"))
     End Sub
 
-    ' ---------- S3 year change ----------
+    ' ---------- year change ----------
 
     <Fact>
-    Public Sub S3_Dossier_Vortragen()
+    Public Sub Dossier_Vortragen()
         Dim cs = SozialDb()
         Dim d1 = Dossier(cs, 1), d2 = Dossier(cs, 2)
         TestDb.Exec(cs, "INSERT INTO sh_Bedarf (ID,DOSSIERNR,VERSION,GRUPPE,BEDARFSART_ID,BETRAG,LC) VALUES ('" & d1 & "',1,2024,'1','13',986,'N')")
@@ -121,7 +121,7 @@ Public Class SozialhilfeTests
     End Sub
 
     <Fact>
-    Public Sub S3_Vortragen_RulesForClosedAndOneOffDossiers()
+    Public Sub Vortragen_RulesForClosedAndOneOffDossiers()
         Dim cs = SozialDb()
         Dim d1 = Dossier(cs, 1), d2 = Dossier(cs, 2)
         ' case 1 closed in March of the new year: carried; case 2 a one-off payment (Leistungsart 3): not carried
@@ -132,7 +132,7 @@ Public Class SozialhilfeTests
         Assert.Equal("", SH.Dossier.DossierID_Stichtag("WSH", "2024-0002", "00", "2025", cs))
     End Sub
 
-    ' ---------- S4 close / reopen ----------
+    ' ---------- close / reopen ----------
 
     Private Shared Function AbschlussDb() As String
         Dim cs = SozialDb("HEADERPEN", "KPunkt", "PendenzPos")
@@ -142,14 +142,14 @@ Public Class SozialhilfeTests
     End Function
 
     <Fact>
-    Public Sub S4_Dossier_AbschliessenReaktivieren()
+    Public Sub Dossier_AbschliessenReaktivieren()
         Dim cs = AbschlussDb()
         Dim d = Dossier(cs)
         Dim req As New SH.Dossier.AbschliessenRequest With {.DossierID = d, .FallBereichID = "WSH", .FallID = "2024-0001", .FallZNR = "00",
             .DatumAbschluss = "30.06.2024", .Beendigungsgrund = "1", .LetzteZahlungAm = "2023-12-31"}
         Assert.Equal({"", ""}, SH.Dossier.Abschliessen(req, U, cs))
         Assert.Equal("30.06.2024", Scalar(cs, "SELECT DAT_ABGESCHLOSSEN FROM sh_Dossier WHERE ID='" & d & "'"))
-        ' the normalised last-payment date is stored (slip S1)
+        ' The normalised last-payment date is stored
         Assert.Equal("31.12.2023", Scalar(cs, "SELECT DAT_LETZTE_ZAHLUNG FROM sh_Personen WHERE ID='" & d & "'"))
         Assert.Equal("30.06.2024|J", Scalar(cs, "SELECT DATUM2, STATUS FROM Pendenz WHERE ID='2024-0001'"))
         Assert.Equal("ABS|30.06.2024", Scalar(cs, "SELECT ID, DATUM FROM PendenzPos WHERE FALLID='2024-0001'"))
@@ -162,7 +162,7 @@ Public Class SozialhilfeTests
     End Sub
 
     <Fact>
-    Public Sub S4_Abschliessen_RejectsBadInput()
+    Public Sub Abschliessen_RejectsBadInput()
         Dim cs = AbschlussDb()
         Dim d = Dossier(cs)
         Dim req As New SH.Dossier.AbschliessenRequest With {.DossierID = d, .FallBereichID = "WSH", .FallID = "2024-0001", .FallZNR = "00",
@@ -176,7 +176,7 @@ Public Class SozialhilfeTests
     End Sub
 
     <Fact>
-    Public Sub S4_Wiederaufnahme_CopiesDossierIntoNewZnr()
+    Public Sub Wiederaufnahme_CopiesDossierIntoNewZnr()
         Dim cs = AbschlussDb()
         Dim d = Dossier(cs)
         Dim r = SH.Dossier.Wiederaufnahme("WSH", "2024-0001", "00", False, U, cs)
@@ -189,10 +189,10 @@ Public Class SozialhilfeTests
         Assert.StartsWith("Zuletzt verwendete Dossier-Nr", SH.Dossier.Wiederaufnahme("WSH", "2024-0009", "00", False, U, cs).ErrMessage)
     End Sub
 
-    ' ---------- S5 code lists ----------
+    ' ---------- code lists ----------
 
     <Fact>
-    Public Sub S5_CodeListsAndRules()
+    Public Sub CodeListsAndRules()
         Assert.Equal(5, SH.Dossier.LoadLeistungsarten("WSH").Count)
         Assert.Equal(1, SH.Dossier.LoadLeistungsarten("ALBV").Count)
         Assert.Equal(SH.Dossier.FilterMix.ALBV, SH.Dossier.GetFilterMix("ALBV", ""))
@@ -209,10 +209,10 @@ Public Class SozialhilfeTests
         Assert.Equal("Mär 2024", SH.Allgemein.FormatBuchungsPeriode(#3/15/2024#).Replace(".", ""))
     End Sub
 
-    ' ---------- S6 persons ----------
+    ' ---------- persons ----------
 
     <Fact>
-    Public Sub S6_Person_AddCountSwapDelete()
+    Public Sub Person_AddCountSwapDelete()
         Dim cs = SozialDb()
         Dim d = Dossier(cs)
         TestDb.Exec(cs, "INSERT INTO AdrGruppe (ADRESSE_ID,ID,GRUPPE,LC) VALUES ('ADR1','ADR3','Lebenspartner','N')")
@@ -241,7 +241,7 @@ Public Class SozialhilfeTests
     End Sub
 
     <Fact>
-    Public Sub S6_NextPersonenNr_FillsGap()
+    Public Sub NextPersonenNr_FillsGap()
         Dim cs = SozialDb()
         Dim d = Dossier(cs)
         SH.Person.Add(d, "ADR2", "HH", "K", U, cs)
@@ -253,7 +253,7 @@ Public Class SozialhilfeTests
         Assert.Equal(0, SH.Person.NextPersonenNr(d, "ADR9", "AP", cs))
     End Sub
 
-    ' ---------- S7/S8 payments ----------
+    ' ---------- payments ----------
 
     Private Shared Function Buchung(cs As String, d As String) As SH.Buchhaltung.Buchung
         Dim b As New SH.Buchhaltung.Buchung(A, U, cs)
@@ -262,7 +262,7 @@ Public Class SozialhilfeTests
     End Function
 
     <Fact>
-    Public Sub S8_CreateBuchung_PostsOnceAndMarksImport()
+    Public Sub CreateBuchung_PostsOnceAndMarksImport()
         Dim cs = SozialDb()
         Dim d = Dossier(cs)
         TestDb.Exec(cs, "INSERT INTO sh_FibuImport (ID,DOSSIER_ID,ADRESSID,TYP,KONTO,JAHR,MONAT,VERBUCHT,AREAID,LC) VALUES ('I1','" & d & "','ADR1','SZ','3660.00','2024','03','0','A1','N')")
@@ -287,7 +287,7 @@ Public Class SozialhilfeTests
     End Sub
 
     <Fact>
-    Public Sub S7_Zahlungen_MonthsLastAndTotals()
+    Public Sub Zahlungen_MonthsLastAndTotals()
         Dim cs = SozialDb()
         Dim d = Dossier(cs)
         Dim b = Buchung(cs, d)
@@ -312,7 +312,7 @@ Public Class SozialhilfeTests
     End Sub
 
     <Fact>
-    Public Sub S8_Vortrag_CopiesBookingsIntoNextYear()
+    Public Sub Vortrag_CopiesBookingsIntoNextYear()
         Dim cs = SozialDb("Stamm")
         Dim d22 = Dossier(cs, 1, "2022"), d23 = Dossier(cs, 1, "2023")
         Dim b = Buchung(cs, d22)
@@ -325,10 +325,10 @@ Public Class SozialhilfeTests
         Assert.StartsWith("Wähle ein Jahr vor", v.Vortragen(Date.Today.Year - 1, "2024-0001", "00", "WSH"))
     End Sub
 
-    ' ---------- S9 accounting setup ----------
+    ' ---------- accounting setup ----------
 
     <Fact>
-    Public Sub S9_StandardDefinitionenAndCheck()
+    Public Sub StandardDefinitionenAndCheck()
         Dim cs = TestDb.NewDb("Stamm", "MyInternCode", "FibuBuchung")
         Dim r = SH.Allgemein.CheckParameter("", cs)
         Assert.Equal("", r.ErrMsg)
@@ -344,10 +344,10 @@ Public Class SozialhilfeTests
         Assert.Equal("WSH: Es ist kein Gegenkonto zum Aufwandkonto bekannt.", r.ErrMsg)
     End Sub
 
-    ' ---------- S10 FIBU import staging ----------
+    ' ---------- FIBU import staging ----------
 
     <Fact>
-    Public Sub S10_FibuImport_AddFindMark()
+    Public Sub FibuImport_AddFindMark()
         Dim cs = SozialDb()
         Dim d = Dossier(cs)
         Dim info = SH.Buchhaltung.GetDossierInfo("D-100", "2024", "WSH", cs)
@@ -368,7 +368,7 @@ Public Class SozialhilfeTests
         Assert.Equal(1, Count(cs, "sh_FibuImport", "VERBUCHT='1' AND MONAT='03'"))
     End Sub
 
-    ' ---------- S11 income ----------
+    ' ---------- income ----------
 
     Private Shared Function Einkommen(d As String, adr As String, id As String, betrag As Double, Optional gruppe As String = "EI") As SH.Einkommen.Item
         Return New SH.Einkommen.Item With {.DossierID = d, .DossierNr = "1", .VersionNr = "2024", .PersonID = adr, .PersonTYP = "UE",
@@ -376,7 +376,7 @@ Public Class SozialhilfeTests
     End Function
 
     <Fact>
-    Public Sub S11_Einkommen_SaveTotalsDelete()
+    Public Sub Einkommen_SaveTotalsDelete()
         Dim cs = SozialDb()
         Dim d = Dossier(cs)
         Assert.Equal("", Einkommen(d, "ADR2", "1", 3000).Save(U, cs))
@@ -391,7 +391,7 @@ Public Class SozialhilfeTests
     End Sub
 
     <Fact>
-    Public Sub S11_Einkommen_OptionsAndAllowanceRules()
+    Public Sub Einkommen_OptionsAndAllowanceRules()
         Dim cs = SozialDb()
         Dim d = Dossier(cs)
         Einkommen(d, "ADR2", "1", 3000).Save(U, cs)
@@ -411,10 +411,10 @@ Public Class SozialhilfeTests
         Assert.Equal("1", Scalar(cs, "SELECT WOHNEIGENTUM FROM sh_Dossier WHERE ID='" & d & "'"))
     End Sub
 
-    ' ---------- S12 needs budget and measures ----------
+    ' ---------- needs budget and measures ----------
 
     <Fact>
-    Public Sub S12_BedarfMassnahmen()
+    Public Sub BedarfMassnahmen()
         Dim cs = SozialDb()
         Dim d = Dossier(cs)
         For Each p In {"13|986", "14|100", "17|50"}
@@ -435,10 +435,10 @@ Public Class SozialhilfeTests
         Assert.Equal(0, SH.Massnahmen.GetItems(d, "", cs).Rows.Count)
     End Sub
 
-    ' ---------- S13 case documents ----------
+    ' ---------- case documents ----------
 
     <Fact>
-    Public Sub S13_Dokumente_StoreFetchRetypeDelete()
+    Public Sub Dokumente_StoreFetchRetypeDelete()
         Dim cs = TestDb.NewDb("PendenzDok", "AdresseDok")
         Dim dir = Path.Combine(Path.GetTempPath(), "shdok" & Guid.NewGuid().ToString("N")) & "/"
         Directory.CreateDirectory(dir)
@@ -468,7 +468,7 @@ Public Class SozialhilfeTests
     End Sub
 
     <Fact>
-    Public Sub S13_AbfrageItemsCount_AddressDocuments()
+    Public Sub AbfrageItemsCount_AddressDocuments()
         Dim cs = TestDb.NewDb("AdresseDok")
         For Each n In {"a.txt", "b.txt"}
             Assert.Equal("", New Fall.Dokumente.Item("RES", "", A) With {.FallID = "ADR1", .DocGruppe = "Brief", .DocFilePath = "/x/", .DocFileName = n}.Save(False, U, cs))
@@ -480,7 +480,7 @@ Public Class SozialhilfeTests
     End Sub
 
     <Fact>
-    Public Sub S13_Registrieren_WindowsPath()
+    Public Sub Registrieren_WindowsPath()
         Dim cs = TestDb.NewDb("PenDok")
         Dim dir = Path.Combine(Path.GetTempPath(), "shreg" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
@@ -495,10 +495,10 @@ Public Class SozialhilfeTests
         Assert.Equal("%PDF plan", File.ReadAllText(Fall.Dokumente.GetDokument("BAKO", id, cs).FileName))
     End Sub
 
-    ' ---------- S14 appeals ----------
+    ' ---------- appeals ----------
 
     <Fact>
-    Public Sub S14_Rechtsmittel_SaveListDelete()
+    Public Sub Rechtsmittel_SaveListDelete()
         Dim cs = TestDb.NewDb("PendenzRecht", "PenRecht")
         For Each adr In {"ADR1", "ADR2"}
             Assert.Equal("", New Akte.Rechtsmittel.Item("VM") With {.FallID = "2024-0001", .FallZNR = "0", .FallBEREICH = "VM", .Gruppe = "Rekurse",
@@ -521,10 +521,10 @@ Public Class SozialhilfeTests
         Assert.Equal(3, r.GetGruppen(New Karteien.Mandant.CurrentParameter()).Count)
     End Sub
 
-    ' ---------- S15 status ----------
+    ' ---------- status ----------
 
     <Fact>
-    Public Sub S15_Status_SuspendAndReset()
+    Public Sub Status_SuspendAndReset()
         Dim cs = TestDb.NewDb("PenStatus", "PendenzStatus")
         Dim st As New Akte.Status.Item With {.ModulID = "BAKO", .StatusCode = "SISTIERT", .FallID = "2024-01", .FallZNR = "00"}
         Assert.Equal("", st.Save(U, cs))
@@ -548,7 +548,7 @@ Public Class SozialhilfeTests
         Assert.False(Akte.Status.IstBewilligt("BAKO", "2024-01", "00", "", cs))
     End Sub
 
-    ' ---------- S16/S17 procedure steps ----------
+    ' ---------- procedure steps ----------
 
     Private Shared Function VerfahrenDb() As String
         Dim cs = TestDb.NewDb("Verfahren", "KPunkt", "PenPos", "PenKopf", "Bereich")
@@ -559,7 +559,7 @@ Public Class SozialhilfeTests
     End Function
 
     <Fact>
-    Public Sub S16_Verfahren_SaveReadNextDelete()
+    Public Sub Verfahren_SaveReadNextDelete()
         Dim cs = VerfahrenDb()
         Assert.Equal("", New Verfahren.Item With {.Modul = "BAKO", .Bereich = "BG", .FallID = "2024-01", .KpunktID = "K1", .DatumPer = "10.04.2024", .ViewOrder = 1}.Save(U, cs))
         Assert.Equal("", New Verfahren.Item With {.Modul = "BAKO", .Bereich = "BG", .FallID = "2024-01", .KpunktID = "K2", .DatumPer = "2024-04-20", .ViewOrder = 2}.Save(U, cs))
@@ -582,7 +582,7 @@ Public Class SozialhilfeTests
     End Sub
 
     <Fact>
-    Public Sub S17_PendenteSchritte()
+    Public Sub PendenteSchritte()
         Dim cs = VerfahrenDb()
         Call New Verfahren.Item With {.Modul = "BAKO", .Bereich = "BG", .FallID = "2024-01", .KpunktID = "K1", .DatumPer = "10.04.2024", .ViewOrder = 1}.Save(U, cs)
         Call New Verfahren.Item With {.Modul = "BAKO", .Bereich = "BG", .FallID = "2024-01", .KpunktID = "K2", .DatumPer = "10.04.2025", .ViewOrder = 2}.Save(U, cs)

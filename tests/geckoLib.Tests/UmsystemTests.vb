@@ -61,7 +61,7 @@ Public Class UmsystemTests
 
     ' ---------- U1 NEST batch sync ----------
     <Fact>
-    Public Sub U1_NestBatch_AddressesParcelOwner()
+    Public Sub NestBatch_AddressesParcelOwner()
         Dim gecko = GeckoDb()
         Dim nest = NestData()
         Dim cfg = Config("SYSTEM", "pConnect", gecko, "BAKO", "pConnectNEST", nest)
@@ -82,7 +82,7 @@ Public Class UmsystemTests
 
     ' ---------- U2 NEST interactive starts ----------
     <Fact>
-    Public Sub U2_NestInteractive_SubjectParcelsCase()
+    Public Sub NestInteractive_SubjectParcelsCase()
         Dim gecko = GeckoDb()
         Dim nest = NestData()
         Dim cfg = Config("BAKO", "pConnectNEST", nest)
@@ -108,7 +108,7 @@ Public Class UmsystemTests
 
     ' ---------- U3 GemoWin sync ----------
     <Fact>
-    Public Sub U3_GemoWin_AddressesParcelsOwners()
+    Public Sub GemoWin_AddressesParcelsOwners()
         Dim gecko = GeckoDb()
         Dim gw = OutsideDb("stubs/GemoWin/GemoWin.sql")
         For Each p In {"'P1', 'E1', 'Muster Hans', 'Muster', 'Hans', 'M', 'Dorfstrasse', '1'", "'P2', 'E2', 'Beispiel Eva', 'Beispiel', 'Eva', 'F', 'Seeweg', '2'"}
@@ -140,7 +140,7 @@ Public Class UmsystemTests
         "<objekt><P_ID>ParzNr</P_ID><P_GEBNR/><P_STRASSE>Lage</P_STRASSE><P_HAUSNR/><P_ORT>Ort</P_ORT><SPLIT_ORT/><P_WERT>Wert</P_WERT></objekt></ObjektDef>"
 
     <Fact>
-    Public Sub U4_Ruf_ResidentsAndParcelsFromFiles()
+    Public Sub Ruf_ResidentsAndParcelsFromFiles()
         Dim gecko = GeckoDb()
         TestDb.Exec(gecko, "INSERT INTO v_land (ID, BEZ, ALPHA_CODE, UMSYSTEM_CODE, LC) VALUES (1, 'Schweiz', 'CHE', '8100', 'N')")
         Dim d = TempDir()
@@ -167,7 +167,7 @@ Public Class UmsystemTests
 
     ' ---------- U5 VRSG owner sync ----------
     <Fact>
-    Public Sub U5_Vrsg_CoOwnersFromCsv()
+    Public Sub Vrsg_CoOwnersFromCsv()
         Dim gecko = GeckoDb()
         Dim f = Path.Combine(TempDir(), "vrsg.csv")
         File.WriteAllLines(f, {"GR-NR;GR-KREIS;GR-ART;STR;HNR;ORT;EIG-PERS-ID;EIG-GR-NR;ANT-NENNER;ANT-ZAEHLER;ANT-GVON;EIG-NAME-1;EIG-NAME-2;EIG-NAME-3;GESCHLECHT;GEB-DAT;EIG-STR;EIG-HNR;EIG-PLZ;EIG-ORT;EIG-ORT-ZUS;EIG-LAND;VTR-PERS-ID;VTR-PERS-ART;VTR-NAME-1;VTR-NAME-2;VTR-NAME-3;VTR-STR;VTR-HNR;VTR-PLZ;VTR-ORT;VTR-ORT-ZUS;VTR-LAND",
@@ -188,7 +188,7 @@ Public Class UmsystemTests
 
     ' ---------- U6 GRAVIS owner update ----------
     <Fact>
-    Public Sub U6_Gravis_OwnersFromGb2avXml()
+    Public Sub Gravis_OwnersFromGb2avXml()
         Dim gecko = GeckoDb()
         Dim g = "<GB2AV.Eigentumsverhaeltnis.Grundstueck TID=""G{0}""><Art>Liegenschaft</Art><Nummer><GB2AV.GrundstueckNummer><EGRID>CH{1}</EGRID><Nummer>{1}</Nummer><SubKreis>1</SubKreis></GB2AV.GrundstueckNummer></Nummer></GB2AV.Eigentumsverhaeltnis.Grundstueck>"
         Dim p = "<GB2AV.Eigentumsverhaeltnis.Person TID=""P{0}""><Name>{1}</Name><Vorname>{2}</Vorname><Strasse>Dorfstrasse</Strasse><Hausnummer>{0}</Hausnummer><PLZ>6000</PLZ><Ortschaft>Luzern</Ortschaft><Art>natuerlichePerson</Art><Geburtsjahr>1970</Geburtsjahr><Geburtsmonat>5</Geburtsmonat><Geburtstag>13</Geburtstag></GB2AV.Eigentumsverhaeltnis.Person>"
@@ -214,7 +214,7 @@ Public Class UmsystemTests
 
     ' ---------- U7 NSP resident / contact import ----------
     <Fact>
-    Public Sub U7_Nsp_ResidentsAndContacts()
+    Public Sub Nsp_ResidentsAndContacts()
         Dim gecko = GeckoDb()
         TestDb.Exec(gecko, "INSERT INTO v_land (ID, BEZ, ALPHA_CODE, UMSYSTEM_CODE, LC) VALUES (1, 'Schweiz', 'CHE', '8100', 'N')")
         Dim d = TempDir()
@@ -242,7 +242,7 @@ Public Class UmsystemTests
 
     ' ---------- U8 FIBU bookings through the system the PEKO row names (Mandant FELD2) ----------
     <Fact>
-    Public Sub U8_Fibu_NestCsbAndNspTxt()
+    Public Sub Fibu_NestCsbAndNspTxt()
         Dim gecko = GeckoDb()
         TestDb.Exec(gecko, "INSERT INTO Adresse (ID, DEBITOR) VALUES ('A1', 'D1')")
         TestDb.Exec(gecko, "UPDATE Mandant SET FELD2='Nest' WHERE MODUL='PEKO'")
@@ -272,7 +272,7 @@ Public Class UmsystemTests
 
     ' ---------- U9 Vars ----------
     <Fact>
-    Public Sub U9_Vars_OutsideSystemSettings()
+    Public Sub Vars_OutsideSystemSettings()
         Dim gecko = GeckoDb()
         TestDb.Exec(gecko, "UPDATE Mandant SET FELD2='Nest' WHERE MODUL='PEKO'")
         Dim params = New Global.gecko.Lib.Karteien.Mandant.CurrentParameter(Global.gecko.Lib.Karteien.Mandant.GruppeCd.PEKO, gecko)

@@ -165,11 +165,11 @@ Public Class CreateHtmlSeite
     Dim mergedItems As New Auftragskontrolle.Auftrag.Items
     mergedItems.Read_TOCHECK(searchCriteria, orderFields, connectString, modulID)
 
-    If Not mergedItems.u.Count = 0 Then
+    If Not mergedItems.List.Count = 0 Then
 
       addedItem = True
       tmpGeschäftsbereichID = String.Empty
-      For Each itm As Auftragskontrolle.Auftrag.Item In mergedItems.u
+      For Each itm As Auftragskontrolle.Auftrag.Item In mergedItems.List
         bulletColor = "#FFFFFF"
         If changeColor Then
           bulletColor = "#EFF3FB"
@@ -1169,7 +1169,7 @@ Public Class CreateHtmlSeite
     Dim myItems As New MailVersand.Items(False)
     myItems.Read(searchCriteria, "", connectString)
 
-    If Not myItems.bd.Count = 0 Then
+    If Not myItems.List.Count = 0 Then
 
       ' Die Tabelle aufbereiten
       Dim index As Integer = 0
@@ -1183,7 +1183,7 @@ Public Class CreateHtmlSeite
       tableRows &= "<th>Betreff</th>"
       tableRows &= "</tr>"
 
-      For Each mvItem As MailVersand.Item In myItems.bd
+      For Each mvItem As MailVersand.Item In myItems.List
 
         index += 1
         Dim color As String = "#ffffff"
@@ -1268,9 +1268,9 @@ Public Class CreateHtmlSeite
     Dim myItems As New Karteien.Parzelle.Items
     myItems.Read(searchCriteria, pCreateForWeb, "", connectString)
 
-    If Not myItems.bh.Count = 0 Then
+    If Not myItems.List.Count = 0 Then
 
-      Dim item As Karteien.Parzelle.Item = myItems.bh(0)
+      Dim item As Karteien.Parzelle.Item = myItems.List(0)
 
       Dim result As String = ""
       result &= "<table class='table blind' cellpadding='0' cellspacing='0'>"
@@ -1316,14 +1316,14 @@ Public Class CreateHtmlSeite
       Dim ownerItems As New Karteien.Grundeigentümer.Items
       ownerItems.Read(parzelleID, False, "", connectString)
 
-      If ownerItems.au.Count = 0 Then
+      If ownerItems.List.Count = 0 Then
         result &= "<p>Keine Einträge vorhanden.</p><br />"
       Else
 
         Dim tableRows As String = String.Empty
         Dim bgColor As Boolean = False
 
-        Dim grundstückRechte As Boolean = ownerItems.au(0).HatGrundstückRechte
+        Dim grundstückRechte As Boolean = ownerItems.List(0).HatGrundstückRechte
 
         tableRows = ""
         tableRows &= "<tr>"
@@ -1337,7 +1337,7 @@ Public Class CreateHtmlSeite
         tableRows &= "<th>Anteil</th>"
         tableRows &= "</tr>"
 
-        For Each ownerItem As Karteien.Grundeigentümer.Item In ownerItems.au
+        For Each ownerItem As Karteien.Grundeigentümer.Item In ownerItems.List
           Dim color As String = "#ffffff"
           If bgColor Then
             color = "#EFF3FB"
@@ -1374,7 +1374,7 @@ Public Class CreateHtmlSeite
       searchCriteria = "Gebaeude.PARZNR='" & SqlText(parzelleID) & "'"
       Dim orderFields As String = "GebEingang.EGID,GebEingang.EDID"
       gebEingangItems.Read_TOCHECK(searchCriteria, orderFields, connectString, False, False)
-      If gebEingangItems.ak.Count = 0 Then
+      If gebEingangItems.List.Count = 0 Then
         result &= "<p>Keine Einträge vorhanden.</p><br />"
       Else
 
@@ -1392,7 +1392,7 @@ Public Class CreateHtmlSeite
 
         Dim itemEGID As String
         itemEGID = ""
-        For Each itm As Karteien.GebEingang.Item In gebEingangItems.ak
+        For Each itm As Karteien.GebEingang.Item In gebEingangItems.List
           Dim color As String = "#ffffff"
           If bgColor Then
             color = "#EFF3FB"
@@ -1425,7 +1425,7 @@ Public Class CreateHtmlSeite
 
       'Wohnungen
 
-      For Each itm As Karteien.GebEingang.Item In gebEingangItems.ak
+      For Each itm As Karteien.GebEingang.Item In gebEingangItems.List
 
         result &= "<p class='header'>" & "Wohnungen " & itm.StrassenameLang & " " & itm.HausNr & " (EGID: " & itm.EGID & ")" & "</p>"
 
@@ -1434,7 +1434,7 @@ Public Class CreateHtmlSeite
         Dim wohnungItems As New Karteien.Wohnung.Items
         orderFields = "Wohnung.AMTLWHGNR, Wohnung.WSTWK"
         wohnungItems.Read(searchCriteria, orderFields, connectString, False)
-        If wohnungItems.ao.Count = 0 Then
+        If wohnungItems.List.Count = 0 Then
           result &= "<p>Keine Einträge vorhanden.</p><br />"
         Else
 
@@ -1450,7 +1450,7 @@ Public Class CreateHtmlSeite
           tableRows &= "<th class='hidden-xs'>EWID</th>"
           tableRows &= "</tr>"
 
-          For Each itmWohnung As Karteien.Wohnung.Item In wohnungItems.ao
+          For Each itmWohnung As Karteien.Wohnung.Item In wohnungItems.List
             Dim color As String = "#ffffff"
             If bgColor Then
               color = "#EFF3FB"
@@ -1560,7 +1560,7 @@ Public Class CreateHtmlSeite
       Dim myBauItems As New Bau.Dossier.Items
       searchCriteria = "PenKopf.PARZSTR1='" & SqlText(parzelleID) & "'"
       myBauItems.Read(searchCriteria, "", connectString)
-      If myBauItems.v.Count = 0 Then
+      If myBauItems.List.Count = 0 Then
         result &= "<p>Keine Einträge vorhanden.</p><br />"
 
       Else
@@ -1579,7 +1579,7 @@ Public Class CreateHtmlSeite
         tableRows &= "<th class='hidden-xs' style='text-align:right'>Bausumme</th>"
         tableRows &= "</tr>"
 
-        For Each itm As Bau.Dossier.Item In myBauItems.v
+        For Each itm As Bau.Dossier.Item In myBauItems.List
 
           Dim color As String = "#ffffff"
 
@@ -1725,7 +1725,7 @@ Public Class CreateHtmlSeite
       Dim adrGruppen As New AdressGruppen.Items(pAdressID)
       adrGruppen.Read("", "", connectString, True)
 
-      If adrGruppen.e.Count = 0 Then
+      If adrGruppen.List.Count = 0 Then
         result &= "<p>Keine Einträge vorhanden.</p><br />"
       Else
         Dim tableRows As String = String.Empty
@@ -1736,7 +1736,7 @@ Public Class CreateHtmlSeite
         tableRows &= "<th>Adresse</th>"
         tableRows &= "</tr>"
 
-        For Each itm As AdressGruppen.Item In adrGruppen.e
+        For Each itm As AdressGruppen.Item In adrGruppen.List
           Dim color As String = "#ffffff"
           If bgColor Then
             color = "#EFF3FB"
@@ -1767,7 +1767,7 @@ Public Class CreateHtmlSeite
 
       eigentümerItems.Read(True, searchCriteria, connectString)
 
-      If eigentümerItems.av.Count = 0 Then
+      If eigentümerItems.List.Count = 0 Then
         result &= "<p>Keine Einträge vorhanden.</p><br />"
       Else
         Dim tableRows As String = String.Empty
@@ -1779,7 +1779,7 @@ Public Class CreateHtmlSeite
         tableRows &= "<th>Anteil</th>"
         tableRows &= "</tr>"
 
-        For Each itm As Karteien.Grundeigentümer.Eigentümer.Item In eigentümerItems.av
+        For Each itm As Karteien.Grundeigentümer.Eigentümer.Item In eigentümerItems.List
           Dim color As String = "#ffffff"
           If bgColor Then
             color = "#EFF3FB"
@@ -1994,8 +1994,8 @@ Public Class CreateHtmlSeite
     gebiede.Read(mySearchCriteria, "", connectString)
 
     If gebiede IsNot Nothing Then
-      If gebiede.aq.Count <> 0 Then
-        itemGecko = gebiede.aq(0)
+      If gebiede.List.Count <> 0 Then
+        itemGecko = gebiede.List(0)
       End If
     End If
 
@@ -2519,8 +2519,8 @@ skipWarmwassersystem:
     projektItems.Read(mySearchCriteria, "", params, connectString)
 
     If projektItems IsNot Nothing Then
-      If projektItems.x.Count <> 0 Then
-        itemGecko = projektItems.x(0)
+      If projektItems.List.Count <> 0 Then
+        itemGecko = projektItems.List(0)
       End If
     End If
 

@@ -268,7 +268,7 @@ Public Class EventsDB
 		Dim dtAnlässe As DataTable = Karteien.InternCode.LoadCodes("SCHULKURS", False, connectString, "", False)
 		Dim i As Integer
 		i = 0
-		For Each li As Item In oList.af
+		For Each li As Item In oList.List
 			If moduleID = EventsDB.DefModuleIdEvent Then
 				' theDate is today, or the first day of the requested year or month.
 				If pAnzahl = 0 Then
@@ -354,7 +354,7 @@ Public Class EventsDB
 		Dim dtAnlässe As DataTable = Karteien.InternCode.LoadCodes("SCHULKURS", False, connectString, "", False)
 		Dim i As Integer
 		i = 0
-		For Each li As Item In oList.af
+		For Each li As Item In oList.List
 			If pAnzahl = 0 Then
 				If CDate(li.ExpireDate) = dateFrom Then
 					AddRow(result, dtAnlässe, li)
@@ -461,7 +461,7 @@ Public Class EventsDB
 
 		Dim dateNext As Date
 
-		For Each li As Item In oList.af
+		For Each li As Item In oList.List
 			dateNext = Convert.ToDateTime(li.ExpireDate, oDateFormatInfo)
 
 			If LoginName.Length <> 0 And LoginPWD.Length <> 0 Then
@@ -739,7 +739,7 @@ Public Class EventsDB
 		oList.Read(filterString, kc, sortString, connectString)
 		If Not oList Is Nothing Then
 
-			For Each anItem As Item In oList.af
+			For Each anItem As Item In oList.List
 				Dim dr As DataRow = table.NewRow
 				dr("ID") = anItem.ID1
 				dr("RESSOURCE") = anItem.RaumID
@@ -1415,7 +1415,7 @@ Public Class EventsDB
 			oList.Read(sqlstring, Nothing, sortKey, connectString)
 			If oList Is Nothing Then
 				Return "Abfrage enthält keine Resultate (Nothing)."
-			ElseIf oList.af.Count = 0 Then
+			ElseIf oList.List.Count = 0 Then
 				Return "Abfrage enthält keine Resultate."
 			End If
 
@@ -1428,7 +1428,7 @@ Public Class EventsDB
 			Dim strMail As String
 			Dim eventName As String
 			Dim personenGebucht As Integer()
-			For Each li As Item In oList.af
+			For Each li As Item In oList.List
 				eventName = li.ThemaName
 				summary = li.Title
 				If eventName.Length <> 0 Then
@@ -1474,12 +1474,12 @@ Public Class EventsDB
 
 #Region "EVENT_IMPORT"
 	''' <summary>
-	''' Holds the result of one or more Read calls in af.
+	''' Holds the result of one or more Read calls in List.
 	''' </summary>
 	Public Class Items
 		Private _items As ItemsCollection
 
-		Public Property af() As ItemsCollection
+		Public Property List() As ItemsCollection
 			Get
 				Return (Me._items)
 			End Get
@@ -1495,7 +1495,7 @@ Public Class EventsDB
 		Public Sub Read(ByVal filterExpression As String, ByVal kc As List(Of GetDataColumnResult), ByVal sortExpression As String, ByVal connectString As String)
 			Dim sV As String = sortExpression
 
-			' Read adds no LC condition of its own and never clears af. Calling Read twice on the
+			' Read adds no LC condition of its own and never clears List. Calling Read twice on the
 			' same Items appends the second result to the first.
 			Dim sb As String = "SELECT Portal_Events.*"
 			sb += ", Raum.BEZ AS RAUM_BEZ"
@@ -1524,7 +1524,7 @@ Public Class EventsDB
 			If dt Is Nothing = False Then
 				For Each dr As DataRow In dt.Rows
 					Dim i As New Item(dr)
-					Me.af.Add(i)
+					Me.List.Add(i)
 				Next
 			End If
 		End Sub
@@ -3244,8 +3244,8 @@ Public Class EventsDB
 		Dim oList As EventsDB.Items = New EventsDB.Items
 
 		oList.Read(sV, kc, "", connectString)
-		If oList Is Nothing = False AndAlso oList.af.Count = 1 Then
-			Return oList.af(0)
+		If oList Is Nothing = False AndAlso oList.List.Count = 1 Then
+			Return oList.List(0)
 		End If
 		Return Nothing
 	End Function

@@ -448,7 +448,7 @@ Public Class MailVersand
 
 
     Public Class Items
-        Public Shadows Property bd() As MailVersand.ItemsCollection
+        Public Shadows Property List() As MailVersand.ItemsCollection
             Get
                 Return (_Items)
             End Get
@@ -463,7 +463,7 @@ Public Class MailVersand
             mCollectIdHauswartung = collectIdHauswartung
         End Sub
         ''' <summary>
-        ''' Appends to bd without clearing it, so a second call adds the rows again. Both
+        ''' Appends to List without clearing it, so a second call adds the rows again. Both
         ''' expressions are inserted into the SQL text as written. An empty sort falls back to
         ''' DATSORT DESC.
         ''' </summary>
@@ -487,7 +487,7 @@ Public Class MailVersand
             If Not DT Is Nothing Then
                 For Each dr In DT.Rows
                     Eintrag = New Item(dr, mCollectIdHauswartung)
-                    bd.Add(Eintrag)
+                    List.Add(Eintrag)
                 Next
             End If
         End Sub

@@ -12,7 +12,7 @@ Module Example
         Console.WriteLine("Save card BG: " & OkOr(card.Save("example", cs)))
         Dim items As New Bereich.Items
         items.Read("BAKO", "", "ID", cs)
-        For Each it As Bereich.Item In items.ab
+        For Each it As Bereich.Item In items.List
             Console.WriteLine("Read back: " & it.ID & " | " & it.Bezeichnung & " | " & it.ModulID)
         Next
     End Sub

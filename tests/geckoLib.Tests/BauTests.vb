@@ -32,7 +32,7 @@ Public Class BauTests
         Assert.Equal("MFH Beispiel", Dossier.Bezeichnung("2024-002", "00", cs))
         Dim its As New Dossier.Items
         its.Read("", "", cs)
-        Assert.Equal(2, its.v.Count)
+        Assert.Equal(2, its.List.Count)
         Assert.Equal("FALLID nicht definiert", New Dossier.Item With {.Bereich = "01"}.Save(True, "admin", cs)(0))
         ' an update keeps the status the Statuskontrolle maintains
         TestDb.Exec(cs, "UPDATE PenKopf SET ABSCHLUSS='E' WHERE ID='2024-001'")
@@ -186,7 +186,7 @@ Public Class BauTests
         Assert.Equal("PARZNR nicht definiert", New DossierAdressen.Item With {.FallID = "2024-001", .FallZNR = "1", .AdressID = "A17", .Gruppe = "U"}.Save(True, "admin", cs))
         Dim its As New DossierAdressen.Items
         its.Read1("PenAdr.FALLID='2024-001'", "", cs)
-        Assert.Equal(2, its.w.Count)
+        Assert.Equal(2, its.List.Count)
         Assert.Equal("", DossierAdressen.Delete("2024-001", "1", "A18", "V", "", cs))
         Assert.Equal("", DossierAdressen.Planverfasser("2024-001", "01", cs))
     End Sub
@@ -393,7 +393,7 @@ Public Class BauTests
         Assert.Null(Statistik8.Projekt.GetItem("2024-002", "00", Params(), cs))
     End Sub
 
-    ' Gebäude/Wohnung Items y/aa, UnbindFromProject argument order
+    ' Gebäude/Wohnung Items and the UnbindFromProject argument order
     <Fact> Public Sub Statistik8_Gebaeude()
         Dim cs = StatistikDb()
         NewProjekt(cs, "2024-001", 1250000)

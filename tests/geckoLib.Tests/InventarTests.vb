@@ -90,11 +90,11 @@ Public Class InventarTests
         Assert.Equal("KONTO nicht definiert", bad.Save("u", cs))
         Dim items As New Rapport.Stunden.Items
         items.Read("RESSOURCE='M1'", "DATSORT", cs)
-        Assert.Equal(2, items.cl.Count)
-        Assert.Equal(36, items.cl(0).BelegID.Length)
-        Assert.Equal("2025.03.03", Value(cs, "SELECT DATSORT FROM Stunden WHERE ID='" & items.cl(0).BelegID & "'"))
-        Assert.Equal("", Rapport.Stunden.Storniere(items.cl(0).BelegID, "M1", cs))
-        Assert.Equal("J", Value(cs, "SELECT LC FROM Stunden WHERE ID='" & items.cl(0).BelegID & "'"))
+        Assert.Equal(2, items.List.Count)
+        Assert.Equal(36, items.List(0).BelegID.Length)
+        Assert.Equal("2025.03.03", Value(cs, "SELECT DATSORT FROM Stunden WHERE ID='" & items.List(0).BelegID & "'"))
+        Assert.Equal("", Rapport.Stunden.Storniere(items.List(0).BelegID, "M1", cs))
+        Assert.Equal("J", Value(cs, "SELECT LC FROM Stunden WHERE ID='" & items.List(0).BelegID & "'"))
         Assert.Equal("ID nicht definiert", Rapport.Stunden.Storniere("", "M1", cs))
     End Sub
 
@@ -192,7 +192,7 @@ Public Class InventarTests
         Assert.Equal("", Rapport.Stempelung.AutoStempel("M1", False, "u", cs, "13:00")(0))
         Dim items As New Rapport.Stempelung.Items
         items.Read("RESSOURCE='M1'", "LFNR", cs)
-        Assert.Equal(2, items.ck.Count)
+        Assert.Equal(2, items.List.Count)
         Assert.Equal("11:45", New Rapport.Stempelung.Item().GetLastEntry("M1", Date.Today.ToString("dd.MM.yyyy"), cs).Geht)
         Assert.Equal("", Rapport.Stempelung.Delete(dt.Rows(0)("ID").ToString, "M1", cs)(0))
         Assert.Equal("1", Value(cs, "SELECT COUNT(LC) FROM ZeitKarte"))
@@ -340,7 +340,7 @@ Public Class InventarTests
         Assert.Equal(10000.0, CDbl(az.Rows(0)("BETRAG")))
         Dim items As New Inventar.Anlage.Items
         items.Read("AREAID='A1'", "ID", cs)
-        Assert.Equal(2, items.l.Count)
+        Assert.Equal(2, items.List.Count)
     End Sub
 
     <Fact>
@@ -486,7 +486,7 @@ Public Class InventarTests
         Assert.Equal("", zi.Save("u", cs))
         Dim items As New Controlling.Zeilen.Items
         items.Read("CKARTE='Bau'", "ID", cs)
-        Assert.Equal(7, items.ac.Count)
+        Assert.Equal(7, items.List.Count)
         Assert.Equal("", Controlling.Zeilen.Rename("Z1", "Z2", cs)(0))
         Assert.Equal("1", Value(cs, "SELECT COUNT(LC) FROM cfCockpitZeile WHERE ID='Z2'"))
     End Sub
@@ -507,7 +507,7 @@ Public Class InventarTests
         Assert.Equal("T8", dt.Rows(0)("TAXID"))
         Dim items As New Basis.Faktura.Items("PEKO")
         items.Read("", "", cs)
-        Assert.Equal(2, items.ag.Count)
+        Assert.Equal(2, items.List.Count)
         Dim tot = Basis.Faktura.GetTotal("PEKO", "24-1", "", cs)
         Assert.Equal(400.0, tot.Betrag)
         Assert.Equal(32.4, tot.MWST, 2)

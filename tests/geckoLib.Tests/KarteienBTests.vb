@@ -48,7 +48,7 @@ Public Class KarteienBTests
         Assert.Equal("", New Grab.Item With {.GrabNr = "14", .GrabartID = "XX"}.Save(U, cs))
         Assert.Null(Grab.GetItemByGrabNr("14", cs))
         Dim all As New Grab.Items : all.Read("", "", cs)
-        Assert.Equal(3, all.at.Count)
+        Assert.Equal(3, all.List.Count)
         Assert.Equal("", Grab.SetStatus(g12.ID, Grab.Status.Besetzt, cs))
         Assert.Equal("", Grab.SetStatus(g12.ID, Grab.Status.Frei, cs))
         Assert.Equal("B", Grab.CurrentStatus(g12.ID, cs))
@@ -130,19 +130,19 @@ Public Class KarteienBTests
         Dim cs = EigentumDb()
         Dim items As New Grundeigentümer.Items
         items.Read("P1", False, "", cs)
-        Assert.Equal(3, items.au.Count)
-        Assert.Equal({"Meier Anna", "Muster Hans"}, {items.au(0).EigentümerName, items.au(1).EigentümerName}.OrderBy(Function(s) s).ToArray())
-        Assert.Equal("1/2", items.au(0).EigentümerAnteil)
-        Assert.Equal("Dorfstrasse 5", items.au(0).ObjektAdresse)
-        Assert.Equal("Gasse 1, 6000 Luzern", items.au(0).EigentümerAdresse)
-        Assert.True(items.au(2).HatGrundstückRechte)
-        Assert.Equal("1/4 an Nr. P1", items.au(2).AnteilGrundstückAn)
+        Assert.Equal(3, items.List.Count)
+        Assert.Equal({"Meier Anna", "Muster Hans"}, {items.List(0).EigentümerName, items.List(1).EigentümerName}.OrderBy(Function(s) s).ToArray())
+        Assert.Equal("1/2", items.List(0).EigentümerAnteil)
+        Assert.Equal("Dorfstrasse 5", items.List(0).ObjektAdresse)
+        Assert.Equal("Gasse 1, 6000 Luzern", items.List(0).EigentümerAdresse)
+        Assert.True(items.List(2).HatGrundstückRechte)
+        Assert.Equal("1/4 an Nr. P1", items.List(2).AnteilGrundstückAn)
         Dim inRange As New Grundeigentümer.Items
         inRange.Read("('P1','P9')", True, "A1", cs)
-        Assert.Equal(3, inRange.au.Count)
+        Assert.Equal(3, inRange.List.Count)
         Dim e As New Grundeigentümer.Eigentümer.Items
         e.Read(False, "Besitzer.ID='P1'", cs)
-        Assert.Equal(3, e.av.Count)
+        Assert.Equal(3, e.List.Count)
         Assert.Equal(2, Grundeigentümer.Eigentümer.GetEigentümer("P1", cs).Rows.Count)
         Assert.True(Grundeigentümer.Eigentümer.IsExisting("P1", "A3", cs, True))
         Assert.False(Grundeigentümer.Eigentümer.IsExisting("P1", "A3", cs))
@@ -231,7 +231,7 @@ Public Class KarteienBTests
         Assert.Equal("0", TestDb.One(cs, "SELECT COUNT(*) FROM QmsPendenz"))
         Assert.False(Gecko.Lib.Runtime.Umgebung.DirectoryExists(params.PathDokumente & "H3\"))
         Dim items As New Handbuch.Items : items.Read("", "", cs)
-        Assert.Equal("H2", items.aw(0).ID)
+        Assert.Equal("H2", items.List(0).ID)
         Directory.Delete(root, True)
     End Sub
 
@@ -308,7 +308,7 @@ Public Class KarteienBTests
         k.DatumBis = "10.08.2025" : Assert.Equal("", k.Save(U, cs))
         Assert.True(k.IsAdded(cs))
         Dim it As New Kalender.Items : it.Read("ID='FERIEN'", "", cs)
-        Assert.Equal("10.08.2025", it.az(0).DatumBis)
+        Assert.Equal("10.08.2025", it.List(0).DatumBis)
         Assert.Equal("", k.Delete("ALLGEMEIN", "", cs))
         Assert.Equal("1", TestDb.One(cs, "SELECT COUNT(*) FROM SollStdDt"))
         Assert.Equal("", New InternCode.Item With {.Gruppe = "KALENDER", .ID = "GR", .Option1 = "SITZUNGEN"}.Save(U, cs))
@@ -411,7 +411,7 @@ Public Class KarteienBTests
         Assert.True(KontoKore.IstKostenträger("200", dtK))
         Assert.False(KontoKore.IstKostenträger("3000", dtK))
         Dim it As New KontoKore.Items(True) : it.Read("", "", cs)
-        Assert.Equal("110", it.ba(0).ID)
+        Assert.Equal("110", it.List(0).ID)
     End Sub
 
     ' ---------------------------------------------------------------- Land
@@ -487,6 +487,6 @@ Public Class KarteienBTests
         Assert.Equal("L3", TestDb.One(cs, "SELECT KONTO FROM Stunden"))
         Assert.Equal({"", ""}, Leistungsart.Delete("ADM", "L2", cs))
         Dim it As New Leistungsart.Items("ADM") : it.Read("", "", cs)
-        Assert.Equal({"FE", "L3"}, it.bc.Cast(Of Leistungsart.Item).Select(Function(x) x.ID).OrderBy(Function(s) s).ToArray())
+        Assert.Equal({"FE", "L3"}, it.List.Cast(Of Leistungsart.Item).Select(Function(x) x.ID).OrderBy(Function(s) s).ToArray())
     End Sub
 End Class

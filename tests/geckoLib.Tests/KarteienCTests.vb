@@ -90,8 +90,8 @@ Public Class KarteienCTests
 
         Dim items As New K.Mitarbeiter.Items
         items.Read("", "", cs)
-        Assert.Equal(2, items.be.Count)
-        Assert.Equal("mmuster", items.be(1).UserLogin)
+        Assert.Equal(2, items.List.Count)
+        Assert.Equal("mmuster", items.List(1).UserLogin)
 
         ' renaming onto an existing ID is refused
         Assert.Contains("besteht bereits", K.Mitarbeiter.Rename("MM", "MB", cs)(0))
@@ -165,9 +165,9 @@ Public Class KarteienCTests
         Assert.Equal("", K.Mitarbeiter.JahresdatenVortragen("2024", "2025", "u", cs))
         Dim items As New K.Mitarbeiter.Jahresdaten.Items
         items.Read("StammJahr.JAHR='2025'", "", cs)
-        Assert.Equal(1, items.bf.Count)
-        Assert.Equal("MM", items.bf(0).MitarbeiterID)
-        Assert.Equal(50.0!, items.bf(0).Pensum)
+        Assert.Equal(1, items.List.Count)
+        Assert.Equal("MM", items.List(0).MitarbeiterID)
+        Assert.Equal(50.0!, items.List(0).Pensum)
         Assert.Equal(50.0!, K.Mitarbeiter.Pensum("MM", "2025", "", cs))
     End Sub
 
@@ -200,8 +200,8 @@ Public Class KarteienCTests
         TestDb.Exec(cs, "INSERT INTO GebDetail (GEBID, GVZ_SCHATZUNG, GEBR_WASSER, LC) VALUES ('G2', 800000, 5, 'N')")
         Dim items As New K.Objekt.Items
         items.Read("GEBID='G1'", "", cs)
-        Assert.Equal(1, items.aj.Count)
-        Dim o = items.aj(0)
+        Assert.Equal(1, items.List.Count)
+        Dim o = items.List(0)
         Assert.Equal(450000L, o.GVZ_Schätzwert)
         Assert.Equal(3, o.GebührEinheitenWasser)
         o.GVZ_Schätzwert = 500000
@@ -259,14 +259,14 @@ Public Class KarteienCTests
 
         Dim items As New K.Parzelle.Items
         items.Read("", False, "ID", cs)
-        Assert.Equal(2, items.bh.Count)
-        Assert.Equal("Dorfstrasse", items.bh(0).Strasse)
-        Assert.Equal(123L, items.bh(0).KatasterNr)
+        Assert.Equal(2, items.List.Count)
+        Assert.Equal("Dorfstrasse", items.List(0).Strasse)
+        Assert.Equal(123L, items.List(0).KatasterNr)
         Assert.True(gecko.Lib.Data.Db.DbFieldAdd("Parzelle", "STANDORT", "Text", 20, cs)) ' added by Data.Update
         TestDb.Exec(cs, "INSERT INTO MyInternCode (GRUPPE, ID, BEZ, LC) VALUES ('GRDBUCHNR','0','Hauptbuch','N')")
         Dim web As New K.Parzelle.Items
         web.Read("Parzelle.ID='124'", True, "", cs)
-        Assert.Equal("Bachweg", web.bh(0).Strasse)
+        Assert.Equal("Bachweg", web.List(0).Strasse)
 
         TestDb.Exec(cs, "INSERT INTO Besitzer (ID, LC) VALUES ('124','N')")
         TestDb.Exec(cs, "INSERT INTO PenParz (ID, LC) VALUES ('124','N')")
@@ -403,8 +403,8 @@ Public Class KarteienCTests
         End Using
         Dim items As New K.Prozess.Items
         items.Read("", "", cs)
-        Assert.Equal(2, items.bm.Count)
-        Assert.Equal("QM2", items.bm(1).Bezeichnung)
+        Assert.Equal(2, items.List.Count)
+        Assert.Equal("QM2", items.List(1).Bezeichnung)
         Assert.Equal("Baugesuch", K.Prozess.Bezeichnung("QM1", cs))
 
         Ok(K.Prozess.Rename("QM3", "QM2", cs))
@@ -459,11 +459,11 @@ Public Class KarteienCTests
         Assert.Equal("", New K.Strasse.Item With {.StrassenNameLang = "Gasse", .PlzNr = "6000"}.Save("u", cs))
         Dim items As New K.Strasse.Items
         items.Read("", "", cs)
-        Assert.Equal(3, items.an.Count)
-        Assert.Equal("Luzern", items.an(1).PlzName) ' looked up in v_plz
-        Assert.Equal("Luzern", items.an(0).PlzName)
-        Dim seeweg = items.an(2).StrassenID
-        Dim bahnhof = items.an(0).StrassenID
+        Assert.Equal(3, items.List.Count)
+        Assert.Equal("Luzern", items.List(1).PlzName) ' looked up in v_plz
+        Assert.Equal("Luzern", items.List(0).PlzName)
+        Dim seeweg = items.List(2).StrassenID
+        Dim bahnhof = items.List(0).StrassenID
 
         TestDb.Exec(cs, "INSERT INTO GebEingang (ID, STRID, LC) VALUES ('E1','" & bahnhof & "','N')")
         Assert.Contains("GebEingang", K.Strasse.Delete(bahnhof, True, cs)(0))
@@ -471,7 +471,7 @@ Public Class KarteienCTests
         Assert.Equal("J", TestDb.One(cs, "SELECT LC FROM Strasse WHERE ID='" & seeweg & "'"))
         Dim after As New K.Strasse.Items
         after.Read("", "", cs)
-        Assert.Equal(2, after.an.Count)
+        Assert.Equal(2, after.List.Count)
     End Sub
 
     ' ---- Tarif: tariff positions -------------------------------------------------------------------
@@ -496,7 +496,7 @@ Public Class KarteienCTests
         Assert.Equal("130.00", K.Tarif.GetItem("E", "T1", "B1", cs).VSATZ)
         Dim items As New K.Tarif.Items("E")
         items.Read("BEREICH='B1'", "ID", cs)
-        Assert.Equal(2, items.co.Count)
+        Assert.Equal(2, items.List.Count)
         Assert.True(K.Tarif.IsExisting("T2", "E", "B1", cs))
 
         Assert.Contains("besteht bereits", K.Tarif.Rename("T2", "T1", "E", "B1", cs)(0))
@@ -521,8 +521,8 @@ Public Class KarteienCTests
         Assert.Equal("FOLGE nicht definiert", NewStep("S3", "").Save("u", cs))
         Dim items As New K.Verfahrensschritt.Items("BAKO")
         items.Read("BEREICH='B1'", "", cs)
-        Assert.Equal(2, items.bb.Count)
-        Assert.Equal("01", items.bb(0).FolgeNr)
+        Assert.Equal(2, items.List.Count)
+        Assert.Equal("01", items.List(0).FolgeNr)
         Assert.True(K.Verfahrensschritt.IsExisting("BAKO", "S2", "B1", False, cs))
 
         TestDb.Exec(cs, "INSERT INTO PenPos (FALLID, ZNR, ID, BEREICH, FOLGE, LC) VALUES ('F1','0','S1','B1','01','N')")

@@ -21,7 +21,7 @@ Public Class RegisterkontrolleTests
         Assert.Equal("00", r.Rows(0)("ZNR").ToString.Trim) : Assert.Equal("N", r.Rows(0)("STATUS").ToString.Trim) : Assert.Equal("2024", r.Rows(0)("JAHR").ToString.Trim)
         Dim its As New Geschäft.Items
         its.Read("Pendenz.ID='2024-0001'", "", cs)
-        Assert.Equal("Test", its.bu(0).Bezeichnung)
+        Assert.Equal("Test", its.List(0).Bezeichnung)
         Assert.True(Geschäft.IsExisting("2024-0002", "0", "EX", cs))
         Assert.False(Geschäft.IsExisting("2024-0003", "0", "EX", cs))
         Assert.Equal("Zweiter", Geschäft.Bezeichnung("2024-0002", "00", "EX", cs))
@@ -143,7 +143,7 @@ Public Class RegisterkontrolleTests
         Assert.Equal("A1", Adressen.GetItem("EX", "2024-0001", "00", "S", "A1", cs).AdressID)
         Dim its As New Adressen.Items
         its.Read1("PendenzAdr.FALLID='2024-0001'", "", "", cs)
-        Assert.Equal(2, its.bq.Count)
+        Assert.Equal(2, its.List.Count)
         ' a share whose numerator is above its denominator is refused
         Assert.StartsWith("Eigentumsanteil", New Adressen.Item With {.FallBereich = "EX", .FallID = "2024-0001", .FallZNR = "0", .AdressID = "A3", .AnteilZähler_OLD = 3, .AnteilNenner_OLD = 2}.Save(False, "u", cs))
         Assert.Equal("", Adressen.Delete("EX", "2024-0001", "0", "A2", "G", cs))
@@ -241,7 +241,7 @@ Public Class RegisterkontrolleTests
         Assert.NotEqual("", newID)
         Dim its As New Geschäft.Tagebuch.Items
         its.Read("", "", cs)
-        Assert.Equal(2, its.bw.Count)
+        Assert.Equal(2, its.List.Count)
         Assert.Equal("ZNR nicht definiert", New Geschäft.Tagebuch.Item With {.FallBereich = "HSV", .FallID = "x"}.Save("u", cs))
         Assert.Equal("", Geschäft.Tagebuch.Data.Delete(newID, cs))
         Assert.Equal("", Geschäft.Tagebuch.Data.GetItemID("2024-0001", "0", "HSV", cs))
@@ -256,14 +256,14 @@ Public Class RegisterkontrolleTests
         Assert.Equal("DATUM nicht definiert", New Geschäft.Pflegekosten.Item With {.FallBereich = "PF", .FallID = "2024-0001", .FallZNR = "0"}.Save("u", cs))
         Dim its As New Geschäft.Pflegekosten.Items
         its.Read("PendenzPflege.FALLID='2024-0001'", False, "", cs)
-        Assert.Equal(2, its.bx.Count)
-        Assert.Equal("31.03.2024", its.bx(0).DatumBis) : Assert.Equal(31, its.bx(0).AnzahlTage) : Assert.Equal(3, its.bx(0).PflegeStufe)
-        Assert.Equal(30, its.bx(1).AnzahlTage) : Assert.Equal(4, its.bx(1).LetzerAbrechnungsMonat)
+        Assert.Equal(2, its.List.Count)
+        Assert.Equal("31.03.2024", its.List(0).DatumBis) : Assert.Equal(31, its.List(0).AnzahlTage) : Assert.Equal(3, its.List(0).PflegeStufe)
+        Assert.Equal(30, its.List(1).AnzahlTage) : Assert.Equal(4, its.List(1).LetzerAbrechnungsMonat)
         ' the Leistungserbringer view joins the case's G address and the case name
         Assert.Equal("", New Adressen.Item With {.FallBereich = "PF", .FallID = "2024-0001", .FallZNR = "0", .AdressID = "H1", .AdressGruppe = "G"}.Save(False, "u", cs))
         Dim j As New Geschäft.Pflegekosten.Items
         j.Read("", True, "", cs)
-        Assert.Equal(2, j.bx.Count) : Assert.Equal("Heim", j.bx(0).FallName)
+        Assert.Equal(2, j.List.Count) : Assert.Equal("Heim", j.List(0).FallName)
         Assert.Equal({"2024"}, Geschäft.Pflegekosten.GetJahre("PF", "2024-0001", "00", cs).ToArray())
         Assert.Equal("", New Pflegestufen.Item With {.Leistungserbringer = "H1", .PflegeStufe = 3, .Ansatz = 120.5}.Save("u", cs))
         Assert.Equal("", New Pflegestufen.Item With {.Leistungserbringer = "H1", .PflegeStufe = 4, .Ansatz = 150}.Save("u", cs))
@@ -306,7 +306,7 @@ Public Class RegisterkontrolleTests
         Assert.Equal("", RK.Inkasso.Basis.UpdateSchritt("2024-0001", "00", "IB", 3, "10.04.2024", "u", cs))
         Dim its As New RK.Inkasso.Forderung.Items
         its.Read("BEREICH='IB'", "FALLID", cs)
-        Assert.Equal(2, its.br.Count) : Assert.Equal("2024-0002", its.br(1).FallID)
+        Assert.Equal(2, its.List.Count) : Assert.Equal("2024-0002", its.List(1).FallID)
         Assert.Equal("", RK.Inkasso.Forderung.Delete(ids(0), cs))
         Assert.Null(One(cs, "SELECT ID FROM Inkasso WHERE ID='" & ids(0) & "'"))
         Assert.Null(One(cs, "SELECT ID FROM InkassoPos WHERE ID='" & ids(0) & "'"))
@@ -388,7 +388,7 @@ Public Class RegisterkontrolleTests
         Assert.Equal("DATUM nicht korrekt", New Berichtsablage.Item With {.FallBereich = "VM", .FallID = "2024-0001", .FallZNR = "0", .Datum = "x"}.Save("u", cs))
         Dim its As New Berichtsablage.Items
         its.Read("FALLID='2024-0001'", "JAHR", cs)
-        Assert.Equal(2, its.bt.Count) : Assert.Equal("2024", its.bt(1).Jahr)
+        Assert.Equal(2, its.List.Count) : Assert.Equal("2024", its.List(1).Jahr)
         Assert.Equal("", Berichtsablage.Delete("VM", "2024-0001", "0", "2023", cs))
         Assert.False(Berichtsablage.IsExisting("VM", "2024-0001", "0", "2023", cs))
     End Sub
@@ -406,7 +406,7 @@ Public Class RegisterkontrolleTests
         Assert.Equal(2, Notizen.GetItems_ForWindows("PEKO", "2024-0001", "EX", "", cs).Rows.Count)
         Dim its As New Notizen.Items("PEKO")
         its.Read("ID='2024-0001'", "", cs)
-        Assert.Equal(2, its.bg.Count)
+        Assert.Equal(2, its.List.Count)
         Assert.Equal("", Notizen.Delete("PEKO", "Pendenz", "2024-0001", "EX", "01.02.2024", "", cs))
         Assert.Equal(1, Notizen.GetItems_ForWindows("PEKO", "2024-0001", "EX", "", cs).Rows.Count)
     End Sub
@@ -424,12 +424,12 @@ Public Class RegisterkontrolleTests
         Next
         Dim its As New Traktanden.Items
         its.ReadAndSort("TL1", cs)
-        Assert.Equal(2, its.cp.Count)
-        Assert.Equal(2, its.cp(0).ViewOrder) : Assert.Equal("2024-0002", its.cp(0).FallID)
-        Assert.Equal("", Traktanden.UpdateViewOrder(its.cp(1).ID, "1", cs))
+        Assert.Equal(2, its.List.Count)
+        Assert.Equal(2, its.List(0).ViewOrder) : Assert.Equal("2024-0002", its.List(0).FallID)
+        Assert.Equal("", Traktanden.UpdateViewOrder(its.List(1).ID, "1", cs))
         Dim its2 As New Traktanden.Items
         its2.ReadAndSort("TL1", cs)
-        Assert.Equal("2024-0001", its2.cp(0).FallID)
-        Assert.Equal("", Traktanden.Delete(its2.cp(0).ID, cs))
+        Assert.Equal("2024-0001", its2.List(0).FallID)
+        Assert.Equal("", Traktanden.Delete(its2.List(0).ID, cs))
     End Sub
 End Class

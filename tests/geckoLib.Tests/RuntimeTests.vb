@@ -215,10 +215,10 @@ Public Class RuntimeTests
         Assert.Equal("", old.Save("u", cs))
         Dim its As New MailVersand.Items(True)
         its.Read("FALLID='24-1'", "", cs)
-        Assert.Equal(3, its.bd.Count)
-        Assert.Equal("alt", its.bd(2).Subject)
-        Assert.Equal(3000, its.bd(2).Body.Length)
-        Assert.Equal("BG", its.bd(0).FallBereich)
+        Assert.Equal(3, its.List.Count)
+        Assert.Equal("alt", its.List(2).Subject)
+        Assert.Equal(3000, its.List(2).Body.Length)
+        Assert.Equal("BG", its.List(0).FallBereich)
         Assert.Equal(0, MailVersand.GetItems("PEKO", "24-1", "VM", cs).Rows.Count)
     End Sub
 
@@ -352,7 +352,7 @@ Public Class RuntimeTests
         Assert.True(EventsDB.GetItem(a.ID1, cs).Freigegeben)
         Dim its As New EventsDB.Items()
         its.Read("Portal_Events.DATSORT>='2026.06.01'", Nothing, "Portal_Events.DATSORT", cs)
-        Assert.Equal({"Konzert", "Lesung"}, its.af.Cast(Of EventsDB.Item).Select(Function(x) x.Title).ToArray())
+        Assert.Equal({"Konzert", "Lesung"}, its.List.Cast(Of EventsDB.Item).Select(Function(x) x.Title).ToArray())
         Assert.True(EventsDB.IsExisting(b.ID1, cs))
         Assert.Equal("", EventsDB.Delete(b.ID1, True, cs))
         Assert.False(EventsDB.IsExisting(b.ID1, cs))

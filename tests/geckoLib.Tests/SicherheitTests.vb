@@ -196,7 +196,7 @@ Public Class SicherheitTests
         Assert.Equal(1, Schlüssel.Schlüssel.BestandVerfügbar(k, cs))
         Dim items As New Schlüssel.Inhaber.Items
         items.Read("KeyInhaber.KEYID='" & k & "'", "KeyInhaber.BEZ", cs)
-        Assert.Equal(2, items.cb.Count)
+        Assert.Equal(2, items.List.Count)
         Dim id1 = Value(cs, "SELECT ID FROM KeyInhaber WHERE BEZ='Muster'")
         Assert.Equal("", Schlüssel.Schlüssel.Rückgabe(id1, "5.3.2025", "u", cs))
         Assert.Equal("05.03.2025", Value(cs, "SELECT RETOUR FROM KeyInhaber WHERE ID='" & id1 & "'"))
@@ -217,13 +217,13 @@ Public Class SicherheitTests
         Assert.Equal("2025-002", b.Rows(1)("BELEG"))
         Dim items As New Qms.Meldung.Items
         items.Read("F", "", "", cs)
-        Assert.Equal(2, items.bn.Count)
+        Assert.Equal(2, items.List.Count)
         ' a malformed top number is skipped; the loop reads the next row
         Ins(cs, "Meldung", "ID, TYP, BELEG, JAHR", "'x','F','2025-XYZ','2025'")
         Assert.Equal("2025-003", Qms.Meldung.GetNewBelegID("04.03.2025", cs))
         Assert.Equal("", New Qms.Vorschlag.Item With {.Idee = "Idee", .Datum = "03.03.2025"}.Save("u", cs))
         Assert.Equal("2025-001", Value(cs, "SELECT BELEG FROM MeldungIdee"))
-        Assert.Equal("", Qms.Meldung.Delete(items.bn(0).ID, cs)(0))
+        Assert.Equal("", Qms.Meldung.Delete(items.List(0).ID, cs)(0))
     End Sub
 
     Private Shared ReadOnly OrgTables As String() = {"Org_Organe", "SitzZugriff", "Org_Mitglieder", "Org_Rollen", "Org_RolleAnsatz", "Adresse", "Sitzungen", "SitzTeilnehmer"}
@@ -264,11 +264,11 @@ Public Class SicherheitTests
         Assert.Equal(80.0, CDbl(Value(cs, "SELECT ANSATZ1 FROM SitzTeilnehmer WHERE PERSON='P1'")))
         Dim t As New Organisator.Teilnehmer.Items
         t.Read("SitzTeilnehmer.ID='S1'", "", cs)
-        Assert.Equal(2, t.cd.Count)
-        Assert.Equal("Muster Hans", t.cd(0).TeilnehmerName)
+        Assert.Equal(2, t.List.Count)
+        Assert.Equal("Muster Hans", t.List(0).TeilnehmerName)
         Dim items As New Organisator.Sitzungen.Items
         items.Read("ORGAN='O1'", "", cs)
-        Assert.Equal(1, items.cc.Count)
+        Assert.Equal(1, items.List.Count)
     End Sub
 
     Private Const pt As gecko.runtime.DataLayer.ProviderType = gecko.runtime.DataLayer.ProviderType.SqlServer
@@ -292,8 +292,8 @@ Public Class SicherheitTests
         Assert.Equal(0.0, Projekte.Buchung.GetKostenExtern("P9", cs))
         Dim items As New Projekte.Buchung.Items
         items.Read("PROJEKT='P1'", "", cs)
-        Assert.Equal(2, items.bk.Count)
-        Assert.Equal("", Projekte.Buchung.Delete(items.bk(0).BuchungsID, cs))
+        Assert.Equal(2, items.List.Count)
+        Assert.Equal("", Projekte.Buchung.Delete(items.List(0).BuchungsID, cs))
         Assert.Equal(50.0, Projekte.Buchung.GetKostenExtern("P1", cs), 6)
     End Sub
 
@@ -314,7 +314,7 @@ Public Class SicherheitTests
         Assert.Equal(3, Projekte.Termine1.GetTermine("P1", "00", "", cs).Rows.Count)
         Dim items As New Projekte.Termine1.Items
         items.Read("PROJEKT='P1'", "", cs)
-        Assert.Equal(3, items.bl.Count)
+        Assert.Equal(3, items.List.Count)
         Assert.Equal("", Projekte.Termine1.Delete("P1", "00", "K0", cs))
         Assert.Equal(2, Projekte.Termine1.GetTermine("P1", "00", "", cs).Rows.Count)
     End Sub
@@ -355,7 +355,7 @@ Public Class SicherheitTests
         Assert.Equal("03.03.2025", dt.Rows(0)("DATUM"))
         Dim items As New Aufgaben.FolgeTermine.Items("BAKO")
         items.Read("FALLID='24-1'", "", cs)
-        Assert.Equal(2, items.p.Count)
+        Assert.Equal(2, items.List.Count)
         Assert.Equal("0", Value(cs, "SELECT COUNT(LC) FROM PenPos"))
     End Sub
 
@@ -395,7 +395,7 @@ Public Class SicherheitTests
         For Each t In {"Prüfen", "Abnahme"}
             Assert.Equal("", Auftragskontrolle.Auftrag.AddFrist("", "", "BAKO", "24-1", "00", "Neubau", "B", "", t, "1.3.2025", 10, "", "", "u", "", cs))
         Next
-        Assert.Equal(2, Auftragskontrolle.Auftrag.GetPendingItems("BAKO", "", "", cs).u.Count)
+        Assert.Equal(2, Auftragskontrolle.Auftrag.GetPendingItems("BAKO", "", "", cs).List.Count)
         Dim cnt As New Auftragskontrolle.Auftrag.AbfrageItemsCount()
         cnt.SetItems("BAKO", "", cs)
         Assert.Equal(2, cnt.Total("24-1", "00"))

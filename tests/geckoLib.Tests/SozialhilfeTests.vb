@@ -90,7 +90,7 @@ Public Class SozialhilfeTests
         Assert.Equal(d2, SH.Dossier.GetItem(d2, cs).DossierID)
         Dim items As New SH.Dossier.Items
         items.Read("", "sh_Dossier.FALLID", cs)
-        Assert.Equal(2, items.ce.Count)
+        Assert.Equal(2, items.List.Count)
         ' a mandate code without "/" adds nothing
         Dim p As New Karteien.Mandant.CurrentParameter() With {.PekoSH_Institutionscode1 = "261"}
         Assert.Equal("", SH.Dossier.Add("2024", "WSH", "2024-0002", "00", "ADR1", "", p, U, cs))
@@ -227,10 +227,10 @@ Public Class SozialhilfeTests
 
         Dim items As New SH.Person.Items
         items.Read("sh_Personen.ID='" & d & "'", "", cs)
-        Assert.Equal(3, items.cf.Count)
-        Assert.Equal("AP", items.cf(0).PersonTYP)
-        Assert.False(items.cf(2).HasGeburtsdatum)   ' ADR3 has no birth date
-        Assert.Equal(#2/3/2010#, items.cf(1).Geburtsdatum)
+        Assert.Equal(3, items.List.Count)
+        Assert.Equal("AP", items.List(0).PersonTYP)
+        Assert.False(items.List(2).HasGeburtsdatum)   ' ADR3 has no birth date
+        Assert.Equal(#2/3/2010#, items.List(1).Geburtsdatum)
 
         Assert.Equal({"", ""}, SH.Person.Delete(d, "ADR3", cs))
         Assert.Equal(1, SH.Person.AnzahlPersonen(d, "UE", cs))
@@ -363,8 +363,8 @@ Public Class SozialhilfeTests
         Assert.False(SH.FibuImport.HatBuchung(d, "SZ", "3660.00", #3/15/2024#, 501, A, cs))
         Dim items As New SH.FibuImport.Items
         items.Read("DOSSIER_ID='" & d & "'", "BUCHDT", cs)
-        Assert.Equal(2, items.cj.Count)
-        Assert.Equal("", SH.FibuImport.SetVerbucht1(items.cj(0).BuchungsID, cs))
+        Assert.Equal(2, items.List.Count)
+        Assert.Equal("", SH.FibuImport.SetVerbucht1(items.List(0).BuchungsID, cs))
         Assert.Equal(1, Count(cs, "sh_FibuImport", "VERBUCHT='1' AND MONAT='03'"))
     End Sub
 
@@ -385,7 +385,7 @@ Public Class SozialhilfeTests
         Assert.Equal("1", Scalar(cs, "SELECT STATUS FROM sh_Einkommen WHERE ADRESSID='ADR2'"))
         Assert.Equal(3500.0, SH.Einkommen.ErwerbseinkommenUE(d, cs))
         Assert.Equal(3500.0, SH.Einkommen.TotalEinnahmen(d, cs))
-        Assert.Equal(1, SH.Einkommen.GetItems(d, "ADR2", "EI", cs).cg.Count)
+        Assert.Equal(1, SH.Einkommen.GetItems(d, "ADR2", "EI", cs).List.Count)
         Assert.Equal({"", ""}, SH.Einkommen.Delete(d, "ADR3", "EI", cs))
         Assert.Equal(3000.0, SH.Einkommen.TotalEinnahmen(d, cs))
     End Sub
@@ -423,10 +423,10 @@ Public Class SozialhilfeTests
         Next
         Assert.Equal("ID BEDARFSART nicht definiert", New SH.Bedarf.Item With {.DossierID = d, .DossierNr = "1", .VersionNr = "2024"}.Save(U, cs))
         Dim b = SH.Bedarf.GetItems(d, "1", cs)
-        Assert.Equal(3, b.ch.Count)
+        Assert.Equal(3, b.List.Count)
         Assert.Equal(886.0, b.BruttoBedarf)
         Assert.Equal({"", ""}, SH.Bedarf.Delete(d, cs))
-        Assert.Equal(0, SH.Bedarf.GetItems(d, "1", cs).ch.Count)
+        Assert.Equal(0, SH.Bedarf.GetItems(d, "1", cs).List.Count)
 
         Assert.Equal("", New SH.Massnahmen.Item With {.DossierID = d, .DossierNr = "1", .VersionNr = "2024", .Gruppe = "Finanzen", .MassnahmeID = "16"}.Save(U, cs))
         Assert.Equal(1, SH.Massnahmen.GetItems(d, "Finanzen", cs).Rows.Count)
@@ -513,7 +513,7 @@ Public Class SozialhilfeTests
         Assert.Equal(0, New Akte.Rechtsmittel("BG").GetItems("2024-0001", "00", cs).Rows.Count)
         Dim items As New Akte.Rechtsmittel.Items("VM")
         items.Read("FALLID='2024-0001'", "", cs)
-        Assert.Equal(2, items.i.Count)
+        Assert.Equal(2, items.List.Count)
         Dim id = dt.Rows(0)("ID").ToString()
         Assert.Equal(dt.Rows(0)("ADRESSID").ToString(), r.AdressID("2024-0001", "00", id, cs))
         Assert.Equal("", r.Delete(id, cs))
@@ -569,9 +569,9 @@ Public Class SozialhilfeTests
         Assert.False(Verfahren.Basis.HasVerfahren("BAKO", "BG", "2024-02", "00", cs))
         Dim items As New Verfahren.Items("BAKO", "BG", "2024-01", "00")
         items.Read("", cs)
-        Assert.Equal(2, items.cq.Count)
-        Assert.Equal("Eingang", items.cq(0).KpunktName)
-        Assert.Equal("20.04.2024", items.cq(1).DatumPer)
+        Assert.Equal(2, items.List.Count)
+        Assert.Equal("Eingang", items.List(0).KpunktName)
+        Assert.Equal("20.04.2024", items.List(1).DatumPer)
         Assert.Equal("K2", Verfahren.Basis.GetNextStep("BAKO", "BG", "K1", "2024-01", "00", cs))
         Assert.Equal(1, Verfahren.Basis.GetItems("BAKO", "BG", "2024-01", "00", "K1", New Karteien.Mandant.CurrentParameter(), cs).Count)
         Assert.Equal("", Verfahren.Basis.UpdateDatum("BAKO", "BG", "2024-01", "00", "K2", "22.04.2024", cs))

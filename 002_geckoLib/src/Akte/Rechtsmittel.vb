@@ -235,7 +235,7 @@ Public Class Rechtsmittel
 #Region "Items"
     Public Class Items
 #Region "Properties"
-        Public Property i As ItemsCollection
+        Public Property List As ItemsCollection
             Get
                 Return _items
             End Get
@@ -278,7 +278,7 @@ Public Class Rechtsmittel
             '____Tabelle durchlaufen und Items-Collection füllen
             For Each dr As DataRow In dt.Rows
                 Dim aItem As New Item(dr)
-                i.Add(aItem)
+                List.Add(aItem)
             Next
         End Sub
 #End Region

@@ -105,8 +105,8 @@ Namespace Aufgaben
             aufgabeListe.Read(strFilter, connectString)
             If aufgabeListe Is Nothing Then Return Nothing
             ' Several matches count as not found rather than picking one of them.
-            If aufgabeListe.q.Count <> 1 Then Return Nothing
-            Return aufgabeListe.q.Item(0)
+            If aufgabeListe.List.Count <> 1 Then Return Nothing
+            Return aufgabeListe.List.Item(0)
         End Function
 
         ''' <summary>
@@ -135,7 +135,7 @@ Namespace Aufgaben
             aufgabeListe.Read(strFilter, connectString)
 
             If aufgabeListe IsNot Nothing Then
-                For Each aufgabe As Item In aufgabeListe.q
+                For Each aufgabe As Item In aufgabeListe.List
 
                     Dim myAufgabe As New Termin.Item(pModulID)
                     myAufgabe.ID = aufgabe.ID
@@ -157,7 +157,7 @@ Namespace Aufgaben
                     myAufgabe.MutiertAm = aufgabe.MutiertAm
                     myAufgabe.MutiertDurch = aufgabe.MutiertDurch
 
-                    result.n.Add(myAufgabe)
+                    result.List.Add(myAufgabe)
                 Next
             End If
             Return result
@@ -614,7 +614,7 @@ Namespace Aufgaben
             Private _modulID As String = String.Empty
             Private _items As New ItemsCollection
 
-            Public Property q() As ItemsCollection
+            Public Property List() As ItemsCollection
                 Get
                     Return _items
                 End Get
@@ -651,7 +651,7 @@ Namespace Aufgaben
                 If Not dt Is Nothing Then
                     For Each dr As DataRow In dt.Rows
                         Dim existingItem As New Item(_modulID, dr)
-                        Me.q.Add(existingItem)
+                        Me.List.Add(existingItem)
                     Next
                 End If
 

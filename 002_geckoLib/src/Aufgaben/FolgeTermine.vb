@@ -283,7 +283,7 @@ Public Class FolgeTermine
 		Private _table As String
 		Private _items As New ItemsCollection
 
-		Public Property p() As ItemsCollection
+		Public Property List() As ItemsCollection
 			Get
 				Return _items
 			End Get
@@ -313,7 +313,7 @@ Public Class FolgeTermine
 
 			For Each dr As DataRow In dtb.Rows
 				Dim Item As New Item(dr)
-				p.Add(Item)
+				List.Add(Item)
 			Next
 
 		End Sub

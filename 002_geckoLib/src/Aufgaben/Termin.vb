@@ -470,7 +470,7 @@ Public Class Termin
 
 		Private _items As New ItemsCollection
 
-		Public Property n() As ItemsCollection
+		Public Property List() As ItemsCollection
 			Get
 				Return _items
 			End Get
@@ -503,7 +503,7 @@ Public Class Termin
 
 			For Each dr As DataRow In dtb.Rows
 				Dim Item As New Item(_modulID, dr)
-				n.Add(Item)
+				List.Add(Item)
 			Next
 
 		End Sub

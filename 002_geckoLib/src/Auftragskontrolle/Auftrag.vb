@@ -1281,14 +1281,14 @@ Public Class Auftrag
         End Function
     End Class
     ''' <summary>
-    ''' Holds the result of Read_TOCHECK in u.
+    ''' Holds the result of Read_TOCHECK in List.
     ''' </summary>
     Public Class Items
         Dim _items As ItemsCollection
         Sub New()
             _items = New ItemsCollection
         End Sub
-        Public Property u() As ItemsCollection
+        Public Property List() As ItemsCollection
             Get
                 Return _items
             End Get
@@ -1297,7 +1297,7 @@ Public Class Auftrag
             End Set
         End Property
         ''' <summary>
-        ''' Appends to u without clearing it, so a second call on the same instance adds the rows
+        ''' Appends to List without clearing it, so a second call on the same instance adds the rows
         ''' again.
         ''' </summary>
         Public Sub Read_TOCHECK(
@@ -1361,7 +1361,7 @@ Public Class Auftrag
                 End If
                 For Each r As DataRow In dtTable.Rows
                     Dim newItem As New Item(r, blnHasUnterTitel)
-                    Me.u.Add(newItem)
+                    Me.List.Add(newItem)
                 Next
             End If
         End Sub
@@ -1489,7 +1489,7 @@ Public Class Auftrag
                     areaID, connectString,
                     "", pFristBis, pVerantwortlich, pAufgabeLike
             )
-            For Each objItem As Auftrag.Item In objItems.u
+            For Each objItem As Auftrag.Item In objItems.List
                 Dim drRow As DataRow = dtReport.NewRow()
                 Dim strName As String = objItem.Bezeichnung
                 ' The subtitle is placed on a second line within the same cell.

@@ -85,7 +85,7 @@ Namespace Basis
                 _modulID = modulID
             End Sub
 
-            Public Property ag() As ItemsCollection
+            Public Property List() As ItemsCollection
                 Get
                     Return _items
                 End Get
@@ -124,7 +124,7 @@ Namespace Basis
                     Dim item As Item
                     For Each dr1 As DataRow In dt1.Rows
                         item = New Item(dr1)
-                        ag.Add(item)
+                        List.Add(item)
                     Next
                 End If
             End Sub

@@ -404,9 +404,9 @@ Public Class Rechnung
 
 	Public Class Items
 
-		Property bp() As ItemsCollection
+		Property List() As ItemsCollection
 		Sub New()
-			bp = New ItemsCollection
+			List = New ItemsCollection
 		End Sub
 		Public Sub Read(ByVal filterExpression As String, ByVal sortExpression As String, ByVal connectString As String)
 			Dim dt As DataTable
@@ -430,7 +430,7 @@ Public Class Rechnung
 			If dt IsNot Nothing Then
 				For Each dr In dt.Rows
 					x = New Item(dr)
-					bp.Add(x)
+					List.Add(x)
 				Next
 			End If
 
@@ -506,8 +506,8 @@ Public Class Rechnung
 		filter &= " AND ID LIKE '%" & SqlValue(rechnungsNr) & "%'"
 		rechnungItems = New Items()
 		rechnungItems.Read(filter, "", connectString)
-		If rechnungItems.bp.Count Then
-			Return rechnungItems.bp.Item(0)
+		If rechnungItems.List.Count Then
+			Return rechnungItems.List.Item(0)
 		Else
 			Return Nothing
 		End If

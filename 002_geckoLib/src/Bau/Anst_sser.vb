@@ -377,7 +377,7 @@ Namespace Bau
       objGrundeigentümer.Read(pParzelleIdAngrenzend, False, "", connectString)
 
       If objGrundeigentümer Is Nothing = False Then
-        For Each objItemEigentümer As Karteien.Grundeigentümer.Item In objGrundeigentümer.au
+        For Each objItemEigentümer As Karteien.Grundeigentümer.Item In objGrundeigentümer.List
           ' This entry of the owner list is not an owner address and is not added.
           If objItemEigentümer.EigentümerID = "Eigentumsverhaeltnis.RechtGrundstueck" Then Continue For
 

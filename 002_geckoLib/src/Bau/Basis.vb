@@ -286,7 +286,7 @@ Public Class Basis
     strWhere = strWhere & " AND PenAdr.PARZNR='" & SqlText(strParzelleID) & "'"
     CoDossierAdressen.Read1(strWhere, "", connectString)
     If CoDossierAdressen IsNot Nothing Then
-      For Each CoAdresse As DossierAdressen.Item In CoDossierAdressen.w
+      For Each CoAdresse As DossierAdressen.Item In CoDossierAdressen.List
         Dim strAdressId As String = CoAdresse.AdressID
 
         Dim CoAdresseAKTE As New Registerkontrolle.Adressen.Item

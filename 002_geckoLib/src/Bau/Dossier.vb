@@ -49,8 +49,8 @@ Namespace Bau
             '
             If bb IsNot Nothing Then
                 ' A non-zero Count is True here.
-                If bb.v.Count Then
-                    Return bb.v.Item(0)
+                If bb.List.Count Then
+                    Return bb.List.Item(0)
                 End If
             End If
             '
@@ -1137,9 +1137,9 @@ Namespace Bau
             strSort &= " And FOLGE='" & SqlText(folgeNr) & "'"
             oSchritte.Read(strSort, "", connectString)
             If oSchritte Is Nothing Then Return "DataReader konnte nicht erstellt werden."
-            If oSchritte.bb.Count <> 1 Then Return "Verfahrensschritt nicht hinterlegt."
+            If oSchritte.List.Count <> 1 Then Return "Verfahrensschritt nicht hinterlegt."
             '
-            Dim oStep As Karteien.Verfahrensschritt.Item = oSchritte.bb.Item(0)
+            Dim oStep As Karteien.Verfahrensschritt.Item = oSchritte.List.Item(0)
             '
             Dim oAufgabe As New Aufgaben.Termin.Item("BAKO")
             oAufgabe.FALLID = fallID
@@ -1179,8 +1179,8 @@ Namespace Bau
             '
             Dim dbs As Statistik8.Projekt.Items = New Statistik8.Projekt.Items
             dbs.Read(vWhere, "", params, connectString)
-            If dbs.x.Count Then
-                objSTAT = dbs.x.Item(0)
+            If dbs.List.Count Then
+                objSTAT = dbs.List.Item(0)
                 pIsUpdated = True
             End If
             '
@@ -1560,7 +1560,7 @@ Namespace Bau
             If tbAdr IsNot Nothing Then
                 Dim arBAU As New ArrayList
                 Dim arEGT As New ArrayList
-                For Each oAD As DossierAdressen.Item In tbAdr.w
+                For Each oAD As DossierAdressen.Item In tbAdr.List
                     Dim strAdrID As String = oAD.AdressID
                     Dim strRefID As String = oAD.AdresseRefID
                     Dim tAdrTyp As String = oAD.Gruppe
@@ -3667,7 +3667,7 @@ Namespace Bau
             '
             Private _items As New ItemsCollection
             '
-            Public Property v() As ItemsCollection
+            Public Property List() As ItemsCollection
                 Get
                     ' The list filled by Read. Setting it replaces the whole collection.
                     Return _items
@@ -3705,7 +3705,7 @@ Namespace Bau
                         obj = New Dossier.Item(dr)
                         ' Read appends, so calling it twice on the same instance lists the files
                         ' twice.
-                        v.Add(obj)
+                        List.Add(obj)
                     Next
                 End If
                 '

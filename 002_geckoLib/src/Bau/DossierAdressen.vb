@@ -375,10 +375,10 @@ Namespace Bau
 
             Private _items As ItemsCollection = New ItemsCollection()
             ''' <summary>
-            ''' Add on ItemsCollection is Friend, so code outside this assembly can fill w only by
+            ''' Add on ItemsCollection is Friend, so code outside this assembly can fill List only by
             ''' assigning a whole collection.
             ''' </summary>
-            Public Property w() As ItemsCollection
+            Public Property List() As ItemsCollection
                 Get
                     Return Me._items
 
@@ -438,11 +438,11 @@ Namespace Bau
                 sSql &= " ORDER BY " & sort
                 Dim dt As DataTable = DB.GetDataTable(sSql, connectString, DB.ConnectionType.Missing)
                 If dt IsNot Nothing Then
-                    ' Items are appended to w without clearing it first, so calling Read1 twice on
+                    ' Items are appended to List without clearing it first, so calling Read1 twice on
                     ' one instance yields each link twice.
                     For Each dr As DataRow In dt.Rows
                         Dim adrItem As Item = New Item(dr)
-                        Me.w.Add(adrItem)
+                        Me.List.Add(adrItem)
                     Next
                 End If
             End Sub
@@ -493,7 +493,7 @@ Namespace Bau
                 filter += " AND PenAdr.PARZNR='" & SqlText(pParzelleID) & "'"
             End If
             col.Read1(filter, String.Empty, connectString)
-            For Each adrItem As Item In col.w
+            For Each adrItem As Item In col.List
 
                 Dim dr As DataRow = dt.NewRow
                 ' For the web, the multi-line address is flattened into one line, for example "A,

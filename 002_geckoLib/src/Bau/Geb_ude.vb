@@ -402,10 +402,10 @@ Public Class Gebäude
         Dim myGebE As New GebEingang.Items
         myGebE.Read_TOCHECK(myWhere, String.Empty, connectString, False, False)
         ' An empty selection counts as success.
-        If (myGebE.ak.Count = 0) Then Return String.Empty
+        If (myGebE.List.Count = 0) Then Return String.Empty
 
         Dim myGebEItem As GebEingang.Item
-        For Each myGebEItem In myGebE.ak
+        For Each myGebEItem In myGebE.List
             ' The existence check is on. Buildings that are already linked are skipped, not
             ' reported.
             Dim myErg As String = Add(fallID, fallZNR, myGebEItem.Gebäude.ParzelleID, myGebEItem.GebäudeID, myGebEItem.Gebäude.VersNr, True, benutzerID, connectString)

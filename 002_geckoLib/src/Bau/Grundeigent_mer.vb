@@ -39,7 +39,7 @@ Public Class Grundeigentümer
 
       Dim owner As gecko.lib.Karteien.Grundeigentümer.Item
 
-      For Each owner In items.au
+      For Each owner In items.List
          ' Entries with this EigentümerID are never copied as addresses.
          If owner.EigentümerID = "Eigentumsverhaeltnis.RechtGrundstueck" Then Continue For
 

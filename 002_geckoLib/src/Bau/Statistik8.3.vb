@@ -583,7 +583,7 @@ Namespace Bau
         Dim objItems As New Items
         objItems.Read(strFilter, "", params, connectString)
         If Not (objItems Is Nothing) Then
-          For Each objItem As Item In objItems.x
+          For Each objItem As Item In objItems.List
             drwResult = tblResults.NewRow
             drwResult.Item("FALLID") = objItem.FallID
             drwResult.Item("ZNR") = objItem.FallZNR

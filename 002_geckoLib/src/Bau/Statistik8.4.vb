@@ -32,7 +32,7 @@ Partial Public Class Statistik8
         xItems.Read(xCriteria, "", params, connectString)
 
         If Not xItems Is Nothing Then
-          For Each xItem As Statistik8.Projekt.Item In xItems.x
+          For Each xItem As Statistik8.Projekt.Item In xItems.List
 
             Dim xRow As DataRow = xTable.NewRow
 
@@ -117,7 +117,7 @@ Partial Public Class Statistik8
 
         If Not xItems Is Nothing Then
           ' With no matching buildings the table stays empty but is still added to the result.
-          For Each xItem As [Lib].Karteien.Gebäude.Item In xItems.aq
+          For Each xItem As [Lib].Karteien.Gebäude.Item In xItems.List
 
             Dim xRow As DataRow = xTable.NewRow
 
@@ -183,7 +183,7 @@ Partial Public Class Statistik8
         xItems.Read("", xSort, params, connectString)
 
         If Not xItems Is Nothing Then
-          For Each xItem As Statistik8.Gebäude.Item In xItems.y
+          For Each xItem As Statistik8.Gebäude.Item In xItems.List
 
             Dim xRow As DataRow = xTable.NewRow
 
@@ -261,7 +261,7 @@ Partial Public Class Statistik8
         xItems.Read_TOCHECK(xCriteria, xSort, connectString, False, False)
 
         If Not xItems Is Nothing Then
-          For Each xItem As [Lib].Karteien.GebEingang.Item In xItems.ak
+          For Each xItem As [Lib].Karteien.GebEingang.Item In xItems.List
 
             Dim xRow As DataRow = xTable.NewRow
 
@@ -301,7 +301,7 @@ Partial Public Class Statistik8
         xItems.Read("", xSort, connectString)
 
         If Not xItems Is Nothing Then
-          For Each xItem As Statistik8.Eingang.Item In xItems.z
+          For Each xItem As Statistik8.Eingang.Item In xItems.List
 
             Dim xRow As DataRow = xTable.NewRow
 
@@ -358,7 +358,7 @@ Partial Public Class Statistik8
         xItems.Read(xCriteria, xSort, connectString, False)
 
         If Not xItems Is Nothing Then
-          For Each xItem As [Lib].Karteien.Wohnung.Item In xItems.ao
+          For Each xItem As [Lib].Karteien.Wohnung.Item In xItems.List
 
             Dim xRow As DataRow = xTable.NewRow
 
@@ -398,7 +398,7 @@ Partial Public Class Statistik8
         xItems.Read("", xSort, connectString)
 
         If Not xItems Is Nothing Then
-          For Each xItem As Statistik8.Wohnung.Item In xItems.aa
+          For Each xItem As Statistik8.Wohnung.Item In xItems.List
 
             Dim xRow As DataRow = xTable.NewRow
 
@@ -464,8 +464,8 @@ Partial Public Class Statistik8
       If Not xItems Is Nothing Then
         ' If several projects match, only the first is returned. If none match, the result is
         ' Nothing.
-        If xItems.x.Count <> 0 Then
-          aReturnItem = xItems.x.Item(0)
+        If xItems.List.Count <> 0 Then
+          aReturnItem = xItems.List.Item(0)
         End If
       End If
 
@@ -493,8 +493,8 @@ Partial Public Class Statistik8
 
       xItem = Nothing
       If Not xItems Is Nothing Then
-        If xItems.x.Count <> 0 Then
-          xItem = xItems.x.Item(0)
+        If xItems.List.Count <> 0 Then
+          xItem = xItems.List.Item(0)
         End If
       End If
       Return xItem

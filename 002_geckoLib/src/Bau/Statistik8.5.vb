@@ -26,12 +26,12 @@ Namespace Bau
                 Dim geb As New Statistik8.Gebäude.Items
                 geb.Read(filter, "", params, connectString)
                 If geb Is Nothing = False Then
-                    If geb.y.Count <> 0 Then
+                    If geb.List.Count <> 0 Then
                         ' The work type comes from the first building only. A non-empty
                         ' building-level value overrides the project-level one.
-                        Dim artDerArbeit As String = geb.y(0).ArtDerArbeitProjekt
-                        If (geb.y(0).ArtDerArbeitGebäude.Length <> 0) Then
-                            artDerArbeit = geb.y(0).ArtDerArbeitGebäude
+                        Dim artDerArbeit As String = geb.List(0).ArtDerArbeitProjekt
+                        If (geb.List(0).ArtDerArbeitGebäude.Length <> 0) Then
+                            artDerArbeit = geb.List(0).ArtDerArbeitGebäude
                         End If
                         ' Codes and text labels are checked side by side ("6007" with "7 - Abbruch
                         ' oder Abgang", "6002" with "5 - Umbau, Erweiterung usw."). A match on the
@@ -42,7 +42,7 @@ Namespace Bau
                         End If
 
                     End If
-                    For Each gb As Statistik8.Gebäude.Item In geb.y
+                    For Each gb As Statistik8.Gebäude.Item In geb.List
                         ' Only buildings whose status is "1004" receive the construction period.
                         ' Their dwellings are updated only inside this branch.
                         If gb.Gebäude.Status = "1004" Then
@@ -67,7 +67,7 @@ Namespace Bau
                             Dim wohnungen As New Statistik8.Wohnung.Items
                             wohnungen.Read(filter, "", connectString)
                             If wohnungen Is Nothing = False Then
-                                For Each w As Statistik8.Wohnung.Item In wohnungen.aa
+                                For Each w As Statistik8.Wohnung.Item In wohnungen.List
                                     sqlUpdate = "UPDATE Wohnung"
                                     sqlUpdate &= " SET WBAUJ='" & bauEndeJahr & "'"
                                     sqlUpdate &= " WHERE ID='" & w.WohnungID & "'"
@@ -116,7 +116,7 @@ Namespace Bau
                 If isAbbruch = True Then
                     workfield = "GABBJ"
                 End If
-                For Each gb As Statistik8.Gebäude.Item In geb.y
+                For Each gb As Statistik8.Gebäude.Item In geb.List
                     'GRENJ IN ('0','-')
                     sqlUpdate = "UPDATE Gebaeude"
                     sqlUpdate &= " SET " & workfield & "='" & year & "'"
@@ -136,7 +136,7 @@ Namespace Bau
                         Dim wohnungen As New Statistik8.Wohnung.Items
                         wohnungen.Read(filter, "", connectString)
                         If wohnungen Is Nothing = False Then
-                            For Each w As Statistik8.Wohnung.Item In wohnungen.aa
+                            For Each w As Statistik8.Wohnung.Item In wohnungen.List
                                 sqlUpdate = "UPDATE Wohnung"
                                 sqlUpdate &= " SET WABBJ='" & year & "'"
                                 sqlUpdate &= " WHERE ID='" & w.WohnungID & "'"
@@ -166,7 +166,7 @@ Namespace Bau
                 Dim geb As New Statistik8.Gebäude.Items
                 geb.Read(filter, "", params, connectString)
                 If geb Is Nothing = False Then
-                    For Each gb As Statistik8.Gebäude.Item In geb.y
+                    For Each gb As Statistik8.Gebäude.Item In geb.List
                         If projektStatus.Length = 0 Then
                             ' The parameter itself is overwritten. An empty project status is
                             ' taken from the first building's Baustatus and then kept for all
@@ -281,7 +281,7 @@ Namespace Bau
                     Dim eingang As New Statistik8.Eingang.Items
                     eingang.Read(filter, "", connectString)
                     If eingang Is Nothing = False Then
-                        For Each e As Statistik8.Eingang.Item In eingang.z
+                        For Each e As Statistik8.Eingang.Item In eingang.List
                             Dim sql As String
                             sql = "UPDATE GebEingang"
                             sql &= " SET DSTAT='" & dstat & "'"
@@ -300,7 +300,7 @@ Namespace Bau
                     Dim wohnungen As New Statistik8.Wohnung.Items
                     wohnungen.Read(filter, "", connectString)
                     If wohnungen Is Nothing = False Then
-                        For Each w As Statistik8.Wohnung.Item In wohnungen.aa
+                        For Each w As Statistik8.Wohnung.Item In wohnungen.List
                             Dim sql As String
                             sql = "UPDATE Wohnung"
                             sql &= " SET WSTAT='" & wstat & "'"

@@ -185,7 +185,7 @@ Namespace Bau
             Public Class Items
 
                 Private _items As ItemsCollection = New ItemsCollection
-                Public Property x() As ItemsCollection
+                Public Property List() As ItemsCollection
                     Get
                         Return _items
                     End Get
@@ -225,7 +225,7 @@ Namespace Bau
                             ' Rows are appended to the existing collection, which is not cleared
                             ' first, so calling Read twice on one instance accumulates the rows of
                             ' both calls.
-                            x.Add(projektItem)
+                            List.Add(projektItem)
                         Next
                     End If
                 End Sub
@@ -591,9 +591,9 @@ Namespace Bau
                 If Not gebäudeItems Is Nothing Then
                     ' An empty collection gives a zero-length array, not Nothing. Items keep the
                     ' collection order.
-                    ReDim pItems(gebäudeItems.y.Count - 1)
+                    ReDim pItems(gebäudeItems.List.Count - 1)
                     Dim z = 0
-                    For Each pItem As Item In gebäudeItems.y
+                    For Each pItem As Item In gebäudeItems.List
                         pItems(z) = pItem
                         z += 1
                     Next
@@ -662,7 +662,7 @@ Namespace Bau
                 Dim gebäudeItems As New gecko.lib.Karteien.Gebäude.Items
                 gebäudeItems.Read(strSQL, "", connectString)
 
-                For Each gebäudeItem As gecko.lib.Karteien.Gebäude.Item In gebäudeItems.aq
+                For Each gebäudeItem As gecko.lib.Karteien.Gebäude.Item In gebäudeItems.List
 
                     egid = gebäudeItem.GebäudeID
 

@@ -44,7 +44,7 @@ Partial Public Class Statistik8
             objs.Read(strW, "", connectString)
 
 
-            For Each obj As Karteien.Gebäude.Item In objs.aq
+            For Each obj As Karteien.Gebäude.Item In objs.List
                 Dim gebäudeID As String = obj.GebäudeID
                 Dim msg As String = DoUpdate(fallID, fallZNR, gebäudeID, artOfArbeitProjekt, False, params, benutzerLogin, connectString)
                 ' Stops at the first error. Buildings handled before it stay in the project.
@@ -152,8 +152,8 @@ Partial Public Class Statistik8
 
             objs = New Gebäude.Items
             objs.Read(strWhere, String.Empty, params, connectString)
-            If Not objs Is Nothing AndAlso objs.y.Count = 1 Then
-                obj = objs.y(0)
+            If Not objs Is Nothing AndAlso objs.List.Count = 1 Then
+                obj = objs.List(0)
                 recordWasAddedBefore = True
                 ' Add passes updateRecords False, so buildings already in the project are left
                 ' untouched when parcels are added again.
@@ -170,8 +170,8 @@ Partial Public Class Statistik8
 
             ' If the registry does not return exactly one building, nothing is saved and the
             ' result is still empty.
-            If Not gebäudeObjs Is Nothing AndAlso gebäudeObjs.aq.Count = 1 Then
-                Dim gebäudeItem As Karteien.Gebäude.Item = gebäudeObjs.aq(0)
+            If Not gebäudeObjs Is Nothing AndAlso gebäudeObjs.List.Count = 1 Then
+                Dim gebäudeItem As Karteien.Gebäude.Item = gebäudeObjs.List(0)
 
                 obj.FallID = fallID
                 obj.FallZNR = fallZNR
@@ -234,7 +234,7 @@ Partial Public Class Statistik8
             objs.Read_TOCHECK(strWhere, String.Empty, connectString, False, False)
             If objs Is Nothing Then Return ""
 
-            For Each obj As Karteien.GebEingang.Item In objs.ak
+            For Each obj As Karteien.GebEingang.Item In objs.List
                 Dim eingangsID As String = obj.EingangsID
                 ' An entrance already in the project is never overwritten.
                 If Not Eingang.IsExisting(fallID, fallZNR, eingangsID, connectString) Then
@@ -267,7 +267,7 @@ Partial Public Class Statistik8
 
             Dim newObj As Wohnung.Item
             Dim wohnungsId As String
-            For Each wohnungKartei As Karteien.Wohnung.Item In objs.ao
+            For Each wohnungKartei As Karteien.Wohnung.Item In objs.List
                 wohnungsId = wohnungKartei.WohnungsID
                 newObj = New Wohnung.Item
                 Dim recordWasAddedBefore As Boolean = False
@@ -277,8 +277,8 @@ Partial Public Class Statistik8
                 Dim vwsn As New Wohnung.Items
                 vwsn.Read(strWhere, String.Empty, connectString)
                 ' Exactly one match counts as an existing project dwelling.
-                If vwsn.aa.Count = 1 Then
-                    newObj = vwsn.aa(0)
+                If vwsn.List.Count = 1 Then
+                    newObj = vwsn.List(0)
                     recordWasAddedBefore = True
                     If Not updateRecords Then Continue For
 
@@ -623,8 +623,8 @@ Partial Public Class Statistik8
                 eingänge.Read_TOCHECK(strW, orderFields, connectString, False, False)
 
                 If Not eingänge Is Nothing Then
-                    If eingänge.ak.Count <> 0 Then
-                        _eingang = eingänge.ak(0)
+                    If eingänge.List.Count <> 0 Then
+                        _eingang = eingänge.List(0)
                     End If
                 End If
 
@@ -692,7 +692,7 @@ Partial Public Class Statistik8
         End Class
         Partial Public Class Items
             Private _items As ItemsCollection
-            Public Property y() As ItemsCollection
+            Public Property List() As ItemsCollection
                 Get
                     Return _items
                 End Get

@@ -57,7 +57,7 @@ Partial Public Class Statistik8
                 If Not tbl Is Nothing Then
                     For Each dr In tbl.Rows
                         newItem = New Item(dr, params, connectString)
-                        y.Add(newItem)
+                        List.Add(newItem)
                     Next dr
                 End If
 
@@ -235,10 +235,10 @@ Partial Public Class Statistik8
             If Not itemList Is Nothing Then
                 ' Gives an array with exactly one slot per item read. Three items give ReDim
                 ' ret(2), which means indexes 0 to 2. No rows give ReDim ret(-1), an empty array.
-                ReDim ret(itemList.z.Count - 1)
+                ReDim ret(itemList.List.Count - 1)
                 Dim ii As Integer = 0
                 Dim entry As Eingang.Item
-                For Each entry In itemList.z
+                For Each entry In itemList.List
                     ret(ii) = entry
                     ii = ii + 1
                 Next entry
@@ -540,8 +540,8 @@ Partial Public Class Statistik8
                     Dim filterExpression As String = "ID='" + Replace(strstrid, "'", "''") + "'"
                     strItems.Read(filterExpression, "", connectString)
                     If Not strItems Is Nothing Then
-                        If strItems.an.Count = 1 Then
-                            Me._strasse = strItems.an(0)
+                        If strItems.List.Count = 1 Then
+                            Me._strasse = strItems.List(0)
                         End If
                     End If
                 End If
@@ -651,7 +651,7 @@ Partial Public Class Statistik8
 
         Public Class Items
             Private _items As ItemsCollection = New ItemsCollection
-            Public Property z() As ItemsCollection
+            Public Property List() As ItemsCollection
                 Get
                     Return Me._items
                 End Get
@@ -660,7 +660,7 @@ Partial Public Class Statistik8
                 End Set
             End Property
             ''' <summary>
-            ''' Fills z with one Item per entrance link that is not flagged LC='J'. Rows are
+            ''' Fills List with one Item per entrance link that is not flagged LC='J'. Rows are
             ''' appended, so calling Read twice on the same instance collects both results.
             ''' </summary>
             Public Sub Read(ByVal filterExpression As String, ByVal sortExpression As String, ByVal connectString As String)
@@ -726,7 +726,7 @@ Partial Public Class Statistik8
                         ' Every row triggers a separate street lookup in CollectData when it has a
                         ' STRID.
                         newItem = New Item(dr, connectString)
-                        Me.z.Add(newItem)
+                        Me.List.Add(newItem)
                     Next dr
                 End If
 
@@ -899,10 +899,10 @@ Partial Public Class Statistik8
             If Not itemList Is Nothing Then
                 ' Gives an array with exactly one slot per item read. An empty result gives ReDim
                 ' ret(-1), a zero-length array.
-                ReDim ret(itemList.aa.Count - 1)
+                ReDim ret(itemList.List.Count - 1)
                 Dim ii As Integer = 0
                 Dim entry As Wohnung.Item
-                For Each entry In itemList.aa
+                For Each entry In itemList.List
                     ret(ii) = entry
                     ii = ii + 1
                 Next entry

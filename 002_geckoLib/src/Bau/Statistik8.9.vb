@@ -199,7 +199,7 @@ Partial Public Class Statistik8
       Public Class Items
          Private _items As ItemsCollection
 
-         Public Property aa() As ItemsCollection
+         Public Property List() As ItemsCollection
             Get
                Return _items
             End Get
@@ -259,7 +259,7 @@ Partial Public Class Statistik8
             If Not table1 Is Nothing Then
                For Each dr As DataRow In table1.Rows
                   Dim wohnungItem As Statistik8.Wohnung.Item = New Statistik8.Wohnung.Item(dr)
-                  Me.aa.Add(wohnungItem)
+                  Me.List.Add(wohnungItem)
                Next dr
             End If
          End Sub

@@ -234,17 +234,17 @@ Public Class Zeilen
         strWhere = strWhere & " And cfCockpitZeile.ID='" & SqlText(strID_OLD) & "'"
         acItems.Read(strWhere, "", connectString)
 
-        If acItems.ac Is Nothing Then
+        If acItems.List Is Nothing Then
             Return "Objekt konnte nicht erstellt werden. Aktion abgebrochen."
         End If
-        If acItems.ac.Count <> 1 Then
+        If acItems.List.Count <> 1 Then
             Return "Objekt nicht eindeutig. Aktion abgebrochen."
         End If
 
         Dim copyItem As New Item
         ' Reuses the item that was read. Changing ZeileID makes Save see no existing key, so it
         ' adds a new row instead of editing the source.
-        copyItem = acItems.ac(0)
+        copyItem = acItems.List(0)
         copyItem.ZeileID = strID_New
         strReturn = copyItem.Save(benutzerLogin, connectString)
 
@@ -540,7 +540,7 @@ Public Class Zeilen
 
         '-- items  -------------------
         Private _items As New ItemsCollection
-        Public Property ac() As ItemsCollection
+        Public Property List() As ItemsCollection
             Get
                 Return _items
             End Get
@@ -569,7 +569,7 @@ Public Class Zeilen
             Dim dr As DataRow
             For Each dr In dt.Rows
                 Dim objItem As New Item(dr)
-                ac.Add(objItem)
+                List.Add(objItem)
             Next
 
         End Sub

@@ -2607,7 +2607,7 @@ Namespace Data
             Dim daten As ArrayList
 
             auftraege.Read_TOCHECK("", "", m_connectString)
-            For Each auftrag As Karteien.Auftrag.Item In auftraege.r
+            For Each auftrag As Karteien.Auftrag.Item In auftraege.List
                 If Not Karteien.Projekt.IsExisting(auftrag.ID, m_connectString) Then
                     mySql = "Select LC From ProjTermin"
                     mySql = mySql & " Where AUFTRAG='" & Replace(auftrag.ID, "'", "''") & "'"

@@ -139,8 +139,8 @@ Public Class Anlage
         Dim strFilter As String = "GEBID='" & pGebäudeID & "'"
         Dim objItems As New Anlage.Items
         objItems.Read(strFilter, "", connectString)
-        If objItems.l.Count = 1 Then
-            Return objItems.l(0)
+        If objItems.List.Count = 1 Then
+            Return objItems.List(0)
         End If
         Return Nothing
     End Function
@@ -1071,13 +1071,13 @@ Public Class Anlage
         strFilter &= " And Inventar.ZNR='000'"
         strFilter &= " And Inventar.AREAID='" & strAreaID & "'"
         objItems.Read(strFilter, "", connectString)
-        If objItems.l Is Nothing Then
+        If objItems.List Is Nothing Then
             strResult(0) = "iDataReader konnte nicht erstellt werden. Aktion abgebrochen."
-        ElseIf objItems.l.Count <> 1 Then
+        ElseIf objItems.List.Count <> 1 Then
             strResult(0) = "Objekt nicht eindeutig. Aktion abgebrochen."
         Else
             objItem = New Anlage.Item
-            objItem = objItems.l(0)
+            objItem = objItems.List(0)
             objItem.InventarNr = strID_New
             strError = objItem.Save(True, False, benutzerLogin, connectString)
             If strError.Length <> 0 Then
@@ -1951,7 +1951,7 @@ Public Class Anlage
     Public Class Items
         Private _items As ItemsCollection 'output
 
-        Public Property l As ItemsCollection
+        Public Property List As ItemsCollection
             Get
                 Return _items
             End Get
@@ -1982,7 +1982,7 @@ Public Class Anlage
                 Dim a As Anlage.Item
                 For Each r In tb.Rows
                     a = New Anlage.Item(r)
-                    l.Add(a)
+                    List.Add(a)
                 Next
             End If
         End Sub

@@ -499,8 +499,8 @@ Namespace Inventar
 				If Not klasseItems Is Nothing Then
 					' Returns the first row found. An unknown ID yields Nothing, which Copy treats
 					' as a load failure.
-					If klasseItems.k.Count Then
-						Return klasseItems.k(0)
+					If klasseItems.List.Count Then
+						Return klasseItems.List(0)
 					End If
 				End If
 				Return Nothing
@@ -647,7 +647,7 @@ Namespace Inventar
 
 
 		''' <summary>
-		''' Loads all classes of one area. Read appends rows to k and does not clear it, so calling
+		''' Loads all classes of one area. Read appends rows to List and does not clear it, so calling
 		''' it twice gives duplicates.
 		''' </summary>
 		Public Class Items
@@ -658,7 +658,7 @@ Namespace Inventar
 
 #Region "Properties"
 			Private _items As New ItemsCollection
-			Public Property k() As ItemsCollection
+			Public Property List() As ItemsCollection
 				Get
 					Return _items
 				End Get
@@ -696,7 +696,7 @@ Namespace Inventar
 
 					For Each dr As DataRow In _tbl.Rows
 						Dim _item As New Item(dr)
-						k.Add(_item)
+						List.Add(_item)
 					Next
 
 				End If

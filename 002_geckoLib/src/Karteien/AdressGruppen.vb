@@ -240,7 +240,7 @@ Namespace Karteien
 
         Public Class Items
 
-            Public Property e() As ItemsCollection
+            Public Property List() As ItemsCollection
                 Get
                     Return _Items
                 End Get
@@ -291,7 +291,7 @@ Namespace Karteien
                 dt = DataLayer.GetData(sql, Nothing, connectString, pt, "", Nothing)
                 If Not dt Is Nothing Then
                     For Each dr As DataRow In dt.Rows
-                        e.Add(New Item(dr))
+                        List.Add(New Item(dr))
                     Next
                 End If
 

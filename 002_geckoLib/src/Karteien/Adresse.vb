@@ -1627,13 +1627,13 @@ Namespace Karteien
         End Class
 
         ''' <summary>
-        ''' Holds the result of Read in d. Read appends, so two calls on the same instance
+        ''' Holds the result of Read in List. Read appends, so two calls on the same instance
         ''' accumulate rows.
         ''' </summary>
         Public Class Items
 
             Private _Items As ItemsCollection
-            Public Property d() As ItemsCollection
+            Public Property List() As ItemsCollection
                 Get
                     Return _Items
                 End Get
@@ -1732,10 +1732,10 @@ Namespace Karteien
 
                         If hasColumnLandNameAdressierung Then
                             Dim adrItem As New Item(dr, True, True, boolHasColumnRabattgruppe, boolHasColumnAusweisNr)
-                            d.Add(adrItem)
+                            List.Add(adrItem)
                         Else
                             Dim adrItem As New Item(dr, False, False, boolHasColumnRabattgruppe, boolHasColumnAusweisNr)
-                            d.Add(adrItem)
+                            List.Add(adrItem)
                         End If
 
                     Next
@@ -1891,10 +1891,10 @@ Namespace Karteien
                 ' Same Anrede sort as the DataTable constructor, so the first and second items
                 ' line up the same way.
                 adrItems.Read(filterExpression, "BEZ0 ASC", connectString, vLand)
-                If adrItems.d.Count > 1 Then
-                    CollectData(adrItems.d(0), adrItems.d(1), adressID, boolIncludeReferenzID)
-                ElseIf adrItems.d.Count > 0 Then
-                    CollectData(adrItems.d(0), Nothing, adressID, boolIncludeReferenzID)
+                If adrItems.List.Count > 1 Then
+                    CollectData(adrItems.List(0), adrItems.List(1), adressID, boolIncludeReferenzID)
+                ElseIf adrItems.List.Count > 0 Then
+                    CollectData(adrItems.List(0), Nothing, adressID, boolIncludeReferenzID)
                 End If
 
             End Sub
@@ -3468,8 +3468,8 @@ Namespace Karteien
             adrItems.Read(filterExpression, "", connectString, Nothing)
 
             If Not adrItems Is Nothing Then
-                If adrItems.d.Count <> 0 Then
-                    RET = adrItems.d.Item(0)
+                If adrItems.List.Count <> 0 Then
+                    RET = adrItems.List.Item(0)
                 End If
             End If
 
@@ -3961,8 +3961,8 @@ Namespace Karteien
             filterExpression = "Adresse.ID='" & SqlText(pKontaktID) & "'"
             Dim adrItems As New Adresse.Items
             adrItems.Read(filterExpression, "", connectString, Nothing)
-            If adrItems.d.Count Then
-                RET = adrItems.d(0)
+            If adrItems.List.Count Then
+                RET = adrItems.List(0)
             End If
 
             Return RET

@@ -154,9 +154,9 @@ Public Class Areas
     End Function
   End Class
   Public Class Items
-    Public Property m As Areas.ItemsCollection
+    Public Property List As Areas.ItemsCollection
     Public Sub New()
-      m = New Areas.ItemsCollection()
+      List = New Areas.ItemsCollection()
     End Sub
     ''' <summary>
     ''' Both expressions are inserted into the SQL text exactly as given. Unlike GetItems, no LC
@@ -174,7 +174,7 @@ Public Class Areas
       If Not dt Is Nothing Then
         For Each mR As DataRow In dt.Rows
           Dim Item As Areas.Item = New Areas.Item(mR)
-          m.Add(Item)
+          List.Add(Item)
         Next
       End If
     End Sub

@@ -187,8 +187,8 @@ Public Class Auftrag
 
         Dim objItems As New Items
         objItems.Read_TOCHECK(strSQL, "", connectString)
-        If objItems.r IsNot Nothing AndAlso objItems.r.Count <> 0 Then
-            objItem = objItems.r(0)
+        If objItems.List IsNot Nothing AndAlso objItems.List.Count <> 0 Then
+            objItem = objItems.List(0)
 
             If bOnlyAktive Then
                 Dim bNotActive As Boolean = False
@@ -270,10 +270,10 @@ Public Class Auftrag
         objItems = New Items
         objItems.Read_TOCHECK(strWHERE, "", connectString)
 
-        If objItems.r Is Nothing Then
+        If objItems.List Is Nothing Then
             strReturn(0) = "iDataReader konnte nicht erstellt werden. Aktion abgebrochen."
             Return strReturn
-        ElseIf objItems.r.Count <> 1 Then
+        ElseIf objItems.List.Count <> 1 Then
             strReturn(0) = "Objekt nicht eindeutig. Aktion abgebrochen."
             Return strReturn
         End If
@@ -282,7 +282,7 @@ Public Class Auftrag
         ' ProjRessource and StdSatz rows stay with the old order. IsExisting has already ruled out
         ' the new ID, so Save adds a row.
         objItem = New Item
-        objItem = objItems.r(0)
+        objItem = objItems.List(0)
         objItem.ID = strID_New
 
         strMsg = objItem.Save(benutzerLogin, connectString)
@@ -697,7 +697,7 @@ Public Class Auftrag
     Public Class Items
         Private _items As New ItemsCollection
 
-        Public Property r() As ItemsCollection
+        Public Property List() As ItemsCollection
             Get
                 Return _items
             End Get
@@ -731,9 +731,9 @@ Public Class Auftrag
             If dt IsNot Nothing Then
                 For Each dr As DataRow In dt.Rows
                     newItem = New Item(dr, False)
-                    ' Rows are appended to r, not replaced. Calling a read twice on the same Items
+                    ' Rows are appended to List, not replaced. Calling a read twice on the same Items
                     ' doubles the entries.
-                    r.Add(newItem)
+                    List.Add(newItem)
                 Next
             End If
         End Sub
@@ -760,7 +760,7 @@ Public Class Auftrag
             If dt IsNot Nothing Then
                 For Each dr As DataRow In dt.Rows
                     newItem = New Item(dr, True)
-                    r.Add(newItem)
+                    List.Add(newItem)
                 Next
             End If
 
@@ -1016,8 +1016,8 @@ Public Class Auftrag
 
             ' Fields are filled only when exactly one row matches. Otherwise they stay empty, and
             ' MutiertAm and MutiertDurch stay Nothing. The resource fields are never copied here.
-            If objItems IsNot Nothing AndAlso objItems.r.Count = 1 Then
-                objItem = objItems.r(0)
+            If objItems IsNot Nothing AndAlso objItems.List.Count = 1 Then
+                objItem = objItems.List(0)
 
                 ID = objItem.ID
                 Bezeichnung = objItem.Bezeichnung

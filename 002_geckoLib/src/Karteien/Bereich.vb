@@ -1006,7 +1006,7 @@ Namespace Karteien
         End Class
         Public Class Items
             Private _items As New ItemsCollection
-            Public Property ab() As ItemsCollection
+            Public Property List() As ItemsCollection
                 Get
                     Return _items
                 End Get
@@ -1036,7 +1036,7 @@ Namespace Karteien
 
                         Dim aItem As New Bereich.Item(drBereich)
 
-                        ab.Add(aItem)
+                        List.Add(aItem)
 
                     Next
 

@@ -462,9 +462,9 @@ Public Class Finanzkonto
         ''' <summary>
         ''' Collection enthält Item:s
         ''' </summary>
-        Public Property ai() As ItemsCollection
+        Public Property List() As ItemsCollection
             Get
-                ai = _items
+                List = _items
             End Get
             Set(ByVal Value As ItemsCollection)
                 _items = Value
@@ -514,7 +514,7 @@ Public Class Finanzkonto
             For Each dr In dt.Rows
                 '
                 Dim O As New Item(dr)
-                Me.ai.Add(O)
+                Me.List.Add(O)
                 '
             Next
             '
@@ -676,11 +676,11 @@ Public Class Finanzkonto
 
         ' With no row or more than one row for the old ID, nothing is copied and both messages
         ' stay empty, the same result as a successful copy.
-        If O Is Nothing OrElse O.ai.Count <> 1 Then
+        If O Is Nothing OrElse O.List.Count <> 1 Then
             Return msg   ' kein Item gefunden
         End If
         '
-        Dim itemKopiert As Item = O.ai.Item(0)
+        Dim itemKopiert As Item = O.List.Item(0)
         ' Only the ID changes. All other fields, including Gegenkonto and KontoReferenz, are taken
         ' from the source row. MutiertAm and MutiertDurch are not written by Save.
         itemKopiert.ID = strID_New

@@ -236,11 +236,11 @@ Public Class GebEingang
 		strFilterExpression &= " AND " & mTableName & ".ID<>'" & eingangsID & "'"
 
         eingangItems.Read_TOCHECK(strFilterExpression, strSortExpression, connectString, False, False)
-		If eingangItems.ak.Count = 0 Then
+		If eingangItems.List.Count = 0 Then
 			retVal(0) = "Der letzte Gebäudeeingang kann nicht gelöscht werden."
 			Return retVal
 		End If
-		Dim itemEingang As GebEingang.Item = eingangItems.ak(0)
+		Dim itemEingang As GebEingang.Item = eingangItems.List(0)
 		haupteingangID = itemEingang.EingangsID
 		haupteingangEDID = itemEingang.EDID
 		If haupteingangID.Length = 0 Then
@@ -998,7 +998,7 @@ Public Class GebEingang
 
 	Public Class Items
 		Private _items As ItemsCollection = New ItemsCollection
-		Public Property ak() As ItemsCollection
+		Public Property List() As ItemsCollection
 			Get
 				Return _items
 			End Get
@@ -1097,7 +1097,7 @@ Public Class GebEingang
 
             For Each dr As DataRow In dt.Rows
                 Dim newItem As GebEingang.Item = New GebEingang.Item(dr, useMerkmalskatalog4)
-                Me.ak.Add(newItem)
+                Me.List.Add(newItem)
             Next
         End Sub
     End Class
@@ -1117,7 +1117,7 @@ Public Class GebEingang
             Return CType(MyBase.List.Add(value), Integer)
         End Function
         Public Shared Function Find(ByVal edid As String, ByVal eingangItems As GebEingang.Items) As GebEingang.Item
-            Dim tempAL As ArrayList = eingangItems.ak.InnerList
+            Dim tempAL As ArrayList = eingangItems.List.InnerList
             For i As Integer = 0 To tempAL.Count - 1
                 Dim loopItem As GebEingang.Item = CType(tempAL(i), GebEingang.Item)
                 Dim loopEDID As String = loopItem.EDID

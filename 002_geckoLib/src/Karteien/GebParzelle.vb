@@ -89,7 +89,7 @@ Namespace Karteien
 
             Private _items As ItemsCollection
 
-            Public Property am() As ItemsCollection
+            Public Property List() As ItemsCollection
                 Get
                     Return _items
                 End Get
@@ -127,7 +127,7 @@ Namespace Karteien
                     Dim newItem As Item
                     For Each dr In dt.Rows
                         newItem = New Item(dr, connectString)
-                        am.Add(newItem)
+                        List.Add(newItem)
                     Next
                 End If
             End Sub

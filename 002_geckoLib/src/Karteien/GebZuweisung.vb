@@ -144,7 +144,7 @@ Public Class GebZuweisung
 
             currentWohnungKey = ""
 
-            For Each itm In lItems.ap
+            For Each itm In lItems.List
                 lGebID = itm.GebäudeID
                 lEWID = itm.EWID
                 ' Only the first item of each run with the same GebäudeID & EWID is evaluated and
@@ -369,7 +369,7 @@ Public Class GebZuweisung
         lItems.Read(True, strWhere, "", connectString)
 
         'Steuerliste
-        For Each itm In lItems.ap
+        For Each itm In lItems.List
             row = ldt.NewRow
             row("Adresse") = itm.ObjektAdresse
             row("EWID") = itm.EWID
@@ -1138,7 +1138,7 @@ Public Class GebZuweisung
 	''' </summary>
 	Public Class Items
 		Private _items As ItemsCollection
-		Public Property ap() As ItemsCollection
+		Public Property List() As ItemsCollection
 			Get
 				Return _items
 			End Get
@@ -1253,7 +1253,7 @@ Public Class GebZuweisung
 			If dt IsNot Nothing Then
 				For Each dr As DataRow In dt.Rows
 					itm = New Item(pCreateDetail, dr, dtGebäudeEingänge)
-					ap.Add(itm)
+					List.Add(itm)
 				Next
 			End If
 		End Sub

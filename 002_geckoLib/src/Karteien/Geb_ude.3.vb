@@ -19,8 +19,8 @@ Namespace Karteien
             items.Read(strWhere, String.Empty, connectString)
 
             ' No match, or more than one match, yields "", the same result as a passing building.
-            If items.aq.Count <> 1 Then Return ""
-            Dim gebItem As Item = items.aq(0)
+            If items.List.Count <> 1 Then Return ""
+            Dim gebItem As Item = items.List(0)
 
             ' `And` does not short-circuit, so GebVersNr must not be Nothing. The leading-zero
             ' rule applies only to canton ZH.
@@ -95,8 +95,8 @@ Namespace Karteien
             geItems.Read_TOCHECK(strWhere, String.Empty, connectString, True, False)
             Dim geItem As GebEingang.Item = Nothing
             ' Only the first entrance read is checked. A nonzero Count converts to True.
-            If geItems.ak.Count Then
-                geItem = geItems.ak(0)
+            If geItems.List.Count Then
+                geItem = geItems.List(0)
                 strStrID = geItem.StrassenID
 
                 ' A street ID that Strasse.IsExisting does not confirm is treated as absent.
@@ -131,7 +131,7 @@ Namespace Karteien
 
 
             If Not whItems Is Nothing Then
-                For Each whItem As Wohnung.Item In whItems.ao
+                For Each whItem As Wohnung.Item In whItems.List
 
                     Dim iJahrBauWohnung As Integer = 0
                     If Validation.IsGanzzahl(whItem.JahrBau) Then iJahrBauWohnung = whItem.JahrBau

@@ -52,13 +52,13 @@ Partial Public Class Gebäude
 		Dim sqlWHERE As String = "Gebaeude.ID='" & Replace(strID_From, "'", "''") & "'"
 		Dim itms As New Items
 		itms.Read(sqlWHERE, "", connectString)
-		If itms.aq.Count = 0 Then
+		If itms.List.Count = 0 Then
 			result(0) = "Gebäude konnte in der gecko Datenbank nicht gefunden werden."
 			Return result
 		End If
 		Dim itm As New Item
 		' Only the first matching row is copied.
-		itm = itms.aq(0)
+		itm = itms.List(0)
 		With itm
 			.GebäudeID = strID_To
 			.GebVersNr = pGebäudeNrNew
@@ -83,8 +83,8 @@ Partial Public Class Gebäude
 		sqlWHERE = "GebEingang.GEBID='" & Replace(strID_From, "'", "''") & "'"
 		Dim geb_eig_itms As New GebEingang.Items
 		geb_eig_itms.Read_TOCHECK(sqlWHERE, "", connectString, False, False)
-		If geb_eig_itms.ak.Count <> 0 Then
-			For Each geb_eig_itm As GebEingang.Item In geb_eig_itms.ak
+		If geb_eig_itms.List.Count <> 0 Then
+			For Each geb_eig_itm As GebEingang.Item In geb_eig_itms.List
 				' The old entrance ID is kept before it is overwritten, because the dwellings
 				' below are still stored under the old entrance and are looked up by it.
 				Dim strGebEingangID_old As String = geb_eig_itm.EingangsID
@@ -107,8 +107,8 @@ Partial Public Class Gebäude
 				sqlWHERE = "Wohnung.EINGID='" & Replace(strGebEingangID_old, "'", "''") & "'"
 				Dim wohn_itms As New Wohnung.Items
 				wohn_itms.Read(sqlWHERE, "", connectString, False)
-				If wohn_itms.ao.Count <> 0 Then
-					For Each wohn_itm As Wohnung.Item In wohn_itms.ao
+				If wohn_itms.List.Count <> 0 Then
+					For Each wohn_itm As Wohnung.Item In wohn_itms.List
 						With wohn_itm
 							' Each dwelling is re-attached to the new building and to the new
 							' entrance, and its identifiers are cleared like the building's.

@@ -242,9 +242,9 @@ Partial Public Class Gebäude
             stammList.Read(where, "", _connectString)
             ' One match updates that record, several matches reject the building, and no match
             ' falls back to GEBNR or creates a new record.
-            Select Case stammList.aq.Count
+            Select Case stammList.List.Count
                 Case 1    'gebäude found at gecko
-                    stamm = stammList.aq(0)
+                    stamm = stammList.List(0)
                     gebäudeID = stamm.GebäudeID
                     ' For a building already in the database its stored GebVersNr wins over the
                     ' GEBNR from the file.
@@ -295,8 +295,8 @@ Partial Public Class Gebäude
                         where = "Gebaeude.GEBNR='" & gebNr.Replace("'", "''") & "'"
                         stammList = New Gebäude.Items
                         stammList.Read(where, "", _connectString)
-                        If stammList.aq.Count = 1 Then
-                            stamm = stammList.aq(0)
+                        If stammList.List.Count = 1 Then
+                            stamm = stammList.List(0)
                         End If
                     End If
                     If gebNr.Length = 0 Then
@@ -310,7 +310,7 @@ Partial Public Class Gebäude
                         stamm.GebäudeID = gebäudeID
                         stamm.GebVersNr = gebNr
                     Else
-                        stamm = stammList.aq(0)
+                        stamm = stammList.List(0)
                         gebäudeID = stamm.GebäudeID
                         gebNr = stamm.GebVersNr
                     End If
@@ -425,8 +425,8 @@ Partial Public Class Gebäude
                 gebEingangList.Read_TOCHECK(where, String.Empty, _connectString, False, False)
                 ' Zero or more than one match both get a new entrance ID, so only a single
                 ' existing entrance is updated.
-                If gebEingangList.ak.Count = 1 Then
-                    eingangItem = gebEingangList.ak(0)
+                If gebEingangList.List.Count = 1 Then
+                    eingangItem = gebEingangList.List(0)
                     eingangsID = eingangItem.EingangsID
                 Else
                     eingangsID = FormatValue.NewGUID()
@@ -519,10 +519,10 @@ Partial Public Class Gebäude
                     Dim wohnungList As New Wohnung.Items
                     wohnungList.Read(where, String.Empty, _connectString, False)
                     ' Several matches skip only this dwelling; the loop goes on with the next one.
-                    If wohnungList.ao.Count = 0 Then
+                    If wohnungList.List.Count = 0 Then
                         wohnungsID = FormatValue.NewGUID
-                    ElseIf wohnungList.ao.Count = 1 Then
-                        wohnungItem = wohnungList.ao(0)
+                    ElseIf wohnungList.List.Count = 1 Then
+                        wohnungItem = wohnungList.List(0)
                         eingangsID = wohnungItem.EingangID
                         wohnungsID = wohnungItem.WohnungsID
                         nummerGecko = wohnungItem.WohnungsNrGecko

@@ -43,8 +43,8 @@ Partial Public Class Gebäude
 
         ' No building, or more than one building, for this ID skips every check. An empty string
         ' is then returned, the same as for a record with no findings.
-        If gList.aq.Count = 1 Then
-            gb = gList.aq(0)
+        If gList.List.Count = 1 Then
+            gb = gList.List(0)
 
             If Not gb.GebVersNr.Length = 0 And params.FirmaKanton = "ZH" Then
                 If gb.GebVersNr.StartsWith("0") Then
@@ -155,9 +155,9 @@ Partial Public Class Gebäude
             einList.Read_TOCHECK(strFilter, String.Empty, connectString, False, False)
             ein = Nothing
 
-            If einList.ak.Count <> 0 Then
+            If einList.List.Count <> 0 Then
                 ' Only the first entrance read is checked. Any further entrances are ignored.
-                ein = einList.ak(0)
+                ein = einList.List(0)
                 strStrID = ein.StrassenID
                 ' A street ID that is not found among the streets counts as no entrance at all.
                 If Not gecko.[lib].Karteien.Strasse.IsExisting(strStrID, connectString) Then
@@ -202,7 +202,7 @@ Partial Public Class Gebäude
 
             If Not wList Is Nothing Then
                 anzWohnungen = 0
-                For Each w In wList.ao
+                For Each w In wList.List
                     'wohnung Jahre versorgen
                     wJahr = 0
                     If gecko.runtime.Validation.IsGanzzahl(w.JahrBau) Then

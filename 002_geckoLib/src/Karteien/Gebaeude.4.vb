@@ -660,7 +660,7 @@ Namespace Karteien
 		Public Class Items
 			Private _items As New ItemsCollection()
 
-			Public Property aq() As ItemsCollection
+			Public Property List() As ItemsCollection
 				Get
 					Return _items
 				End Get
@@ -693,7 +693,7 @@ Namespace Karteien
 				If (table IsNot Nothing) Then
 					For Each row As DataRow In table.Rows
 						Dim item As New Item(row)
-						aq.Add(item)
+						List.Add(item)
 					Next
 				End If
 			End Sub

@@ -442,8 +442,8 @@ Namespace Karteien
 			Dim f As String = "Gebaeude.ID='" & Replace(gebäudeId, "'", "''") & "'"
 			Dim itemList As New Items
 			itemList.Read(f, "", connectString)
-			If Not (itemList Is Nothing) AndAlso itemList.aq.Count = 1 Then
-				Dim foundItem As Item = CType(itemList.aq(0), Item)
+			If Not (itemList Is Nothing) AndAlso itemList.List.Count = 1 Then
+				Dim foundItem As Item = CType(itemList.List(0), Item)
 				Return foundItem
 			End If
 			Return Nothing
@@ -453,8 +453,8 @@ Namespace Karteien
 			Dim f As String = "Gebaeude.EGID='" & Replace(egid, "'", "''") & "'"
 			Dim itemList As New Items
 			itemList.Read(f, "", connectString)
-			If Not (itemList Is Nothing) AndAlso itemList.aq.Count = 1 Then
-				Dim foundItem As Item = CType(itemList.aq(0), Item)
+			If Not (itemList Is Nothing) AndAlso itemList.List.Count = 1 Then
+				Dim foundItem As Item = CType(itemList.List(0), Item)
 				Return foundItem
 			End If
 			Return Nothing
@@ -561,8 +561,8 @@ Namespace Karteien
 			Dim f As String = "Gebaeude.ID='" & Replace(gebäudeID, "'", "''") & "'"
 			Dim itemList As New Items
 			itemList.Read(f, "", connectString)
-			If Not (itemList Is Nothing) AndAlso itemList.aq.Count = 1 Then
-				Dim foundItem As Item = CType(itemList.aq(0), Item)
+			If Not (itemList Is Nothing) AndAlso itemList.List.Count = 1 Then
+				Dim foundItem As Item = CType(itemList.List(0), Item)
 				Return foundItem
 			End If
 			Return Nothing

@@ -339,7 +339,7 @@ Namespace Karteien
 
         Public Class Items
             Private _items As ItemsCollection
-            Public Property at As ItemsCollection
+            Public Property List As ItemsCollection
                 Get
                     Return _items
                 End Get
@@ -384,7 +384,7 @@ Namespace Karteien
                 If dt Is Nothing Then Exit Sub
                 For Each dr As DataRow In dt.Rows
                     Dim newItem As New Grab.Item(dr, includeGrabart)
-                    Me.at.Add(newItem)
+                    Me.List.Add(newItem)
                 Next
             End Sub
 
@@ -513,7 +513,7 @@ Namespace Karteien
             grabs.Read(filterCriteria, "", connectString, True)
 
             If grabs IsNot Nothing Then
-                If grabs.at.Count <> 0 Then Return grabs.at(0)
+                If grabs.List.Count <> 0 Then Return grabs.List(0)
             End If
             Return Nothing
         End Function
@@ -525,7 +525,7 @@ Namespace Karteien
             grabs.Read(filterCriteria, "", connectString, True)
 
             If grabs IsNot Nothing Then
-                If grabs.at.Count <> 0 Then Return grabs.at(0)
+                If grabs.List.Count <> 0 Then Return grabs.List(0)
             End If
             Return Nothing
         End Function

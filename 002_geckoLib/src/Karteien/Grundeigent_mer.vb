@@ -868,7 +868,7 @@ Namespace Karteien
 					Me._items = New ItemsCollection
 				End Sub
 
-				Property av() As ItemsCollection
+				Property List() As ItemsCollection
 					Get
 						Return Me._items
 					End Get
@@ -908,7 +908,7 @@ Namespace Karteien
 						Dim dr As DataRow
 						For Each dr In dt.Rows
 							Dim item As New Grundeigentümer.Eigentümer.Item(dr)
-							Me.av.Add(item)
+							Me.List.Add(item)
 						Next dr
 					End If
 
@@ -1476,7 +1476,7 @@ Namespace Karteien
 				Me._items = New ItemsCollection
 			End Sub
 
-			Property au() As ItemsCollection
+			Property List() As ItemsCollection
 				Get
 					Return Me._items
 				End Get
@@ -1562,7 +1562,7 @@ Namespace Karteien
 						Dim dr As DataRow
 						For Each dr In dt.Rows
 							Dim item As New Grundeigentümer.Item(istIstPersonRecht, dr)
-							Me.au.Add(item)
+							Me.List.Add(item)
 						Next dr
 					End If
 				Next

@@ -848,7 +848,7 @@ Namespace Karteien
 
             Private _items As New Handbuch.ItemsCollection
 
-            Public Property aw() As Handbuch.ItemsCollection
+            Public Property List() As Handbuch.ItemsCollection
                 Get
                     Return Me._items
                 End Get
@@ -877,7 +877,7 @@ Namespace Karteien
                 If Not rst Is Nothing Then
                     For Each dr As DataRow In rst.Rows
                         Dim P As New Handbuch.Item(dr)
-                        Me.aw.Add(P)
+                        Me.List.Add(P)
                     Next
                 End If
             End Sub

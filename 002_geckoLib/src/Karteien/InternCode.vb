@@ -415,7 +415,7 @@ Namespace Karteien
     Public Class Items
       Private _items As ItemsCollection = New ItemsCollection
       Private _gruppe As String
-      Public Property ax() As ItemsCollection
+      Public Property List() As ItemsCollection
         Get
           Return _items
         End Get
@@ -446,7 +446,7 @@ Namespace Karteien
         If Not dt Is Nothing Then
           For Each dr As DataRow In dt.Rows
             Dim it As Item = New Item(dr)
-            ax.Add(it)
+            List.Add(it)
           Next
         End If
       End Sub
@@ -476,8 +476,8 @@ Namespace Karteien
       Dim itemList As Items = New Items(pGruppe)
       itemList.Read1(sql, args, String.Empty, connectString)
       If Not itemList Is Nothing Then
-        If itemList.ax.Count = 1 Then
-          Return itemList.ax(0)
+        If itemList.List.Count = 1 Then
+          Return itemList.List(0)
         End If
       End If
       Return Nothing

@@ -1124,7 +1124,7 @@ Public Class Kalender
     End Class
     Public Class Items
         Private _Items As New ItemsCollection
-        Public Property az() As ItemsCollection
+        Public Property List() As ItemsCollection
             Get
                 Return _Items
             End Get
@@ -1146,9 +1146,9 @@ Public Class Kalender
                 Dim dr As DataRow
                 For Each dr In dt.Rows
                     oItem = New Item(dr)
-                    ' Rows are appended; az is not cleared first, so a second Read adds the rows
+                    ' Rows are appended; List is not cleared first, so a second Read adds the rows
                     ' again.
-                    az.Add(oItem)
+                    List.Add(oItem)
                 Next
             End If
         End Sub

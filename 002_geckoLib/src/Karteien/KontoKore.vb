@@ -92,9 +92,9 @@ Public Class KontoKore
 		Dim strWhere As String = cTableName & "." & DefTbl.ID & "='" & SqlText(pItemID) & "'"
 		items_.Read(strWhere, "", connectString)
 		' No matching row leaves the result as Nothing.
-		If items_.ba Is Nothing OrElse items_.ba.Count = 0 Then
+		If items_.List Is Nothing OrElse items_.List.Count = 0 Then
 		Else
-			GetItem = items_.ba(0)
+			GetItem = items_.List(0)
 
 			If bOnlyAktive = True Then
 				Dim exclude As Boolean = False
@@ -846,7 +846,7 @@ Public Class KontoKore
 		Private _typOfKonto As String		'"S","T"
 		Private _items As New ItemsCollection()
 
-		Public Property ba() As ItemsCollection
+		Public Property List() As ItemsCollection
 			Get
 				Return _items
 			End Get
@@ -887,7 +887,7 @@ Public Class KontoKore
 			If Not dt Is Nothing Then
 				For Each dr As DataRow In dt.Rows
 					Dim newItem As New Item(dr)
-					Me.ba.Add(newItem)
+					Me.List.Add(newItem)
 				Next
 			End If
 		End Sub

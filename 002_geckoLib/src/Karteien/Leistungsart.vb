@@ -93,9 +93,9 @@ Namespace Karteien
             strBed = String.Format("{0}.ID='{1}'", "Stamm", pItemID)
             itmLst.Read(strBed, "", connectString)
 
-            If Not itmLst.bc Is Nothing Then
-                If itmLst.bc.Count <> 0 Then
-                    retItem = itmLst.bc(0)
+            If Not itmLst.List Is Nothing Then
+                If itmLst.List.Count <> 0 Then
+                    retItem = itmLst.List(0)
 
                     If bOnlyAktive Then
 
@@ -197,15 +197,15 @@ Namespace Karteien
 
             bedStr = String.Format("Stamm.ID='{0}'", strID_OLD)
             lst.Read(bedStr, "", connectString)
-            If lst.bc Is Nothing Then
+            If lst.List Is Nothing Then
                 strResult(0) = "iDataReader konnte nicht erstellt werden. Aktion abgebrochen."
                 Return strResult
             End If
-            If lst.bc.Count <> 1 Then
+            If lst.List.Count <> 1 Then
                 strResult(0) = "Objekt nicht eindeutig. Aktion abgebrochen."
             Else
                 mySubFacility = New Item(bereichID)
-                mySubFacility = lst.bc(0)
+                mySubFacility = lst.List(0)
                 mySubFacility.ID = strID_New
                 msgStr = mySubFacility.Save(benutzerLogin, connectString)
 
@@ -1007,7 +1007,7 @@ Namespace Karteien
             Private _bereichID As String
             Private _items As New ItemsCollection
 
-            Public Property bc() As ItemsCollection
+            Public Property List() As ItemsCollection
                 Get
                     Return _items
                 End Get
@@ -1056,7 +1056,7 @@ Namespace Karteien
 
                     For Each dr In dt.Rows
                         newItem = New Item(dr)
-                        bc.Add(newItem)
+                        List.Add(newItem)
                     Next
                 End If
 

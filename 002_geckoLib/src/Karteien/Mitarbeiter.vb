@@ -756,7 +756,7 @@ Public Class Mitarbeiter
         filterExpression &= " And Stamm.STATUS='0'"
         Dim itemsListe As New Karteien.Mitarbeiter.Jahresdaten.Items
         itemsListe.Read(filterExpression, "", connectString)
-        For Each itemVorjahr As Karteien.Mitarbeiter.Jahresdaten.Item In itemsListe.bf
+        For Each itemVorjahr As Karteien.Mitarbeiter.Jahresdaten.Item In itemsListe.List
             Dim itemNew As New Karteien.Mitarbeiter.Jahresdaten.Item
 
             ' Item is a class, so itemNew now refers to the same object as itemVorjahr; setting
@@ -1355,7 +1355,7 @@ Public Class Mitarbeiter
         Public Sub New()
         End Sub
 
-        Public Property be() As ItemsCollection
+        Public Property List() As ItemsCollection
             Get
                 Return _items
             End Get
@@ -1382,7 +1382,7 @@ Public Class Mitarbeiter
             If dt IsNot Nothing Then
                 For Each dr As DataRow In dt.Rows
                     Dim MitarbeiterStammdaten As New Mitarbeiter.Item(dr)
-                    be.Add(MitarbeiterStammdaten)
+                    List.Add(MitarbeiterStammdaten)
                 Next
             End If
         End Sub
@@ -1712,7 +1712,7 @@ Public Class Mitarbeiter
             Public Sub New()
             End Sub
 
-            Public Property bf() As ItemsCollection
+            Public Property List() As ItemsCollection
                 Get
                     Return _items
                 End Get
@@ -1741,7 +1741,7 @@ Public Class Mitarbeiter
                 If dt IsNot Nothing Then
                     For Each dr As DataRow In dt.Rows
                         Dim bfItem As New Mitarbeiter.Jahresdaten.Item(dr)
-                        bf.Add(bfItem)
+                        List.Add(bfItem)
                     Next
                 End If
             End Sub

@@ -287,7 +287,7 @@ End Structure
 
     Private _items As ItemsCollection
 
-    Public Property aj() As ItemsCollection
+    Public Property List() As ItemsCollection
       Get
         Return _items
       End Get
@@ -332,7 +332,7 @@ End Structure
         '/// Objekt laden
         For Each dr In dt.Rows
           Obj = New Objekt.Item(dr, connectString)
-          aj.Add(Obj)
+          List.Add(Obj)
         Next
       End If
     End Sub

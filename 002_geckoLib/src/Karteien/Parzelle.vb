@@ -1319,7 +1319,7 @@ Public Class Parzelle
         End Function
     End Class
     Public Class Items
-        Public Property bh() As ItemsCollection
+        Public Property List() As ItemsCollection
             Get
                 Return _Items
             End Get
@@ -1363,7 +1363,7 @@ Public Class Parzelle
             If Not datat Is Nothing Then
                 For Each drow As System.Data.DataRow In datat.Rows
                     Dim itm As New Item(drow, forWeb)
-                    bh.Add(itm)
+                    List.Add(itm)
                 Next
             End If
         End Sub

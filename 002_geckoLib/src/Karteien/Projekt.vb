@@ -90,9 +90,9 @@ Public Class Projekt
     Dim projects As New Projekt.Items, filter As String
     filter = "Stamm.ID='" & Replace(pItemID, "'", "''") & "'"
     projects.Read(filter, "", connectString)
-    If Not projects.bi Is Nothing Then
-      If (projects.bi.Count <> 0) Then
-        GetItem = projects.bi(0)
+    If Not projects.List Is Nothing Then
+      If (projects.List.Count <> 0) Then
+        GetItem = projects.List(0)
         ' With bOnlyAktive, a project whose start lies after today or whose end lies before today
         ' is returned as Nothing. Empty or non-date bounds count as open.
         If bOnlyAktive Then
@@ -154,15 +154,15 @@ Public Class Projekt
       projects = New Projekt.Items
       filter = "Stamm.ID='" & Replace(strID_OLD, "'", "''") & "'"
       projects.Read(filter, "", connectString)
-      If (projects.bi Is Nothing) Then
+      If (projects.List Is Nothing) Then
         arr(0) = "iDataReader konnte nicht erstellt werden. Aktion abgebrochen."
-      ElseIf (projects.bi.Count <> 1) Then
+      ElseIf (projects.List.Count <> 1) Then
         arr(0) = "Objekt nicht eindeutig. Aktion abgebrochen."
       Else
         ' Only the item read into memory gets the new ID. The source row in Stamm is not touched,
         ' so Save writes the copied fields under strID_New while the old project remains.
         proj = New Projekt.Item
-        proj = projects.bi(0)
+        proj = projects.List(0)
         proj.ID = strID_New
         resultText = proj.Save(benutzerLogin, connectString)
         If resultText.Length <> 0 Then
@@ -756,19 +756,19 @@ Public Class Projekt
 
       Dim tbl As DataTable
       tbl = DataLayer.GetData(sqlSelect, Nothing, connectString, Projekt.pt, "", Nothing)
-      ' Rows are appended to bi without clearing it first, so calling Read twice on one instance
+      ' Rows are appended to List without clearing it first, so calling Read twice on one instance
       ' accumulates both results.
       If Not tbl Is Nothing Then
         Dim bo As Item, rows As DataRow
         For Each rows In tbl.Rows
           bo = New Item(rows)
-          bi.Add(bo)
+          List.Add(bo)
         Next
       End If
     End Sub
 
     Private _items As ItemsCollection = New ItemsCollection
-    Public Property bi() As ItemsCollection
+    Public Property List() As ItemsCollection
       Get
         Return _items
       End Get
@@ -941,18 +941,18 @@ Public Class Projekt
 
         Dim tbl As DataTable
         tbl = DataLayer.GetData(sqlSelect, Nothing, connectString, Projekt.pt, "", Nothing)
-        ' Rows are appended to bj without clearing it, so repeated reads accumulate.
+        ' Rows are appended to List without clearing it, so repeated reads accumulate.
         If Not tbl Is Nothing Then
           Dim bo As Item, rows As DataRow
           For Each rows In tbl.Rows
             bo = New Item(rows)
-            bj.Add(bo)
+            List.Add(bo)
           Next
         End If
       End Sub
 
       Private _items As ItemsCollection = New ItemsCollection
-      Public Property bj() As ItemsCollection
+      Public Property List() As ItemsCollection
         Get
           Return _items
         End Get

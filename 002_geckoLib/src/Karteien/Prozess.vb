@@ -13,8 +13,8 @@ Namespace Karteien
             Dim objItems As Items = New Items
             objItems.Read(strWhere, "", connectString)
 
-            If Not objItems Is Nothing AndAlso objItems.bm.Count Then
-                Return objItems.bm.Item(0)
+            If Not objItems Is Nothing AndAlso objItems.List.Count Then
+                Return objItems.List.Item(0)
             Else
                 Return Nothing
             End If
@@ -384,7 +384,7 @@ Namespace Karteien
         End Class
         Public Class Items
             Private _items As ItemsCollection
-            Public Property bm() As ItemsCollection
+            Public Property List() As ItemsCollection
                 Get
                     Return _items
                 End Get
@@ -411,7 +411,7 @@ Namespace Karteien
                     Dim mItem As Item
                     For Each dr In dt.Rows
                         mItem = New Item(dr)
-                        bm.Add(mItem)
+                        List.Add(mItem)
                     Next dr
                 End If
             End Sub

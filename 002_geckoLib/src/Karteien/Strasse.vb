@@ -1017,7 +1017,7 @@ Public Class Strasse
 #Region " Items "
     Public Class Items
         Private _items As New ItemsCollection
-        Public Property an() As ItemsCollection
+        Public Property List() As ItemsCollection
             Get
                 Return _items
             End Get
@@ -1048,7 +1048,7 @@ Public Class Strasse
                 Dim strasse As Item
                 For Each drStrasse In dt.Rows
                     strasse = New Item(drStrasse)
-                    an.Add(strasse)
+                    List.Add(strasse)
                 Next
             End If
         End Sub

@@ -460,7 +460,7 @@ Namespace Karteien
             Private _typ As String
             Private _items As New ItemsCollection
 
-            Public Property co() As ItemsCollection
+            Public Property List() As ItemsCollection
                 Get
                     Return _items
                 End Get
@@ -492,7 +492,7 @@ Namespace Karteien
                 If dt IsNot Nothing Then
                     For Each dr In dt.Rows
                         newItem = New Item(dr)
-                        co.Add(newItem)
+                        List.Add(newItem)
                     Next
                 End If
             End Sub
@@ -540,7 +540,7 @@ Namespace Karteien
 
             Dim kto As New Items(tarifTYP)
             kto.Read(strWhere, "", connectString)
-            If kto IsNot Nothing AndAlso kto.co.Count = 1 Then Return kto.co(0)
+            If kto IsNot Nothing AndAlso kto.List.Count = 1 Then Return kto.List(0)
 
             Return Nothing
         End Function

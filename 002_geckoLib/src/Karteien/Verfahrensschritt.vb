@@ -340,7 +340,7 @@ Namespace Karteien
 
 #Region "Properties"
 
-            Property bb() As ItemsCollection
+            Property List() As ItemsCollection
                 Get
                     Return _items
                 End Get
@@ -375,7 +375,7 @@ Namespace Karteien
 
                 For Each dr In myTable.Rows
                     objectItem = New Item(dr)
-                    Me.bb.Add(objectItem)
+                    Me.List.Add(objectItem)
                 Next
 
             End Sub

@@ -608,8 +608,8 @@ Public Class Wohnung
         Dim items As Items = New Items()
         items.Read(filter, "", connectString, False)
         If items IsNot Nothing Then
-            If items.ao.Count = 1 Then
-                Return items.ao.Item(0)
+            If items.List.Count = 1 Then
+                Return items.List.Item(0)
             End If
         End If
         Return Nothing
@@ -714,7 +714,7 @@ Public Class Wohnung
         Dim oltmp As Items = New Items
         oltmp.Read(strFilter, "", connectString, False)
 
-        For Each itm As Item In oltmp.ao
+        For Each itm As Item In oltmp.List
             Dim dummy_row As DataRow
             dummy_row = mDataLayoutTable.NewRow
             dummy_row("Eingang") = itm.Adresse
@@ -1643,7 +1643,7 @@ Public Class Wohnung
     Public Class Items
         Private _items As ItemsCollection
 
-        Property ao() As ItemsCollection
+        Property List() As ItemsCollection
             Get
                 Return _items
             End Get
@@ -1758,7 +1758,7 @@ Public Class Wohnung
 
                 For Each dr As DataRow In myTable.Rows
                     Dim myItem As Item = New Item(dr, useWSTWKNR)
-                    Me.ao.Add(myItem)
+                    Me.List.Add(myItem)
                 Next
 
             End If
@@ -1787,7 +1787,7 @@ Public Class Wohnung
         ''' Returns Nothing when no item matches.
         ''' </summary>
         Public Shared Function Find(ewid As String, infrastructure As Items) As Item
-            Dim Al As ArrayList = infrastructure.ao.InnerList
+            Dim Al As ArrayList = infrastructure.List.InnerList
             Dim i As Integer
             For i = 0 To Al.Count - 1
                 Dim pItem As Item = CType(Al(i), Item)

@@ -135,7 +135,7 @@ Public Class Sitzungen
   ''' the items. Filter and sort are appended as raw SQL and must be valid fragments for Sitzungen.
   ''' </summary>
   Public Class Items
-    Public Property cc() As ItemsCollection
+    Public Property List() As ItemsCollection
       Set(ByVal Value As ItemsCollection)
         _Items = Value
       End Set
@@ -160,7 +160,7 @@ Public Class Sitzungen
 
         For Each dr As DataRow In dt.Rows
           Dim objItem As New Sitzungen.Item(dr)
-          cc.Add(objItem)
+          List.Add(objItem)
         Next
 
       End If
@@ -522,7 +522,7 @@ Public Class Teilnehmer
   End Function
 
   Public Class Items
-    Public Property cd() As ItemsCollection
+    Public Property List() As ItemsCollection
       Set(ByVal Value As ItemsCollection)
         _Items = Value
       End Set
@@ -567,7 +567,7 @@ Public Class Teilnehmer
           ' Each row triggers a role lookup in CollectData, which means one extra query per
           ' participant.
           Dim objItem As New Teilnehmer.Item(dr, connectString)
-          cd.Add(objItem)
+          List.Add(objItem)
         Next
 
       End If

@@ -572,7 +572,7 @@ Public Class Buchung
       ''' Collection filled by Read. Reading again appends to the items already held.
       ''' </summary>
       Private _items As New Buchung.ItemsCollection
-      Public Property bk() As Buchung.ItemsCollection
+      Public Property List() As Buchung.ItemsCollection
          Get
             Return _items
          End Get
@@ -611,7 +611,7 @@ Public Class Buchung
          If dtb IsNot Nothing Then
             For Each dr As DataRow In dtb.Rows
                Dim Item As New Buchung.Item(dr)
-               bk.Add(Item)
+               List.Add(Item)
             Next
          End If
       End Sub

@@ -35,8 +35,8 @@ Public Class Termine1
       ' With no matching step, nothing is saved and an empty string is returned, the same result
       ' as a successful save.
       If itemsV IsNot Nothing _
-      AndAlso itemsV.bb.Count Then
-         Dim itemV As gecko.lib.Karteien.Verfahrensschritt.Item = itemsV.bb(0)
+      AndAlso itemsV.List.Count Then
+         Dim itemV As gecko.lib.Karteien.Verfahrensschritt.Item = itemsV.List(0)
          Dim itemT As New Termine1.Item
 
          ' The task is written through this class's Item, so it lands in ProjTermin where
@@ -382,7 +382,7 @@ Public Class Termine1
    ''' </summary>
    Public Class Items
       Private _items As New ItemsCollection
-      Public Property bl() As ItemsCollection
+      Public Property List() As ItemsCollection
          Get
             Return _items
          End Get
@@ -420,7 +420,7 @@ Public Class Termine1
          If dtb IsNot Nothing Then
             For Each dr As DataRow In dtb.Rows
                Dim Item As New Termine1.Item(dr)
-               bl.Add(Item)
+               List.Add(Item)
             Next
          End If
       End Sub

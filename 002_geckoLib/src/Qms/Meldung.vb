@@ -332,7 +332,7 @@ Namespace Qms
                 MyBase.New()
             End Sub
 
-            Public Property bn As ItemsCollection
+            Public Property List As ItemsCollection
                 Get
                     Return _items
                 End Get
@@ -362,7 +362,7 @@ Namespace Qms
                     Dim sr As Item
                     For Each dr In dTbl.Rows
                         sr = New Item(dr)
-                        bn.Add(sr)
+                        List.Add(sr)
                     Next
                 End If
             End Sub 'Read

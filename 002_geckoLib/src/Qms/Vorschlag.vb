@@ -259,7 +259,7 @@ Namespace Qms
                 MyBase.New()
             End Sub
 
-            Public Property bo As ItemsCollection
+            Public Property List As ItemsCollection
                 Get
                     Return _items
                 End Get
@@ -288,7 +288,7 @@ Namespace Qms
                     Dim sr As Item
                     For Each dr In dTbl.Rows
                         sr = New Item(dr)
-                        bo.Add(sr)
+                        List.Add(sr)
                     Next
                 End If
             End Sub 'Read

@@ -1195,15 +1195,15 @@ Public Class Data
             azGrf = New Karteien.Kalender.Items
             azGrf.Read(filter, "", connectString)
             ' With no calendar, or no entries for the year, only the weekday values count.
-            If azGrf.az.Count = 0 Then
+            If azGrf.List.Count = 0 Then
                 fKalender = False
             Else
                 fKalender = True
-                klEnd = azGrf.az.Count
+                klEnd = azGrf.List.Count
                 ReDim aKalender(1, klEnd - 1)
                 'ArbeitsZeitTage spulen
                 curLowBoundKalEntry = 0
-                For Each sollEntry In azGrf.az
+                For Each sollEntry In azGrf.List
                     aKalender(0, curLowBoundKalEntry) = sollEntry.Datum
                     aKalender(1, curLowBoundKalEntry) = sollEntry.Tagessoll
                     curLowBoundKalEntry += 1

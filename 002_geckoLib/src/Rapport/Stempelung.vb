@@ -142,7 +142,7 @@ Namespace Rapport
 
             Dim tbg As New Stempelung.Items
             tbg.Read(filter, "LFNR", connectionString)
-            If tbg.ck.Count = 0 Then
+            If tbg.List.Count = 0 Then
                 Return True
             End If
 
@@ -162,11 +162,11 @@ Namespace Rapport
             k.Read(filter, "LFNR", connectionString)
 
             'keine Stempelung --> nur Kommen gültig
-            If k.ck.Count = 0 Then
+            If k.List.Count = 0 Then
                 Return True
             End If
 
-            Dim stp As Stempelung.Item = k.ck(k.ck.Count - 1)
+            Dim stp As Stempelung.Item = k.List(k.List.Count - 1)
 
             If kommt > stp.Geht Then
                 Return True
@@ -752,8 +752,8 @@ Namespace Rapport
                 Dim tbg As New Stempelung.Items
                 tbg.Read(filter, "BIS DESC", connectionString)
 
-                If tbg.ck.Count <> 0 Then
-                    Return tbg.ck(0)
+                If tbg.List.Count <> 0 Then
+                    Return tbg.List(0)
                 End If
 
                 Return Nothing
@@ -1147,7 +1147,7 @@ Namespace Rapport
                 _Items = New Stempelung.ItemsCollection
             End Sub
 
-            Public Property ck() As Stempelung.ItemsCollection
+            Public Property List() As Stempelung.ItemsCollection
                 Get
                     Return _Items
                 End Get

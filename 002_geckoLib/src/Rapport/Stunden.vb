@@ -712,11 +712,11 @@ Public Class Stunden
         ' Items.Read skips cancelled rows (LC='J'), so a cancelled source entry yields zero rows
         ' and ends up in the "not unique" branch.
         aCol.Read(strSqlWhere, "", connectString)
-        If aCol.cl Is Nothing Then
+        If aCol.List Is Nothing Then
             results(0) = "iDataReader konnte nicht erstellt werden. Aktion abgebrochen."
             Return results
         End If
-        If aCol.cl.Count <> 1 Then
+        If aCol.List.Count <> 1 Then
             results(0) = "Objekt nicht eindeutig. Aktion abgebrochen."
             Return results
         End If
@@ -725,7 +725,7 @@ Public Class Stunden
         ' This is the very instance from the collection that gets its ID changed and is saved. Its
         ' _addRecord is False, so the surcharge is not recomputed and the source's stored factors
         ' are written.
-        newItem = aCol.cl(0)
+        newItem = aCol.List(0)
         newItem.BelegID = strID_New
         Dim msg As String = newItem.Save(benutzerLogin, connectString, "")
         If msg.Length <> 0 Then
@@ -1544,7 +1544,7 @@ Public Class Stunden
         Public Sub New()
         End Sub
 
-        Public Property cl() As ItemsCollection
+        Public Property List() As ItemsCollection
             Get
                 Return _items
             End Get
@@ -1581,7 +1581,7 @@ Public Class Stunden
 
             For Each aRow As DataRow In aTable.Rows
                 Dim newItem As New Stunden.Item(aRow)
-                cl.Add(newItem)
+                List.Add(newItem)
             Next
         End Sub
 

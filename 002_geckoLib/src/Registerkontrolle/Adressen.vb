@@ -278,7 +278,7 @@ Namespace Registerkontrolle
             Dim adrItems As New Items
             adrItems.Read1(pendingWhere, "", "", connectString, False)
             If Not adrItems Is Nothing Then
-                If adrItems.bq.Count <> 0 Then Return adrItems.bq(0)
+                If adrItems.List.Count <> 0 Then Return adrItems.List(0)
             End If
             Return Nothing
         End Function
@@ -393,7 +393,7 @@ Namespace Registerkontrolle
             Dim grpBez As String = ""
             col.Read(grpBez, "", connectString, True)
             If Not col Is Nothing Then
-                For Each grpItem As gecko.[lib].Karteien.AdressGruppen.Item In col.e
+                For Each grpItem As gecko.[lib].Karteien.AdressGruppen.Item In col.List
                     Dim newGruppe As String = ""
                     'Gruppenmitglieder anders gewichten
                     '   aus:
@@ -1066,7 +1066,7 @@ Namespace Registerkontrolle
             ''' <summary>
             ''' The setter replaces the list that Read1 appends to.
             ''' </summary>
-            Public Property bq As ItemsCollection
+            Public Property List As ItemsCollection
                 Get
                     Return _items
                 End Get
@@ -1078,7 +1078,7 @@ Namespace Registerkontrolle
             ''' <summary>
             ''' filterExpression uses DataTable.Select syntax, not SQL, and runs on the table of the
             ''' last Read1. Returns Nothing before any successful Read1. Rows come in table order,
-            ''' not in the dcSort order of bq.
+            ''' not in the dcSort order of List.
             ''' </summary>
             Public Function SelectItems(filterExpression As String) As Item()
                 Dim result As Item() = Nothing
@@ -1109,7 +1109,7 @@ Namespace Registerkontrolle
                 'In: filterExpression, sort
                 Dim sSort As String = sortExpression
                 ' This default order applies when sortExpression is empty. It stays in effect for
-                ' bq unless a date column is given.
+                ' List unless a date column is given.
                 If sSort.Length = 0 Then sSort = "PendenzAdr.TYP, Adresse.NACHNAME, Adresse.VORNAME, Adresse.BEZ"
                 Dim ssql As String = "Select PendenzAdr.*,"
                 ssql &= " Pendenz.DATUM1, Pendenz.DATUM2, Pendenz.STATUS,"
@@ -1132,12 +1132,12 @@ Namespace Registerkontrolle
                 'DataView erstellen
                 If Not dtX Is Nothing Then
                     ' _dt keeps the last loaded table for SelectItems. When the query returns
-                    ' Nothing, the previous table and bq stay as they were.
+                    ' Nothing, the previous table and List stay as they were.
                     _dt = dtX
                     Dim dv As DataView = _dt.DefaultView
                     ' The given date column is converted with ConvDatum into the text column
                     ' dcSort and sorted descending as text. This order replaces the SQL order for
-                    ' bq.
+                    ' List.
                     If sortByDateColumnName.Length <> 0 Then
                         'Neue Sortierung
                         Dim newColumn As New System.Data.DataColumn("dcSort", Type.GetType("System.String"))
@@ -1156,7 +1156,7 @@ Namespace Registerkontrolle
                         Dim drv As DataRowView = dv.Item(j)
                         Dim rec As DataRow = drv.Row
                         Dim c As New Item(rec)
-                        bq.Add(c)
+                        List.Add(c)
                     Next
                 End If
             End Sub

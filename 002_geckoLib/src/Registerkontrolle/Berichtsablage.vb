@@ -335,7 +335,7 @@ Public Class Berichtsablage
 #Region "Eigenschaften"
 		Private _items As New ItemsCollection
 
-		Public Property bt() As ItemsCollection
+		Public Property List() As ItemsCollection
 			Get
 				Return _items
 			End Get
@@ -367,7 +367,7 @@ Public Class Berichtsablage
 			If dt IsNot Nothing Then
 				For Each dr As DataRow In dt.Rows
 					Dim it As New Item(dr)
-					bt.Add(it)
+					List.Add(it)
 				Next
 			End If
 		End Sub

@@ -67,7 +67,7 @@ Public Class Eigentümer
     filter &= " And PendenzAdrParz.ZNR='" & Replace(fallZNR, "'", "''") & "'"
     filter &= " And PendenzAdrParz.TYP='" & Replace(pGruppe, "'", "''") & "'"
     items.Read(filter, "", connectString)
-    For Each item In items.ca
+    For Each item In items.List
       dr = dt.NewRow
       dr.Item("Name") = item.EigentümerName
       dr.Item("Adresse") = item.EigentümerAdresse
@@ -122,8 +122,8 @@ Public Class Eigentümer
       grundeigentümer = New gecko.lib.Karteien.Grundeigentümer.Items
       grundeigentümer.Read(parzellenID, False, adressID, connectString)
       If grundeigentümer IsNot Nothing Then
-        If grundeigentümer.au.Count <> 0 Then
-          grundeigentümerItem = grundeigentümer.au.Item(0)
+        If grundeigentümer.List.Count <> 0 Then
+          grundeigentümerItem = grundeigentümer.List.Item(0)
           eigentumsart = grundeigentümerItem.EigentumsArt
           parzellenEignerAnteilZähler = grundeigentümerItem.EigentümerAnteilZähler
           parzellenEignerAnteilNenner = grundeigentümerItem.EigentümerAnteilNenner
@@ -301,9 +301,9 @@ Public Class Eigentümer
 
     Private _items As New ItemsCollection
 
-    Public Property ca As ItemsCollection
+    Public Property List As ItemsCollection
       Get
-        ca = _items
+        List = _items
       End Get
       Set(value As ItemsCollection)
         _items = value
@@ -348,7 +348,7 @@ Public Class Eigentümer
       If dt IsNot Nothing Then
         For Each dr In dt.Rows
           item = New Item(dr)
-          Me.ca.Add(item)
+          Me.List.Add(item)
         Next
       End If
     End Sub

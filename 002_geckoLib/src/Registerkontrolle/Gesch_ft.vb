@@ -1122,8 +1122,8 @@ Public Class Geschäft
 
             Dim dtcFall As New Geschäft.Items
             dtcFall.Read(filterExpression, "", connectString)
-            If dtcFall IsNot Nothing AndAlso dtcFall.bu.Count = 1 Then
-                Dim fallItem As Geschäft.Item = dtcFall.bu(0)
+            If dtcFall IsNot Nothing AndAlso dtcFall.List.Count = 1 Then
+                Dim fallItem As Geschäft.Item = dtcFall.List(0)
                 subjectRegistername = fallItem.Bezeichnung
                 If fallItem.ParzelleID.Length Then al.Add("Grundstück¦" & fallItem.ParzelleID)
                 If fallItem.RegistraturNrDMS.Length Then al.Add("Geschäfts-Nr.¦" & fallItem.RegistraturNrDMS)
@@ -1277,9 +1277,9 @@ Public Class Geschäft
             Next
         End If
 
-        If dtcAdr.bq.Count Then
+        If dtcAdr.List.Count Then
             Dim savAdrGroup As String = ""
-            For Each oitem As Adressen.Item In dtcAdr.bq
+            For Each oitem As Adressen.Item In dtcAdr.List
                 If oitem.AdressGruppe <> savAdrGroup Then
                     body += "<tr><td colspan='2' height='10px'></td></tr>"
                     body += "<tr valign=""top"">"
@@ -2143,7 +2143,7 @@ Public Class Geschäft
     Public Class Items
         Private _items As New ItemsCollection
 
-        Public Property bu() As ItemsCollection
+        Public Property List() As ItemsCollection
             Get
                 Return _items
             End Get
@@ -2171,7 +2171,7 @@ Public Class Geschäft
             If dt IsNot Nothing Then
                 For Each dr As DataRow In dt.Rows
                     Dim x As New Item(dr)
-                    Me.bu.Add(x)
+                    Me.List.Add(x)
                 Next
             End If
         End Sub
@@ -2690,7 +2690,7 @@ Public Class Geschäft
         Public Class Items
             Private _items As New ItemsCollection
 
-            Public Property bv() As ItemsCollection
+            Public Property List() As ItemsCollection
                 Get
                     Return Me._items
                 End Get
@@ -2711,7 +2711,7 @@ Public Class Geschäft
                 If dt IsNot Nothing Then
                     For Each dr As DataRow In dt.Rows
                         Dim x As New Item(dr)
-                        Me.bv.Add(x)
+                        Me.List.Add(x)
                     Next
                 End If
 
@@ -3172,7 +3172,7 @@ Public Class Geschäft
         Public Class Items
             Private _items As New ItemsCollection
 
-            Public Property bw() As ItemsCollection
+            Public Property List() As ItemsCollection
                 Get
                     Return Me._items
                 End Get
@@ -3193,7 +3193,7 @@ Public Class Geschäft
                 If dt IsNot Nothing Then
                     For Each dr As DataRow In dt.Rows
                         Dim x As New Item(dr)
-                        Me.bw.Add(x)
+                        Me.List.Add(x)
                     Next
                 End If
 
@@ -3551,7 +3551,7 @@ Public Class Geschäft
         Public Class Items
             Private _items As New ItemsCollection
 
-            Public Property bx() As ItemsCollection
+            Public Property List() As ItemsCollection
                 Get
                     Return Me._items
                 End Get
@@ -3595,7 +3595,7 @@ Public Class Geschäft
                 If dt IsNot Nothing Then
                     For Each dr As DataRow In dt.Rows
                         Dim x As New Item(dr, joinLeistungserbringer)
-                        Me.bx.Add(x)
+                        Me.List.Add(x)
                     Next
                 End If
 

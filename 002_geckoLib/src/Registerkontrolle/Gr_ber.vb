@@ -439,7 +439,7 @@ Public Class Gräber
 		If Not pendenzTode Is Nothing Then
 			' Each entry becomes a grave address ('G') on the concession case. The death case is
 			' kept as its reference so the death case's object ID can be updated later.
-			For Each Item As Adressen.Item In pendenzTode.bq
+			For Each Item As Adressen.Item In pendenzTode.List
 				Dim mItem As Adressen.Item
 				Dim saveErrMsg As String
 

@@ -607,7 +607,7 @@ Namespace Registerkontrolle
             Class Items
 
                 Private _items As ItemsCollection
-                Public Property br() As ItemsCollection
+                Public Property List() As ItemsCollection
                     Get
                         Return _items
                     End Get
@@ -638,7 +638,7 @@ Namespace Registerkontrolle
                         _sSQL &= " Order By " & sortExpression
                     End If
 
-                    ' Read appends to br without clearing it, so calling Read twice on one Items
+                    ' Read appends to List without clearing it, so calling Read twice on one Items
                     ' lists the rows twice.
                     _dt = GetDataTable(_sSQL, connectString)
                     If _dt IsNot Nothing Then
@@ -646,7 +646,7 @@ Namespace Registerkontrolle
                         For Each _dr As System.Data.DataRow In _dt.Rows
 
                             Dim _item As Item = New Item(_dr, connectString)
-                            br.Add(_item)
+                            List.Add(_item)
 
                         Next
                     End If
@@ -1448,8 +1448,8 @@ Namespace Registerkontrolle
                     _expression &= " And FOLGE='" & 3.ToString & "'"
                     _items.Read(_expression, "", connectString)
 
-                    If _items.bs.Count = 1 Then
-                        _betreibungsNr = _items.bs(0).Referenz
+                    If _items.List.Count = 1 Then
+                        _betreibungsNr = _items.List(0).Referenz
                     End If
 
                     Return _betreibungsNr
@@ -1470,7 +1470,7 @@ Namespace Registerkontrolle
                 _expression &= " And FOLGE='" & folgeNr.ToString & "'"
                 _items.Read(_expression, "FOLGE", connectString)
 
-                If _items.bs.Count = 1 Then Return _items.bs(0)
+                If _items.List.Count = 1 Then Return _items.List(0)
 
                 Return Nothing
             End Function
@@ -1806,7 +1806,7 @@ Namespace Registerkontrolle
 
             Class Items
                 Private _items As ItemsCollection
-                Public Property bs() As ItemsCollection
+                Public Property List() As ItemsCollection
                     Get
                         Return _items
                     End Get
@@ -1843,7 +1843,7 @@ Namespace Registerkontrolle
                         For Each _dr As System.Data.DataRow In _dt.Rows
 
                             Dim _item As Verfahren.Item = New Verfahren.Item(_dr)
-                            bs.Add(_item)
+                            List.Add(_item)
 
                         Next
                     End If

@@ -8,7 +8,7 @@ Partial Public Class Notizen
         Private _modul As String
         Private _items As New ItemsCollection
 
-        Public Property bg() As ItemsCollection
+        Public Property List() As ItemsCollection
             Get
                 Return _items
             End Get
@@ -41,7 +41,7 @@ Partial Public Class Notizen
                 Dim aDr As DataRow
                 For Each aDr In aDt.Rows
                     Dim aItem As New Item(aDr)
-                    bg.Add(aItem)
+                    List.Add(aItem)
                 Next
             End If
         End Sub

@@ -124,7 +124,7 @@ Public Class Parzellen
                 items.Read(parzelleID, False, "", connectString)
                 If items Is Nothing = False Then
                     Dim it As gecko.lib.Karteien.Grundeigentümer.Item
-                    For Each it In items.au
+                    For Each it In items.List
                         If it.EigentümerID = "Eigentumsverhaeltnis.RechtGrundstueck" Then Continue For
 
                         Dim owner As New Eigentümer.Item

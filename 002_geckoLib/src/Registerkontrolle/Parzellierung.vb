@@ -220,7 +220,7 @@ Public Class Parzellierung
         Public Sub New()
             'do nothing
         End Sub
-        Public Property bz() As ItemsCollection
+        Public Property List() As ItemsCollection
             Get
                 Return _items
             End Get
@@ -248,7 +248,7 @@ Public Class Parzellierung
                 Dim it As Item
                 For Each dr In dt.Rows
                     it = New Item(dr)
-                    Me.bz.Add(it)
+                    Me.List.Add(it)
                 Next
             End If
         End Sub

@@ -465,10 +465,10 @@ Namespace Registerkontrolle
         End Class
 
         Public Class Items
-            Public Property cp As ItemsCollection
+            Public Property List As ItemsCollection
 
             Public Sub New()
-                cp = New ItemsCollection
+                List = New ItemsCollection
             End Sub
 
             Public Sub Read(bereichID As String, itemOfTraktandenliste As String, connectString As String)
@@ -486,7 +486,7 @@ Namespace Registerkontrolle
                     ' Items read here never load contact addresses, because Nothing is passed for
                     ' params.
                     Dim x As New Item(dr, modulID, False, Nothing, connectString)
-                    cp.Add(x)
+                    List.Add(x)
                 Next
             End Sub
 
@@ -584,7 +584,7 @@ Namespace Registerkontrolle
                 For i As Integer = 0 To dv.Count - 1
                     Dim modulID As String = IsVar(dv.Item(i).Row("MODUL"))
                     Dim x As New Item(dv.Item(i).Row, modulID, pGetDetails, params, connectString)
-                    cp.Add(x)
+                    List.Add(x)
                 Next
             End Sub
 

@@ -371,7 +371,7 @@ Namespace Schlüssel
       Private _items As New ItemsCollection
       Public Sub New()
       End Sub
-      Public Property cb() As ItemsCollection
+      Public Property List() As ItemsCollection
         Get
           Return _items
         End Get
@@ -396,7 +396,7 @@ Namespace Schlüssel
         If Not dt Is Nothing Then
           For Each dr As DataRow In dt.Rows
             Dim K As New Item(dr, connectString)
-            Me.cb.Add(K)
+            Me.List.Add(K)
           Next
         End If
       End Sub

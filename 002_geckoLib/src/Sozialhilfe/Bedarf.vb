@@ -278,7 +278,7 @@ Public Class Bedarf
             End Get
         End Property
 
-        Property ch() As ItemsCollection
+        Property List() As ItemsCollection
             Get
                 Return _Items
             End Get
@@ -316,7 +316,7 @@ Public Class Bedarf
                 Dim T As Item
                 For Each dr In dt.Rows
                     T = New Item(dr)
-                    Me.ch.Add(T)
+                    Me.List.Add(T)
                     If T.BedarfsArtID = "14" Then
                         _bruttoBedarf += (T.Betrag * -1)
                     ElseIf T.BedarfsArtID = "17" Then

@@ -253,9 +253,9 @@ Namespace Sozialhilfe
             Items.Read(req, "", connectString)
 
             If Not (Items Is Nothing) Then
-                If Items.ce.Count <> 0 Then
+                If Items.List.Count <> 0 Then
 
-                    For Each Item In Items.ce
+                    For Each Item In Items.List
                         MustDossierNeu = True
                         If Item.DatumAbschluss.Length() = 0 Then
                             ' Fall ist a) nicht abgeschlossen und
@@ -988,7 +988,7 @@ Namespace Sozialhilfe
             aItems.Read1(MySql, "", "", connectString, False)
 
             If Not (aItems Is Nothing) Then
-                For Each aItem In aItems.bq
+                For Each aItem In aItems.List
                     retArr = Person.Add(pDossierID, aItem.AdressID, "UE", aItem.AdressGruppe, userLogin, connectString, -1)
                     If retArr(0).Length <> 0 Then Exit For
                 Next
@@ -1454,8 +1454,8 @@ Namespace Sozialhilfe
 
             Dim Item As Dossier.Item = Nothing
             If Not (Items Is Nothing) Then
-                If Items.ce.Count <> 0 Then
-                    Item = Items.ce.Item(0)
+                If Items.List.Count <> 0 Then
+                    Item = Items.List.Item(0)
                 End If
             End If
             Return Item
@@ -1470,8 +1470,8 @@ Namespace Sozialhilfe
 
             Dim Item As Dossier.Item = Nothing
             If Not (Items Is Nothing) Then
-                If Items.ce.Count <> 0 Then
-                    Item = Items.ce.Item(0)
+                If Items.List.Count <> 0 Then
+                    Item = Items.List.Item(0)
                 End If
             End If
             Return Item
@@ -2795,7 +2795,7 @@ Namespace Sozialhilfe
         Public Class Items
 
             Private _Items As ItemsCollection
-            Public Property ce As ItemsCollection
+            Public Property List As ItemsCollection
                 Get
                     Return Me._Items
                 End Get
@@ -2860,7 +2860,7 @@ Namespace Sozialhilfe
                 If Not (MyTbl Is Nothing) Then
                     For Each MyRow In MyTbl.Rows
                         MyItem = New Item(MyRow)
-                        ce.Add(MyItem)
+                        List.Add(MyItem)
                     Next
                 End If
 

@@ -31,7 +31,7 @@ Namespace Sozialhilfe
         Public Class Items
 
             Private _Items As ItemsCollection
-            Public Property cg() As ItemsCollection
+            Public Property List() As ItemsCollection
                 Get
                     Return _Items
                 End Get
@@ -47,7 +47,7 @@ Namespace Sozialhilfe
             ''' <summary>
             ''' Both expressions are appended to the SQL as they are, so callers must escape any
             ''' values with SqlText first. An empty string adds nothing; Nothing is not allowed
-            ''' because .Length is read. Read appends to cg and does not clear items that are
+            ''' because .Length is read. Read appends to List and does not clear items that are
             ''' already there.
             ''' </summary>
             Public Sub Read(ByVal filterExpression As String, ByVal sortExpression As String, ByVal connectString As String)
@@ -76,7 +76,7 @@ Namespace Sozialhilfe
                 If Not cData Is Nothing Then
                     For Each rows In cData.Rows
                         oItem = New Einkommen.Item(rows)
-                        Me.cg.Add(oItem)
+                        Me.List.Add(oItem)
                     Next
                 End If
             End Sub

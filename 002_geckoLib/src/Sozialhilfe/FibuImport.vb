@@ -486,7 +486,7 @@ Public Class FibuImport
 #Region "ITEMS"
 
     ''' <summary>
-    ''' Loads rows into cj. Read appends, so calling it twice on one instance keeps the rows from
+    ''' Loads rows into List. Read appends, so calling it twice on one instance keeps the rows from
     ''' the first call.
     ''' </summary>
     Public Class Items
@@ -496,7 +496,7 @@ Public Class FibuImport
 #End Region
 
 #Region "PROPERTIES"
-        Public Property cj() As ItemsCollection
+        Public Property List() As ItemsCollection
             Get
                 Return _Items
             End Get
@@ -535,7 +535,7 @@ Public Class FibuImport
             If Not myTable Is Nothing Then
                 For Each dr In myTable.Rows
                     myItem = New Item(dr)
-                    cj.Add(myItem)
+                    List.Add(myItem)
                 Next
             End If
 

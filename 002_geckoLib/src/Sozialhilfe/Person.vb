@@ -2032,12 +2032,12 @@ Public Class Person
                 Dim personItem As Item
                 For Each row As DataRow In dt.Rows
                     personItem = New Item(row)
-                    Me.cf.Add(personItem)
+                    Me.List.Add(personItem)
                 Next
             End If
         End Sub
 
-        Public Property cf() As ItemsCollection
+        Public Property List() As ItemsCollection
             Get
                 Return _Items
             End Get

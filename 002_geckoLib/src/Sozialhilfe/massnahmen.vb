@@ -307,7 +307,7 @@ Public Class Massnahmen
 
   Public Class Items
     Private _Items As ItemsCollection
-    Property ci() As ItemsCollection
+    Property List() As ItemsCollection
       Get
         Return _Items
       End Get
@@ -340,7 +340,7 @@ Public Class Massnahmen
       If Not dt Is Nothing Then
         For Each dr As DataRow In dt.Rows
           Dim c As New Item(dr)
-          ci.Add(c)
+          List.Add(c)
         Next
       End If
     End Sub

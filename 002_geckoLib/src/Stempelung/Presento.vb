@@ -381,10 +381,10 @@ Public Class Presento
         r = New gecko.lib.Rapport.Stunden.Item
 
         ' An existing record only gets its Menge overwritten. A new one is filled completely.
-        If r_stds.cl.Count = 0 Then
+        If r_stds.List.Count = 0 Then
             boolNew = True
-        ElseIf r_stds.cl.Count = 1 Then
-            r = r_stds.cl(0)
+        ElseIf r_stds.List.Count = 1 Then
+            r = r_stds.List(0)
         Else
             Return "Mehr als 1 Datensatz am " & strDatum & " auf Konto  " & strKontoID & " vorhanden."
         End If

@@ -359,10 +359,10 @@ Namespace Stempelung
             Dim _oItem As Stunden.Item = New Stunden.Item()
             ' An existing entry for employee, day and account is overwritten, not added to, so
             ' repeated calls leave only the last amount.
-            If _items.cl.Count = 0 Then
+            If _items.List.Count = 0 Then
                 blnAdd = True
-            ElseIf _items.cl.Count = 1 Then
-                _oItem = _items.cl(0)
+            ElseIf _items.List.Count = 1 Then
+                _oItem = _items.List(0)
             Else
                 Return "Mehr als 1 Datensatz am " & strDatum & " auf Konto  " & strKonto & " vorhanden."
             End If

@@ -728,9 +728,9 @@ Public Class GRAVIS
         clsAdrs.Read(sFilter, "", m_ConnectGecko, Nothing)
         ' Exactly one contact with this external number is reused. Several matches return Nothing
         ' without trying the name searches, and the caller then creates a new contact.
-        If clsAdrs.d.Count = 1 Then
-            Return clsAdrs.d.Item(0)
-        ElseIf clsAdrs.d.Count > 1 Then
+        If clsAdrs.List.Count = 1 Then
+            Return clsAdrs.List.Item(0)
+        ElseIf clsAdrs.List.Count > 1 Then
 
         Else
             ' A non-empty Vorname marks a natural person, who is matched on first name, surname
@@ -752,8 +752,8 @@ Public Class GRAVIS
             End If
 
             clsAdrs.Read(sFilter, "", m_ConnectGecko, Nothing)
-            If clsAdrs.d.Count = 1 Then
-                Return clsAdrs.d.Item(0)
+            If clsAdrs.List.Count = 1 Then
+                Return clsAdrs.List.Item(0)
             End If
 
             '> Suche ohne Strasse
@@ -765,8 +765,8 @@ Public Class GRAVIS
                 sFilter = sFilter & " And Adresse.PLZ='" + Replace(oPerson.PLZ, "'", "''") + "'"
 
                 clsAdrs.Read(sFilter, "", m_ConnectGecko, Nothing)
-                If clsAdrs.d.Count = 1 Then
-                    Return clsAdrs.d.Item(0)
+                If clsAdrs.List.Count = 1 Then
+                    Return clsAdrs.List.Item(0)
                 End If
             End If
 
@@ -889,10 +889,10 @@ Public Class GRAVIS
             clsItems.Read(sCriteria, False, "", m_ConnectGecko)
             ' Exactly one parcel with this ID is updated, and only its EGRID, and only when the
             ' export has one. No match or several matches build a new item.
-            If clsItems.bh.Count = 1 Then
+            If clsItems.List.Count = 1 Then
                 '> update
                 '---------------------------------------------------------------------------------------------------------
-                clsItem = clsItems.bh.Item(0)
+                clsItem = clsItems.List.Item(0)
 
                 If pEGRID.Length <> 0 Then
                     clsItem.EGRID = pEGRID

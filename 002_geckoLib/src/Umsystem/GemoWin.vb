@@ -364,10 +364,10 @@ lExit:
         Dim adrItms As New Karteien.Adresse.Items
         adrItms.Read(FullName, "", m_ConnectGecko, Nothing)
 
-        Select Case adrItms.d.Count
+        Select Case adrItms.List.Count
             Case 1
                 'Update:
-                adrItem = adrItms.d(0)
+                adrItem = adrItms.List(0)
                 AdressID = adrItem.ID
                 result.AdressID = AdressID
                 newAdress = False
@@ -692,8 +692,8 @@ lExit:
 
             mySelectSql = "ID='" & pParzelleID.Replace("'", "''") & "'"
             Parzellen.Read(mySelectSql, False, "", m_ConnectGecko)
-            If Parzellen.bh.Count = 1 Then
-                Parzelle = Parzellen.bh.Item(0)
+            If Parzellen.List.Count = 1 Then
+                Parzelle = Parzellen.List.Item(0)
                 If pObjektStrasse.Length Then Parzelle.Strasse = pObjektStrasse
                 If pObjektHausNr.Length Then Parzelle.HausNr = pObjektHausNr
             Else

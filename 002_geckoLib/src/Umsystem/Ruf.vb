@@ -913,8 +913,8 @@ Namespace Umsystem
                 Dim pWhere = "ID='" & parzTeile.ParzelleID.Replace("'", "''") & "'"
                 Items.Read(pWhere, False, "ID", m_ConnectGecko)
                 ' Exactly one match counts as existing. Otherwise a new item is saved.
-                If Items.bh.Count = 1 Then
-                    parzItem = Items.bh(0)
+                If Items.List.Count = 1 Then
+                    parzItem = Items.List(0)
                     pNewRec = False
                 Else
                     pNewRec = True

@@ -164,11 +164,11 @@ Public Class VRSG
 
         ' Exactly one match updates that address, more than one aborts with an error, and none
         ' creates a new address with a new ID.
-        If adrItems.d.Count = 1 Then
-            adrItem = adrItems.d(0)
+        If adrItems.List.Count = 1 Then
+            adrItem = adrItems.List(0)
             newID = adrItem.ID
             isNewAdresse = False
-        ElseIf adrItems.d.Count > 1 Then
+        ElseIf adrItems.List.Count > 1 Then
             resAdrSave.ErrMsg = "Subjekt " + vAdressNrExtern + " doppelt vorhanden."
             Return resAdrSave
         Else

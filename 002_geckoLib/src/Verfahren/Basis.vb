@@ -72,7 +72,7 @@ Public Class Basis
         adrItems.Read("", connectString, False)
 
         'VERFAHRESKARTE noch nicht erstellt
-        If adrItems.cq.Count = 0 Then
+        If adrItems.List.Count = 0 Then
             Dim dt As DataTable = gecko.lib.Karteien.Verfahrensschritt.ToTable(modulID, bereichID, connectString, "", "")
             If dt IsNot Nothing Then
                 Dim pos As Integer = 1
@@ -101,7 +101,7 @@ Public Class Basis
             End If
         Else
             Dim pos As Integer = 1
-            For Each li As Item In adrItems.cq
+            For Each li As Item In adrItems.List
                 If folgeNr.Length = 0 Then
                     Dim name As String = pos.ToString.PadLeft(2, "0"c) & "  " & li.KpunktName
                     If modulID = "BAKO" Then
@@ -196,7 +196,7 @@ Public Class Basis
             adrItems.Read("", connectString, False)
 
             'VERFAHRESKARTE noch nicht erstellt
-            If adrItems.cq.Count = 0 Then
+            If adrItems.List.Count = 0 Then
                 Dim dt As DataTable = gecko.lib.Karteien.Verfahrensschritt.ToTable(modulID, bereichID, connectString, "", "")
                 If dt IsNot Nothing Then
                     For Each dr As DataRow In dt.Rows
@@ -209,7 +209,7 @@ Public Class Basis
                     Next
                 End If
             Else
-                For Each li As Item In adrItems.cq
+                For Each li As Item In adrItems.List
                     If li.KpunktFolgeNr > currentFolgeNr Then
                         al.Add(New gecko.runtime.myItems(li.KpunktID, li.KpunktName))
                     End If
@@ -233,8 +233,8 @@ Public Class Basis
             Dim adrItems As New Items(modulID, bereichID, fallID, fallZNR)
             adrItems.Read("", connectString, False)
 
-            If adrItems.cq.Count Then
-                For Each li As Item In adrItems.cq
+            If adrItems.List.Count Then
+                For Each li As Item In adrItems.List
                     If li.KpunktFolgeNr > currentFolgeNr Then
                         If li.KpunktProzessNr.Length Then
                             res = li.KpunktID
@@ -287,7 +287,7 @@ Public Class Basis
         Dim orderby As String = "Verfahren.VIEWORDER DESC"
         InfoItems.Read(orderby, connectString, False)
 
-        If InfoItems.cq.Count Then
+        If InfoItems.List.Count Then
             Dim ConnectKalenderFahrplan As List(Of String) = gecko.lib.Karteien.Verfahrensschritt.GetKalenderConnectedItems(pModulID, pBereichID, connectString)
             Dim PrevDatumPer As String = ""
             'SITZUNGSDATEN für aktuelles Jahr. Man geht aber von Minimum 99 Sitzungen der MILESTONES VER/GRES/KR aus
@@ -300,7 +300,7 @@ Public Class Basis
             Dim dDaysOff As ArrayList = gecko.lib.Karteien.Kalender.FerienUndFeiertage(PeriodeJahr, connectString, 99)
             Dim dvSitzungen As DataView = gecko.lib.Karteien.Kalender.GetSitzungen(connectString, "")
 
-            For Each li As Item In InfoItems.cq
+            For Each li As Item In InfoItems.List
                 If li.ViewOrder <= itemStart Then
 
 

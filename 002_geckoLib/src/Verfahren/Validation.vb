@@ -248,7 +248,7 @@ Public Class Items
     ''' </summary>
     Private _items As ItemsCollection = New ItemsCollection()
 
-    Public Property cq() As ItemsCollection
+    Public Property List() As ItemsCollection
         Get
             Return _items
         End Get
@@ -332,7 +332,7 @@ Public Class Items
                 ' Rows that fail the validity check are skipped and not counted.
                 If gecko.runtime.Validation.RecIsGültig(dr, True, "") Then
                     verfahrenItem = New Item(dr, joinAufgabe)
-                    cq.Add(verfahrenItem)
+                    List.Add(verfahrenItem)
                 End If
             Next
         End If

@@ -432,7 +432,6 @@ Partial Public Class Gebäude
                     eingangsID = FormatValue.NewGUID()
                 End If
 
-                'issue 1082
                 Dim strasseRequest As New Strasse.ResolveStrassenIdRequest
                 With strasseRequest
                     .ESTRID = Format.ToString(Postrow("DSTRID"))
@@ -443,7 +442,6 @@ Partial Public Class Gebäude
                     .PostleitzahlZusatz = Format.ToString(Postrow("DPLZZ"))
                     Dim resp As Strasse.ResolveStrassenIdResponse = Strasse.ResolveStrassenID(strasseRequest, _connectString)
                     strasseID = resp.StrassenID
-                    'issue 1083
                     eingangItem.GebäudeID = gebäudeID
                     eingangItem.EGID = egid
                     eingangItem.EingangsID = eingangsID
@@ -466,7 +464,6 @@ Partial Public Class Gebäude
                     pc.extensionOfPostcode = .PostleitzahlZusatz
                     eingangItem.PostCode = pc
                 End With
-                'issue 1082 ende
                 'save values
                 msg = eingangItem.Save(True, _userLogin, _connectString)
                 If msg.Length Then
@@ -478,7 +475,6 @@ Partial Public Class Gebäude
                 ' entrance rows never gets its parcel added here.
                 If parzelleIsCreated Then
                     'wenn keine Parzelle vorhanden ist, wird bei der Verarbeitung der ersten Eingangszeile die Parzelle mit dem ersten gefundenen Eingang hinzugefügt
-                    'issue 1082
                     msg = AddParzelle_TOCHECK(cParzellenID, grundbuchNr, gebäudeNr, eidgParzelleID _
                                               , eingangItem.StrassenameLang, eingangItem.HausNr, pc, _queryTablePLZ)
                     If msg.Length Then

@@ -160,7 +160,7 @@ namespace gecko.DbBatch
 				}
 				finally
 				{
-					if (aService != null) ((IDisposable)aService).Dispose();
+					if (aService != null) aService.Dispose();
 				}
 			}
 		}
@@ -353,7 +353,7 @@ namespace gecko.DbBatch
 				}
 				finally
 				{
-					if (aService != null) ((IDisposable)aService).Dispose();
+					if (aService != null) aService.Dispose();
 				}
 
 			}

@@ -1187,8 +1187,7 @@ namespace gecko.runtime
                 //ausführung
                 var sqlCommand = "DROP TABLE " + tableName;
 
-                var result = new DbOperationResult();
-                result = DataLayer.InitOperationResult();
+                DbOperationResult result;
                 if (dbProvider == ProviderType.SqlServer)
                 {
                     result = DataLayerSqlClient.ExecuteSqlCommand(sqlCommand, connectString);
@@ -1650,12 +1649,7 @@ namespace gecko.runtime
         #region GetData 
         public static GetDataResult GetData(string sqlSelectCommand, string connectString)
         {
-            var result = new GetDataResult();
-            result.ErrorMessage = "";
-            result.Table = null;
-
-            result = DataLayerSqlClient.GetData(sqlSelectCommand, null, connectString);
-            return result;
+            return DataLayerSqlClient.GetData(sqlSelectCommand, null, connectString);
         }
         public static DataTable GetData(string sqlSelectCommand, DataColumn[] keyColumn,
             string connectString, ProviderType dbProvider, 

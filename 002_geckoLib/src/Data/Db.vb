@@ -132,7 +132,7 @@ Partial Public Class Db
 
                 Case DbType.dbInt16
 
-                    strType = " Byte"
+                    strType = " Short"
 
                 Case DbType.dbInt32
 

@@ -407,19 +407,7 @@ Partial Public Class Db
 
 
     Public Shared Function RemoveProviderFromConnectString(connectString As String) As String
-        Dim beginIndex As Integer = connectString.IndexOf("PROVIDER", StringComparison.OrdinalIgnoreCase)
-        If beginIndex <> -1 Then
-            Dim endIndex As Integer = connectString.IndexOf(";", beginIndex)
-            If endIndex = -1 Then endIndex = connectString.Length
-            If endIndex <> -1 And endIndex > beginIndex Then
-            connectString = connectString.Remove(beginIndex, (endIndex - beginIndex))
-                If connectString.StartsWith(";") Then
-                    connectString = connectString.Remove(0, 1)
-                End If
-            End If
-        End If
-
-        Return connectString
+        Return DataLayerSqlClient.AdjustProvider1(connectString)
     End Function
 
 #Region "PrepareSqlClientCommand"

@@ -98,7 +98,7 @@ namespace gecko.runtime
                 {
                     p2 = connectString.Length;
                 }
-                if (p2 != -1 && p2 > p1)
+                if (p2 > p1)
                 {
                     var providerValue = connectString.Substring(p1, p2 - p1);
                     if (providerValue.ToUpper().Contains("MSDAORA") || providerValue.ToUpper().Contains("ORAOLEDB"))
@@ -1187,15 +1187,7 @@ namespace gecko.runtime
                 //ausführung
                 var sqlCommand = "DROP TABLE " + tableName;
 
-                DbOperationResult result;
-                if (dbProvider == ProviderType.SqlServer)
-                {
-                    result = DataLayerSqlClient.ExecuteSqlCommand(sqlCommand, connectString);
-                }
-                else
-                {
-                    result = ExecuteSqlCommand(sqlCommand, connectString, dbProvider);
-                }
+                var result = ExecuteSqlCommand(sqlCommand, connectString, dbProvider);
 
                 if (result.ErrorMessage.Length == 0)
                 {

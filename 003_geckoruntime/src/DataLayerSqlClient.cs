@@ -42,17 +42,14 @@ namespace gecko.runtime
         {
           idx1 = connectString.Length;
         }
-        if (idx1 != -1)
+        if (idx1 > idx)
         {
-          if (idx1 > idx)
+          connectString = connectString.Remove(idx, idx1 - idx);
+          // When Provider was the first entry, its ';' is now leading. ";Data Source=s" becomes
+          // "Data Source=s".
+          if (connectString.StartsWith(";"))
           {
-            connectString = connectString.Remove(idx, idx1 - idx);
-            // When Provider was the first entry, its ';' is now leading. ";Data Source=s" becomes
-            // "Data Source=s".
-            if (connectString.StartsWith(";"))
-            {
-              connectString = connectString.Remove(0, 1);
-            }
+            connectString = connectString.Remove(0, 1);
           }
         }
       }

@@ -110,7 +110,7 @@ Public Class Rechtsmittel
             End If
         End Sub
         Sub New(ByVal dr As DataRow)
-            _tableName = ""
+            _tableName = If(dr.Table.Columns.Contains("BEREICH"), "PendenzRecht", "PenRecht")
             _bereichID = ""
             CollectData(dr)
         End Sub
@@ -476,11 +476,8 @@ Public Class Rechtsmittel
         Else
             Dim s() As String =
                    {
-                    GruppeID.Einsprache,
-                    GruppeID.Beschwerde,
-                    GruppeID.Rechtsverwahrung,
-                    GruppeID.Lastenausgleichsbegehren,
-                    GruppeID.Fristerstreckung
+                    GruppeName.Einsprache,
+                    GruppeName.Beschwerde
                     }
             Return s(index)
         End If

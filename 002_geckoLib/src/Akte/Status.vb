@@ -117,10 +117,12 @@ Namespace Akte
 
                 Dim tblNeu As Boolean = False
 
-                ' Save picks PendenzStatus only for PEKO and PenStatus for every other module. The
-                ' readers below pick PenStatus only for BAKO. A new module name would therefore be
-                ' written to one table and read from the other.
-                Dim tbl As String = "PenStatus"
+                ' Save picks PenStatus only for BAKO and PendenzStatus for every other module, the
+                ' same as the readers below.
+                Dim tbl As String = "PendenzStatus"
+                If ModulID = "BAKO" Then
+                    tbl = "PenStatus"
+                End If
                 If ModulID = "PEKO" Then
                     If FallBEREICH.Length = 0 Then
                         Return "BEREICH nicht definiert"

@@ -471,6 +471,7 @@ Namespace Aufgaben
             ''' BENUTZER. A missing column makes the DataRow indexer throw.
             ''' </summary>
             Public Sub New(ByVal modulID As String, ByVal dr As DataRow)
+                _modulID = modulID
                 CollectData(modulID, dr)
             End Sub
 

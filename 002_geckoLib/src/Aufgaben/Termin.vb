@@ -148,11 +148,13 @@ Public Class Termin
 			Dim colShadow As String() = {
 			"BEREICH",      'colBereich
 		 "FALLID",      'colFallID
+		 "ZNR",         'colZNR
 		 "ID"           'colID
 	}
 			Dim valShadow As String() = {
 			fallBEREICH,    'colBereich
 		 fallID,        'colFallID
+		 fallZNR,       'colZNR
 		 kpunktID       'colID
 	}
 			Dim result As DbOperationResult = DeleteRow(tablePos, colShadow, valShadow, connectString, pt)
@@ -324,6 +326,8 @@ Public Class Termin
 			_table = TableName(modulID)
 		End Sub
 		Friend Sub New(modulID As String, dr As DataRow)
+			_modulID = modulID
+			_table = TableName(modulID)
 			CollectData(modulID, dr)
 		End Sub
 
@@ -335,6 +339,7 @@ Public Class Termin
 			_id = Format.ToString(dr("ID"))
 			_bez = Format.ToString(dr("BEZ"))
 			_fallid = Format.ToString(dr(colFallID))
+			_bereich = Format.ToString(dr("BEREICH"))
 			_znr = Format.ToString(dr("ZNR"))
 			_folge = Format.ToString(dr("FOLGE"))
 			_datum = Format.ToString(dr(colDatum))

@@ -503,7 +503,7 @@ Public Class Rechnung
 
 		filter = "MODUL='" & SqlValue(modulID) & "'"
 		filter &= " AND LC<>'J'"
-		filter &= " AND ID LIKE '%" & SqlValue(rechnungsNr) & "%'"
+		filter &= " AND ID='" & SqlValue(rechnungsNr) & "'"
 		rechnungItems = New Items()
 		rechnungItems.Read(filter, "", connectString)
 		If rechnungItems.List.Count Then

@@ -119,7 +119,7 @@ Namespace Bau
 
       ' Only PARZNR (as Parzelle) and the composed POSTADR (as EigentümerIn) remain. Removing a
       ' column that the SELECT no longer returns raises an exception.
-      If pSetFriendlyColumnName = True Then
+      If pSetFriendlyColumnName = True AndAlso GetItems Is Nothing = False Then
         With GetItems
           .Columns("PARZNR").ColumnName = "Parzelle"
           .Columns("POSTADR").ColumnName = "EigentümerIn"
@@ -229,9 +229,8 @@ Namespace Bau
         dtbAnstösserParzelle = Karteien.AnstösserParzellen.GetAnstösser(strBauParzIDs, pAnstösserPlanID, connectString)
       End If
 
-      ' A missing lookup result leaves the case with the snapshot rows deleted and returns
-      ' success.
-      If dtbAnstösserParzelle Is Nothing = True Then Return ""
+      ' A missing lookup result adds no new rows, and the snapshot rows are restored below.
+      If dtbAnstösserParzelle Is Nothing = True Then dtbAnstösserParzelle = New DataTable
 
       'Zu jeder Bauparzelle 
       Dim strAnstSets() As String = {}, strGrundAnstSets() As String, objRowPenVern As DataRow
@@ -380,6 +379,9 @@ Namespace Bau
         For Each objItemEigentümer As Karteien.Grundeigentümer.Item In objGrundeigentümer.List
           ' This entry of the owner list is not an owner address and is not added.
           If objItemEigentümer.EigentümerID = "Eigentumsverhaeltnis.RechtGrundstueck" Then Continue For
+          If Data.Db.RecIsAdded(cTableName, {DefTbl.FALLID, DefTbl.ZNR, DefTbl.BAUPARZ, DefTbl.PARZNR, DefTbl.ID, DefTbl.TYP},
+                                {pFallID, pFallZNR, pBauparzelleID, pParzelleIdAngrenzend, objItemEigentümer.EigentümerID, "A"},
+                                connectString, Nothing) = True Then Continue For
 
           strGrundAnstSets = {DefTbl.FALLID, DefTbl.ZNR, DefTbl.ID, DefTbl.TYP}
           strAnstSets = {pFallID, pFallZNR, objItemEigentümer.EigentümerID, "A"}

@@ -243,9 +243,9 @@ Public Class Basis
     Dim strResult As String
 
     Dim CoAkteHeader As New Registerkontrolle.HeaderItem
-    ' A header that cannot be opened returns no error text, so the caller sees success.
+    ' A header that cannot be opened returns an error text, so the caller sees the failure.
     If CoAkteHeader.Open(strBereichIdPEKO, connectString) = False Then
-      Return String.Empty
+      Return "Der Bereich '" & strBereichIdPEKO & "' der Geschäftskontrolle konnte nicht geöffnet werden."
     End If
     Dim strDatumY As String = Runtime.Extrakt.Datum(strDatum, "y")
 

@@ -20,6 +20,7 @@ Public Class Einsprachen
       sql = sql & " Where (PenEins.ID=Adresse.ID)"
       sql = sql & " And PenEins.FALLID='" & Replace(fallID, "'", "''") & "'"
       sql = sql & " And PenEins.ZNR='" & Replace(fallZNR, "'", "''") & "'"
+      sql = sql & " And PenEins.TYP='P'"
       If adressID.Length <> 0 Then sql = sql & " And PenEins.ID='" & Replace(adressID, "'", "''") & "'"
       sql = sql & " Order By PenEins.STNAHME, PenEins.BEZ"
 

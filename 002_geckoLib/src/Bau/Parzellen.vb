@@ -55,6 +55,7 @@ Public Class Parzellen
       sql = "Select ID From PenParz"
       sql = sql & " Where FALLID='" & Replace(fallID, "'", "''") & "'"
       sql = sql & " And ZNR='" & Replace(fallZNR, "'", "''") & "'"
+      sql = sql & " And LC<>'J'"
       sql = sql & " Order By FALLID, ZNR, ID"
 
       als = Gecko.lib.Data.Db.LoadDataArray(sql, connectString)

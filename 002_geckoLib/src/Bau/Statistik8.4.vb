@@ -282,8 +282,6 @@ Partial Public Class Statistik8
             xRow("DADRC") = xItem.GADRC
             xRow("DPLZ4") = xItem.PostCode.postcodeForAddress
             xRow("DPLZZ") = xItem.PostCode.extensionOfPostcode
-            xRow("DKODE") = ""
-            xRow("DKODN") = ""
             xRow("DKODX") = ""
             xRow("DKODY") = ""
             xRow("DPLAUS") = ""

@@ -7,9 +7,8 @@ Namespace Bau
 
             ''' <summary>
             ''' Sets the construction year and month on a case's buildings and the year on their
-            ''' dwellings, taking both from the end-of-construction date. It returns "" in every
-            ''' path, including an invalid date and a failed update, so callers cannot detect
-            ''' failure from the result.
+            ''' dwellings, taking both from the end-of-construction date. It returns "" on success
+            ''' and for an invalid date, and the error message of the first failed update.
             ''' </summary>
             Public Shared Function SetBauperiode(pFallID As String, pFallZNR As String, pDatumBauende As String, params As gecko.lib.Karteien.Mandant.CurrentParameter, connectString As String) As String
                 If Validation.IsDate(pDatumBauende) = False Then
@@ -58,9 +57,8 @@ Namespace Bau
 
                             result = ExecuteSqlCommand(sqlUpdate, connectString, pt)
                             If result.ErrorMessage.Length <> 0 Then
-                                ' Leaves the building loop, so later buildings get no year. The
-                                ' error is not returned.
-                                Exit For
+                                ' Stops at the first failed building and returns its error.
+                                Return result.ErrorMessage
                             End If
                             ' Wohnungen aktualisieren
                             filter = "BauDwelling.GEBID='" & gb.GebäudeID & "'"
@@ -76,9 +74,8 @@ Namespace Bau
                                     sqlUpdate &= " And WBAUJ IN ('0','-')"
                                     result = ExecuteSqlCommand(sqlUpdate, connectString, pt)
                                     If result.ErrorMessage.Length <> 0 Then
-                                        ' This leaves only the dwelling loop. The outer loop goes
-                                        ' on with the next building.
-                                        Exit For
+                                        ' Stops at the first failed dwelling and returns its error.
+                                        Return result.ErrorMessage
                                     End If
                                 Next
                             End If
@@ -92,7 +89,8 @@ Namespace Bau
 
             ''' <summary>
             ''' Writes the end-date year into GRENJ, or into GABBJ when isAbbruch is set. For
-            ''' demolition it also writes WABBJ on every dwelling. It returns "" in every path.
+            ''' demolition it also writes WABBJ on every dwelling. It returns "" on success and for
+            ''' an invalid date, and the error message of the first failed update.
             ''' </summary>
             Public Shared Function SetUmbauOrAbbruch(pFallID As String, pFallZNR As String, isAbbruch As Boolean, pDatumBauende As String, params As gecko.lib.Karteien.Mandant.CurrentParameter, connectString As String) As String
                 If Validation.IsDate(pDatumBauende) = False Then
@@ -128,8 +126,8 @@ Namespace Bau
                     result = ExecuteSqlCommand(sqlUpdate, connectString, pt)
                     If result.ErrorMessage.Length <> 0 Then
                         ' Stops all remaining buildings, including this building's dwellings,
-                        ' without reporting the error.
-                        Exit For
+                        ' and returns the error.
+                        Return result.ErrorMessage
                     End If
                     If isAbbruch = True Then
                         filter = "BauDwelling.GEBID='" & gb.GebäudeID & "'"
@@ -144,9 +142,8 @@ Namespace Bau
                                 sqlUpdate &= " OR WABBJ IS NULL)"
                                 result = ExecuteSqlCommand(sqlUpdate, connectString, pt)
                                 If result.ErrorMessage.Length <> 0 Then
-                                    ' This leaves only the dwelling loop. The next building is
-                                    ' still processed.
-                                    Exit For
+                                    ' Stops at the first failed dwelling and returns its error.
+                                    Return result.ErrorMessage
                                 End If
                             Next
                         End If
@@ -229,12 +226,14 @@ Namespace Bau
                                     End If
                                 End If
                         End Select
+                        If result.Length <> 0 Then
+                            Exit For
+                        End If
 
                     Next
                 End If
 
-                ' Only the last UpdateStatus message is returned. An earlier building's error is
-                ' overwritten by a later call, and the loop does not stop on errors.
+                ' The loop stops at the first failed UpdateStatus, and its message is returned.
                 Return result
             End Function
             ''' <summary>

@@ -26,8 +26,8 @@ Partial Public Class Karten
 
         objTable = gecko.lib.Data.Db.GetDataTable(sSQL, connectString)
         If objTable IsNot Nothing Then
+            iCounter = 0
             For Each objRow As DataRow In objTable.Rows
-                iCounter = 0
                 For i As Integer = 1 To 12
                     objValue = objRow("MONAT" & i.ToString.PadLeft(2, "0"c))
                     If Check.IsDouble(objValue) Then
@@ -39,12 +39,12 @@ Partial Public Class Karten
                         End If
                     End If
                 Next
-                ' A non-zero counter converts to True. If no month was counted, the sum is
-                ' returned undivided.
-                If iCounter Then
-                    IstWert /= iCounter
-                End If
             Next
+            ' A non-zero counter converts to True. If no month was counted, the sum is
+            ' returned undivided.
+            If iCounter Then
+                IstWert /= iCounter
+            End If
         End If
 
     End Function

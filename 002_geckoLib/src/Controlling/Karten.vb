@@ -54,8 +54,8 @@ Partial Public Class Karten
 
             End If
 
-            ' A new ID is only needed for an insert. For an edit without boolAddAutoValue it is
-            ' replaced below by the stored ID.
+            ' A new ID is only needed for an insert. For an edit it is replaced below by the
+            ' stored ID.
             If ID.Length = 0 Then
                 ID = gecko.lib.Data.Db.GetNewID
             End If
@@ -99,6 +99,10 @@ Partial Public Class Karten
                 If boolAddAutoValue Then
                     If Check.IsDouble(colRecords(0)) Then
                         WertSoll = CDbl(colRecords(0))
+                    End If
+                    Dim colIDs As ArrayList = gecko.lib.Data.Db.LoadDataArray("Select ID" & sSQL.Substring("Select SOLL".Length), connectString)
+                    If (colIDs IsNot Nothing AndAlso colIDs.Count = 1) Then
+                        ID = Check.IsVar(colIDs(0))
                     End If
                 Else
                     ID = Check.IsVar(colRecords(0))

@@ -150,7 +150,7 @@ Partial Public Class Db
     strSQL &= " VALUES ("
 
     For idx = 0 To strFeldName.Length - 1
-      If strFeldName(idx) Is Nothing = False Then
+      If strFeldName(idx) Is Nothing = False AndAlso strFeldName(idx).Trim.Length <> 0 Then
         strWert = ""
         If strFeldWert(idx) Is Nothing = False Then strWert = Convert.ToString(strFeldWert(idx))
 
@@ -158,7 +158,7 @@ Partial Public Class Db
           If strWert.Length = 0 Then
             strWert = "0"
           Else
-            strWert = Convert.ToDouble(strWert).ToString
+            strWert = Convert.ToDouble(strWert).ToString(System.Globalization.CultureInfo.InvariantCulture)
           End If
           strSQL &= strWert & ","
         ElseIf IsDateTimeDbField(strTableName, strFeldName(idx)) = True Then
@@ -352,7 +352,7 @@ Partial Public Class Db
           If strWert.Length = 0 Then
             strWert = "0"
           Else
-            strWert = Convert.ToDouble(strWert).ToString
+            strWert = Convert.ToDouble(strWert).ToString(System.Globalization.CultureInfo.InvariantCulture)
           End If
           strSQL &= strFeld & "=" & strWert
         ElseIf IsDateTimeDbField(strTableName, strFeld) = True Then
@@ -478,10 +478,7 @@ Partial Public Class Db
       comm2.Parameters.Add("@LC", OleDbType.VarChar).Value = "N"
     End If
     For idx = 0 To keyColumn.Length - 1
-      Dim dicJa As Boolean = comm2.Parameters.Contains("@" & keyColumn(idx).ColumnName)
-      If dicJa = False Then
-        comm2 = InsertOleDbParameter(comm2, keyColumn(idx), False)
-      End If
+      comm2 = InsertOleDbParameter(comm2, keyColumn(idx), False)
     Next
 
     comm2.CommandText = strSQL

@@ -382,10 +382,12 @@ Partial Public Class Db
                 Try
                     conn.Open()
 
-                    dr = cmd.ExecuteReader(CommandBehavior.Default)
+                    dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
                 Catch ex As Exception
                     WriteErrLogNew("SQLCLIENT", ex.Message.ToString, sqlCommand, "", "", "")
                     If dr IsNot Nothing Then dr.Dispose()
+                    dr = Nothing
+                    conn.Dispose()
                 End Try
             End Using
             Return dr
@@ -400,10 +402,12 @@ Partial Public Class Db
                 Next
                 Try
                     conn.Open()
-                    dr = cmd.ExecuteReader(CommandBehavior.Default)
+                    dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
                 Catch ex As OleDbException
                     WriteErrLogNew("OLEDB", ex.Message.ToString, sqlCommand, "", "", "")
                     If dr IsNot Nothing Then dr.Dispose()
+                    dr = Nothing
+                    conn.Dispose()
                 End Try
             End Using
 
@@ -516,6 +520,8 @@ Partial Public Class Db
                             End If
                         Catch ex As SqlException
                             vError = ex.Message
+                            WriteErrLogNew("SQLCLIENT", vError, sqlCommand, "", "", "")
+                            alData = Nothing
                         End Try
                     End Using
                 End Using
@@ -540,6 +546,8 @@ Partial Public Class Db
                             End If
                         Catch ex As OleDbException
                             vError = ex.Message
+                            WriteErrLogNew("OLEDB", vError, sqlCommand, "", "", "")
+                            alData = Nothing
                         End Try
                     End Using
                 End Using

@@ -60,6 +60,11 @@ Namespace Data
 
          '--- Lösche Primary-Key
          If Not isNewKey Then
+            Dim dtCheck As DataTable = db.GetDataTable("SELECT TOP 1 1 FROM " & tblName & " WHERE " & columnName &
+                                                       " IS NULL OR LEN(" & columnName & ") > 40")
+            If dtCheck IsNot Nothing AndAlso dtCheck.Rows.Count > 0 Then
+               Return "Tabelle " & tblName & ": Spalte " & columnName & " enthält NULL oder Werte länger als 40 Zeichen"
+            End If
             Dim strError As String = SqlServerWartung.DeletePrimaryKey(tblName, pkName, connectString)
             ' The existing key is dropped first, because SQL Server cannot alter a column that a
             ' primary key constraint uses. With isNewKey True, an existing key on the column makes

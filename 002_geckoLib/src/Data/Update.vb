@@ -684,10 +684,10 @@ Namespace Data
                                     ' last.
                                     mySql = mySql & " Where ID='" & Replace(id, "'", "''") & "'"
                                     msg = Db.DbsExecuteNoneQuery(mySql, m_connectString)
-                                    ' The first failed update ends the loop. The rows after it
-                                    ' keep an empty MONAT, and because the column now exists, a
+                                    ' The first failed update returns its message. The rows after
+                                    ' it keep an empty MONAT, and because the column now exists, a
                                     ' later run will not start this backfill again.
-                                    If msg.Length <> 0 Then Exit For
+                                    If msg.Length <> 0 Then Return msg
                                 End If
                             End If
                         Next
@@ -1666,13 +1666,19 @@ Namespace Data
                     If Not Db.DbFieldAdd(TableName, "GKODE", "Double", 0, m_connectString) _
                     Then Return "Tabelle " & TableName & ": Feld GKODE konnte nicht erstellt werden."
                 Else
-                    If Db.IsFieldTypeSingle(TableName, "GKODE", m_connectString) Then msg = Db.DbFieldChange(TableName, "GKODE", Db.DbType.dbDouble, m_connectString)
+                    If Db.IsFieldTypeSingle(TableName, "GKODE", m_connectString) Then
+                        msg = Db.DbFieldChange(TableName, "GKODE", Db.DbType.dbDouble, m_connectString)
+                        If msg.Length <> 0 Then Return msg
+                    End If
                 End If
                 If Not Db.DbFieldExists(TableName, "GKODN", m_connectString) Then
                     If Not Db.DbFieldAdd(TableName, "GKODN", "Double", 0, m_connectString) _
                     Then Return "Tabelle " & TableName & ": Feld GKODN konnte nicht erstellt werden."
                 Else
-                    If Db.IsFieldTypeSingle(TableName, "GKODN", m_connectString) Then msg = Db.DbFieldChange(TableName, "GKODN", Db.DbType.dbDouble, m_connectString)
+                    If Db.IsFieldTypeSingle(TableName, "GKODN", m_connectString) Then
+                        msg = Db.DbFieldChange(TableName, "GKODN", Db.DbType.dbDouble, m_connectString)
+                        If msg.Length <> 0 Then Return msg
+                    End If
                 End If
 
                 If Not Db.DbFieldExists(TableName, "GDENR", m_connectString) Then
@@ -2966,6 +2972,8 @@ Namespace Data
             Dim meld() As String
             Dim transfer As Boolean
 
+            Try
+
             ' LC <> 'J' also leaves out rows whose LC is Null, since such a comparison is never
             ' true for Null. All rows are read before the first rename, in ID order, so the loop
             ' works on the IDs as they were at that moment.
@@ -3050,9 +3058,10 @@ Namespace Data
                 End If
             End If
 
-            ' The log is closed only here. An exception thrown inside either pass leaves the file
-            ' open until the writer is collected.
-            writer.Close()
+            ' The log is closed here, also when an exception is thrown inside either pass.
+            Finally
+                writer.Close()
+            End Try
 
             Return msg
         End Function

@@ -320,14 +320,16 @@ Namespace Data
 
 
                         '** BauPRO Eingang corrigieren: Eingang_dt und Eingang_Jahr
-                        sqlStmt = "UPDATE BauPRO"
-                        ' The entry year is set to 1900 to match the new entry date.
-                        sqlStmt += " SET EINGANGDT='01.01.1900'"
-                        sqlStmt += ", EINGJAHR='1900'"
-                        sqlStmt += " Where FALLID ='" & Replace(FallID, "'", "''") & "'"
-                        sqlStmt += " And ZNR ='" & Replace(ZNr, "'", "''") & "'"
-                        fehler = Db.DbsExecuteX(sqlStmt, m_connectString)
-                        If fehler.Length > 0 Then Exit For
+                        If Db.DbTableExists("BauPRO", m_connectString) Then
+                            sqlStmt = "UPDATE BauPRO"
+                            ' The entry year is set to 1900 to match the new entry date.
+                            sqlStmt += " SET EINGANGDT='01.01.1900'"
+                            sqlStmt += ", EINGJAHR='1900'"
+                            sqlStmt += " Where FALLID ='" & Replace(FallID, "'", "''") & "'"
+                            sqlStmt += " And ZNR ='" & Replace(ZNr, "'", "''") & "'"
+                            fehler = Db.DbsExecuteX(sqlStmt, m_connectString)
+                            If fehler.Length > 0 Then Exit For
+                        End If
 
                     End If
                 Next

@@ -104,6 +104,7 @@ Namespace Data
 
             Ds.Dispose()
 
+            If dt Is Nothing Then Return False
             Dim drfound() As DataRow = dt.Select(strWhere)
             If drfound Is Nothing = False Then
               ' Only exactly one match counts, so duplicates report False just like no match.
@@ -113,6 +114,8 @@ Namespace Data
             End If
           End Using
 
+        Catch ex As FileNotFoundException
+          Return False
         Finally
           If _stream IsNot Nothing Then _stream.Dispose()
         End Try
@@ -135,8 +138,9 @@ Namespace Data
       Dim _xmlDocument As New XmlDocument
       Try
         _xmlDocument.Load(m_connection)
-      Catch
-        ' Without a readable file, a new document starts with the NewDataSet root that
+      Catch ex As Exception
+        If File.Exists(m_connection) Then Return ex.Message.ToString
+        ' Without an existing file, a new document starts with the NewDataSet root that
         ' DataSet.WriteXml also writes, so both access paths can read it.
         _xmlDocument.LoadXml("<NewDataSet></NewDataSet>")
       End Try
@@ -227,7 +231,7 @@ Namespace Data
           '** Fehler
           Return ""
         Else
-          nParent.RemoveChild(nSearch)
+          nSearch.ParentNode.RemoveChild(nSearch)
           Try
             _xmlDocument.Save(m_connection)
             Return ""
@@ -245,6 +249,7 @@ Namespace Data
 
         Dim dt As DataTable
         dt = Ds.Tables(strTab)
+        If dt Is Nothing Then Return ""
 
         Dim drfound() As DataRow = dt.Select(strWhere)
 

@@ -234,7 +234,7 @@ Namespace Data
 
             Try
                conn.Open()
-               GetDataReader = cmd.ExecuteReader(CommandBehavior.Default)
+               GetDataReader = cmd.ExecuteReader(CommandBehavior.CloseConnection)
 
             Catch ex As Exception
                Call Db.WriteErrLogNew(ex.Source.ToString, ex.Message.ToString, strSqlCommand, m_ConnectString, "", "")

@@ -133,7 +133,7 @@ Namespace Data
          Using cmd As New OdbcCommand(strSqlCommand, conn)
             Try
                conn.Open()
-               GetDataReader = cmd.ExecuteReader(CommandBehavior.Default)
+               GetDataReader = cmd.ExecuteReader(CommandBehavior.CloseConnection)
 
             Catch ex As Exception
                Call Db.WriteErrLogNew(ex.Source.ToString, ex.Message.ToString, strSqlCommand, m_connection, "", "")

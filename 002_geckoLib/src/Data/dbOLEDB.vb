@@ -212,7 +212,7 @@ Namespace Data
 			Dim outResult As IDataReader = Nothing
 
 			' Not in a Using block because the returned reader needs the connection open. With
-			' CommandBehavior.Default, closing the reader does not close the connection.
+			' CommandBehavior.CloseConnection, closing the reader also closes the connection.
 			Dim cn As OleDbConnection = New OleDbConnection(m_ConnectString)
 
 			Using cmd As OleDbCommand = New OleDbCommand(strSqlCommand, cn)
@@ -239,7 +239,7 @@ Namespace Data
 
 				Try
 					cn.Open()
-					outResult = cmd.ExecuteReader(CommandBehavior.Default)
+					outResult = cmd.ExecuteReader(CommandBehavior.CloseConnection)
 				Catch ex As OleDbException
 					Db.WriteErrLogNew( _
 					 ex.Source.ToString, _
@@ -250,6 +250,10 @@ Namespace Data
 					 "")
 					If cn.State = ConnectionState.Open Then cn.Close()
 					If outResult IsNot Nothing Then outResult.Dispose()
+				Catch
+					If outResult IsNot Nothing Then outResult.Dispose()
+					cn.Dispose()
+					Throw
 				End Try
 
 			End Using

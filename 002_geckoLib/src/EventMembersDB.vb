@@ -593,16 +593,16 @@ Public Class EventMembersDB
 		selectExpression &= ", Portal_Events.K_INSTITUTION"
 		selectExpression &= ", SUM(Portal_EventMembers.Teilnehmer1) As TOTAL1"
 		selectExpression &= ", SUM(Portal_EventMembers.Teilnehmer2) As TOTAL2"
-		selectExpression &= " FROM Portal_EventMembers"
-		selectExpression &= " INNER JOIN Portal_Events ON Portal_EventMembers.EVENT_ID=Portal_Events.ItemID"
-		selectExpression &= " WHERE Portal_EventMembers.LC<>'J'"
+		selectExpression &= " FROM Portal_Events"
+		selectExpression &= " LEFT JOIN Portal_EventMembers ON Portal_EventMembers.EVENT_ID=Portal_Events.ItemID"
+		selectExpression &= " AND Portal_EventMembers.LC<>'J'"
 
 		Dim name As String = "EVENT_ID"
 		dataColumns.Add(DataLayer.GetDataColumn(name, eventID, False))
 		If paramPlaceholder = "@" Then
-			selectExpression &= " AND Portal_EventMembers." & name & "=" & paramPlaceholder & name
+			selectExpression &= " WHERE Portal_Events.ItemID=" & paramPlaceholder & name
 		Else
-			selectExpression &= " AND Portal_EventMembers." & name & "=" & paramPlaceholder
+			selectExpression &= " WHERE Portal_Events.ItemID=" & paramPlaceholder
 		End If
 		selectExpression &= " GROUP BY Portal_Events.TEILNEHMER"
 		selectExpression &= ", Portal_Events.NAME"

@@ -586,8 +586,11 @@ Public Class Dokumente
 
         ' GetTempFileName creates the .tmp file. The content type becomes the extension of the
         ' file actually written, e.g. "pdf" yields a .pdf name.
-        Dim resultFile As String = Path.GetTempFileName()
-        resultFile = resultFile.Replace(".tmp", "." & contentType)
+        Dim tempFile As String = Path.GetTempFileName()
+        Dim resultFile As String = tempFile.Replace(".tmp", "." & contentType)
+        If resultFile <> tempFile Then
+          File.Delete(tempFile)
+        End If
 
         Using stream As New FileStream(resultFile, FileMode.OpenOrCreate, FileAccess.Write)
           stream.Write(bytes, 0, bytes.Length)

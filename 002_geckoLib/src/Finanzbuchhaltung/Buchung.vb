@@ -924,7 +924,7 @@ Namespace Finanzbuchhaltung
 
                 Me._MWST = 0.0
                 strH = gecko.lib.runtime.Check.IsVar(dr("MWST"))
-                If gecko.lib.runtime.Check.IsNumeric(strH) Then Me._MWST = CType(strH, Single)
+                If gecko.lib.runtime.Check.IsNumeric(strH) Then Me._MWST = CType(strH, Double)
 
                 Me._verbucht = False
                 strH = gecko.lib.runtime.Check.IsVar(dr("VERBUCHT"))

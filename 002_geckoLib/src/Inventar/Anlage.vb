@@ -1,6 +1,7 @@
 Imports gecko.[lib].Data
 Imports gecko.[lib].Runtime.gFormat
 Imports gecko.[lib].Runtime.Extrakt
+Imports System.Text.RegularExpressions
 
 Namespace Inventar
 Public Class Anlage
@@ -116,7 +117,7 @@ Public Class Anlage
                                          ByVal pAreaID As String,
                                          ByVal pSortColumn As String,
                                          ByVal connectString As String) As DataTable
-        If pSortColumn.Length = 0 Then
+        If pSortColumn.Length = 0 OrElse Not Regex.IsMatch(pSortColumn, "^[\w.]+( (asc|desc))?(, ?[\w.]+( (asc|desc))?)*$", RegexOptions.IgnoreCase) Then
             pSortColumn = "ZNR"
         ElseIf pSortColumn = "VWERT" Then
             pSortColumn &= " Desc"
@@ -125,7 +126,7 @@ Public Class Anlage
         Dim dt As DataTable
         Dim strSql As String = "SELECT ZNR, BEZ, GEBNR"
         strSql &= " From Inventar"
-        strSql &= " WHERE ID='" & pAnlageID & "'"
+        strSql &= " WHERE ID='" & pAnlageID.Replace("'", "''") & "'"
         strSql &= " And ZNR<>'000'"
         strSql &= " And AREAID='" & pAreaID & "'"
         strSql &= " And LC<>'J'"
@@ -136,7 +137,7 @@ Public Class Anlage
 
     Public Shared Function FindItemByGebäudeID(ByVal pGebäudeID As String,
                                               ByVal connectString As String) As Anlage.Item
-        Dim strFilter As String = "GEBID='" & pGebäudeID & "'"
+        Dim strFilter As String = "GEBID='" & pGebäudeID.Replace("'", "''") & "'"
         Dim objItems As New Anlage.Items
         objItems.Read(strFilter, "", connectString)
         If objItems.List.Count = 1 Then
@@ -1690,7 +1691,7 @@ Public Class Anlage
                 _bilanzierungPer = _anschaffungsDatum
             End If
 
-            If _ersteAbschreibungPer.Length = 0 Then
+            If _ersteAbschreibungPer.Length = 0 AndAlso Not (BucheAnlagenzugang AndAlso Saldoführung) Then
                 _ersteAbschreibungPer = _bilanzierungPer
             End If
             If _verkehrsWert = 0.0 Then _verkehrsWert = _anschaffungsWert
@@ -1785,7 +1786,7 @@ Public Class Anlage
                     End If
 
                     ' Erste Abschreibung, wenn noch nicht definiert.
-                    If (Runtime.Check.IsDate(_ersteAbschreibungPer) = False) Then
+                    If (Runtime.Check.IsDate(_ersteAbschreibungPer) = False) AndAlso Runtime.Check.IsDate(_bilanzierungPer) Then
                         Dim bilanzierungPer_Date As Date = CDate(_bilanzierungPer)
                         _ersteAbschreibungPer = FormatDate(String.Concat("31.12.", (bilanzierungPer_Date.Year + 1).ToString), "")
                     End If

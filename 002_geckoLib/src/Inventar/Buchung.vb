@@ -441,7 +441,7 @@ Namespace Inventar
                      Return msgOutPut
                   End If
                   If Not mIsRechnungskreisKORE AndAlso kontierung.AbschreibungsMethode = "9" Then
-                     Return ""
+                     Continue For
                   End If
                   If Not strBestandesKonto.Length = 0 Then
                      kontierung.Bestandeskonto = strBestandesKonto
@@ -466,7 +466,7 @@ Namespace Inventar
                      Return msgKlasse
                   End If
                   If Not mIsRechnungskreisKORE AndAlso kontierung.AbschreibungsMethode = "9" Then
-                     Return ""
+                     Continue For
                   End If
 
                   If Not strBestandesKonto.Length = 0 Then
@@ -474,7 +474,7 @@ Namespace Inventar
                   End If
                   Dim msg As String
                   msg = CreateBuchungenLoop(anlageID, anlageZNR, intAnlageTyp, dblBilanzwert, dblGrundstücksWert,
-                     ersteAbschreibungAbJahr, mIsRechnungskreisKORE, buchvorgang, ersteAbschreibungAbJahr, bVor2019, kontierung)
+                     ersteAbschreibungAbJahr, mIsRechnungskreisKORE, buchvorgang, ersteAbschreibungAbJahr, Math.Min(bVor2019, bisJahr), kontierung)
                   If msg.Length <> 0 Then
                      Return msg
                   End If
@@ -486,7 +486,7 @@ Namespace Inventar
                      Return msgOutPut
                   End If
                   If Not mIsRechnungskreisKORE AndAlso kontierung.AbschreibungsMethode = "9" Then
-                     Return ""
+                     Continue For
                   End If
                   If Not strBestandesKonto.Length = 0 Then
                      kontierung.Bestandeskonto = strBestandesKonto

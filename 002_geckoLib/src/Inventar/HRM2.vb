@@ -26,7 +26,15 @@ Public Class HRM2
     Return ""
   End Function
   Public Shared Function ExtraktFunktionFromKonto(bestandeskontoID As String, anlagenKlasse As String, koreKonto As String, firstPart As Boolean, connectString As String) As String
-    Dim hrm2 As String = ResolveKontoHRM2("", anlagenKlasse, koreKonto, firstPart)
+    Dim kategorie As String = ""
+    Dim dt As DataTable = GetAbfragetabelleFinanzkonten(connectString)
+    If dt IsNot Nothing Then
+      Dim dr() As DataRow = dt.Select("ID='" & Replace(bestandeskontoID, "'", "''") & "'")
+      If dr.Length = 1 Then
+        kategorie = Check.IsVar(dr(0)("KATEGORIE"))
+      End If
+    End If
+    Dim hrm2 As String = ResolveKontoHRM2(kategorie, anlagenKlasse, koreKonto, firstPart)
     Return hrm2
   End Function
   ''' <summary>

@@ -125,6 +125,7 @@ Public Class Validierung
       strSql &= " LEFT JOIN Stamm ON (InventarBuch." & bkonten(i) & "=Stamm.ID"
       strSql &= " AND Stamm.TYP='Y')"
       strSql &= " WHERE Stamm.ID IS NULL"
+      strSql &= " AND InventarBuch." & bkonten(i) & "<>''"
       strSql &= " GROUP BY InventarBuch." & bkonten(i)
       dt = Db.GetDataTable(strSql, mConnectString, Db.ConnectionType.Missing)
       If Not dt Is Nothing AndAlso dt.Rows.Count <> 0 Then
@@ -149,6 +150,10 @@ Public Class Validierung
           mandantKo.SollHaben = "H"
         End If
         Dim retCd As String = mandantKo.Save("SYSTEM", mConnectString)
+        If Not String.IsNullOrEmpty(retCd) Then
+          rcSet.ErrorMessage = retCd
+          Return rcSet
+        End If
       End If
     Next
     rcSet.HtmlBody = mHtmlBody

@@ -514,7 +514,7 @@ Namespace Karteien
 
                 Case Verwandschaftsgrad.Bruder
                     'pKontaktIdRelated ist Bruder oder Schwester
-                    Dim geschlecht = Adresse.Geschlecht(pKontaktIdRelated, connectString)
+                    Dim geschlecht = Adresse.Geschlecht(pKontaktID, connectString)
                     If geschlecht = "1" Then
                         gruppe = Verwandschaftsgrad.Bruder
                     Else
@@ -523,7 +523,7 @@ Namespace Karteien
 
                 Case Verwandschaftsgrad.Schwester
                     'pKontaktIdRelated ist Bruder oder Schwester
-                    Dim geschlecht = Adresse.Geschlecht(pKontaktIdRelated, connectString)
+                    Dim geschlecht = Adresse.Geschlecht(pKontaktID, connectString)
                     If geschlecht = "2" Then
                         gruppe = Verwandschaftsgrad.Schwester
                     Else

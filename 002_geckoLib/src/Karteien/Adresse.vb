@@ -1996,32 +1996,36 @@ Namespace Karteien
                 _currentNames = names
                 _currentNamesWithAnrede = namesWithAnrede
 
+                Dim adrItem As Adresse.Item = firstItem
+                If hasSecondItem And Not boolIncludeReferenzID And firstItem.ID <> adressID Then
+                    adrItem = secondItem
+                End If
                 Dim adressTeil As String = ""
-                Dim postleitzahl As String = firstItem.PLZ
-                Dim ort As String = firstItem.Ort
+                Dim postleitzahl As String = adrItem.PLZ
+                Dim ort As String = adrItem.Ort
 
-                If firstItem.Zusatz1.Length <> 0 Then
-                    adressTeil &= ", " & firstItem.Zusatz1
+                If adrItem.Zusatz1.Length <> 0 Then
+                    adressTeil &= ", " & adrItem.Zusatz1
                 End If
 
-                If firstItem.Zusatz2.Length <> 0 Then
-                    adressTeil &= ", " & firstItem.Zusatz2
+                If adrItem.Zusatz2.Length <> 0 Then
+                    adressTeil &= ", " & adrItem.Zusatz2
                 End If
 
                 ' With UsePostfachAdresse, the Postfach number replaces the street, and a
                 ' non-empty Postfach PLZ or Ort replaces the home value.
-                If firstItem.UsePostfachAdresse Then
-                    If firstItem.PostfachNr.Length <> 0 Then
-                        adressTeil &= ", " & firstItem.PostfachNr
+                If adrItem.UsePostfachAdresse Then
+                    If adrItem.PostfachNr.Length <> 0 Then
+                        adressTeil &= ", " & adrItem.PostfachNr
                     End If
-                    If firstItem.PostfachPlz.Length <> 0 Then
-                        postleitzahl = firstItem.PostfachPlz
+                    If adrItem.PostfachPlz.Length <> 0 Then
+                        postleitzahl = adrItem.PostfachPlz
                     End If
-                    If firstItem.PostfachOrt.Length <> 0 Then
-                        ort = firstItem.PostfachOrt
+                    If adrItem.PostfachOrt.Length <> 0 Then
+                        ort = adrItem.PostfachOrt
                     End If
-                ElseIf firstItem.Strasse.Length <> 0 Then
-                    adressTeil &= ", " & firstItem.Strasse
+                ElseIf adrItem.Strasse.Length <> 0 Then
+                    adressTeil &= ", " & adrItem.Strasse
                 End If
 
                 If postleitzahl.Length <> 0 Then
@@ -2609,6 +2613,9 @@ Namespace Karteien
                 For Each dr In dt.Rows
                     strAnzeigeAdrID = Format.ToString(dr("ID"))
                     strReferenzID = Format.ToString(dr("REFID"))
+                    If strReferenzID = "-" Then
+                        strReferenzID = ""
+                    End If
 
                     Dim boolAdd As Boolean = False
                     ' With includeEhepartner, a linked pair is listed once. A with REFID B is
@@ -3225,7 +3232,7 @@ Namespace Karteien
                     strStreet = Format.ToString(dr(DefTbl.STRASSE))
                     strPLZ = Format.ToString(dr(DefTbl.PLZ))
                     strOrt = Format.ToString(dr(DefTbl.ORT))
-                    RET = strPLZ & " " & strOrt
+                    RET = (strPLZ & " " & strOrt).Trim
                     If (RET.Length = 0) Then
                         RET = strStreet
                     ElseIf strStreet.Length <> 0 Then
@@ -3269,7 +3276,7 @@ Namespace Karteien
                         If i = aryString.Length - 1 Then
                             tmpNo = aryString(i).Trim
                         Else
-                            tmpName = tmpName & aryString(i).Trim
+                            tmpName = (tmpName & " " & aryString(i).Trim).Trim
                         End If
                     Next
                     RET(0) = tmpName
@@ -3712,8 +3719,8 @@ Namespace Karteien
 
             sql = "UPDATE Adresse"
 
-            sql &= " SET STEINKOMMEN=" & pEinkommen.ToString
-            sql &= ", STVERMOEGEN=" & pVermögen.ToString
+            sql &= " SET STEINKOMMEN=" & pEinkommen.ToString(System.Globalization.CultureInfo.InvariantCulture)
+            sql &= ", STVERMOEGEN=" & pVermögen.ToString(System.Globalization.CultureInfo.InvariantCulture)
 
             If pIstInErstausbildung Then
                 sql &= ", KENNUNG='" & Adresse.Kennung.JugendlicherInErstausbildung & "'"
@@ -4489,8 +4496,12 @@ Namespace Karteien
                             Case "Buchung", "BuchRechnung"
                                 sql &= " Where DEBITOR='" & SqlText(strID) & "'"
 
-                            Case "AdrGruppe"
+                            Case "AdrGruppe", "ParzRechte"
                                 sql &= " WHERE ADRESSE_ID='" & SqlText(strID) & "'"
+
+                            Case "MyInternCode"
+                                sql &= " WHERE OPTION4='" & SqlText(strID) & "'"
+                                sql &= " AND GRUPPE='VERTEILER'"
 
                             Case Else
 
@@ -4526,17 +4537,17 @@ Namespace Karteien
 
 
         ''' <summary>
-        ''' Tables that hold address references: 25 entries, or 29 with the child tables. Adding a
+        ''' Tables that hold address references: 25 entries, or 30 with the child tables. Adding a
         ''' table means enlarging both array sizes and adding its column case in Rename and
         ''' HasReferenzItems.
         ''' </summary>
         Public Shared Function GetDependingTables(ByVal includeChildren As Boolean) As String()
 
-            ' Upper bound 24 gives 25 entries; upper bound 28 below gives 29.
+            ' Upper bound 24 gives 25 entries; upper bound 29 below gives 30.
             Dim RET(24) As String
 
             If includeChildren Then
-                ReDim RET(28)
+                ReDim RET(29)
             End If
 
             RET(0) = "Stamm"
@@ -4576,6 +4587,7 @@ Namespace Karteien
                 RET(26) = "AdresseDok"
                 RET(27) = "AdrKontakt"
                 RET(28) = "AdrMerkmale"
+                RET(29) = "PendenzPflegeStufen"
             End If
 
             Return RET
@@ -4599,6 +4611,10 @@ Namespace Karteien
             Dim sql As String
             Dim dtDoppelteAdresse As DataTable
             Dim drDoppelteAdresse As DataRow
+
+            If Format.ToString(pData.SubjektID).Length = 0 Then
+                Return strError
+            End If
 
             sql = "Select ID, BEZ1, ADRNREXT, ADRNREXT2, NACHNAME, RUFNAME,"
             sql &= " VORNAME, PLZ, GEBDATUM, VERSICHERTENNR, AHVNR"

@@ -539,6 +539,7 @@ Public Class Auftrag
         ' Example: one entry of MENGE 2 at ANSATZ 120 adds 240 to that order's Kosten.
         tmpSql = "Select AUFTRAG, Sum(MENGE * ANSATZ) As Kosten From Stunden"
         tmpSql += " Where BEREICH='" & SqlText(vBereichID) & "'"
+        tmpSql += " And LC<>'J'"
         tmpSql += " Group By AUFTRAG Order By AUFTRAG"
         dt = gecko.lib.Data.Db.GetDataTable(tmpSql, vConnectString, gecko.lib.Data.Db.ConnectionType.Missing)
         If Not dt Is Nothing Then
@@ -546,6 +547,7 @@ Public Class Auftrag
 
             tmpSql = "Select AUFTRAG, Sum(BETRAG) As Kosten From Faktura"
             tmpSql += " Where BEREICH='" & SqlText(vBereichID) & "'"
+            tmpSql += " And LC<>'J'"
             tmpSql += " Group By AUFTRAG Order By AUFTRAG"
             dt = gecko.lib.Data.Db.GetDataTable(tmpSql, vConnectString, gecko.lib.Data.Db.ConnectionType.Missing)
             If Not dt Is Nothing Then

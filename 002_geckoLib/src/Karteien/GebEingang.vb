@@ -62,7 +62,7 @@ Public Class GebEingang
 			strSql &= " AND GebEingang.GEBID='" & gebäudeID & "'"
 		End If
 		If Not strasseName.Length = 0 Then
-			strSql &= " AND GebEingang.GSTR LIKE '" & strasseName & "%'"
+			strSql &= " AND GebEingang.GSTR LIKE '" & strasseName.Replace("'", "''") & "%'"
 		End If
 		If onlyAktiveEingänge Then
 			strSql &= " AND GebEingang.DSTAT Not In " & inRangeGebäudeEingangNotExisting
@@ -161,7 +161,7 @@ Public Class GebEingang
 		If gebäudeBezeichnung.Length = 0 Then
 			strSql = strSql & " AND " & tblNameGebäude & ".GBEZ In ('-','--')"
 		Else
-			strSql = strSql & " AND " & tblNameGebäude & ".GBEZ='" & gebäudeBezeichnung & "'"
+			strSql = strSql & " AND " & tblNameGebäude & ".GBEZ='" & gebäudeBezeichnung.Replace("'", "''") & "'"
 		End If
 
         Dim id As String = DataLayer.GetSingleStringValue(strSql, Nothing, connectString, pt, "", Nothing)

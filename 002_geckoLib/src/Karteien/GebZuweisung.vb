@@ -132,6 +132,7 @@ Public Class GebZuweisung
         strSql &= " And (GwrZuweisung.EDID=Wohnung.EDID)"
         strSql &= " And (GwrZuweisung.EWID=Wohnung.EWID)"
         strSql &= " And (GwrZuweisung.ADRESSID=Adresse.ID)"
+        strSql &= " And GwrZuweisung.LC<>'J'"
         strSql &= " And Wohnung.KOSTENMIETE IN ('1','2','3')"
         adt1 = Db.GetDataTable(strSql, connectString, Db.ConnectionType.Missing)
 
@@ -474,6 +475,7 @@ Public Class GebZuweisung
         strSql = "SELECT GwrZuweisung.GEBID"
         strSql &= " FROM GwrZuweisung,KeyPlanGebRel,KeyNr"
         strSql &= " WHERE (KeyPlanGebRel.PLANID=KeyNr.PLANID)"
+        strSql &= " And (GwrZuweisung.GEBID=KeyPlanGebRel.GEBID)"
         strSql &= " And KeyNr.ID='" & Replace(pSchlüsselID, "'", "''") & "'"
         strSql &= " And GwrZuweisung.ADRESSID='" & Replace(pAdressID, "'", "''") & "'"
 
@@ -1095,10 +1097,9 @@ Public Class GebZuweisung
 
 			nFields = New String() {"ID"}
 			nValues = New String() {_itemID}
-			' Only these nine columns are written. NOTIZ is read in detail mode but is not part of
-			' this list.
-			ReDim fields(8)
-			ReDim values(8)
+			' Only these ten columns are written.
+			ReDim fields(9)
+			ReDim values(9)
 			fields(0) = "ID"
 			fields(1) = "GEBID"
 			fields(2) = "ADRESSID"
@@ -1108,6 +1109,7 @@ Public Class GebZuweisung
 			fields(6) = "EWID"
 			fields(7) = "ADRNREXT"
 			fields(8) = "SORTWHG"
+			fields(9) = "NOTIZ"
 			values(0) = _itemID
 			values(1) = _gebäudeID
 			values(2) = _adressID
@@ -1117,6 +1119,7 @@ Public Class GebZuweisung
 			values(6) = _ewid
 			values(7) = _ewkNr
 			values(8) = sortwhg.ToString
+			values(9) = _notizen
 
 			If newRecord Then
 				errorMessage = Db.RecAdd(cTableName, fields, values, benutzerID, connectString, False)
@@ -1183,7 +1186,9 @@ Public Class GebZuweisung
 					strSort &= adresse & ".BEZ"
 				Else
 					strSort &= parzelle & ".BEZ, "
-					strSort &= tableName & ".SORTWHG"
+					strSort &= tableName & ".SORTWHG, "
+					strSort &= tableName & ".GEBID, "
+					strSort &= tableName & ".EWID"
 				End If
 			End If
 

@@ -201,6 +201,8 @@ Partial Public Class Gebäude
             Return "Fernwärme (Niedertemparatur)"
         ElseIf (code = "7598") Then
             Return "Unbestimmt"
+        ElseIf (code = "7599") Then
+            Return "Andere"
         End If
 
         Return "Keine"

@@ -62,9 +62,8 @@ Namespace Karteien
                 Case "1009" 'prov. genehmigt
 
                 Case "1001", "1002", "1003" 'projektiert, bewilligt geplant, in Bau
-                    ' The renovation year is not part of this test, only construction and
-                    ' demolition.
-                    If Not iJahrBauGebäude = 0 Or Not iJahrAbbruchGebäude = 0 Then
+                    ' Construction, renovation and demolition years are all part of this test.
+                    If Not iJahrBauGebäude = 0 Or Not iJahrRenovationGebäude = 0 Or Not iJahrAbbruchGebäude = 0 Then
                         Return "Gebäude " & gebItem.GebVersNr & ": Jahr (Bau, Umbau oder Abbruch) bei projektierten, bewilligten oder in Bau befindlichen Gebäuden nicht möglich."
                     End If
                 Case "1004" 'bestehend

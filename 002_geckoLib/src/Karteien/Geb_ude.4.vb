@@ -279,13 +279,13 @@ Partial Public Class Gebäude
 			Dim tbl As System.Data.DataTable
 			tbl = gecko.runtime.DataLayer.GetData(strSql, Nothing, connectString, pt, "", Nothing)
 			If tbl Is Nothing = False Then
+				Dim found As Boolean = False
 				For Each rw As System.Data.DataRow In tbl.Rows
 					Dim gebnr As String = gecko.runtime.Format.ToString(rw.Item("GEBNR"))
-					' Non-integer GEBNR values are skipped. The first integer value in descending
-					' order is taken as the highest.
-					If gecko.runtime.Validation.IsGanzzahl(gebnr) = True Then
+					' Non-integer GEBNR values are skipped. The highest integer value is taken.
+					If gecko.runtime.Validation.IsGanzzahl(gebnr) = True AndAlso (found = False OrElse Convert.ToInt32(gebnr) > result) Then
 						result = Convert.ToInt32(gebnr)
-						Exit For
+						found = True
 					End If
 				Next
 			End If
@@ -422,12 +422,11 @@ Partial Public Class Gebäude
 						If strError.Length <> 0 Then
 							Exit For
 						End If
-					Else
-						If gbCount = 1 Then
-							strError = Bau.Parzellen.Delete(fallId, znr, strParzelleID_Old, connectString)
-							If strError.Length <> 0 Then
-								Exit For
-							End If
+					End If
+					If gbCount = 1 Then
+						strError = Bau.Parzellen.Delete(fallId, znr, strParzelleID_Old, connectString)
+						If strError.Length <> 0 Then
+							Exit For
 						End If
 					End If
 
@@ -592,10 +591,10 @@ Partial Public Class Gebäude
 		' stored value as it is, so zero cannot be written through here. GDENR is always written,
 		' even when empty.
 		If koordinateE <> 0 Then
-			strSql = strSql & ", GKODE=" & koordinateE.ToString
+			strSql = strSql & ", GKODE=" & koordinateE.ToString(System.Globalization.CultureInfo.InvariantCulture)
 		End If
 		If koordinateN <> 0 Then
-			strSql = strSql & ", GKODN=" & koordinateN.ToString
+			strSql = strSql & ", GKODN=" & koordinateN.ToString(System.Globalization.CultureInfo.InvariantCulture)
 		End If
 		If koordinateX <> Nothing Then
 			strSql = strSql & ", GKODX='" & koordinateX.ToString & "'"
@@ -623,17 +622,20 @@ Partial Public Class Gebäude
 			Dim sql As String = "SELECT GBAGID FROM Gebaeude"
 			sql &= " Order By GBAGID Desc"
 			dt = gecko.runtime.DataLayer.GetData(sql, Nothing, connectString, pt, "", Nothing)
-			' Takes the first GBAGID in descending order that IsLong accepts and adds one, for
+			' Takes the highest GBAGID that IsLong accepts and adds one, for
 			' example 100000042 gives "100000043". With no such row the default "100000000" is
 			' returned as is, without the increment applied in NextGebäudeVersNr.
 			If dt Is Nothing = False AndAlso dt.Rows.Count <> 0 Then
 				Dim sku As String = ""
+				Dim found As Boolean = False
 				For Each dr As System.Data.DataRow In dt.Rows
 					If gecko.runtime.Validation.IsLong(dr.Item("GBAGID")) = True Then
 						Dim l As Int64 = CType(dr.Item("GBAGID"), Int64)
 						l = l + 1
-						result = l.ToString
-						Exit For
+						If found = False OrElse l > Convert.ToInt64(result) Then
+							result = l.ToString
+							found = True
+						End If
 					End If
 				Next
 			End If
@@ -709,7 +711,7 @@ Partial Public Class Gebäude
 							dbres = gecko.runtime.DataLayer.ExecuteSqlCommand(strSQL, connectString, pt)
 							If dbres.ErrorMessage.Length <> 0 Then
 								strError = dbres.ErrorMessage
-								Exit For
+								Return strError
 							End If
 						End If
 					Next

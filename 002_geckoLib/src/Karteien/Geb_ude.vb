@@ -168,6 +168,8 @@ Namespace Karteien
                 retVal = "Kleinboiler"
             ElseIf code = "7460" Or code = "7461" Or code = "7660" Then
                 retVal = "Wärmetauscher"
+            ElseIf code = "7499" Or code = "7699" Then
+                retVal = "Andere"
             Else
                 Return "Kein Wärmeerzeuger"
             End If

@@ -102,7 +102,7 @@ Partial Public Class Gebäude
                 Case "1001", "1002", "1003"
                     'projektiert, bewilligt, in Bau befunden
                     'bei diesen Status kein Jahr
-                    If (gebJahr <> 0 Or gebJahrAbbruch <> 0) Then errorstring &= "- Gebäude " & gb.GebVersNr & ": Jahr (Bau, Umbau oder Abbruch) bei projektierten, bewilligten oder in Bau befindlichen Gebäuden nicht möglich." & vbCrLf
+                    If (gebJahr <> 0 Or gebJahrRenovation <> 0 Or gebJahrAbbruch <> 0) Then errorstring &= "- Gebäude " & gb.GebVersNr & ": Jahr (Bau, Umbau oder Abbruch) bei projektierten, bewilligten oder in Bau befindlichen Gebäuden nicht möglich." & vbCrLf
                 Case "1004" 'bestehend
                     'bei diesen Status immer Jahr
                     If params.FirmaKanton = "ZH" Then

@@ -481,7 +481,8 @@ Namespace Karteien
 				End If
 
 				If request = SaveRequestVersion4.SaveFromBfsWebservice Then
-					message = UpdateKoordinatenherkunft(_koordinatenHerkunft, connectString)
+					Dim koordinatenMessage As String = UpdateKoordinatenherkunft(_koordinatenHerkunft, connectString)
+					If message.Length = 0 Then message = koordinatenMessage
 				End If
 
 				Return message

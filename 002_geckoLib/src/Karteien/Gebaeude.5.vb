@@ -173,6 +173,16 @@ Partial Public Class Gebäude
                 If result.ErrorMessage.Length <> 0 Then
                     Return result.ErrorMessage
                 End If
+
+                sql = "UPDATE Gebaeude"
+                sql &= " SET " & DefTbl.GENH1 & "='" & neu(i) & "'"
+                sql &= " WHERE " & DefTbl.GENHZ & "='" & alt(i) & "'"
+                sql &= " AND " & DefTbl.GENHZ & "<>" & DefTbl.GENWW
+
+                result = ExecuteSqlCommand(sql, connectString, pt)
+                If result.ErrorMessage.Length <> 0 Then
+                    Return result.ErrorMessage
+                End If
             Next
 
             ' This must run after the copy above and after GWW1 = 1 has been set. REPLACE changes

@@ -28,7 +28,7 @@ Namespace Karteien
 			url &= "&crosshair=marker"
 			url &= "&lang=de"
 			url &= "&topic=ech"
-			url &= "&E=" & koordinateE.ToString & "&N=" & koordinateN.ToString & "'"
+			url &= "&E=" & koordinateE.ToString & "&N=" & koordinateN.ToString
 			Return url
 		End Function
 

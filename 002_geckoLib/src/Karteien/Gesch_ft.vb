@@ -114,7 +114,7 @@ Namespace Karteien
       Dim result As gecko.runtime.DataLayer.DbOperationResult
       Dim strCmd As String
       ' References are updated before the Stamm row. If the Stamm update then fails, QmsPendenz
-      ' already carries the new ID.
+      ' is set back to the old ID.
       Dim arrRefTabNamen() As String = {"QmsPendenz"}
       For i As Integer = 0 To arrRefTabNamen.Length - 1
         ' A table absent from this database is skipped rather than treated as an error.
@@ -139,6 +139,14 @@ Namespace Karteien
       If result.ErrorMessage.Length <> 0 Then
         arrMessages(0) = "Rename: ID konnte in der Tabelle Stamm nicht aktualisiert werden."
         arrMessages(1) = result.ErrorMessage
+        For i As Integer = 0 To arrRefTabNamen.Length - 1
+          If gecko.runtime.DataLayer.DbTableExists(arrRefTabNamen(i), connectString, pt, "LC") Then
+            strCmd = "Update " & arrRefTabNamen(i)
+            strCmd &= " Set GENR='" & Basis.SqlText(strID_Old) & "'"
+            strCmd &= " Where GENR='" & Basis.SqlText(strID_New) & "'"
+            gecko.runtime.DataLayer.ExecuteSqlCommand(strCmd, connectString, pt)
+          End If
+        Next
         Return arrMessages
       End If
       Return arrMessages
@@ -157,7 +165,7 @@ Namespace Karteien
       Dim arrRefTabNamen() As String = {"QmsPendenz"}
       For i As Integer = 0 To arrRefTabNamen.Length - 1
         If gecko.runtime.DataLayer.DbTableExists(arrRefTabNamen(i), connectString, pt, "LC") Then
-          strCmd = "Select LC From " & arrRefTabNamen(i)
+          strCmd = "Select GENR From " & arrRefTabNamen(i)
           strCmd &= " Where GENR='" & Basis.SqlText(geschäftsID) & "'"
           strCmd &= " And LC<>'J'"
           Dim strValue As String = gecko.runtime.DataLayer.GetSingleStringValue(strCmd, Nothing, connectString, pt, "", Nothing)

@@ -593,7 +593,8 @@ Namespace Karteien
         ''' <summary>
         ''' Result layout: 0 is min X, 1 is max X, 2 is min Y, 3 is max Y, all in map units from
         ''' AdjustMapXY. A slot stays 0 when nothing was read. Min and max are the first and last
-        ''' rows of an ascending sort on that column within the sector.
+        ''' rows of an ascending sort on that column within the sector; graves without a coordinate
+        ''' are left out.
         ''' </summary>
         Public Shared Function GetKoordinatesMinMax(pSektionID As String, params As Mandant.CurrentParameter, connectString As String) As Long()
             Dim result(3) As Long : result(0) = 0 : result(1) = 0 : result(2) = 0 : result(3) = 0
@@ -602,9 +603,10 @@ Namespace Karteien
             For i As Integer = 0 To coordFieldsANDS.Length - 1
                 Dim strSQL As String = "Select " + coordFieldsANDS(i) + " From " + m_tableNAME
                 strSQL += " Where " + Grab.DefTbl.SEKTOR + "='" + SqlValue(pSektionID) + "'"
+                strSQL += " And " + coordFieldsANDS(i) + " Not In ('', '-', '--')"
                 strSQL += " Order By " + coordFieldsANDS(i) + " Asc"
                 Dim dq As ArrayList = Db.LoadDataArray(strSQL, connectString)
-                If dq IsNot Nothing Then
+                If dq IsNot Nothing AndAlso dq.Count <> 0 Then
                     Dim fieldValueMin As String = Check.IsVar(dq(0))
                     Dim fieldValueMax As String = Check.IsVar(dq(dq.Count - 1))
 

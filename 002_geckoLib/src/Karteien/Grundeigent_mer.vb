@@ -229,7 +229,7 @@ Namespace Karteien
 					cmd = String.Concat(cmd, " AND Adresse.NACHNAME LIKE '", SqlText(f.Nachname), "%'")
 				End If
 
-				If f.ParzelleID.Length Then
+				If f.ParzelleID.Length > 0 AndAlso Not selectSubjektDinglicheEigentümer Then
 					cmd = String.Concat(cmd, " AND Parzelle.ID='", SqlText(f.ParzelleID), "'")
 				End If
 
@@ -454,6 +454,7 @@ Namespace Karteien
 				cmd = String.Concat(cmd, ", SORTBIS='", CDate(pGültigBis).ToString("yyyy.MM.dd"), "'")
 				cmd = String.Concat(cmd, " WHERE ID='", SqlText(pParzelleID), "'")
 				cmd = String.Concat(cmd, " And ID2='", SqlText(pAdressID), "'")
+				cmd = String.Concat(cmd, " And GULTIGBIS In ('-', '--')")
 				Dim result As DbOperationResult = ExecuteSqlCommand(cmd, connectString, pt)
 				If result.ErrorMessage.Length Then
 					Return result.ErrorMessage
@@ -1538,7 +1539,8 @@ Namespace Karteien
 						cmd = String.Concat(cmd, "Adresse.BEZ1, Adresse.BEZ2, Adresse.STRASSE, Adresse.PLZ, Adresse.ORT, ")
 						cmd = String.Concat(cmd, "Parzelle.BEZ As OBJEKTADRESSE, Parzelle.HAUSNR")
 						cmd = String.Concat(cmd, " FROM ParzRechte")
-						cmd = String.Concat(cmd, " INNER JOIN Besitzer ON (ParzRechte.UNTER_ID=Besitzer.ID)")
+						cmd = String.Concat(cmd, " INNER JOIN Besitzer ON (ParzRechte.UNTER_ID=Besitzer.ID")
+						cmd = String.Concat(cmd, " AND ParzRechte.ADRESSE_ID=Besitzer.ID2 AND Besitzer.GULTIGBIS IN ('-', '--'))")
 						cmd = String.Concat(cmd, " INNER JOIN Adresse ON (ParzRechte.ADRESSE_ID=Adresse.ID)")
 						cmd = String.Concat(cmd, " INNER JOIN Parzelle ON (ParzRechte.PARZELLE_ID=Parzelle.ID)")
 

@@ -295,8 +295,8 @@ Public Class Kalender
         sSQL &= " FROM " & cTableName
         sSQL &= " WHERE " & Kalender.DefTbl.ID & "='" & Kalender.Typ.Sperrplan & "'"
         ' Blocked rows are filtered by JAHR, which Save derives from the start date DATUM, not
-        ' from DATUMBIS.
-        sSQL &= " AND " & Kalender.DefTbl.JAHR & ">='" & sJahrVon & "'"
+        ' from DATUMBIS, so the previous year is included for ranges that start in December.
+        sSQL &= " AND " & Kalender.DefTbl.JAHR & ">='" & (CInt(sJahrVon) - 1).ToString & "'"
         sSQL &= " ORDER BY " & Kalender.DefTbl.JAHR
         dtGesperrt = DataLayer.GetData(sSQL, Nothing, connectString, pt, "", Nothing)
         If Not dtGesperrt Is Nothing Then

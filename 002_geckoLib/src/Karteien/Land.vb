@@ -606,13 +606,14 @@ Public Class Land
 
             cols = {"LAND", "NATION", "ZUZUG_GEM_GEMEINDE_LAND", "ZUZUG_KANT_KANTON"}
             ' This part is not guarded by the CODE check above, so it runs on every call. It
-            ' issues 93 × 6 = 558 UPDATE statements. Each statement only matches the old
+            ' issues up to 93 × 6 = 558 UPDATE statements. Each statement only matches the old
             ' two-letter value, so a second run changes only rows that hold a two-letter code
             ' again. The values come from the fixed arrays and are not escaped.
             For col = 0 To countryCodeIso.Length - 1
                 strSQL = ""
                 tblName = ""
                 For i = 0 To cols.Length - 1
+                    If cols(i) = "ZUZUG_KANT_KANTON" AndAlso Land.IsKantonskürzel(countryCodeIso(col)) Then Continue For
                     strSQL = "UPDATE Adresse"
                     strSQL &= " SET " & cols(i) & "='" & countryCodeAlpha(col) & "'"
                     strSQL &= " WHERE " & cols(i) & "='" & countryCodeIso(col) & "'"
@@ -729,9 +730,9 @@ Public Class Land
             End If
 
             sqlSelect = "SELECT " & DefTbl.ID & " FROM " & cTableName
-            ' The three-letter value is matched against the CODE column, not ALPHA_CODE. Rows with
+            ' The two-letter value is matched against the CODE column, not ALPHA_CODE. Rows with
             ' LC='J' are not found.
-            sqlSelect &= " WHERE " & DefTbl.CODE_ISO & "='" & alphaCode & "'"
+            sqlSelect &= " WHERE " & DefTbl.CODE_ISO & "='" & EscapeSql(isoCode) & "'"
             sqlSelect &= " AND LC<>'J'"
 
             row = DataLayer.GetSingleStringValue(sqlSelect, Nothing, connectString, Land.pt, "", Nothing)

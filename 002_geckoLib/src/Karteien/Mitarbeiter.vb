@@ -848,9 +848,9 @@ Public Class Mitarbeiter
                 strSql &= " WHERE MODUL='" & SqlText(pModulID) & "'"
                 strSql &= " AND KONTO3 In ('-','--')"
                 Dim dbResult As DbOperationResult = ExecuteSqlCommand(strSql, connectStringDB, pt)
-                ' This error is returned only if no employee is saved below, because that Save
-                ' replaces errMsg.
+                ' This error is returned at once, before any employee is saved.
                 errMsg = dbResult.ErrorMessage
+                If errMsg.Length <> 0 Then Return errMsg
             End If
         End If
 
@@ -1309,7 +1309,7 @@ Public Class Mitarbeiter
             ' an exit date of yesterday. Otherwise, and with "-", it is "0".
             dbValues(10) = "0"
             If Not _austritt = "-" Then
-                If CDate(_austritt) <= Today Then dbValues(10) = "1"
+                If gecko.runtime.Validation.IsDate(_austritt) AndAlso CDate(_austritt) <= Today Then dbValues(10) = "1"
             End If
 
             dbValues(11) = _personalNrLohn
@@ -1324,16 +1324,12 @@ Public Class Mitarbeiter
             dbValues(18) = _saldoKompensation.ToString
             dbValues(19) = _saldoÜberzeit.ToString
 
-            ' Must run before UpdateRow, because it records whether the row existed before this
-            ' save. It is the same check IsExisting uses.
-            Dim addFunction As Boolean = RowIsAdded(cTableName, cols, condition, connectString, pt, False)
-
             Dim dbResult As DbOperationResult = UpdateRow(cTableName, cols, condition,
                                                           dbCols, dbValues,
                                                           vBenutzerID, connectString, pt, False, False)
             Dim msg As String = dbResult.ErrorMessage
-            If addFunction = False And msg.Length = 0 Then
-                ' Runs only when that check was False, the save succeeded, and the exit date is a
+            If msg.Length = 0 Then
+                ' Runs only when the save succeeded and the exit date is a
                 ' valid date; "-" never qualifies. StdZugriff rows whose RESSOURCE equals the ID
                 ' are then deleted.
                 If gecko.runtime.Validation.IsDate(_austritt) Then
@@ -2041,23 +2037,20 @@ Public Class Mitarbeiter
                 If jahre.Count = 0 Then
                     jahre.Add(New KeyValuePair(Of String, String)(currentYear.ToString, currentYear.ToString))
                 Else
-                    ' The callers sort descending. The current year is inserted directly after the
-                    ' first entry whose text is greater than or equal to it. With current year Y
-                    ' and entries Y+1, Y-1 the result is Y+1, Y, Y-1. If every entry is earlier
-                    ' than Y, no entry qualifies and Y is not added.
+                    ' The callers sort descending. The current year is inserted directly before the
+                    ' first entry whose text is less than it. With current year Y and entries Y+1,
+                    ' Y-1 the result is Y+1, Y, Y-1. If every entry is later than Y, Y is added at
+                    ' the end.
                     Dim insertIndex As Integer = 0
                     For Each entry As KeyValuePair(Of String, String) In jahre
                         ' This is a string comparison; it matches numeric order only while all
                         ' years have four digits.
-                        If entry.Key >= currentYear.ToString Then
-                            ' Inserting into a List(Of T) while it is being enumerated works here
-                            ' only because Exit For leaves the loop at once; continuing the loop
-                            ' would throw.
-                            jahre.Insert(insertIndex + 1, New KeyValuePair(Of String, String)(currentYear.ToString, currentYear.ToString))
+                        If entry.Key < currentYear.ToString Then
                             Exit For
                         End If
                         insertIndex += 1
                     Next
+                    jahre.Insert(insertIndex, New KeyValuePair(Of String, String)(currentYear.ToString, currentYear.ToString))
                 End If
             End If
 

@@ -152,6 +152,7 @@ Public Class Parzelle
                     Else
                         strSql &= " WHERE ID='" & SqlText(strID) & "'"
                     End If
+                    strSql &= " AND LC<>'J'"
                     Dim strItemID As String = gecko.runtime.DataLayer.GetSingleStringValue(strSql, Nothing, connectString, pt, "", Nothing)
                     If Not strItemID.Length = 0 Then
                         Return True

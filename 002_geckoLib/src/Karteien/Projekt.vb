@@ -268,6 +268,7 @@ Public Class Projekt
       s1 &= " WHERE WERT='" & Replace(strID_Old, "'", "''") & "'"
       s1 &= " AND REGISTER='Favoriten'"
       s1 &= " AND EINTRAG='StammF'"
+      res = DataLayer.ExecuteSqlCommand(s1, connectString, pt)
 
       ' The Stamm ID changes last, so references have already moved when the master record is
       ' renamed. Only rows of TYP 'F' are touched.

@@ -1150,8 +1150,11 @@ Public Class Strasse
             Dim arrString As String()
             Dim dr As DataRow
 
+            Try
             Do While sr.Peek() > -1
                 myLine = sr.ReadLine
+                ' Blank lines, such as one at the end of the file, are skipped.
+                If myLine.Trim.Length = 0 Then Continue Do
                 arrString = myLine.Split(vbTab)
                 dr = dt.NewRow
                 dr.Item(colName.ESTRID) = arrString(0).Trim
@@ -1171,7 +1174,13 @@ Public Class Strasse
                 dr.Item(colName.STRANR) = arrString(14).Trim
                 dt.Rows.Add(dr)
             Loop
-            sr.Close()
+            Catch ex As Exception
+                If dt IsNot Nothing Then dt.Dispose()
+                result.ErrorMessage = ex.Message.ToString
+                Return result
+            Finally
+                sr.Close()
+            End Try
 
             If dt Is Nothing Then
                 result.ErrorMessage = "DataTable is null"

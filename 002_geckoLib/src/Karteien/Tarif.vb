@@ -101,7 +101,7 @@ Namespace Karteien
             Private _fibukto As String = String.Empty
             Private _verrechnung As String = "V"
             Private _basis As String = "E"
-            Private _vsatz As Single = 0.0
+            Private _vsatz As Decimal = 0D
             Private _mengenEinheit As String = String.Empty
             Private _refKostenart As String = String.Empty
             Private _kostenGruppe As String = String.Empty
@@ -216,7 +216,7 @@ Namespace Karteien
             ''' <summary>
             ''' The getter formats with a group separator and two decimals, e.g. 1234.5 gives
             ''' "1,234.50" under a culture using comma grouping. Non-numeric input in the setter
-            ''' stores 0. The value is held as a Single.
+            ''' stores 0. The value is held as a Decimal.
             ''' </summary>
             Public Property VSATZ() As String
                 Get
@@ -224,9 +224,9 @@ Namespace Karteien
                 End Get
                 Set(ByVal value As String)
                     If Runtime.Check.IsNumeric(value) Then
-                        _vsatz = Convert.ToSingle(value)
+                        _vsatz = Convert.ToDecimal(value)
                     Else
-                        _vsatz = 0.0
+                        _vsatz = 0D
                     End If
                 End Set
             End Property
@@ -305,7 +305,7 @@ Namespace Karteien
                 strSource = Runtime.Check.IsVar(dr.Item("VSATZ"))
                 ' A non-numeric VSATZ leaves the default 0.
                 If Runtime.Check.IsNumeric(strSource) Then
-                    _vsatz = CType(strSource, Single)
+                    _vsatz = CType(strSource, Decimal)
                 End If
 
                 _mengenEinheit = Runtime.Check.IsVar(dr.Item("ME"))

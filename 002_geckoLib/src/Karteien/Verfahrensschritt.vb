@@ -536,6 +536,9 @@ Namespace Karteien
                 cs = New String() {Verfahrensschritt.DefTbl.VERTEILER}
                 vs = New String() {Value}
                 Dim sqlResult As DataLayer.DbOperationResult = DataLayer.UpdateRow(Verfahrensschritt.cTableName, ks, kw, cs, vs, "SYSTEM", connectString, Verfahrensschritt.pt, False, False)
+                If sqlResult.ErrorMessage.Length <> 0 Then
+                    Throw New System.InvalidOperationException("Verteiler konnte in der Datenbank nicht gespeichert werden. " & sqlResult.ErrorMessage)
+                End If
             End Set
         End Property
 

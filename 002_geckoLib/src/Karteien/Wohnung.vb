@@ -751,13 +751,17 @@ Public Class Wohnung
     ''' The entrance, floor code and padded apartment number are joined into one sortable number.
     ''' For example, entrance "1", floor "3102" and number "5" give "01"+"3102"+"005", which is
     ''' 13102005. With an empty floor the same input gives 1005, so rows without a floor sort before
-    ''' rows with one. Text that is not numeric makes Convert.ToInt64 throw.
+    ''' rows with one. Text that is not numeric gives Int64.MaxValue, so such rows sort last.
     ''' </summary>
     Public Shared Function GetSortNumber(eingangsNr As String, wohnungsNr As String, stockwerk As String) As Int64
         Dim strNumber As String
         strNumber = eingangsNr.PadLeft(2, "0"c) & stockwerk & wohnungsNr.PadLeft(3, "0"c)
 
-        Return Convert.ToInt64(strNumber)
+        Dim sortNumber As Int64
+        If Int64.TryParse(strNumber, sortNumber) Then
+            Return sortNumber
+        End If
+        Return Int64.MaxValue
     End Function
 
     ''' <summary>

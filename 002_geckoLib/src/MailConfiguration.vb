@@ -392,12 +392,18 @@ Public Class MailVersand
             Dim vIDFeld As String() = {"ID"}
             Dim vIDValue As String()
             Dim pDbResult As Global.gecko.runtime.DataLayer.DbOperationResult
+            Dim vDatum As Date
 
             If _id.Length = 0 Then
                 _id = Global.gecko.runtime.FormatValue.NewGUID
             End If
 
-            If Not Global.gecko.runtime.Validation.IsDate(_datum) Then _datum = Date.Today.ToString("dd.MM.yyyy")
+            If Not Global.gecko.runtime.Validation.IsDate(_datum) Then
+                vDatum = Date.Today
+                _datum = vDatum.ToString("dd.MM.yyyy")
+            Else
+                vDatum = Convert.ToDateTime(_datum)
+            End If
             ' Example: a 3500-character body is stored as its first 3000 characters.
             If _body.Length > 3000 Then
                 _body = _body.Substring(0, 3000)
@@ -422,7 +428,7 @@ Public Class MailVersand
             vFV(2) = _datum
             ' DATSORT repeats DATUM as yyyy.MM.dd (year first instead of day first). Its text
             ' order then equals date order, which is what the ORDER BY clauses rely on.
-            vFV(3) = Convert.ToDateTime(_datum).ToString("yyyy.MM.dd")
+            vFV(3) = vDatum.ToString("yyyy.MM.dd")
             vFV(4) = _mailFrom
             vFV(5) = _mailTo
             vFV(6) = _subject

@@ -325,9 +325,11 @@ Public Class DB
                                 Dim monat As String = gecko.lib.Runtime.Extrakt.Datum(strGebdatum, "m")
                                 Try
                                     ' The birthday is rebuilt in the current year from day and
-                                    ' month only. If CDate fails, for example for 29.02 in a year
+                                    ' month only, or in the next year when it has already passed.
+                                    ' If CDate fails, for example for 29.02 in a year
                                     ' without that day, the Catch below skips the person silently.
                                     Dim datumGeb As Date = CDate(tag & "." & monat & "." & Date.Today.Year)
+                                    If datumGeb < Date.Today Then datumGeb = datumGeb.AddYears(1)
                                     If datumGeb >= Date.Today Then
                                         ' On the day itself, staff (TYP "I") are always listed.
                                         ' Everyone else is listed only at 50, 60, 70, 80, 90 or
@@ -374,11 +376,11 @@ Public Class DB
                                             If strEmail.Length <> 0 Then
                                                 Dim htmlString As String = "<a href=" & """" & "mailto:" & strEmail
                                                 htmlString &= "?subject=Alles Gute zum Geburtstag" & """" & " target='_blank' title='Gratuliere dieser Person'>"
-                                                htmlString &= strBEZ & strAlter
+                                                htmlString &= System.Net.WebUtility.HtmlEncode(strBEZ) & strAlter
                                                 htmlString &= "</a>"
                                                 row(0) = htmlString
                                             Else
-                                                row(0) = strBEZ & strAlter
+                                                row(0) = System.Net.WebUtility.HtmlEncode(strBEZ) & strAlter
                                             End If
                                         End If
                                         dt.Rows.Add(row)
@@ -424,23 +426,14 @@ Public Class DB
                 For Each rw As DataRow In dt.Rows
                     strVon = gecko.lib.Runtime.Check.IsVar(rw("GULTIGVON"))
                     strBis = gecko.lib.Runtime.Check.IsVar(rw("GULTIGBIS"))
-                    ' Without a date, the first row whose start lies before today or whose end
-                    ' lies after today is taken. Bounds equal to today do not count, and a row
-                    ' with neither date set gives 0.
+                    ' Without a date, the first row valid today is taken. Empty bounds count as
+                    ' open, and today itself is valid on both ends.
                     If strDatumPer.Length = 0 Then    '-- kein Datum angegeben; nur gültige ausgeben
-                        If gecko.lib.Runtime.Check.IsDate(strVon) Then
-                            If CDate(strVon) < Date.Today Then
-                                ' strDatumPer is passed on empty, so AnsatzFetchValue does not
-                                ' consult the dated role rates in this branch.
-                                dValue = AnsatzFetchValue(rw, "ANSATZ", strDatumPer, connectString)
-                                Exit For
-                            End If
-                        End If
-                        If gecko.lib.Runtime.Check.IsDate(strBis) Then
-                            If CDate(strBis) > Date.Today Then
-                                dValue = AnsatzFetchValue(rw, "ANSATZ", strDatumPer, connectString)
-                                Exit For
-                            End If
+                        If gecko.lib.Runtime.Check.StammSatzIsValid(strVon, strBis, "") Then
+                            ' strDatumPer is passed on empty, so AnsatzFetchValue does not
+                            ' consult the dated role rates in this branch.
+                            dValue = AnsatzFetchValue(rw, "ANSATZ", strDatumPer, connectString)
+                            Exit For
                         End If
                     Else
                         ' With a date, the first valid row is taken and later rows are ignored, so
@@ -486,19 +479,11 @@ Public Class DB
                     strBis = gecko.lib.Runtime.Check.IsVar(rw("GULTIGBIS"))
                     If strDatumPer.Length = 0 Then
                         '-- kein Datum angegeben; nur gültige ausgeben
-                        If gecko.lib.Runtime.Check.IsDate(strVon) Then
-                            If CDate(strVon) < Date.Today Then
-                                ' "ANSATZ2" is the per-page column in Org_RolleAnsatz.
-                                ' AnsatzStunde passes "ANSATZ" for the hourly one.
-                                dValue = AnsatzFetchValue(rw, "ANSATZ2", strDatumPer, connectString)
-                                Exit For
-                            End If
-                        End If
-                        If gecko.lib.Runtime.Check.IsDate(strBis) Then
-                            If CDate(strBis) > Date.Today Then
-                                dValue = AnsatzFetchValue(rw, "ANSATZ2", strDatumPer, connectString)
-                                Exit For
-                            End If
+                        If gecko.lib.Runtime.Check.StammSatzIsValid(strVon, strBis, "") Then
+                            ' "ANSATZ2" is the per-page column in Org_RolleAnsatz.
+                            ' AnsatzStunde passes "ANSATZ" for the hourly one.
+                            dValue = AnsatzFetchValue(rw, "ANSATZ2", strDatumPer, connectString)
+                            Exit For
                         End If
                     Else
                         If gecko.lib.Runtime.Check.StammSatzIsValid(strVon, strBis, strDatumPer) Then
@@ -593,17 +578,9 @@ Public Class DB
                     strVon = gecko.lib.Runtime.Check.IsVar(rw("GULTIGVON"))
                     strBis = gecko.lib.Runtime.Check.IsVar(rw("GULTIGBIS"))
                     If strDatumPer.Length = 0 Then    '-- kein Datum angegeben; nur gültige ausgeben
-                        If gecko.lib.Runtime.Check.IsDate(strVon) Then
-                            If CDate(strVon) < Date.Today Then
-                                strValue = gecko.lib.Runtime.Check.IsVar(rw("BEZ"))
-                                Exit For
-                            End If
-                        End If
-                        If gecko.lib.Runtime.Check.IsDate(strBis) Then
-                            If CDate(strBis) > Date.Today Then
-                                strValue = gecko.lib.Runtime.Check.IsVar(rw("BEZ"))
-                                Exit For
-                            End If
+                        If gecko.lib.Runtime.Check.StammSatzIsValid(strVon, strBis, "") Then
+                            strValue = gecko.lib.Runtime.Check.IsVar(rw("BEZ"))
+                            Exit For
                         End If
                     Else
                         ' Same selection rules as AnsatzStunde, but returns the role name instead

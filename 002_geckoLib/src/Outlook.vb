@@ -176,7 +176,7 @@ Public Class Outlook
             If (vFolderID = m_olFolderContacts) Then
                 ' The comparison is by text, so filter "M" matches last names from "M" onward,
                 ' such as "Meier" and "Zurbriggen".
-                strOlFilter = "[LastName] >= '" & strFilter & "'"
+                strOlFilter = "[LastName] >= '" & strFilter.Replace("'", "''") & "'"
             ElseIf vFolderID = m_olFolderCalendar Then
                 Dim s_tmp As String
                 ' The upper bound is today in dd.MM.yyyy format, so the calendar range runs from
@@ -193,7 +193,7 @@ Public Class Outlook
         End If
 
         ' Reset der Folder, sonst ist der Iterator nicht auf NULL (bug)
-        colFolderItems = objFolder.items
+        colFolderItems = If(strFilter.Length <> 0, objFolder.Items.Restrict(strOlFilter), objFolder.items)
 
         ' Und die Items zurückgeben
         Return colFolderItems

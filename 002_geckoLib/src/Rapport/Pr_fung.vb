@@ -206,7 +206,8 @@ Namespace Rapport
                 Return pResult
             End If
             ' Normalised to dd.MM.yyyy. IsDate and CDate parse with the current culture.
-            pItem.BuchDatum = CDate(pItem.BuchDatum).ToString("dd.MM.yyyy")
+            Dim buchDatum As Date = CDate(pItem.BuchDatum)
+            pItem.BuchDatum = buchDatum.ToString("dd.MM.yyyy")
 
             'DatumBis
             Dim bIsSerien As Boolean = False
@@ -218,15 +219,15 @@ Namespace Rapport
             End If
 
             If bIsSerien Then
+                Dim datumBis As Date
                 If IsDate(pDatumBis) Then
-                    pDatumBis = CDate(pDatumBis).ToString("dd.MM.yyyy")
+                    datumBis = CDate(pDatumBis)
+                    pDatumBis = datumBis.ToString("dd.MM.yyyy")
                 Else
                     pResult.ErrorMessage = "Datum BIS nicht korrekt."
                     Return pResult
                 End If
 
-                Dim buchDatum As Date = CDate(pItem.BuchDatum)
-                Dim datumBis As Date = CDate(pDatumBis)
                 If datumBis < buchDatum Then
                     pResult.ErrorMessage = "Datum BIS muss nach " & buchDatum.ToString("dd.MM.yyyy") & " liegen."
                     Return pResult

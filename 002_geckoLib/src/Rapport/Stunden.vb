@@ -342,10 +342,10 @@ Public Class Stunden
                 isoverNight = True
             End If
 
-            If (bisTime > vonTime) Then
+            If (bisTime > vonTime Or isoverNight) Then
                 Dim isMatch As Boolean = False
                 If isoverNight Then
-                    If (thisDate >= vonTime And thisDate < CDate("24:00")) Then
+                    If (thisDate >= vonTime Or thisDate < bisTime) Then
                         isMatch = True
                     End If
                 Else

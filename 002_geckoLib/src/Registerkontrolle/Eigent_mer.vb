@@ -64,7 +64,7 @@ Public Class Eigentümer
     ' column.
     filter = "PendenzAdrParz.BEREICH='" & Replace(fallBereichID, "'", "''") & "'"
     filter &= " And PendenzAdrParz.FALLID='" & Replace(fallID, "'", "''") & "'"
-    filter &= " And PendenzAdrParz.ZNR='" & Replace(fallZNR, "'", "''") & "'"
+    filter &= " And PendenzAdrParz.ZNR='" & Replace(fallZNR.PadLeft(2, "0"), "'", "''") & "'"
     filter &= " And PendenzAdrParz.TYP='" & Replace(pGruppe, "'", "''") & "'"
     items.Read(filter, "", connectString)
     For Each item In items.List

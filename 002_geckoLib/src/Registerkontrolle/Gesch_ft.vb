@@ -1052,7 +1052,7 @@ Public Class Geschäft
             strSQL += " Set INFO6 = " & CStr(betrag)
         Else
             strSQL += " Set INFO6 = 0"
-            strSQL += ", INFO5='" & strBEZ & "'"
+            strSQL += ", INFO5='" & strBEZ.Replace("'", "''") & "'"
         End If
         strSQL += " Where BEREICH='" & bereichID & "'"
         strSQL += " And ID='" & fallID & "'"
@@ -2077,9 +2077,9 @@ Public Class Geschäft
             strValue(10) = _info3
             strValue(11) = _info4
             strValue(12) = _info5
-            strValue(13) = _info6.ToString("#,##0.00")
-            strValue(14) = _info7.ToString("#,##0.00")
-            strValue(15) = _info8.ToString("#,##0.00")
+            strValue(13) = _info6.ToString("0.00")
+            strValue(14) = _info7.ToString("0.00")
+            strValue(15) = _info8.ToString("0.00")
             strValue(16) = _info9
             strValue(17) = _info10
 

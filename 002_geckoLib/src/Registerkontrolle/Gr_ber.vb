@@ -186,6 +186,7 @@ Public Class Gräber
 				If grabID.Length = 0 Then
 					Return ""
 				End If
+				pGrabID = grabID
 			End If
 		End If
 
@@ -242,8 +243,8 @@ Public Class Gräber
 
 		whereFelder = New String() {DefTbl.FALLID, DefTbl.ZNR, DefTbl.GRAB_ID}
 		whereWerte = New String() {pFallID, pFallZNR, pGrabID}
-		' The delete matches FALLID, ZNR and pGrabID exactly as passed. grabNr only drives the
-		' burial checks above.
+		' The delete matches FALLID, ZNR and pGrabID, or the grave ID found through the address
+		' when pGrabID was empty. grabNr only drives the burial checks above.
 		errMsg = Db.RecDel(mTable, whereFelder, whereWerte, connectString)
 
 		Return errMsg

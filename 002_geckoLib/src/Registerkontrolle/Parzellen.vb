@@ -144,6 +144,12 @@ Public Class Parzellen
             End If
         Next
 
+        If updateStammblatt = True Then
+            'update Dossier (Stammblatt):
+            s = DoUpdateStammblatt(sbereichID, sfallID, sfallZNR, connectString)
+            If s.Length Then Return s
+        End If
+
         Return String.Empty
     End Function
     Public Shared Function Delete(ByVal bereichID As String, ByVal fallID As String, ByVal fallZNR As String, ByVal parzelleNr As String, ByVal updateStammblatt As Boolean, ByVal connectString As String) As String
@@ -178,6 +184,7 @@ Public Class Parzellen
 
         Dim info As String = String.Empty
         Dim al As ArrayList = GetParzellen(bereichID, fallID, fallZNR, connectString)
+        If al Is Nothing Then Return "Parzellen konnten nicht gelesen werden"
         If al.Count = 1 Then
             info = Runtime.Check.IsVar(al.Item(0))
             Dim s As String = Karteien.Parzelle.Objektadresse(Runtime.Check.IsVar(al.Item(0)), False, connectString)
@@ -189,6 +196,8 @@ Public Class Parzellen
                 info &= Runtime.Check.IsVar(al.Item(i)) & ","
             Next
             info = info.Substring(0, info.Length - 1)
+        Else
+            info = "-"
         End If
 
         If info.Length Then

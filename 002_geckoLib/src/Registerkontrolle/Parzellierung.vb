@@ -13,7 +13,7 @@ Public Class Parzellierung
         sSql &= " From PendenzParzMut"
         sSql &= " Where BEREICH='HSV'"
         sSql &= " And FALLID='" & SqlText(fallID) & "'"
-        sSql &= " And ZNR='" & SqlText(fallZNR) & "'"
+        sSql &= " And ZNR='" & SqlText(fallZNR).PadLeft(2, "0"c) & "'"
         sSql &= " And ID='" & SqlText(pParzelleTop) & "'"
         sSql &= " Order By ID2"
 

@@ -469,7 +469,7 @@ Public Class Check
         vCon = vConnectString.ToUpper
 
         If Not vCon.Contains("PROVIDER") Then
-            If Not vCon.Contains("DNS") Then
+            If Not vCon.Contains("DSN") Then
                 Return True
             End If
         End If
@@ -538,11 +538,13 @@ Public Class Check
 
         Select Case tagNr
             Case 1, 11
-                Try
-                    Dim d1 As Double = Convert.ToDouble(value)
-                Catch ex As Exception
-                    Return "Nur Zahlen möglich." & deli & "Eingabe '" & value & "' nicht gültig."
-                End Try
+                If value.Trim <> "" Then
+                    Try
+                        Dim d1 As Double = Convert.ToDouble(value)
+                    Catch ex As Exception
+                        Return "Nur Zahlen möglich." & deli & "Eingabe '" & value & "' nicht gültig."
+                    End Try
+                End If
             Case 2, 12
                 ' Only reachable for tag 12, since tag 2 already returned on empty input. Empty
                 ' input therefore gets the "ohne 0" message.

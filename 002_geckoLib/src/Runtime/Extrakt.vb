@@ -216,6 +216,9 @@ Namespace Runtime
             ' in the order SQL Server, MySQL, XML, other.
             If sqlServerIsUsed Or IsSqlServer(connectString) Then
                 vDummy = QueryTag(connectString, "Data Source").Trim
+                If vDummy.Length = 0 Then
+                    vDummy = QueryTag(connectString, "Server").Trim
+                End If
                 ' With "Data Source =x", QueryTag skips the space instead of "=", so a leading "="
                 ' can be left over. Text following that "=" is not trimmed again.
                 If vDummy.StartsWith("=") Then

@@ -132,7 +132,11 @@ Public Class Umgebung
         End If
         'es wird geprüft, ob das zu ersetzende Dokument bereits existiert
         Dim aFiles As String() = System.IO.Directory.GetFiles(aNewDir, aFileName & "*" & aExtension)
-        Return aNewDir & aFileName & "(" & aFiles.Length.ToString & ")." & aExtension
+        Dim aNr As Integer = aFiles.Length
+        While FileExists(aNewDir & aFileName & "(" & aNr.ToString & ")." & aExtension)
+            aNr += 1
+        End While
+        Return aNewDir & aFileName & "(" & aNr.ToString & ")." & aExtension
     End Function
     Public Shared Function GetPrivateINIString(ByVal strCategory As String, ByVal strItem As String, ByVal strDefault As String,
                                                Optional ByVal strFileName As String = "") As String
@@ -319,7 +323,10 @@ Public Class Umgebung
         End If
         Try
             ' Formatted as dd.MM.yyyy, and any error leaves "".
-            sResult = System.IO.File.GetLastWriteTime(pFile).ToString("dd.MM.yyyy")
+            Dim aDate As Date = System.IO.File.GetLastWriteTime(pFile)
+            If aDate <> DateTime.FromFileTime(0) Then
+                sResult = aDate.ToString("dd.MM.yyyy")
+            End If
         Catch ex As Exception
 
         End Try
@@ -900,7 +907,7 @@ Public Class Umgebung
             Dim aRegKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(comKey, True)
             ' A missing key is created first and then opened again for writing.
             If aRegKey Is Nothing Then
-                Microsoft.Win32.Registry.CurrentUser.CreateSubKey(comKey)
+                Microsoft.Win32.Registry.CurrentUser.CreateSubKey(comKey).Close()
                 aRegKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(comKey, True)
             End If
             ' Stored as a string value, replacing any earlier value of the same name.

@@ -108,6 +108,7 @@ Namespace Schlüssel
             Select Case _personType
               Case PersonTypeCd.Mieter
                 Dim err As String = Karteien.GebZuweisung.SetMieter(_personID, _keyID, benutzerID, connectString)
+                If Not String.IsNullOrEmpty(err) Then Return err
             End Select
           End If
         End If

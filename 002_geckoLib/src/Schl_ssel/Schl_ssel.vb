@@ -174,6 +174,7 @@ Public Class Schlüssel
     ' Only keys with status Vorhanden count as stock, so the optional status column can only carry
     ' that value.
     pSql &= " WHERE KeyNr.STATUS='" & StatusCd.Vorhanden & "'"
+    pSql &= " And KeyNr.LC<>'J'"
     If schliessplanID.Length <> 0 Then pSql &= " And KeyNr.PLANID='" & SqlText(schliessplanID) & "'"
     pSql &= " GROUP BY KeyNr.FACHNR, KeyNr.BEZ"
     pSql &= ", KeyPlan.BEZ, KeyPlan.PLANNR"
@@ -275,6 +276,7 @@ Public Class Schlüssel
       Dim i As Integer = 0
       For i = 0 To cSchrankfächer.Count - 1
         Dim nItem As String = Format.ToString(cSchrankfächer(i))
+        If CInt(nItem) < y Then Continue For
         ' The comparison only finds gaps if GetSchrankfächer returns distinct numbers in ascending
         ' order.
         If CInt(nItem) <> y Then

@@ -469,7 +469,8 @@ Namespace Sicherheit
             End If
 
             'markieren tabelie MyInternCode
-            strError = ChangeValueInternCode(currentUserMail, "-", connectString)
+            strError = ""
+            If currentUserMail.Length <> 0 Then strError = ChangeValueInternCode(currentUserMail, "-", connectString)
             If strError.Length <> 0 Then
                 result(0) = currentUserMail & " konnte in der Tabelle MyInternCode nicht auf Leer gestellt werden."
                 result(1) = strError
@@ -483,15 +484,17 @@ Namespace Sicherheit
                 Dim colNames As String() = {"GRUPPE2", "URL"}
                 For i As Integer = 0 To colNames.Length - 1
                     '#1
-                    sql = "UPDATE Stamm"
-                    sql &= " SET " & colNames(i) & "='-'"
-                    sql &= " WHERE " & colNames(i) & "='" & SqlValue(currentUserMail) & "'"
-                    sql &= " And TYP='M'"
-                    dbResult = gecko.runtime.DataLayer.ExecuteSqlCommand(sql, connectString, pt)
-                    If dbResult.ErrorMessage.Length <> 0 Then
-                        result(0) = currentUserMail & " konnte in der Tabelle Stamm nicht auf Leer gestellt werden."
-                        result(1) = dbResult.ErrorMessage
-                        Return result
+                    If currentUserMail.Length <> 0 Then
+                        sql = "UPDATE Stamm"
+                        sql &= " SET " & colNames(i) & "='-'"
+                        sql &= " WHERE " & colNames(i) & "='" & SqlValue(currentUserMail) & "'"
+                        sql &= " And TYP='M'"
+                        dbResult = gecko.runtime.DataLayer.ExecuteSqlCommand(sql, connectString, pt)
+                        If dbResult.ErrorMessage.Length <> 0 Then
+                            result(0) = currentUserMail & " konnte in der Tabelle Stamm nicht auf Leer gestellt werden."
+                            result(1) = dbResult.ErrorMessage
+                            Return result
+                        End If
                     End If
                     ' The name pass is skipped when no name was found, so the query never matches
                     ' cells that hold an empty string.
@@ -514,13 +517,15 @@ Namespace Sicherheit
             Dim sql1 As String
             If gecko.runtime.DataLayer.DbTableExists("Settings", connectString, pt, "LC") Then
                 '#1
-                sql1 = "DELETE FROM Settings"
-                sql1 &= " WHERE ANWENDER='" & SqlValue(currentUserMail) & "'"
-                dbResult = gecko.runtime.DataLayer.ExecuteSqlCommand(sql1, connectString, pt)
-                If dbResult.ErrorMessage.Length <> 0 Then
-                    result(0) = currentUserMail & " konnte in der Tabelle Settings nicht gelöscht werden."
-                    result(1) = dbResult.ErrorMessage
-                    Return result
+                If currentUserMail.Length <> 0 Then
+                    sql1 = "DELETE FROM Settings"
+                    sql1 &= " WHERE ANWENDER='" & SqlValue(currentUserMail) & "'"
+                    dbResult = gecko.runtime.DataLayer.ExecuteSqlCommand(sql1, connectString, pt)
+                    If dbResult.ErrorMessage.Length <> 0 Then
+                        result(0) = currentUserMail & " konnte in der Tabelle Settings nicht gelöscht werden."
+                        result(1) = dbResult.ErrorMessage
+                        Return result
+                    End If
                 End If
                 If Not isForWindowsClient And currentUserName.Length <> 0 Then
                     sql1 = "DELETE FROM Settings"
@@ -538,13 +543,15 @@ Namespace Sicherheit
             '#2
 
             If gecko.runtime.DataLayer.DbTableExists("QmsPendenz", connectString, pt, "LC") Then
-                sql1 = "DELETE FROM QmsPendenz"
-                sql1 &= " WHERE RESSOURCE='" & SqlValue(currentUserMail) & "'"
-                dbResult = gecko.runtime.DataLayer.ExecuteSqlCommand(sql1, connectString, pt)
-                If dbResult.ErrorMessage.Length <> 0 Then
-                    result(0) = currentUserMail & " konnte in der Tabelle QmsPendenz nicht gelöscht werden."
-                    result(1) = dbResult.ErrorMessage
-                    Return result
+                If currentUserMail.Length <> 0 Then
+                    sql1 = "DELETE FROM QmsPendenz"
+                    sql1 &= " WHERE RESSOURCE='" & SqlValue(currentUserMail) & "'"
+                    dbResult = gecko.runtime.DataLayer.ExecuteSqlCommand(sql1, connectString, pt)
+                    If dbResult.ErrorMessage.Length <> 0 Then
+                        result(0) = currentUserMail & " konnte in der Tabelle QmsPendenz nicht gelöscht werden."
+                        result(1) = dbResult.ErrorMessage
+                        Return result
+                    End If
                 End If
                 If Not isForWindowsClient And currentUserName.Length <> 0 Then
                     sql1 = "DELETE FROM QmsPendenz"
@@ -564,14 +571,16 @@ Namespace Sicherheit
                     Dim tabname As String = tableszugriff(i)
                     Dim cols() As String = {"RESSOURCE", "ID"}
                     For c As Integer = 0 To cols.Length - 1
-                        sql1 = "DELETE FROM " & tabname
-                        sql1 &= " WHERE " & cols(c) & "='" & SqlValue(currentUserMail) & "'"
+                        If currentUserMail.Length <> 0 Then
+                            sql1 = "DELETE FROM " & tabname
+                            sql1 &= " WHERE " & cols(c) & "='" & SqlValue(currentUserMail) & "'"
 
-                        dbResult = gecko.runtime.DataLayer.ExecuteSqlCommand(sql1, connectString, pt)
-                        If dbResult.ErrorMessage.Length <> 0 Then
-                            result(0) = currentUserMail & " konnte in der Tabelle " & tabname & " auf Spalte " & cols(c) & " nicht gelöscht werden."
-                            result(1) = dbResult.ErrorMessage
-                            Return result
+                            dbResult = gecko.runtime.DataLayer.ExecuteSqlCommand(sql1, connectString, pt)
+                            If dbResult.ErrorMessage.Length <> 0 Then
+                                result(0) = currentUserMail & " konnte in der Tabelle " & tabname & " auf Spalte " & cols(c) & " nicht gelöscht werden."
+                                result(1) = dbResult.ErrorMessage
+                                Return result
+                            End If
                         End If
                         If Not isForWindowsClient And currentUserName.Length <> 0 Then
                             sql1 = "DELETE FROM " & tabname
@@ -931,6 +940,7 @@ Namespace Sicherheit
                     ' roles, RoleID plus UserID for user roles, ACCOUNT plus UserID plus
                     ' FriendUserID for user accounts, and ID for the other tables.
                     For i As Integer = 0 To tbl.Length - 1
+                        If dsUserLight.Tables(tbl(i)) Is Nothing OrElse dsTbls.Tables(tbl(i)) Is Nothing Then Continue For
                         Dim r As DataRow
                         For Each r In dsUserLight.Tables(tbl(i)).Rows
                             Dim strFilter As String

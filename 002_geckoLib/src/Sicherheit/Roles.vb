@@ -198,6 +198,9 @@ Namespace Sicherheit
                 values(1) = userId
                 r = DataLayer.AddRow("Portal_UserRoles", fields, values, "SYSTEM", connect, pt, False)
             End If
+            If r.ErrorMessage.Length() <> 0 Then
+                Throw New System.Exception(r.ErrorMessage)
+            End If
         End Sub
 
         ''' <summary>

@@ -26,14 +26,15 @@ Public Class Allgemein
     Dim strSql As String
 
     If Runtime.Check.IsOracle(connectString) Then
-      strSql = "SELECT DDATEXP FROM sh_Dossier"
+      strSql = "SELECT DDATEXP FROM (SELECT DDATEXP FROM sh_Dossier"
+      strSql += " WHERE LC<>'J'"
+      strSql += " ORDER BY JAHR Desc)"
       strSql += " WHERE ROWNUM<10"
-      strSql += " And LC<>'J'"
     Else
       strSql = "SELECT TOP 10 DDATEXP FROM sh_Dossier"
       strSql += " WHERE LC<>'J'"
+      strSql += " ORDER BY JAHR Desc"
     End If
-    strSql += " ORDER BY JAHR Desc"
 
     arr = Data.Db.LoadDataArray(strSql, connectString)
     If arr Is Nothing = False Then

@@ -450,7 +450,7 @@ Public Class Buchhaltung
 			' The target year must lie before the current year. With current year Y, fromYear can
 			' be at most Y - 2.
 			If toYear >= Date.Today.Year Then
-				msg = "Wähle ein Jahr vor " & (toYear - 2).ToString & "."
+				msg = "Wähle ein Jahr vor " & (Date.Today.Year - 1).ToString & "."
 				Return msg
 			End If
 			' modify

@@ -346,7 +346,7 @@ Public Class Person
                             nextNr = CType(coll.Item(i), Integer)
                         End If
                     Next
-                    If nextNr = anzPers Then
+                    If nextNr = coll.Count Then
                         nextNr += 1
                     Else
                         For i As Integer = 0 To available.Length - 1
@@ -1825,7 +1825,7 @@ Public Class Person
 
             _wohnhaftInGemeindeSeit = Check.IsVar(dr("IN_GEMEINDE_SEIT"))
             If Check.IsDate(_wohnhaftInGemeindeSeit) Then
-                If Date.Today.Year - CType(_wohnhaftInGemeindeSeit, Date).Year >= 2 Then _wohnhaftInGemeinde2Jahre = True
+                If CType(_wohnhaftInGemeindeSeit, Date).AddYears(2) <= Date.Today Then _wohnhaftInGemeinde2Jahre = True
             End If
             _zuzugInGemeindeAusGemeinde = Check.IsVar(dr("ZUZUG_GEM_GEMEINDE_ID"))
             _zuzugInGemeindeAusLandID = Check.IsVar(dr("ZUZUG_GEM_GEMEINDE_LAND"))
@@ -1833,7 +1833,7 @@ Public Class Person
             If Check.IsVar(dr("IM_KANTON")) = "1" Then _wohnhaftImKanton2Jahre = True
             _wohnhaftImKantonSeit = Check.IsVar(dr("IM_KANTON_SEIT"))
             If Check.IsDate(_wohnhaftImKantonSeit) Then
-                If Date.Today.Year - CType(_wohnhaftImKantonSeit, Date).Year >= 2 Then _wohnhaftImKanton2Jahre = True
+                If CType(_wohnhaftImKantonSeit, Date).AddYears(2) <= Date.Today Then _wohnhaftImKanton2Jahre = True
             End If
             _zuzugInKantonAusKantonOrLand = Check.IsVar(dr("ZUZUG_KANT_KANTON"))
 

@@ -202,15 +202,6 @@ Public Class Presento
             strDatumBisAccess = strJahr & "." & CInt(strMonat).ToString & "." & CInt(strTagBis).ToString
         End If
 
-        ' Existing ZeitKarte rows in the window are removed first, so running the import again
-        ' replaces stamps instead of adding them. If the delete fails, nothing is imported.
-        strSQL = "DELETE FROM ZeitKarte"
-        strSQL &= " WHERE RESSOURCE='" & m_strMitarbeiterID.Replace("'", "''") & "'"
-        strSQL &= " AND DATSORT>='" & strDatumVon & "'"
-        strSQL &= " AND DATSORT<='" & strDatumBis & "'"
-        strHelp = gecko.lib.Data.Db.DbsExecuteNoneQuery(strSQL, m_strConnectDest)
-        If strHelp.Length <> 0 Then Return strHelp
-
         strSQL = "SELECT DATUM, ZEIT, STMTYP, STMCODE"
         strSQL &= " FROM " & mstrTableStempelung
         ' In Presento-Struktur steht PERSNR unterschiedlich zu GECKO auch für PERSONALNR
@@ -232,9 +223,19 @@ Public Class Presento
 
         If dt Is Nothing Then Return "Abfragefehler in SQL Select Command."
 
+        ' Existing ZeitKarte rows in the window are removed first, so running the import again
+        ' replaces stamps instead of adding them. If the delete fails, nothing is imported.
+        strSQL = "DELETE FROM ZeitKarte"
+        strSQL &= " WHERE RESSOURCE='" & m_strMitarbeiterID.Replace("'", "''") & "'"
+        strSQL &= " AND DATSORT>='" & strDatumVon & "'"
+        strSQL &= " AND DATSORT<='" & strDatumBis & "'"
+        strHelp = gecko.lib.Data.Db.DbsExecuteNoneQuery(strSQL, m_strConnectDest)
+        If strHelp.Length <> 0 Then Return strHelp
+
         Dim strDatumCheck As String = String.Empty
 
         strHelp = String.Empty
+        Dim strFehler As String = String.Empty
         For Each dr As DataRow In dt.Rows
 
             strDatum = gecko.lib.Runtime.Check.IsVar(dr("DATUM"))
@@ -330,11 +331,13 @@ Public Class Presento
                         If strHelp.Length <> 0 Then Exit For
                     End If
                 Next
+                If strHelp.Length <> 0 Then strFehler = strHelp
             End If
             ' Marks the date as handled so its remaining rows are skipped.
             strDatumCheck = strDatum
         Next
 
+        If strHelp.Length = 0 Then Return strFehler
         Return strHelp
 
     End Function
@@ -342,8 +345,8 @@ Public Class Presento
     ''' <summary>
     ''' Books an absence code onto the account mapped in ObjektDef. A missing mapping or Bereich, a
     ''' non-integer number or code, a code not mapped exactly once, or an empty account all return
-    ''' an empty string, so the absence is silently skipped. The only reported error is more than
-    ''' one existing record.
+    ''' an empty string, so the absence is silently skipped. The only reported errors are more than
+    ''' one existing record and a failed save.
     ''' </summary>
     Private Shared Function VerarbeiteAbwesenheiten(ByVal strPersonalNr As String, ByVal strDatum As String,
                                                     ByVal strSTM_Code As String) As String
@@ -452,6 +455,7 @@ Public Class Presento
                         r.Menge = singleValue.ToString("#.##")
                     End If
                     Dim strResult As String = r.Save(m_strBenutzerID, m_strConnectDest, "")
+                    If strResult.Length <> 0 Then Return strResult
                 End If
             Next
         End If

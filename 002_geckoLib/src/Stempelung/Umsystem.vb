@@ -389,7 +389,7 @@ Namespace Stempelung
                 _oItem.Menge = sngMenge.ToString("#.##")
             End If
             Dim _cZeit As String = _oItem.Save(m_strBenutzerID, m_strConnectDest, "")
-            Return String.Empty
+            Return _cZeit
         End Function
 
 

@@ -31,6 +31,7 @@ Public Class GRAVIS
     Private m_geckoParamsBako As Karteien.Mandant.CurrentParameter
     Private m_ArrayParzelleID As List(Of String)
     Private m_InRangeParzelleID As String = ""
+    Private m_ErrorBerechtigte As String = ""
 
     Private mTableGrundstücke As DataTable = Nothing
     Private mTableEigentümer As DataTable = Nothing    'Eigentumsverhaeltnis.RechtPerson
@@ -184,9 +185,10 @@ Public Class GRAVIS
             '-------------------------------------------------------------------------
             Dim sFilter = "betroffenesGrundstueck='" & uid & "'"
             Dim foundRows_Berechtigte As DataRow() = mTableEigentümer.Select(sFilter)
-            ' Neither branch returns an error. A failure inside only stops the owners of this
-            ' parcel, and the loop goes on with the next one. With no RechtPerson row, the parcel
+            ' Neither branch returns an error directly. A failure inside is kept in
+            ' m_ErrorBerechtigte and ends the import after this parcel. With no RechtPerson row, the parcel
             ' is owned only through rights of other parcels, which are followed recursively.
+            m_ErrorBerechtigte = ""
             If foundRows_Berechtigte.Length = 0 Then
                 '> für den Fall, wo nur Miteigentumsbeteilung aber kein Besitzer
                 '------------------------------------------------------------------
@@ -197,6 +199,9 @@ Public Class GRAVIS
                 '> Besitzer erfassen
                 '-------------------------------------------------------------------------
                 Call CollectBerechtigte(parzID, foundRows_Berechtigte)
+            End If
+            If m_ErrorBerechtigte.Length <> 0 Then
+                Return m_ErrorBerechtigte
             End If
 
         Next
@@ -465,9 +470,8 @@ Public Class GRAVIS
                 Dim parzID_Untergeordnet As String = sColumn_ParzID
                 If Me.m_geckoParamsBako.BakoParzelleIdExtend = True Then
                     If sColumn_Kreis.Length = 0 Or sColumn_Kreis = "0" Then
-                        ' This is Return rather than Continue. A parcel without Kreis here ends
-                        ' processing of all remaining rights at this level, not just this row.
-                        Return
+                        ' A parcel without Kreis here is skipped, as in the main loop.
+                        Continue For
                     End If
                     Dim strParzID As New Karteien.Parzelle.ConfigID
                     Dim aParts As Karteien.Parzelle.ConfigID.Parts = strParzID.Concat(sColumn_ParzID, sColumn_Kreis, m_geckoParamsBako)
@@ -483,7 +487,11 @@ Public Class GRAVIS
                 ' A sub-parcel without person owners gets a right with the placeholder contact.
                 ' Its own rights are then followed with it as the new upper parcel.
                 If foundRows_EigentümerPlus.Length = 0 Then
-                    AddGrundstückRecht(pParzelleTopID, pParzelleIDÜber, parzID_Untergeordnet, "", drMiteigentum)
+                    Dim sErrorRecht As String = AddGrundstückRecht(pParzelleTopID, pParzelleIDÜber, parzID_Untergeordnet, "", drMiteigentum)
+                    If sErrorRecht.Length <> 0 Then
+                        m_ErrorBerechtigte = sErrorRecht
+                        Return
+                    End If
 
                     Call AddBerechtigteRekursive(pParzelleTopID, uid, parzID_Untergeordnet)
                 Else
@@ -501,18 +509,24 @@ Public Class GRAVIS
                         Dim PersonMitVornamen As GravisPerson = CollectDataPerson(person)
                         Dim resAdrSave As Import.resultAdrSave = SaveRecordAdresse(berechtigterPerson, PersonMitVornamen)
                         If resAdrSave.ErrMsg.Length <> 0 Then
+                            m_ErrorBerechtigte = resAdrSave.ErrMsg
                             Return
                         End If
 
                         Dim adrID As String = resAdrSave.AdressID
                         ' One right is written per owner of the sub-parcel. Each carries the share
                         ' from the RechtGrundstueck row, not the owner's share.
-                        AddGrundstückRecht(pParzelleTopID, pParzelleIDÜber, parzID_Untergeordnet, adrID, drMiteigentum)
+                        Dim sErrorRecht As String = AddGrundstückRecht(pParzelleTopID, pParzelleIDÜber, parzID_Untergeordnet, adrID, drMiteigentum)
+                        If sErrorRecht.Length <> 0 Then
+                            m_ErrorBerechtigte = sErrorRecht
+                            Return
+                        End If
 
                         ' The owner is also written on the sub-parcel itself, with the Art and
                         ' share of its RechtPerson row.
                         Dim sError As String = SaveRecordEigentümer(parzID_Untergeordnet, adrID, drEigentümer)
                         If sError.Length <> 0 Then
+                            m_ErrorBerechtigte = sError
                             Return
                         End If
                     Next
@@ -542,8 +556,9 @@ Public Class GRAVIS
 
             sError = SaveEigentümer_PersonToDb(strParzelleID, dr, alEigentümer)
             If sError.Length <> 0 Then
-                ' The first error stops the remaining owners of this parcel, and the caller does
-                ' not see it.
+                ' The first error stops the remaining owners of this parcel and is passed to the
+                ' caller through m_ErrorBerechtigte.
+                m_ErrorBerechtigte = sError
                 Exit Sub
             End If
 
@@ -619,8 +634,8 @@ Public Class GRAVIS
     End Function
 
     ''' <summary>
-    ''' Saves one parcel-to-parcel right under the imported parcel. Callers ignore the returned
-    ''' message.
+    ''' Saves one parcel-to-parcel right under the imported parcel. Callers pass the returned
+    ''' message on through m_ErrorBerechtigte.
     ''' </summary>
     Private Function AddGrundstückRecht(ByVal pParzelleTopID As String, ByVal pParzelleUeberID As String, ByVal pParzelleUnterID As String, ByVal pAdressID As String, ByVal dr As DataRow) As String
         ' Shares that are not integers are saved as 0.

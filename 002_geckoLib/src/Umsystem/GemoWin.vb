@@ -567,6 +567,7 @@ lExit:
         End If
 
         Dim deleteGrundeigentümer As Boolean = False
+        Dim deletedParzelleIDs As New List(Of String)
 
         For Each dr As DataRow In dt.Rows
             Dim ParzellenNr As String = Check.IsVar(dr("ParzellenNr"))
@@ -591,8 +592,8 @@ lExit:
 
             If ParzelleID.Length Then
                 ' The parcel must exist before owners point to it. It is created or updated only
-                ' once, together with the owner delete.
-                If Not deleteGrundeigentümer Then
+                ' once per parcel ID, together with the owner delete.
+                If Not deletedParzelleIDs.Contains(ParzelleID) Then
                     'Parzelle muss existieren
                     Dim errMsg As String
                     Dim Objekt_Strasse As String = Check.IsVar(dr("Objekt_Strasse"))
@@ -608,6 +609,7 @@ lExit:
                         Return errMsg
                     End If
                     deleteGrundeigentümer = True
+                    deletedParzelleIDs.Add(ParzelleID)
                 End If
 
                 ' An expired person is skipped. Unparseable dates are treated as open.

@@ -200,7 +200,9 @@ Namespace Umsystem
                         .Nachname = Nachname
                         .Vorname = Vorname
                         .Strasse = IsVar(dr("Adresse"))
-                        .AdressZusatzzeile = IsVar(dr("Adresse 2"))
+                        If columns.Contains("Adresse 2") Then
+                            .AdressZusatzzeile = IsVar(dr("Adresse 2"))
+                        End If
                         .PLZ = IsVar(dr("PLZ"))
                         .Ort = IsVar(dr("Ort"))
                     End With
@@ -209,6 +211,7 @@ Namespace Umsystem
 
                     If errMessage.Length Then
                         result.ErrMsg = errMessage
+                        Return result
                     End If
                     result.ErrMsg = ""
                 End If
@@ -614,6 +617,8 @@ Namespace Umsystem
                 Next
                 If input.Length Then
                     pRückgabe.ErrorMessage = "Stelle sicher, dass die Exportdatei die Spalte '" & input & "' enthält."
+                    dtBuchungen.Columns.Remove("SOLL")
+                    dtBuchungen.Columns.Remove("HABEN")
                     Return pRückgabe
                 End If
                 Dim row As DataRow
@@ -625,8 +630,8 @@ Namespace Umsystem
                     row("Soll_Konto") = IsVar(dr(required(1)))
                     row("Einzelkonto") = IsVar(dr(required(2)))
                     row("Datum") = IsVar(dr(required(3)))
-                    row("SOLL") = IsVar(dr(required(4)))
-                    row("HABEN") = IsVar(dr(required(5)))
+                    row("SOLL") = If(IsVar(dr(required(4))).Length > 0, IsVar(dr(required(4))), "0")
+                    row("HABEN") = If(IsVar(dr(required(5))).Length > 0, IsVar(dr(required(5))), "0")
                     row("Buchungstext") = ""
                     pRückgabe.Buchungen.Rows.Add(row)
 

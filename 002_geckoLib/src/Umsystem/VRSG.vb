@@ -183,6 +183,9 @@ Public Class VRSG
         adrItem.TYP = "S"
         adrItem.Vornamen = ""
         adrItem.Nachname = ""
+        adrItem.Zusatz1 = ""
+        adrItem.Zusatz2 = ""
+        adrItem.Anrede = ""
 
         If IsVar(dr("GESCHLECHT")) = "M" Then
             adrItem.Anrede = "Herr"
@@ -345,15 +348,16 @@ Public Class VRSG
             ' here.
             For Each dr As DataRow In dt.Rows
                 Dim grundstuckNrExtern As String = IsVar(dr("GR-NR"))
-                If grundstuckNrExtern <> nrExtVorher AndAlso grundstuckNrExtern.Length <> 0 Then
+                Dim parzelleID As String = GetParzelleID(grundstuckNrExtern, IsVar(dr("GR-KREIS")))
+                If parzelleID <> nrExtVorher AndAlso grundstuckNrExtern.Length <> 0 Then
                     'Zuerst die bestehenden Eigentümer der Parzelle löschen
-                    Dim tempErrMsg = Eigentümer.DeleteItems(grundstuckNrExtern, m_ConnectGecko, "", False)
+                    Dim tempErrMsg = Eigentümer.DeleteItems(parzelleID, m_ConnectGecko, "", False)
 
                     If (tempErrMsg.Length <> 0) Then
                         Return tempErrMsg
                     End If
                 End If
-                nrExtVorher = grundstuckNrExtern
+                nrExtVorher = parzelleID
             Next
         Else
             'Nur den Eigentümer der definierten Parzelle updaten
@@ -425,7 +429,7 @@ Public Class VRSG
 
                     If eigentümerID.Length <> 0 Then
                         Dim eig As New Eigentümer.Item
-                        eig.ParzelleID = grundstuckNrExtern
+                        eig.ParzelleID = GetParzelleID(grundstuckNrExtern, gemeinde)
                         eig.EigentümerID = eigentümerID
                         ' Equal numerator and denominator means sole ownership: 1/1 gives
                         ' Alleineigentum and 1/2 gives Miteigentum1. If both share columns are
@@ -489,7 +493,7 @@ Public Class VRSG
                                 If personID.Length <> 0 Then
                                     Dim eigentum As New Eigentümer.Item
 
-                                    eigentum.ParzelleID = grundstuckNrExtern
+                                    eigentum.ParzelleID = GetParzelleID(grundstuckNrExtern, gemeinde)
                                     eigentum.EigentümerID = personID
                                     If anteilNenner = anteilZähler Then
                                         eigentum.EigentumsArt = "Alleineigentum"
@@ -521,6 +525,17 @@ Public Class VRSG
 
         Return String.Empty
 
+    End Function
+
+    Private Function GetParzelleID(katasterNr As String, grundbuchNr As String) As String
+        If m_geckoParamsBako.BakoParzelleIdExtend Then
+            Dim parzConfigParts As New Karteien.Parzelle.ConfigID
+            Dim cfgID As Karteien.Parzelle.ConfigID.Parts = parzConfigParts.Concat(katasterNr, grundbuchNr, m_geckoParamsBako)
+            If Not cfgID.HasError Then
+                Return cfgID.ParzelleID
+            End If
+        End If
+        Return katasterNr
     End Function
 
     ''' <summary>

@@ -404,6 +404,9 @@ Public Class Basis
             End If
             If isSpecial Then
                 nextdatum = nextdatum.AddDays(-1)
+                Do While nextdatum.DayOfWeek = DayOfWeek.Saturday OrElse nextdatum.DayOfWeek = DayOfWeek.Sunday OrElse alDaysOff.IndexOf(nextdatum.ToString("dd.MM.yyyy")) <> -1
+                    nextdatum = nextdatum.AddDays(-1)
+                Loop
             End If
         End If
 
@@ -596,7 +599,7 @@ Public Class Basis
             End If
 
             If f.AufgabeText.Length Then
-                sql &= " AND KPunkt.NOTIZ LIKE '%" & f.AufgabeText & "%'"
+                sql &= " AND KPunkt.NOTIZ LIKE '%" & f.AufgabeText.Replace("'", "''") & "%'"
             End If
             sql &= " AND " & tblPos & ".ID IS NULL"
             sql &= " ORDER BY Verfahren.DATSORT ASC"
@@ -615,7 +618,7 @@ Public Class Basis
                         If verantwortlich.Length = 0 Then verantwortlich = "N/A"
 
                         Dim milestone As String = ""
-                        If modulId = "PROJ" And Not f.GetForDashboard Then
+                        If modulId = "PROJ" And Not f.GetForDashboard And dt.Columns.Contains("ZIELDATUM") Then
                             milestone = gecko.runtime.Format.ToString(dr("ZIELDATUM"))  'ZIELDATUM für PROJ
                         End If
                         Dim kpunktId As String = gecko.runtime.Format.ToString(dr("ID"))

@@ -56,7 +56,7 @@ Public Class Dateien
             zeile = ""
             For i As Integer = 0 To dt.Columns.Count - 1
                 If encloseValues Then
-                    zeile &= """" & CStr(Runtime.Check.IsVar(dr(i))).Trim & """" & strDel
+                    zeile &= """" & CStr(Runtime.Check.IsVar(dr(i))).Trim.Replace("""", """""") & """" & strDel
                 Else
                     zeile &= CStr(Runtime.Check.IsVar(dr(i))).Trim & strDel
                 End If
@@ -321,10 +321,9 @@ Public Class Dateien
                     End If
                 End If
             Next
-            ' Only an empty directory is removed (non-recursive). If files without the old
-            ' number remain, the delete throws and its message is returned, after the matching
-            ' files have already been moved.
-            If System.IO.Directory.Exists(strDirectoryOld) Then System.IO.Directory.Delete(strDirectoryOld, False)
+            ' Only an empty directory is removed (non-recursive). If other files remain, e.g.
+            ' in a shared year folder, the directory is kept.
+            If System.IO.Directory.Exists(strDirectoryOld) AndAlso System.IO.Directory.GetFileSystemEntries(strDirectoryOld).Length = 0 Then System.IO.Directory.Delete(strDirectoryOld, False)
         Catch ex As Exception
             Return ex.Message.ToString
         End Try

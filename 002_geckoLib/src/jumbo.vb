@@ -360,6 +360,10 @@ Public Class Jumbo
     End Function
 
     Public Shared Function DeleteSerie(ByVal serieItemID As String, ByVal connectString As String) As String
+        If serieItemID.Length = 0 Then
+            Return "SERIEID nicht definiert"
+        End If
+
         Dim keyFields() As String
         Dim keyValues() As String
         Dim dbResult As DataLayer.DbOperationResult

@@ -40,6 +40,7 @@ Public Class Einsprachen
       sql = sql & " Where (PenEins.ID=Adresse.ID)"
       sql = sql & " And PenEins.FALLID='" & Replace(fallID, "'", "''") & "'"
       sql = sql & " And PenEins.ZNR='" & Replace(fallZNR, "'", "''") & "'"
+      sql = sql & " And PenEins.TYP='P'"
       If pNurStellungnahmen = True Then
          sql = sql & " And PenEins.STNAHME='1'"
       Else

@@ -357,8 +357,8 @@ Public Class BauTests
         Dim pos = Rows(cs, "SELECT FOLGE, ID, BEZ, VERANTW, DATUM FROM PendenzPos WHERE FALLID='2024-001'")
         Assert.Equal(1, pos.Rows.Count)
         Assert.Equal("01|K1|Eingang Gesuch|chef|01.02.2024", String.Join("|", pos.Rows(0).ItemArray.Select(Function(o) o.ToString.Trim)))
-        ' an area without a header opens nothing
-        Assert.Equal("", gecko.Lib.Bau.Basis.AddAkteToGeschäftskontrolle("XY", "X", "2024-002", "00", "01.02.2024", "A1", "admin", cs))
+        ' an area without a header opens nothing and says so
+        Assert.NotEqual("", gecko.Lib.Bau.Basis.AddAkteToGeschäftskontrolle("XY", "X", "2024-002", "00", "01.02.2024", "A1", "admin", cs))
         Assert.False(gecko.Lib.Registerkontrolle.Geschäft.IsExisting("2024-002", "00", "XY", cs))
     End Sub
 

@@ -236,8 +236,14 @@ Public Class BauTests
         TestDb.Exec(cs, "INSERT INTO Besitzer (ID, ID2, ANTEILNENNER, ANTEILZAEHLER, GULTIGBIS, LC) VALUES ('N3','A22',1,1,'-','N')")
         Assert.Equal("", Anstösser.AddGrundeigentümerAngrenzend("2024-001", "00", "A1", "N3", "P1", "admin", cs))
         Assert.Equal("1", One(cs, "SELECT INFORM FROM PenVern WHERE ID='A22' AND PARZNR='N3'"))
+        Assert.Equal("", Anstösser.AddGrundeigentümerAngrenzend("2024-001", "00", "A1", "N3", "P1", "admin", cs))
+        Assert.Equal("1", One(cs, "SELECT COUNT(*) FROM PenVern WHERE ID='A22' AND PARZNR='N3'"))
         Assert.Equal("PARZNR nicht definiert.", Anstösser.Delete("2024-001", "00", "", "A22", False, cs))
         Assert.Equal("", Anstösser.Delete("2024-001", "00", "N3", "A22", False, cs))
+        Assert.Equal("2", One(cs, "SELECT COUNT(*) FROM PenVern WHERE TYP='A'"))
+        ' a case without parcels keeps its rows on rebuilding
+        Assert.Equal("", Parzellen.Delete("2024-001", "00", "A1", cs))
+        Assert.Equal("", Anstösser.Add("2024-001", "00", "", "P1", "admin", cs))
         Assert.Equal("2", One(cs, "SELECT COUNT(*) FROM PenVern WHERE TYP='A'"))
     End Sub
 
@@ -278,6 +284,7 @@ Public Class BauTests
         Assert.Equal("", Auflagen.Add("2024-001", "00", "O13", "Auflage Y", "", "", "E", "", "admin", cs))
         Dim it = Auflagen.GetItem("2024-001", "00", "O12", cs)
         Assert.Equal("Auflage X", it.Bezeichnung) : Assert.Equal("Baubeginn", it.FristenCdName)
+        Assert.Equal("J|N", it.VersanCd & "|" & it.ErledigtCd)
         Assert.Equal(2, Auflagen.GetItems("2024-001", "00", cs).Rows.Count)
         Assert.Equal("", Auflagen.AddSpezifikation("2024-001", "00", "O12", "Detail", "admin", cs))
         Assert.Equal("Detail", Auflagen.GetSpezifikation("2024-001", "00", "O12", cs))

@@ -463,6 +463,17 @@ Public Class InventarTests
         Assert.Equal("CINDIKATOR nicht definiert", New Controlling.Karten.Item With {.BuchJahr = "2024", .Controllingkarte = "Bau"}.Save(False, "u", cs))
         Assert.Equal(4.0, Controlling.Karten.IstWert("Bau", "X", "2024", False, cs))
         Assert.Equal(8.0 / 12, Controlling.Karten.IstWert("Bau", "X", "2024", True, cs), 6)
+        ' saving with the stored target keeps the record's ID
+        Dim idX = Value(cs, "SELECT ID FROM cfCockpitData WHERE CINDIKATOR='X'")
+        Assert.Equal("", New Controlling.Karten.Item With {.BuchJahr = "2024", .Controllingkarte = "Bau", .Indikator = "X"}.Save(True, "u", cs))
+        Assert.Equal(idX, Value(cs, "SELECT ID FROM cfCockpitData WHERE CINDIKATOR='X'"))
+        ' one row per Gemeinde: the average is taken over all rows
+        For Each g In {"G1", "G2"}
+            Dim kz As New Controlling.Karten.Item With {.BuchJahr = "2024", .Controllingkarte = "Bau", .Indikator = "Z", .Gemeinde = g}
+            kz.WertMonat(0) = If(g = "G1", 2, 4)
+            Assert.Equal("", kz.Save(False, "u", cs))
+        Next
+        Assert.Equal(3.0, Controlling.Karten.IstWert("Bau", "Z", "2024", False, cs))
         Assert.Equal("", Controlling.Karten.CopySollwerte("2024", "2025", cs))
         Dim dt = Rows(cs, "SELECT SOLL, IST FROM cfCockpitData WHERE JAHR='2025' AND CINDIKATOR='X'")
         Assert.Equal(1, dt.Rows.Count)
@@ -550,6 +561,9 @@ Public Class InventarTests
         Assert.Equal("", Basis.Rechnung.SetStatus("RES", "R1", "", cs))
         Assert.Equal("5", Value(cs, "SELECT STATUS FROM BuchRechnung WHERE ID='R1'"))
         Assert.Equal(1, Basis.Rechnung.GetRechnungen("A7", cs).Count)
+        ' a newer invoice whose number contains R1 is not taken for R1
+        Assert.Equal("", New Basis.Rechnung.Item With {.ModulID = "RES", .RechnungsNr = "R10", .DebitorID = "A7", .Datum = "04.03.2025", .BetragLeistung = 7}.Save("u", cs))
+        Assert.Equal("R1", Basis.Rechnung.GetHeaderInfo("RES", "R1", cs).RechnungsNr)
     End Sub
 
 End Class

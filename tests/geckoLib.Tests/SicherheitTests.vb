@@ -340,6 +340,25 @@ Public Class SicherheitTests
         Assert.False(New Aufgaben.Termin("BAKO").IsExisting("B", "24-1", "00", "K9", cs))
         Assert.Equal("", Aufgaben.Termin.Delete("BAKO", "24-1", "00", "B", "K2", cs))
         Assert.Equal(1, Aufgaben.Termin.GetItems("BAKO", "24-1", "00", "", False, cs).Rows.Count)
+        ' a task read back is saved to its own row
+        Dim items As New Aufgaben.Termin.Items("BAKO")
+        items.Read("FALLID='24-1'", "", cs)
+        items.List(0).Datum = "3.3.2025"
+        Assert.Equal("", items.List(0).Save("u", cs))
+        Assert.Equal("1|03.03.2025", One(cs, "SELECT COUNT(*) FROM PenPos WHERE FALLID='24-1'") & "|" & One(cs, "SELECT DATUM FROM PenPos WHERE FALLID='24-1'"))
+        ' deleting a PEKO task keeps the same task of the other ZNR
+        For Each z In {"00", "01"}
+            Assert.Equal("", New Aufgaben.Termin.Item("PEKO") With {.FALLID = "24-2", .ZNR = z, .Bereich = "B", .FolgeNr = "1", .ID = "K1", .Datum = "2.2.2025"}.Save("u", cs))
+        Next
+        Assert.Equal("", Aufgaben.Termin.Delete("PEKO", "24-2", "00", "B", "K1", cs))
+        Assert.Equal("01", One(cs, "SELECT ZNR FROM PendenzPos WHERE FALLID='24-2'"))
+        ' a task execution read back can be saved again
+        Ins(cs, "MyInternCode", "GRUPPE, ID, BEZ, OPTION1", "'BAUAUFGABE','GEB','Gebühr','1'")
+        Ins(cs, "PenAufgabe", "FALLID, ZNR, ID, KPUNKT, BEREICH", "'24-1','00','GEB','K1','B'")
+        Dim au = Aufgaben.Ausführung.GetItem("BAKO", "K1", "24-1", "00", "", cs)
+        au.Notizen = "bezahlt"
+        Assert.Equal("", au.Save(False, "u", cs))
+        Assert.Equal("bezahlt", One(cs, "SELECT NOTIZ FROM PenAufgabe WHERE ID='GEB'"))
     End Sub
 
     <Fact>

@@ -514,6 +514,10 @@ Public Class SozialhilfeTests
         Dim items As New Akte.Rechtsmittel.Items("VM")
         items.Read("FALLID='2024-0001'", "", cs)
         Assert.Equal(2, items.List.Count)
+        ' an item read back keeps its area and saves to its own row
+        Assert.Equal("VM", items.List(0).FallBEREICH)
+        Assert.Equal("", items.List(0).Save(U, cs))
+        Assert.Equal(2, r.GetItems("2024-0001", "00", cs).Rows.Count)
         Dim id = dt.Rows(0)("ID").ToString()
         Assert.Equal(dt.Rows(0)("ADRESSID").ToString(), r.AdressID("2024-0001", "00", id, cs))
         Assert.Equal("", r.Delete(id, cs))
@@ -530,6 +534,9 @@ Public Class SozialhilfeTests
         Assert.Equal("", st.Save(U, cs))
         Assert.Equal("", New Akte.Status.Item With {.ModulID = "BAKO", .StatusCode = "BEWILLIGT", .FallID = "2024-01", .FallZNR = "00", .DatumVON = "01.03.2024"}.Save(U, cs))
         Assert.Equal("BEREICH nicht definiert", New Akte.Status.Item With {.ModulID = "PEKO", .StatusCode = "SISTIERT", .FallID = "F", .FallZNR = "00"}.Save(U, cs))
+        ' another module's status is found where it was saved
+        Assert.Equal("", New Akte.Status.Item With {.ModulID = "ANBU", .StatusCode = "SISTIERT", .FallID = "2024-02", .FallZNR = "00"}.Save(U, cs))
+        Assert.True(Akte.Status.IstSistiert("ANBU", "2024-02", "00", "", cs))
         Assert.Equal(Date.Today.ToString("dd.MM.yyyy") & "|-|-", Scalar(cs, "SELECT VON, BIS, NOTIZ FROM PenStatus WHERE ID='" & st.ItemID & "'"))
         Assert.True(Akte.Status.IstSistiert("BAKO", "2024-01", "00", "", cs))
         Assert.True(Akte.Status.IstBewilligt("BAKO", "2024-01", "00", "", cs))

@@ -215,10 +215,15 @@ Public Class FolgeTermine
 		Public Sub New(dr As DataRow)
 			CollectData(dr)
 		End Sub
+		Friend Sub New(table As String, dr As DataRow)
+			_table = table
+			CollectData(dr)
+		End Sub
 		Private Sub CollectData(dr As DataRow)
 			_id = Format.ToString(dr("ID"))
 			_fallid = Format.ToString(dr("FALLID"))
 			_znr = Format.ToString(dr("ZNR"))
+			_bereich = Format.ToString(dr("BEREICH"))
 			_kPunkt = Format.ToString(dr("KPUNKT"))
 			_datum = Format.ToString(dr("DATUM"))
 			_notiz = Format.ToString(dr("NOTIZ"))
@@ -312,7 +317,7 @@ Public Class FolgeTermine
 			If dtb Is Nothing Then Exit Sub
 
 			For Each dr As DataRow In dtb.Rows
-				Dim Item As New Item(dr)
+				Dim Item As New Item(_table, dr)
 				List.Add(Item)
 			Next
 

@@ -375,6 +375,10 @@ Public Class SicherheitTests
         Dim items As New Aufgaben.FolgeTermine.Items("BAKO")
         items.Read("FALLID='24-1'", "", cs)
         Assert.Equal(2, items.List.Count)
+        ' a follow-up date read back is saved to its own row
+        items.List(0).DATUM = "4.3.2025"
+        Assert.Equal("", items.List(0).Save("u", cs))
+        Assert.Equal("2|04.03.2025", Value(cs, "SELECT COUNT(LC) FROM PenPosFolge") & "|" & One(cs, "SELECT MIN(DATUM) FROM PenPosFolge"))
         Assert.Equal("0", Value(cs, "SELECT COUNT(LC) FROM PenPos"))
     End Sub
 

@@ -393,7 +393,7 @@ Partial Public Class Db
             If strValue = "{Null}" Then
                 strErg &= strName & " IS NULL"
             ElseIf IsNumericDbField(tableName, strName) Then
-                strErg &= strName & "=" & Convert.ToDouble(strValue).ToString()
+                strErg &= strName & "=" & Convert.ToDouble(strValue).ToString(System.Globalization.CultureInfo.InvariantCulture)
             Else
                 strErg &= strName & "='" & gFormat.StripHochkomma(strValue) & "'"
             End If

@@ -24,6 +24,18 @@ Public Class DataTests
         Assert.Equal("Geändert", Db.GetDataRow("SELECT BEZ1 FROM Import WHERE ID='4711'", cs)("BEZ1"))
         Assert.Equal("", Db.RecDel("Import", {"TYPE", "ID"}, {"T1", "4711"}, cs))
         Assert.False(Db.RecIsAdded("Import", {"TYPE", "ID"}, {"T1", "4711"}, cs))
+        Assert.Equal("", Db.RecAdd("Import", {"TYPE", "ID", ""}, {"T1", "4713", ""}, "admin", cs))
+        Dim fk = TestDb.NewDb("Faktura")
+        Dim kultur = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.Equal("", Db.RecAdd("Faktura", {"ID", "MENGE"}, {"f1", "1,5"}, "admin", fk))
+            Assert.Equal("", Db.RecEdit("Faktura", {"MENGE"}, {"2,5"}, {"ID"}, {"f1"}, "admin", fk))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = kultur
+        End Try
+        Assert.Equal(2.5, CDbl(Db.GetDataRow("SELECT MENGE FROM Faktura WHERE ID='f1'", fk)("MENGE")))
+        Assert.False(Db.RecIsAdded("Import", {"TYPE", "ID"}, {"T1", "4711"}, Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xml")))
     End Sub
 
     <Fact>
@@ -122,6 +134,10 @@ Public Class DataTests
         Assert.Equal("", New UpdateKumule(cs).KumulativeÄnderungen())
         Dim dt = TestDb.Rows(cs, "SELECT DATUM, DATSORT FROM PenPos ORDER BY ZNR")
         Assert.Equal({"01.01.1900", "1900.01.01", "03.03.2025"}, {dt.Rows(0)("DATUM"), dt.Rows(0)("DATSORT"), dt.Rows(1)("DATUM")})
+        Dim ohneBauPro = TestDb.NewDb("Settings", "Stamm", "PenPos", "PenKopf")
+        TestDb.Ins(ohneBauPro, "PenPos", "FALLID, ZNR, FOLGE, DATUM, DATSORT", "'24-1', '1', '00', '31.12.1899', '1899.12.31'")
+        Assert.Equal("", New UpdateKumule(ohneBauPro).KumulativeÄnderungen())
+        Assert.Equal("01.01.1900", TestDb.One(ohneBauPro, "SELECT DATUM FROM PenPos"))
     End Sub
 
     <Fact>

@@ -432,7 +432,7 @@ Public Class InventarTests
     <Fact>
     Public Sub FibuEntries()
         Dim cs = TestDb.NewDb("FibuBuchung", "Stamm", "Adresse")
-        Dim b1 As New Finanzbuchhaltung.Buchung.Item With {.AreaID = "A1", .BuchungsTYP = "HB", .BuchungsDatum = "03.03.2025", .KontoSoll = "1000", .KontoHaben = "3000", .Betrag = 100}
+        Dim b1 As New Finanzbuchhaltung.Buchung.Item With {.AreaID = "A1", .BuchungsTYP = "HB", .BuchungsDatum = "03.03.2025", .KontoSoll = "1000", .KontoHaben = "3000", .Betrag = 100, .MWST = 7.7}
         Dim b2 As New Finanzbuchhaltung.Buchung.Item With {.AreaID = "A1", .BuchungsTYP = "HB", .BuchungsDatum = "04.03.2025", .KontoSoll = "1000", .KontoHaben = "3000", .Betrag = 200}
         Assert.Equal("", b1.Save("u", cs))
         Assert.Equal("", b2.Save("u", cs))
@@ -448,6 +448,7 @@ Public Class InventarTests
         Dim items As New Finanzbuchhaltung.Buchung.Items
         items.Read("FibuBuchung.AREAID='A1'", "FibuBuchung.BELEG", cs)
         Assert.Equal(2, items.items.Count)
+        Assert.Equal(7.7, items.items(0).MWST)
         Assert.Equal("", Finanzbuchhaltung.Buchung.Storniere(items.items(0).BuchungsID, "A1", cs)(0))
         Assert.Equal("J", Value(cs, "SELECT LC FROM FibuBuchung WHERE BELEG='2025-1001'"))
     End Sub

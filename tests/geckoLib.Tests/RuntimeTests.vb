@@ -367,6 +367,7 @@ Public Class RuntimeTests
         Dim e = NewEvent("Führung", "05.06.2026")
         e.TeilnehmerMax = 5
         Assert.Equal("", e.Save("u", cs))
+        Assert.True(EventMembersDB.IstVerfügbar(e.ID1, cs))
         Dim m1 As New EventMembersDB.Item With {.EventID = e.ID1, .KontaktNachname = "Muster", .KontaktVorname = "Eva", .TeilnehmerErwachsene = 2}
         Dim m2 As New EventMembersDB.Item With {.EventID = e.ID1, .KontaktNachname = "Beispiel", .TeilnehmerErwachsene = 1, .TeilnehmerKinder = 1}
         Assert.Equal("", m1.Save(True, "u", cs))

@@ -147,7 +147,7 @@ Public Class KarteienATests
         Assert.Equal("Tochter", K.AdressGruppen.GetVerwandtschaftsgrad("T", "M", cs))
         Assert.Equal("Sohn", K.AdressGruppen.GetVerwandtschaftsgrad("S", "M", cs))
         Assert.Equal("Mutter", K.AdressGruppen.GetVerwandtschaftsgrad("M", "T", cs))
-        Assert.Equal("Bruder", K.AdressGruppen.GetVerwandtschaftsgrad("T", "B", cs))
+        Assert.Equal("Schwester", K.AdressGruppen.GetVerwandtschaftsgrad("T", "B", cs))
     End Sub
 
     ' ---------------------------------------------------------------- AnstösserParzellen

@@ -341,6 +341,8 @@ Public Class InventarTests
         Dim items As New Inventar.Anlage.Items
         items.Read("AREAID='A1'", "ID", cs)
         Assert.Equal(2, items.List.Count)
+        Dim a3 = Anlage("AN3", 1000) : a3.BilanzierungPer = "" : a3.Anschaffungsdatum = ""
+        Assert.Equal("", a3.Save(True, False, "u", cs))
     End Sub
 
     <Fact>
@@ -376,6 +378,16 @@ Public Class InventarTests
         Assert.Equal("3901", ak.Rows(0)("HKTO"))
         Assert.Equal("Anlagen ohne Bestandesführung können nicht bewertet werden.", cb.Execute("AN1", "000", 2024, 2024, 10000, 0, "1400", Inventar.Anlage.TYP.OhneSaldoführung))
         Assert.Equal("Anlagen ohne Bilanzwert können nicht bewertet werden.", cb.Execute("AN1", "000", 2024, 2024, 0, 0, "1400", Inventar.Anlage.TYP.MitSaldoführung))
+        ' A class without FIBU depreciation (AART 9) still gets its KORE interest.
+        Dim k9 As New Inventar.Klasse.Item With {.AreaID = "A1", .KlasseID = "509", .Bezeichnung = "Ohne Abschreibung", .AbschreibungsMethode = "9",
+            .NutzungsdauerHRM1 = 4, .NutzungsdauerHRM2 = 4, .KontoWertberichtigung = "1409", .KontoAbschreibung = "3300", .KontoKalkAbschreibung = "3301",
+            .KontoKalkZinsen = "3302", .Zinssatz = 2, .Zinsmethode = 2, .Kategorie = "1400"}
+        Assert.Equal("", k9.Save("u", cs))
+        Ins(cs, "Stamm", "TYP, ID, BEZ, FIBUKTO, GULTIGVON, GULTIGBIS", "'Y','3302','Kalk. Zinsen','3902','-','-'")
+        Dim a2 = Anlage("AN2", 10000) : a2.Klasse = "509"
+        Assert.Equal("", a2.Save(True, False, "u", cs))
+        Assert.Equal("", cb.Execute("AN2", "000", 2024, 2024, 10000, 0, "1400", Inventar.Anlage.TYP.MitSaldoführung))
+        Assert.Equal("200", Value(cs, "SELECT BETRAG FROM InventarBuch WHERE TYP='ZI' AND ANLAGE='AN2'"))
     End Sub
 
     <Fact>

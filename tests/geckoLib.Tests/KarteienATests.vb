@@ -46,9 +46,11 @@ Public Class KarteienATests
     End Sub
 
     <Fact> Public Sub RenameMovesReferences_VerbindenLinksPartners()
-        Dim cs = TestDb.NewDb("Adresse", "v_land", "Stamm", "Besitzer", "AdrGruppe")
+        Dim cs = TestDb.NewDb("Adresse", "v_land", "Stamm", "Besitzer", "AdrGruppe", "ParzRechte")
         NewAdresse("ALT", "Muster", "Hans", "Herr").Save(U, cs)
         NewAdresse("B", "Muster", "Eva", "Frau").Save(U, cs)
+        TestDb.Exec(cs, "INSERT INTO ParzRechte (ID, PARZELLE_ID, ADRESSE_ID, LC) VALUES ('R1','P1','B','N')")
+        Assert.Equal("ParzRechte", K.Adresse.HasReferenzItems("B", cs))
         TestDb.Exec(cs, "INSERT INTO Stamm (TYP, ID, BEREICH, GRUPPE1, LC) VALUES ('Z','Z1','B1','ALT','N')")
         TestDb.Exec(cs, "INSERT INTO Besitzer (ID, ID2, LC) VALUES ('P1','ALT','N')")
         Assert.Equal("Stamm", K.Adresse.HasReferenzItems("ALT", cs))
@@ -68,7 +70,10 @@ Public Class KarteienATests
         Dim cs = TestDb.NewDb("Adresse", "v_land", "Besitzer")
         NewAdresse("A", "Muster", "Hans", "Herr").Save(U, cs)
         NewAdresse("A2", "Muster", "Hans", "Herr").Save(U, cs)
+        NewAdresse("C", "Beispiel", "Anna", "Frau").Save(U, cs)
         TestDb.Exec(cs, "INSERT INTO Besitzer (ID, ID2, LC) VALUES ('P1','A2','N')")
+        Assert.Equal("", K.Adresse.CheckAndDeleteDoppelteAdresseWindowsClient(New K.Adresse.KontaktData With {.AdressID = "A", .SubjektID = ""}, U, cs))
+        Assert.True(K.Adresse.IsExisting("C", False, cs))
         Assert.Equal({"", ""}, K.Adresse.Rename("A", "A2", True, True, U, cs))
         Assert.Equal("A", TestDb.One(cs, "SELECT ID2 FROM Besitzer WHERE ID='P1'"))
         Assert.False(K.Adresse.IsExisting("A2", False, cs))
@@ -424,8 +429,9 @@ Public Class KarteienATests
         TestDb.Exec(cs, "INSERT INTO Wohnung (ID, GEBID, EDID, EWID, KOSTENMIETE, NETTOMIETZINS, WAZIM, WAREA, WSTWK, WBEZ, LC) VALUES ('W1','G1','0','1','1',1000,2,60,'3100','','N')")
         TestDb.Exec(cs, "INSERT INTO Adresse (ID, BEZ1, STEINKOMMEN, STVERMOEGEN, LC) VALUES ('A1','Hans Muster','30000','0','N')")
         TestDb.Exec(cs, "INSERT INTO Adresse (ID, BEZ1, STEINKOMMEN, STVERMOEGEN, LC) VALUES ('A2','Eva Muster','10000','0','N')")
-        Dim t1 As New K.GebZuweisung.Item With {.GebäudeID = "G1", .AdressID = "A1", .EDID = "0", .EWID = "1", .KennungCd = K.GebZuweisung.Kennung.Bewohner}
+        Dim t1 As New K.GebZuweisung.Item With {.GebäudeID = "G1", .AdressID = "A1", .EDID = "0", .EWID = "1", .KennungCd = K.GebZuweisung.Kennung.Bewohner, .Notizen = "Schlüssel beim Hauswart"}
         Assert.Equal("", t1.Save(U, cs))
+        Assert.Equal("Schlüssel beim Hauswart", TestDb.One(cs, "SELECT NOTIZ FROM GwrZuweisung WHERE ADRESSID='A1'"))
         Dim t2 As New K.GebZuweisung.Item With {.GebäudeID = "G1", .AdressID = "A2", .EDID = "0", .EWID = "1", .KennungCd = K.GebZuweisung.Kennung.Untermiete}
         Assert.Equal("", t2.Save(U, cs))
         Assert.Equal("ID Kontakt nicht definiert.", New K.GebZuweisung.Item With {.GebäudeID = "G1"}.Save(U, cs))
@@ -433,6 +439,7 @@ Public Class KarteienATests
         TestDb.Exec(cs, "INSERT INTO KeyNr (ID, PLANID, LC) VALUES ('KEY1','PL1','N')")
         Assert.Equal("", K.GebZuweisung.SetMieter("A1", "KEY1", U, cs))
         Assert.Equal("1", TestDb.One(cs, "SELECT KENNUNG FROM GwrZuweisung WHERE ADRESSID='A1'"))
+        TestDb.Exec(cs, "INSERT INTO GwrZuweisung (ID, GEBID, EDID, EWID, ADRESSID, KENNUNG, LC) VALUES ('Z9','G1','0','1','A2','0','J')")
         Dim p As New K.Mandant.CurrentParameter()
         Dim t As DataTable
         Try

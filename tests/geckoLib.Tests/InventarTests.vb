@@ -434,6 +434,8 @@ Public Class InventarTests
         Dim cs = TestDb.NewDb(InvTables)
         Ins(cs, "InventarKlasse", "AREAID, ID, BEZ, AART, KATEGORIE", "'A1','500','Hochbauten','9',''")
         Ins(cs, "InventarKlasse", "AREAID, ID, BEZ, AART, KATEGORIE", "'A1','599','Sonstige','9',''")
+        Ins(cs, "Stamm", "TYP, ID, BEZ, KATEGORIE, GULTIGVON, GULTIGBIS", "'Y','1404','Hochbauten VV','620.6150','-','-'")
+        Assert.Equal("620", Inventar.HRM2.ExtraktFunktionFromKonto("1404", "503", "", True, cs))
         Dim r = New Inventar.Validierung(cs).Start()
         Assert.Equal("", r.ErrorMessage)
         Assert.Equal("1400", Value(cs, "SELECT KATEGORIE FROM InventarKlasse WHERE ID='500'"))

@@ -391,6 +391,7 @@ Public Class Projekt
     where = "SELECT PROJEKT"
     where &= ", SUM(MENGE * ANSATZ) AS KOSTEN"
     where &= " FROM Stunden"
+    where &= " WHERE LC<>'J'"
     where &= " GROUP BY PROJEKT"
     where &= " ORDER BY PROJEKT"
 
@@ -403,6 +404,7 @@ Public Class Projekt
     where = "SELECT PROJEKT"
     where &= ", SUM(BETRAG) AS KOSTEN"
     where &= " FROM Faktura"
+    where &= " WHERE LC<>'J'"
     where &= " GROUP BY PROJEKT"
     where &= " ORDER BY PROJEKT"
 

@@ -472,11 +472,12 @@ Public Class GebEingang
             dt = DataLayer.GetData(strSql, Nothing, connectString, pt, "", Nothing)
             If dt Is Nothing Then Return nextID
 
+            Dim found As Boolean = False
             For Each row As DataRow In dt.Rows
-                If Validation.IsLong(row("DBADID")) Then
+                If Validation.IsLong(row("DBADID")) AndAlso (found = False OrElse CLng(row("DBADID")) + 1 > CLng(nextID)) Then
                     nextID = CLng(row("DBADID")) + 1
                     nextID = nextID.ToString()
-                    Exit For
+                    found = True
                 End If
             Next
             Return nextID

@@ -964,8 +964,8 @@ Public Class Wohnung
     End Property
 
     ''' <summary>
-    ''' The first value in descending database order that parses as Long is taken and increased by
-    ''' 1. When no query result comes back or no value parses, the result is "100000000".
+    ''' The highest value that parses as Long is taken and increased by 1. When no query result
+    ''' comes back or no value parses, the result is "100000000".
     ''' </summary>
     Public Shared ReadOnly Property NextWBAWID(ByVal connectString As String) As String
         Get
@@ -981,11 +981,12 @@ Public Class Wohnung
                 Return myValue
             End If
 
+            Dim found As Boolean = False
             For Each dr As DataRow In dt.Rows
                 If Validation.IsLong(dr("WBAWID")) Then
                     Dim lngValue As Long = CLng(dr("WBAWID")) + 1
-                    myValue = lngValue.ToString
-                    Exit For
+                    If found = False OrElse lngValue > CLng(myValue) Then myValue = lngValue.ToString
+                    found = True
                 End If
             Next
 

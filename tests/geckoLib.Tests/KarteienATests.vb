@@ -514,6 +514,12 @@ Public Class KarteienATests
         Assert.True(r.Contains("- Gebäude 200: Kategorie zuweisen." & Environment.NewLine))
         Assert.True(r.Contains("- Gebäudeeingang nicht definiert."))
         Assert.Equal("Gebäude 200: Kategorie zuweisen.", K.Gebäude.CheckQualiAnforderungMerkmalskatalog4("G2", p, cs))
+        ' a planned building with only a renovation year
+        Dim g3 As New K.Gebäude.Item With {.GebäudeID = "G3", .GebVersNr = "300", .ParzelleID = "P1", .Status = "1001", .Kategorie = "1020", .Klasse = "1110", .JahrRenovation = "2020"}
+        g3.SaveVersion4(K.Gebäude.Item.SaveRequestVersion4.None, U, cs)
+        Dim jahrMsg = "Gebäude 300: Jahr (Bau, Umbau oder Abbruch) bei projektierten, bewilligten oder in Bau befindlichen Gebäuden nicht möglich."
+        Assert.Equal(jahrMsg, K.Gebäude.CheckQualiAnforderungMerkmalskatalog4("G3", p, cs))
+        Assert.Contains("- " & jahrMsg, K.Gebäude.CheckQualiAnforderung("G3", p, cs, False))
     End Sub
 
     <Fact> Public Sub PlausiWärmeerzeugerUndQuelle()

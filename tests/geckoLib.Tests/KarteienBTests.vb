@@ -22,6 +22,10 @@ Public Class KarteienBTests
         Assert.Contains("Referenzen vorhanden", Geschäft.Delete("G2", cs)(0))
         Assert.Equal({"", ""}, Geschäft.Delete("G3", cs))
         Assert.Equal("1", TestDb.One(cs, "SELECT COUNT(*) FROM Stamm"))
+        ' a reference row with an empty LC still counts
+        Assert.Equal("", New Geschäft With {.ID = "G4"}.Save(U, cs))
+        TestDb.Exec(cs, "INSERT INTO QmsPendenz (ID, GENR, LC) VALUES ('Q2','G4','')")
+        Assert.Contains("Referenzen vorhanden", Geschäft.Delete("G4", cs)(0))
     End Sub
 
     ' ---------------------------------------------------------------- Grab
@@ -105,6 +109,10 @@ Public Class KarteienBTests
         ' X 212312.5 / 212313.5 and Y 648012.25 / 648013.25, in metres * 1000 minus the offsets
         Dim mm = Grab.GetKoordinatesMinMax("A", New Mandant.CurrentParameter(), cs)
         Assert.Equal(New Long() {312500, 313500, 12250, 13250}, mm)
+        ' a grave without coordinates does not move the minimum; a sector without graves gives zeros
+        Assert.Equal("", New Grab.Item With {.GrabNr = "14", .GrabartID = "EF", .Sektor = "A", .Reihe = 3}.Save(U, cs))
+        Assert.Equal(New Long() {312500, 313500, 12250, 13250}, Grab.GetKoordinatesMinMax("A", New Mandant.CurrentParameter(), cs))
+        Assert.Equal(New Long() {0, 0, 0, 0}, Grab.GetKoordinatesMinMax("B", New Mandant.CurrentParameter(), cs))
         Assert.Equal(20, Grab.GetGrabesruhe("12", cs))
         Assert.Equal(0, Grab.GetGrabesruhe("99", cs))
     End Sub
@@ -149,6 +157,12 @@ Public Class KarteienBTests
         Assert.True(Grundeigentümer.Rechte.HasItems("P1", cs))
         Assert.False(Grundeigentümer.Rechte.HasItems("P9", cs))
         Assert.Equal("P1->P9", Grundeigentümer.Rechte.GetRechteStruktur1("P9", "A1", cs))
+        ' a former owner of the lower parcel adds no second copy of the right
+        TestDb.Exec(cs, "INSERT INTO Besitzer (ID, ID2, ART, GULTIGVON, GULTIGBIS, SORTBIS, LC) VALUES ('P9','A2','Alleineigentum','01.01.2000','31.12.2009','2009.12.31','N')")
+        Dim again As New Grundeigentümer.Items
+        again.Read("P1", False, "", cs)
+        Assert.Equal(3, again.List.Count)
+        Assert.Equal("1/4 an Nr. P1", again.List(2).AnteilGrundstückAn)
     End Sub
 
     <Fact> Public Sub Grundeigentuemer_Change()
@@ -183,6 +197,10 @@ Public Class KarteienBTests
         Assert.Equal("Besitzer: Parzelle ID nicht definiert.", Grundeigentümer.Eigentümer.Delete("", "A1", "-", cs)(0))
         Assert.Equal({"", ""}, Grundeigentümer.Eigentümer.Delete("P9", "A1", "", cs))
         Assert.Equal("1", TestDb.One(cs, "SELECT COUNT(*) FROM Besitzer WHERE ID='P9'"))
+        ' setting an owner inactive leaves the owner's closed periods as they are
+        TestDb.Exec(cs, "INSERT INTO Besitzer (ID, ID2, ART, GULTIGVON, GULTIGBIS, SORTBIS, LC) VALUES ('P9','B1','Alleineigentum','01.01.2000','31.12.2005','2005.12.31','N')")
+        Assert.Equal("", Grundeigentümer.Eigentümer.SetInaktiv("P9", "B1", "31.12.2024", cs))
+        Assert.Equal("31.12.2005|31.12.2024", TestDb.One(cs, "SELECT MIN(GULTIGBIS) + '|' + MAX(GULTIGBIS) FROM Besitzer WHERE ID='P9' AND ID2='B1'"))
     End Sub
 
     <Fact> Public Sub Grundeigentuemer_Eigentumsarten()
@@ -338,6 +356,9 @@ Public Class KarteienBTests
         Assert.Contains("07.07.2025", fe.Cast(Of String))
         Assert.True(Kalender.PeriodeGesperrt("30.11.2025", "01.12.2025", cs))
         Assert.False(Kalender.PeriodeGesperrt("03.12.2025", "05.12.2025", cs))
+        ' a blocked range from December into January also blocks the January days
+        Assert.Equal("", New Kalender.Item With {.KalenderID = "GESPERRT", .Datum = "30.12.2025", .DatumBis = "02.01.2026"}.Save(U, cs))
+        Assert.True(Kalender.PeriodeGesperrt("02.01.2026", "05.01.2026", cs))
         Assert.Equal("", New InternCode.Item With {.Gruppe = "KALENDER", .ID = "GR", .Bezeichnung = "Gemeinderat", .Option1 = "SITZUNGEN"}.Save(U, cs))
         Dim sk = Kalender.SitzungsKalender(True, cs)
         Assert.Equal({"", "GR"}, sk.Select(Function(p) p.Key).ToArray())
@@ -455,13 +476,20 @@ Public Class KarteienBTests
         Assert.Equal("CH", TestDb.One(cs, "SELECT CODE FROM v_land"))
         Assert.True(Land.Import.TabelleLandIstMigriert(cs))
         Assert.Equal("CHE|DEU|AUT|CHE", TestDb.One(cs, "SELECT (SELECT LAND FROM Adresse) + '|' + (SELECT NATION FROM Adresse) + '|' + (SELECT LAND FROM AdrKontakt) + '|' + (SELECT LAND FROM v_plz)"))
+        ' the canton column keeps a canton code that is also a country code
+        TestDb.Exec(cs, "INSERT INTO Adresse (ID, ZUZUG_KANT_KANTON, LC) VALUES ('A2','BE','N')")
+        Assert.Equal("", Land.Upgrade.ChangeIsoColumnToAlphaCode1(cs))
+        Assert.Equal("BE", TestDb.One(cs, "SELECT ZUZUG_KANT_KANTON FROM Adresse WHERE ID='A2'"))
         ' the import finds the migrated row by its old code and keeps it; a new country is added by ID
         Dim cur = Land.Import.ToQueryTable(cs)
         Assert.Equal("", Land.Import.Update1(New Land.Item With {.Land_ID = 1, .Land_Name = "Schweiz", .Land_AlphaCode = "che", .Land_IsoCode = "CH"}, cur, U, cs))
         Assert.Equal("", Land.Import.Update1(New Land.Item With {.Land_ID = 2, .Land_Name = "Österreich", .Land_AlphaCode = "aut", .Land_IsoCode = "AT"}, cur, U, cs))
         Assert.Equal("CHE|AUT", TestDb.One(cs, "SELECT (SELECT ALPHA_CODE FROM v_land WHERE CODE='CH') + '|' + (SELECT ALPHA_CODE FROM v_land WHERE ID=2)"))
         Assert.Equal("", InternCode.Add("LANDCD", "CH", U, cs))
+        Assert.Equal("", New InternCode.Item With {.Gruppe = "LANDCD", .ID = "CH", .Option1 = "8100"}.Save(U, cs))
+        TestDb.Exec(cs, "UPDATE v_land SET ID=1 WHERE CODE='CH'")
         Assert.Equal("", Land.Upgrade.MoveCodeFromTableInternCodeToLand(cs))
+        Assert.Equal("8100", TestDb.One(cs, "SELECT UMSYSTEM_CODE FROM v_land WHERE CODE='CH'"))
         Assert.False(InternCode.IsExisting("LANDCD", "CH", cs))
         Assert.Equal("CHE", Land.Upgrade.GetAlphaCode("CH"))
         Assert.Equal("", Land.Upgrade.GetAlphaCode("QQ"))

@@ -113,8 +113,8 @@ Public Class RuntimeTests
         Assert.Equal(2, names(ol.ReadKontakteByFolderName("Kontakte", "M")).Count)
         Assert.Equal(3, names(ol.ReadKontakteByFolderName("Kontakte", "")).Count)
         Assert.Null(ol.ReadKontakteByFolderName("Gibtsnicht", ""))
-        ' ReadFolder hands back the whole folder (Outlook.vb resets the restricted list on purpose)
-        Assert.Equal(3, names(ol.ReadFolder(Outlook.FoldersID.Kontakte, "M")).Count)
+        ' ReadFolder applies the last-name filter
+        Assert.Equal(2, names(ol.ReadFolder(Outlook.FoldersID.Kontakte, "M")).Count)
         Dim a As Object = app.CreateItem(1)
         a.Subject = subj : a.Start = Date.Today.AddDays(-1) : a.Save()
         Assert.Contains(CType(ol.ReadFolder(Outlook.FoldersID.Kalender, Date.Today.AddDays(-3).ToString("dd.MM.yyyy")), IEnumerable).Cast(Of Object)(), Function(x) x.Subject = subj)

@@ -231,7 +231,7 @@ Public Class Outlook
 
             If strFilter.Length <> 0 Then
                 ' The last-name filter is applied whatever the folder contains.
-                strOlFilter = "[LastName] >= '" & strFilter & "'"
+                strOlFilter = "[LastName] >= '" & strFilter.Replace("'", "''") & "'"
                 colFolderItems = objFolder.Items.Restrict(strOlFilter)
             Else
                 colFolderItems = objFolder.items

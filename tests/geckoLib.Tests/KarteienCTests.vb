@@ -110,13 +110,21 @@ Public Class KarteienCTests
 
     <Fact>
     Public Sub Mitarbeiter_ExitDateSetsInactive()
-        Dim cs = TestDb.NewDb("Stamm")
+        Dim cs = TestDb.NewDb("Stamm", "StdZugriff")
         Dim m = NewMa("MA", "Alt", "")
+        Assert.Equal("", m.Save("u", cs))
+        TestDb.Ins(cs, "StdZugriff", "ID, RESSOURCE", "'MB','MA'")
         m.Austritt = "31.1.2020"
         Assert.Equal("", m.Save("u", cs))
         Assert.Equal("1", TestDb.One(cs, "SELECT STATUS FROM Stamm WHERE ID='MA'"))
         Assert.Equal("31.01.2020", K.Mitarbeiter.AustrittPer("MA", cs))
         Assert.True(K.Mitarbeiter.IstInaktiv("MA", cs))
+        ' an existing employee who leaves loses the access rows on him
+        Assert.Equal("0", TestDb.One(cs, "SELECT COUNT(*) FROM StdZugriff"))
+        ' an exit date that is not a date is stored as it is
+        m.Austritt = "offen"
+        Assert.Equal("", m.Save("u", cs))
+        Assert.Equal("0", TestDb.One(cs, "SELECT STATUS FROM Stamm WHERE ID='MA'"))
         Assert.Equal("ID Mitarbeiter nicht definiert.", NewMa("", "x", "").Save("u", cs))
     End Sub
 
@@ -494,6 +502,9 @@ Public Class KarteienCTests
         t1.VSATZ = "130"
         Assert.Equal("", t1.Save("u", cs)) ' edits the same row
         Assert.Equal("130.00", K.Tarif.GetItem("E", "T1", "B1", cs).VSATZ)
+        t1.VSATZ = "123456.78"
+        Assert.Equal("", t1.Save("u", cs))
+        Assert.Equal(123456.78D.ToString("#,##0.00"), K.Tarif.GetItem("E", "T1", "B1", cs).VSATZ)
         Dim items As New K.Tarif.Items("E")
         items.Read("BEREICH='B1'", "ID", cs)
         Assert.Equal(2, items.List.Count)

@@ -250,6 +250,10 @@ Public Class SicherheitTests
         Assert.Equal(80.0, Organisator.DB.AnsatzStunde("O1", "P1", "1.6.2025", cs))
         Assert.Equal(50.0, Organisator.DB.AnsatzStunde("O1", "P2", "1.6.2025", cs))
         Assert.Equal(0.0, Organisator.DB.AnsatzStunde("O1", "P9", "1.6.2025", cs))
+        ' without a date only a membership valid today counts, not an ended one
+        Ins(cs, "Org_Mitglieder", "ORGAN, PERSON, ROLLE, ANSATZ1, GULTIGVON, GULTIGBIS", "'O1','P3','R1',70,'01.01.2020','31.12.2021'")
+        Assert.Equal(0.0, Organisator.DB.AnsatzStunde("O1", "P3", "", cs))
+        Assert.Equal(80.0, Organisator.DB.AnsatzStunde("O1", "P1", "", cs))
     End Sub
 
     <Fact>

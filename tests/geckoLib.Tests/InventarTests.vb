@@ -41,6 +41,10 @@ Public Class InventarTests
         Assert.Equal(0.0F, Rapport.Stunden.TotalHrs("M1", 2025, 4, False, p, cs))
         Dim dt = Rapport.Stunden.GetStundenSummeIST("M1", "2025", p, True, cs)
         Assert.Equal(2, dt.Rows.Count)
+        ' a night surcharge 22:00-06:00 applies before and after midnight
+        Ins(cs, "StdZuschlag", "ID, STDPLAN, WOCHENTAGE, VON, BIS, ZWERT, GWERT", "'Z1','P1','24.12','22:00','06:00',1.5,2")
+        Assert.Equal(2.0F, Rapport.Stunden.Zeitzuschlag("P1", "24.12.2025", "22:00", "23:00", "M1", cs).Geld)
+        Assert.Equal(1.5F, Rapport.Stunden.Zeitzuschlag("P1", "24.12.2025", "02:00", "03:00", "M1", cs).Zeit)
     End Sub
 
     <Fact>

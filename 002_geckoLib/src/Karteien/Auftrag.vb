@@ -512,9 +512,9 @@ Public Class Auftrag
         strSQL &= " Where WERT='" & SqlText(strID_Old) & "'"
         strSQL &= " And REGISTER='Favoriten'"
         strSQL &= " And EINTRAG='StammZ'"
+        strMsg = gecko.lib.Data.Db.DbsExecuteNoneQuery(strSQL, connectString)
 
-        ' Only this Stamm statement is executed. The Settings text built just above is replaced
-        ' here before any call.
+        ' Only an error of this Stamm statement is returned.
         strSQL = "Update Stamm"
         strSQL &= " Set ID='" & SqlText(strID_New) & "'"
         strSQL &= " Where ID='" & SqlText(strID_Old) & "'"

@@ -238,10 +238,13 @@ Public Class FolgeTermine
 			If _kPunkt.Length = 0 Then
 				Return "KPUNKT nicht definiert"
 			End If
+			Dim datSort As String = Date.Today.ToString("yyyy.MM.dd")
 			If _datum.Length = 0 Then
 				_datum = Date.Today.ToString("dd.MM.yyyy")
 			ElseIf Not Validation.IsDate(_datum) Then
 				_datum = Date.Today.ToString("dd.MM.yyyy")
+			Else
+				datSort = CDate(_datum).ToString("yyyy.MM.dd")
 			End If
 
 			Dim colShadow As String() = {"ID"}
@@ -263,7 +266,7 @@ Public Class FolgeTermine
 		_bereich,
 		_notiz,
 		_datum,
-		CDate(_datum).ToString("yyyy.MM.dd")
+		datSort
 	}
 
 			Dim result As DbOperationResult = UpdateRow(_table, colShadow, valShadow, cols, vals, benutzerID, connectString, pt, False, False)

@@ -409,7 +409,7 @@ Public Class Termin
 		 _notiz,		    'colNotiz
 		 _betragAkonto.ToString(),    'colBetragAkonto
 		 _betragEffektiv.ToString(),    'colBetragEffektiv
-		CDate(_datum).ToString("yyyy.MM.dd")
+		Date.ParseExact(_datum, "dd.MM.yyyy", Nothing).ToString("yyyy.MM.dd")
 		}
 
 			Dim result As DbOperationResult = UpdateRow(_table, colShadow, valShadow, cols, vals, benutzerID, connectString, pt, False, False)

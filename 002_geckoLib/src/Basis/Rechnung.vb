@@ -348,11 +348,13 @@ Public Class Rechnung
 			If _rechnungsTitel.Length = 0 Then
 				_rechnungsTitel = _rechnungsNr
 			End If
+			Dim datSort As String = Date.Today.ToString("yyyy.MM.dd")
 			If _datum.Length = 0 Then
 				_datum = Date.Today.ToString("dd.MM.yyyy")
-			End If
-			If IsDate(_datum) = False Then
+			ElseIf IsDate(_datum) = False Then
 				_datum = Date.Today.ToString("dd.MM.yyyy")
+			Else
+				datSort = CDate(_datum).ToString("yyyy.MM.dd")
 			End If
 			_debitorName = gecko.lib.Karteien.Adresse.Fullname(_debitorID, True, connectString)
 			If _status.Length = 0 Then
@@ -391,7 +393,7 @@ Public Class Rechnung
 			colValues(6) = _betragDiverses.ToString
 			colValues(7) = _mwst.ToString
 			colValues(8) = _status
-			colValues(9) = CDate(_datum).ToString("yyyy.MM.dd")
+			colValues(9) = datSort
 			colValues(10) = _anlassNr
 			colValues(11) = _kunde
 

@@ -451,7 +451,7 @@ Public Class KarteienCTests
         Dim file = Path.Combine(Path.GetTempPath(), "kc14_" & Guid.NewGuid().ToString("N") & ".txt")
         System.IO.File.WriteAllLines(file, {
             String.Join(vbTab, {"10001", "0", "9901", "LU", "1061", "6000", "0", "Bahnhofstrasse", "Bahnhofstr.", "B", "2", "1", "", "1", "1"}),
-            String.Join(vbTab, {"10002", "0", "9901", "LU", "1061", "6000", "0", "Seeweg", "Seeweg", "S", "2", "1", "", "1", "2"})})
+            String.Join(vbTab, {"10002", "0", "9901", "LU", "1061", "6000", "0", "Seeweg", "Seeweg", "S", "2", "1", "", "1", "2"}), ""}) ' ends with an empty line
         Dim imp As New K.Strasse.Import("u", cs)
         Assert.NotEqual("", imp.GetFile(file & ".missing").ErrorMessage)
         Dim res = imp.GetFile(file)

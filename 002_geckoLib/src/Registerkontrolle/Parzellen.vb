@@ -27,7 +27,7 @@ Public Class Parzellen
         Dim sSql As String = "Select LC From PendenzParz"
         sSql &= " Where BEREICH='" & SqlText(bereichID) & "'"
         sSql &= " And FALLID='" & SqlText(fallID) & "'"
-        sSql &= " And ZNR='" & SqlText(fallZNR) & "'"
+        sSql &= " And ZNR='" & SqlText(fallZNR.PadLeft(2, "0"c)) & "'"
         sSql &= " And ID='" & SqlText(parzelleID) & "'"
 
         Dim al As ArrayList = Data.Db.LoadDataArray(sSql, connectString)

@@ -52,6 +52,9 @@ Public Class RegisterkontrolleTests
         TestDb.Exec(cs, "INSERT INTO MyInternCode (GRUPPE, ID, BEZ, LC) VALUES ('HSTBEFREIUNG','B1','Erbgang','N')")
         Assert.Equal("", Geschäft.UpdateHandänderung("EX", "2024-0002", "0", 1234.5, "B1", cs))
         Assert.Equal("Erbgang", One(cs, "SELECT INFO5 FROM Pendenz WHERE ID='2024-0002'"))
+        TestDb.Exec(cs, "INSERT INTO MyInternCode (GRUPPE, ID, BEZ, LC) VALUES ('HSTBEFREIUNG','B2','Restructuration d''entreprise','N')")
+        Assert.Equal("", Geschäft.UpdateHandänderung("EX", "2024-0002", "0", 1234.5, "B2", cs))
+        Assert.Equal("Restructuration d'entreprise", One(cs, "SELECT INFO5 FROM Pendenz WHERE ID='2024-0002'"))
         Assert.Equal("", Geschäft.UpdateHandänderung("EX", "2024-0001", "0", 1234.5, "", cs))
         Assert.Equal(1234.5, CDbl(One(cs, "SELECT INFO6 FROM Pendenz WHERE ID='2024-0001'")))
     End Sub
@@ -164,6 +167,7 @@ Public Class RegisterkontrolleTests
         Assert.Equal("", Eigentümer.DeleteByParzelle("HSV", "2024-0001", "0", "P2", cs))
         Assert.Equal("1", One(cs, "SELECT COUNT(*) FROM PendenzAdrParz"))
         Assert.Equal(1, Eigentümer.GetItems("HSV", "2024-0001", "00", "N", cs).Rows.Count)
+        Assert.Equal(1, Eigentümer.GetItems("HSV", "2024-0001", "0", "N", cs).Rows.Count)
     End Sub
 
     <Fact> Public Sub Parzellen_und_Parzellierung()
@@ -178,7 +182,9 @@ Public Class RegisterkontrolleTests
         Assert.Equal("2", One(cs, "SELECT COUNT(*) FROM PendenzParz"))
         Assert.Equal("A1", One(cs, "SELECT ID2 FROM PendenzAdrParz WHERE ID='P1'"))
         Assert.Equal("1", One(cs, "SELECT ANTEILZAEHLER FROM PendenzAdrParz WHERE ID='P1'"))
+        Assert.Equal("P1,P2", One(cs, "SELECT INFO3 FROM Pendenz WHERE ID='2024-0001'"))
         Assert.True(RK.Parzellen.IsExisting("HSV", "2024-0001", "00", "P2", cs))
+        Assert.True(RK.Parzellen.IsExisting("HSV", "2024-0001", "0", "P2", cs))
         Assert.Equal("", RK.Parzellen.Delete("HSV", "2024-0001", "0", "P2", True, cs))
         Assert.Equal("P1", One(cs, "SELECT ID FROM PendenzParz"))
         Assert.Null(One(cs, "SELECT ID FROM PendenzAdrParz WHERE ID='P2'"))
@@ -187,6 +193,10 @@ Public Class RegisterkontrolleTests
         Dim pm As New Parzellierung.Item With {.FallBereich = "HSV", .FallID = "2024-0001", .FallZNR = "0", .ParzelleID_TOP = "P1", .ParzelleID_SUB = "P1a"}
         Assert.Equal("", pm.Save("u", cs))
         Assert.Equal(1, Parzellierung.GetItems("2024-0001", "00", "P1", cs).Rows.Count)
+        Assert.Equal(1, Parzellierung.GetItems("2024-0001", "0", "P1", cs).Rows.Count)
+        ' deleting the last parcel clears the summary
+        Assert.Equal("", RK.Parzellen.Delete("HSV", "2024-0001", "0", "P1", True, cs))
+        Assert.Equal("-", One(cs, "SELECT INFO3 FROM Pendenz WHERE ID='2024-0001'"))
     End Sub
 
     <Fact> Public Sub Graeber_AddBestattung()

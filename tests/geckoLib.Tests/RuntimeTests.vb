@@ -57,6 +57,10 @@ Public Class RuntimeTests
         Assert.Equal(d & "\y.txt", Umgebung.GetFileToSave(d & "\y.txt"))
         Assert.Equal(d & "\x(1).txt", Umgebung.GetFileToSave(d & "\x.txt"))
         Assert.True(Umgebung.FileExists(d & "\x.txt"))
+        ' with copy (1) gone and copy (2) still there, no existing copy is offered
+        File.WriteAllText(Path.Combine(d, "x(2).txt"), "2")
+        Assert.False(Umgebung.FileExists(Umgebung.GetFileToSave(d & "\x.txt")))
+        Assert.Equal("", Umgebung.FileLastWriteTime(d & "\fehlt.txt"))
         Directory.CreateDirectory(Path.Combine(d, "alt"))
         Assert.Equal("", Umgebung.DirectoryRename(d & "/alt", d & "/neu"))
         Assert.True(Directory.Exists(Path.Combine(d, "neu")))
@@ -74,6 +78,9 @@ Public Class RuntimeTests
         Assert.False(Check.IsDate("31.13.2025"))
         Assert.Equal("abc", Extrakt.QueryTag("Server=abc;Database=x", "Server"))
         Assert.Equal("", Extrakt.QueryTag("Server=-;Database=x", "Server"))
+        Assert.Equal("HOST1", Extrakt.DataSource("Server=HOST1;Initial Catalog=gecko;Integrated Security=True", True))
+        Assert.False(Check.IsSqlClient("DSN=gecko;UID=u"))
+        Assert.Equal("", Check.Eingabe("", 11))
     End Sub
 
     <Fact>

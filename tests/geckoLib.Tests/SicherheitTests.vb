@@ -181,6 +181,14 @@ Public Class SicherheitTests
         Assert.Equal("3", Value(cs, "SELECT COUNT(LC) FROM KeyNr"))
         Assert.Equal("", Schlüssel.Schlüssel.Delete(id, cs)(0))
         Assert.Equal("2", Value(cs, "SELECT COUNT(LC) FROM KeyNr"))
+        ' a key marked deleted is no stock
+        TestDb.Exec(cs, "INSERT INTO KeyNr (ID, KEYNR, BEZ, PLANID, MENGE, STATUS, FACHNR, LC) VALUES ('K9','A2-alt','" & One(cs, "SELECT BEZ FROM KeyNr WHERE KEYNR='A2'") & "','" & p & "',2,'Vorhanden','0008','J')")
+        Assert.Equal("1", Schlüssel.Schlüssel.Kontrollliste(p, False, cs).Select("Fach='0008'")(0)("Schrank"))
+        ' the copy of a key without a numeric compartment goes to 0000; 0001 is taken, 0002 is free
+        Assert.Equal("", New Schlüssel.Schlüssel.Item With {.PlanID = p, .SchlüsselNr = "B1", .FachNr = "Tresor", .Menge = 1, .Status = "Vorhanden"}.Save("u", cs))
+        Assert.Equal("", Schlüssel.Schlüssel.Copy(Value(cs, "SELECT ID FROM KeyNr WHERE KEYNR='B1'"), "u", cs).ErrorMessage)
+        Assert.Equal("", New Schlüssel.Schlüssel.Item With {.PlanID = p, .SchlüsselNr = "B2", .FachNr = "1", .Menge = 1, .Status = "Vorhanden"}.Save("u", cs))
+        Assert.Equal("0002", Schlüssel.Schlüssel.GetNextFreeFachNr(cs))
     End Sub
 
     <Fact>

@@ -931,6 +931,7 @@ Public Class EventsDB
 	''' the final delete removes every event row carrying this SerieID.
 	''' </summary>
 	Public Shared Function DeleteSerie(ByVal pSerieID As String, ByVal pDeleteDependingungRessources As Boolean, ByVal connectString As String) As String
+		If pSerieID.Length = 0 Then Return "SERIEID nicht definiert"
 		Dim aList As List(Of String) = EventsDB.DependingEventsToList(pSerieID, connectString)
 
 		Dim aResult As DbOperationResult

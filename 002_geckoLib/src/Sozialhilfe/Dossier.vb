@@ -2566,7 +2566,7 @@ Namespace Sozialhilfe
 
                 'sub val check
                 If Check.IsDate(MyAPItem.WohnhaftInGemeindeSeit) Then
-                    If Today.Year - CType(MyAPItem.WohnhaftInGemeindeSeit, Date).Year >= 2 Then
+                    If CType(MyAPItem.WohnhaftInGemeindeSeit, Date).AddYears(2) <= Today Then
                         MyAPItem.WohnhaftInGemeinde2Jahre = True
                     End If
                 End If
@@ -2582,7 +2582,7 @@ Namespace Sozialhilfe
 
                 'sub val check
                 If Check.IsDate(MyAPItem.WohnhaftImKantonSeit) Then
-                    If Today.Year - CType(MyAPItem.WohnhaftImKantonSeit, Date).Year >= 2 Then
+                    If CType(MyAPItem.WohnhaftImKantonSeit, Date).AddYears(2) <= Today Then
                         MyAPItem.WohnhaftImKanton2Jahre = True
                     End If
                 End If

@@ -502,9 +502,8 @@ Namespace Umsystem
                     ' The date is normalised to dd.MM.yyyy text and parsed back with CDate on the
                     ' next line, so that parse follows the current culture.
                     k.WohnhaftInGemeindeSeit = CDate(strZuzugsDatum).ToString("dd.MM.yyyy")
-                    ' Only calendar years are compared, not full dates: a move-in late in one year
-                    ' already counts as two years on the first day of the year after next.
-                    If DateTime.Today.Year - CDate(k.WohnhaftInGemeindeSeit).Year >= 2 Then
+                    ' Two full years must have passed since the move-in date.
+                    If CDate(k.WohnhaftInGemeindeSeit).AddYears(2) <= DateTime.Today Then
                         k.WohnhaftInGemeinde2Jahre = True
                     Else
                         k.WohnhaftInGemeinde2Jahre = False

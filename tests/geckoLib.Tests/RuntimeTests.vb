@@ -158,6 +158,17 @@ Public Class RuntimeTests
         Assert.Equal("", Dateien.WriteDataTableToFile(d & "\a.txt", dt, Nothing, False))
         Assert.Equal("Muster" & vbTab & "Bern", File.ReadAllLines(Path.Combine(d, "a.txt"))(1))
         Assert.NotEqual("", Dateien.WriteDataTableToFile(d & "/fehlt/a.csv", dt))
+        dt.Rows.Add("Restaurant ""Sonne""", "Bern")
+        Assert.Equal("", Dateien.WriteDataTableToFile(d & "\b.csv", dt))
+        Assert.Equal("""Restaurant """"Sonne"""""";""Bern""", File.ReadAllLines(Path.Combine(d, "b.csv"))(3))
+        ' renumbering an invoice in the shared year folder
+        prm.RappPfadDokumente = d
+        Directory.CreateDirectory(Path.Combine(d, "2023"))
+        File.WriteAllText(Path.Combine(d, "2023", "0815-2023.pdf"), "x")
+        File.WriteAllText(Path.Combine(d, "2023", "0900-2023.pdf"), "x")
+        Assert.Equal({"", ""}, Dateien.RenameDokumente("RES", "0815-2023", "0816-2023", prm))
+        prm.RappPfadDokumente = ""
+        Assert.True(File.Exists(Path.Combine(d, "2023", "0816-2023.pdf")))
     End Sub
 
     <Fact>
@@ -498,5 +509,11 @@ Public Class RuntimeTests
         Assert.Equal("", Jumbo.Delete("u1", "15.12.2026", "08:00", cs))
         Assert.Equal("", Jumbo.GetID_ByEntryID("X2", cs))
         Assert.StartsWith("Mind. ein Wert", Jumbo.Delete("u1", "", "08:00", cs))
+        ' entries of no series keep their empty series ID
+        For Each ol In {"X3", "X4"}
+            Assert.Equal("", New Jumbo.Item With {.UserID = "u1", .Datum = "16.12.2026", .ZeitVon = "09:00", .OutlookID = ol}.Save("u", cs, False))
+        Next
+        Assert.Equal("SERIEID nicht definiert", Jumbo.DeleteSerie("", cs))
+        Assert.Equal(36, Jumbo.GetID_ByEntryID("X4", cs).Length)
     End Sub
 End Class

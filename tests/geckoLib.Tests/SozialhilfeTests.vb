@@ -225,9 +225,12 @@ Public Class SozialhilfeTests
         Assert.True(SH.Person.IstEingetragen(d, "ADR3", cs))
         Assert.Equal("ADR3", SH.Person.AdressID("WSH", "2024-0001", "00", 2, cs))
 
+        ' moved in less than two full years ago, though two calendar years back
+        TestDb.Exec(cs, "UPDATE Adresse SET IN_GEMEINDE_SEIT='" & Date.Today.AddYears(-2).AddDays(1).ToString("dd.MM.yyyy") & "' WHERE ID='ADR2'")
         Dim items As New SH.Person.Items
         items.Read("sh_Personen.ID='" & d & "'", "", cs)
         Assert.Equal(3, items.List.Count)
+        Assert.False(items.List(1).WohnhaftInGemeinde2Jahre)
         Assert.Equal("AP", items.List(0).PersonTYP)
         Assert.False(items.List(2).HasGeburtsdatum)   ' ADR3 has no birth date
         Assert.Equal(#2/3/2010#, items.List(1).Geburtsdatum)
@@ -247,6 +250,10 @@ Public Class SozialhilfeTests
         SH.Person.Add(d, "ADR2", "HH", "K", U, cs)
         SH.Person.Add(d, "ADR3", "HH", "K", U, cs)
         Assert.Equal(3, SH.Person.NextPersonenNr(d, "ADR9", "HH", cs))
+        ' a row marked deleted still holds its number
+        TestDb.Exec(cs, "UPDATE sh_Personen SET LC='J' WHERE ADRESSID='ADR3'")
+        Assert.Equal(3, SH.Person.NextPersonenNr(d, "ADR9", "HH", cs))
+        TestDb.Exec(cs, "UPDATE sh_Personen SET LC='N' WHERE ADRESSID='ADR3'")
         TestDb.Exec(cs, "UPDATE sh_Personen SET PERSON_NR=3 WHERE ADRESSID='ADR3'")
         SH.Person.Delete(d, "ADR2", cs)
         Assert.Equal(2, SH.Person.NextPersonenNr(d, "ADR9", "HH", cs))
@@ -322,7 +329,7 @@ Public Class SozialhilfeTests
         Assert.Equal("", v.Vortragen(2022, "2024-0001", "00", "WSH"))
         Assert.Equal("28.02.2023|Vortrag Buchung aus Jahr 2022|" & d23, Scalar(cs, "SELECT BUCHDT, BUCHTXT, DOSSIER_ID FROM FibuBuchung WHERE JAHR='2023'"))
         Assert.StartsWith("Für das Jahr 2023 sind schon Buchungen", v.Vortragen(2022, "2024-0001", "00", "WSH"))
-        Assert.StartsWith("Wähle ein Jahr vor", v.Vortragen(Date.Today.Year - 1, "2024-0001", "00", "WSH"))
+        Assert.Equal("Wähle ein Jahr vor " & (Date.Today.Year - 1) & ".", v.Vortragen(Date.Today.Year - 1, "2024-0001", "00", "WSH"))
     End Sub
 
     ' ---------- accounting setup ----------
@@ -601,5 +608,11 @@ Public Class SozialhilfeTests
         TestDb.Exec(cs, "INSERT INTO PenPos (BEREICH,FALLID,ZNR,ID,FOLGE,DATUM,LC) VALUES ('BG','2024-01','00','K1','01','12.04.2024','N')")
         Assert.Equal(0, Verfahren.Basis.GetPendenteSchritte1("BAKO", cs, "31.12.2024").Rows.Count)
         Assert.Equal(1, Verfahren.Basis.GetPendenteSchritte1("BAKO", cs, "31.12.2025").Rows.Count)
+        ' task text with an apostrophe
+        TestDb.Exec(cs, "UPDATE KPunkt SET NOTIZ='Brief an O''Brien' WHERE ID='K2'")
+        Dim f As New Verfahren.Basis.GetPendenteSchritteFilter With {.arModule = {"BAKO"}, .FristenBis = "31.12.2025", .AufgabeText = "O'Brien"}
+        Assert.Equal("Brief an O'Brien", Verfahren.Basis.GetPendenteSchritte3(f, cs).Rows(0)("Notizen"))
+        ' a day off on a Monday goes back to the Friday before
+        Assert.Equal(#4/12/2024#, Verfahren.Basis.GetNextDatum("15.04.2024", New ArrayList From {"15.04.2024"}))
     End Sub
 End Class

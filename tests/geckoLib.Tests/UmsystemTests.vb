@@ -184,6 +184,14 @@ Public Class UmsystemTests
         ' parcel 125 takes the owners of the parcel it refers to
         Assert.Equal(2, Rows(gecko, "SELECT ID2 FROM Besitzer WHERE ID='125'").Rows.Count)
         Assert.Equal("Konfiguration [BAKO] pConnectExtData->Connection not defined.", New VRSG().Start(Config("SYSTEM", "pConnect", gecko)))
+        ' extended parcel IDs: the owners go to the parcel the import creates, also on a second run
+        Dim g2 = GeckoDb()
+        TestDb.Exec(g2, "UPDATE Mandant SET FLAG3='1', FELD9='.' WHERE MODUL='BAKO'")
+        Assert.Equal("", New VRSG().Start(Config("SYSTEM", "pConnect", g2, "BAKO", "pConnectExtData", f)))
+        Assert.Equal("", New VRSG().Start(Config("SYSTEM", "pConnect", g2, "BAKO", "pConnectExtData", f)))
+        Assert.Equal(2, Rows(g2, "SELECT ID2 FROM Besitzer WHERE ID='123.1'").Rows.Count)
+        Dim p As New Global.gecko.Lib.Karteien.Mandant.CurrentParameter()
+        p.BakoParzelleIdExtend = False : p.BakoParzelleIdSeparator = ""
     End Sub
 
     ' ---------- U6 GRAVIS owner update ----------
@@ -235,6 +243,11 @@ Public Class UmsystemTests
         Dim imp = Rows(gecko, "SELECT ID, BEZ1 FROM Import WHERE TYPE='Kontakt'")
         Assert.Equal(1, imp.Rows.Count)
         Assert.Equal("K2", imp.Rows(0)("ID").ToString)
+        ' a contact file without the optional column "Adresse 2"
+        File.WriteAllLines(Path.Combine(d, "kontakte2.txt"), {"Nr." & t & "Name" & t & "Nachname" & t & "Vorname" & t & "Adresse" & t & "PLZ" & t & "Ort",
+            "K3" & t & "Bau GmbH" & t & "" & t & "" & t & "Gasse 5" & t & "6003" & t & "Luzern"})
+        Assert.Equal("", New NewSystemPublic(True, Path.Combine(d, "kontakte2.txt"), gecko).Start())
+        Assert.Equal("K3", Rows(gecko, "SELECT ID FROM Import WHERE TYPE='Kontakt'").Rows(0)(0).ToString)
         ' a file without the number column
         File.WriteAllLines(Path.Combine(d, "leer.txt"), {"Name" & t & "PLZ", "X" & t & "1"})
         Assert.Equal("Tabelle enthält keine Spalte 'Nummer'. Aktion abgebrochen.", New NewSystemPublic(False, Path.Combine(d, "leer.txt"), gecko).Start())
@@ -262,6 +275,16 @@ Public Class UmsystemTests
         r = New BuchungenFIBU(Path.Combine(d, "fibu.txt"), gecko).GetData("")
         Assert.Equal("", r.ErrorMessage)
         Assert.Equal({"-120.5", "-80"}, r.Buchungen.Rows.Cast(Of DataRow).Select(Function(x) x("Betrag").ToString).ToArray)
+        Assert.False(r.Buchungen.Columns.Contains("SOLL"))
+        ' an empty debit cell, and a file without a required column
+        File.WriteAllLines(Path.Combine(d, "fibu2.txt"), {"Analyseansichtscode" & t & "Kontonr." & t & "Dimensionswertcode 1" & t & "Buchungsdatum" & t & "Sollbetrag" & t & "Habenbetrag",
+            "WSH" & t & "4200" & t & "D1" & t & "16.03.2025" & t & "" & t & "80"})
+        r = New BuchungenFIBU(Path.Combine(d, "fibu2.txt"), gecko).GetData("")
+        Assert.Equal("", r.ErrorMessage)
+        Assert.Equal("80", r.Buchungen.Rows(0)("Betrag").ToString)
+        File.WriteAllLines(Path.Combine(d, "fibu3.txt"), {"Analyseansichtscode" & t & "Kontonr.", "WSH" & t & "4200"})
+        r = New BuchungenFIBU(Path.Combine(d, "fibu3.txt"), gecko).GetData("")
+        Assert.Equal("Stelle sicher, dass die Exportdatei die Spalte 'Dimensionswertcode 1' enthält.", r.ErrorMessage)
         Assert.False(r.Buchungen.Columns.Contains("SOLL"))
         ' a system Vars.Check refuses for bookings: its message, no rows
         TestDb.Exec(gecko, "UPDATE Mandant SET FELD2='GemoWin' WHERE MODUL='PEKO'")

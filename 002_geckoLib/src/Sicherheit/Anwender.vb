@@ -322,6 +322,8 @@ Namespace Sicherheit
             Else
                 currentUserMail = gecko.runtime.UsersModel.Users.UserName(userID, connectString, pt)
             End If
+            ' With no old value nothing refers to the user, and an empty match would rewrite unrelated rows.
+            If currentUserMail.Length = 0 Then Return result
 
             If needsNameInTbl Then
                 strError = ChangeValueInternCode(currentUserMail, newValue, connectString)

@@ -1,4 +1,4 @@
-' Tests of the outside-system imports (Umsystem U1–U9): NEST and GemoWin read from a second
+' Tests of the outside-system imports: NEST and GemoWin read from a second
 ' database made from stubs/Nest/Nest.sql and stubs/GemoWin/GemoWin.sql; VRSG, Ruf, GRAVIS, NSP
 ' and FIBU read files the test writes to a temp folder.
 Imports System.Runtime.CompilerServices
@@ -59,7 +59,7 @@ Public Class UmsystemTests
         Return nest
     End Function
 
-    ' ---------- U1 NEST batch sync ----------
+    ' ---------- NEST batch sync ----------
     <Fact>
     Public Sub NestBatch_AddressesParcelOwner()
         Dim gecko = GeckoDb()
@@ -80,7 +80,7 @@ Public Class UmsystemTests
         Assert.Equal("Connection to gecko DB not defined.", New Nest(True, "").Start(Config("BAKO", "pConnectNEST", nest)))
     End Sub
 
-    ' ---------- U2 NEST interactive starts ----------
+    ' ---------- NEST interactive starts ----------
     <Fact>
     Public Sub NestInteractive_SubjectParcelsCase()
         Dim gecko = GeckoDb()
@@ -106,7 +106,7 @@ Public Class UmsystemTests
         Assert.Equal("Neu", adr.Rows(0)("NACHNAME").ToString)
     End Sub
 
-    ' ---------- U3 GemoWin sync ----------
+    ' ---------- GemoWin sync ----------
     <Fact>
     Public Sub GemoWin_AddressesParcelsOwners()
         Dim gecko = GeckoDb()
@@ -134,7 +134,7 @@ Public Class UmsystemTests
         Assert.Equal("Parzellen-Nr. 12a nicht nummerisch.", New GemoWin().Start(cfg))
     End Sub
 
-    ' ---------- U4 Ruf file import ----------
+    ' ---------- Ruf file import ----------
     Private Const ObjektDef As String = "<ObjektDef><subjekt><S_ID>Nr</S_ID><S_NAME>Name</S_NAME><S_VORNAME>Vorname</S_VORNAME><S_TITEL/><S_ANREDE/>" &
         "<S_STRASSE>Strasse</S_STRASSE><S_HAUSNR>HausNr</S_HAUSNR><S_PLZ>PLZ</S_PLZ><S_ORT>Ort</S_ORT><S_AHVNR/><S_GEBDATUM/><S_NATION>Nation</S_NATION></subjekt>" &
         "<objekt><P_ID>ParzNr</P_ID><P_GEBNR/><P_STRASSE>Lage</P_STRASSE><P_HAUSNR/><P_ORT>Ort</P_ORT><SPLIT_ORT/><P_WERT>Wert</P_WERT></objekt></ObjektDef>"
@@ -165,7 +165,7 @@ Public Class UmsystemTests
         Assert.Equal("Datei " & Path.Combine(d, "fehlt.txt") & " nicht gefunden.", New Ruf(False, gecko).Start(cfg, Path.Combine(d, "fehlt.txt")))
     End Sub
 
-    ' ---------- U5 VRSG owner sync ----------
+    ' ---------- VRSG owner sync ----------
     <Fact>
     Public Sub Vrsg_CoOwnersFromCsv()
         Dim gecko = GeckoDb()
@@ -194,7 +194,7 @@ Public Class UmsystemTests
         p.BakoParzelleIdExtend = False : p.BakoParzelleIdSeparator = ""
     End Sub
 
-    ' ---------- U6 GRAVIS owner update ----------
+    ' ---------- GRAVIS owner update ----------
     <Fact>
     Public Sub Gravis_OwnersFromGb2avXml()
         Dim gecko = GeckoDb()
@@ -220,7 +220,7 @@ Public Class UmsystemTests
         Assert.Equal("Bitte wähle eine gültige Datei.", New GRAVIS(f, gecko).UpdateEigentümer())
     End Sub
 
-    ' ---------- U7 NSP resident / contact import ----------
+    ' ---------- NSP resident / contact import ----------
     <Fact>
     Public Sub Nsp_ResidentsAndContacts()
         Dim gecko = GeckoDb()
@@ -253,7 +253,7 @@ Public Class UmsystemTests
         Assert.Equal("Tabelle enthält keine Spalte 'Nummer'. Aktion abgebrochen.", New NewSystemPublic(False, Path.Combine(d, "leer.txt"), gecko).Start())
     End Sub
 
-    ' ---------- U8 FIBU bookings through the system the PEKO row names (Mandant FELD2) ----------
+    ' ---------- FIBU bookings through the system the PEKO row names (Mandant FELD2) ----------
     <Fact>
     Public Sub Fibu_NestCsbAndNspTxt()
         Dim gecko = GeckoDb()
@@ -293,7 +293,7 @@ Public Class UmsystemTests
         Assert.Equal(0, r.Buchungen.Rows.Count)
     End Sub
 
-    ' ---------- U9 Vars ----------
+    ' ---------- Vars ----------
     <Fact>
     Public Sub Vars_OutsideSystemSettings()
         Dim gecko = GeckoDb()

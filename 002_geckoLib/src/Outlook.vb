@@ -192,9 +192,6 @@ Public Class Outlook
             colFolderItems = objFolder.items
         End If
 
-        ' Reset der Folder, sonst ist der Iterator nicht auf NULL (bug)
-        colFolderItems = If(strFilter.Length <> 0, objFolder.Items.Restrict(strOlFilter), objFolder.items)
-
         ' Und die Items zurückgeben
         Return colFolderItems
     End Function

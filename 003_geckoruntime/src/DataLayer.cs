@@ -2023,9 +2023,10 @@ namespace gecko.runtime
         /// </summary>
         /// <param name="sqlCommand"></param>
         /// <param name="connectString"></param>
+        /// <param name="keyColumn">Parameterwerte (ColumnName, DefaultValue) für die Platzhalter im Befehl</param>
         /// <returns></returns>
         public static DbOperationResult ExecuteSqlCommand(string sqlCommand,
-            string connectString, ProviderType dbProvider)
+            string connectString, ProviderType dbProvider, DataColumn[] keyColumn = null)
         {
             var result = InitOperationResult();
             if (connectString.Length == 0)
@@ -2036,11 +2037,11 @@ namespace gecko.runtime
 
             if (dbProvider == ProviderType.SqlServer)
             {
-                result = DataLayerSqlClient.ExecuteSqlCommand(sqlCommand, connectString);
+                result = DataLayerSqlClient.ExecuteSqlCommand(sqlCommand, connectString, keyColumn);
             }
             else if (dbProvider == ProviderType.OleDB)
             {
-                result = DataLayerOleDb.ExecuteSqlCommand(sqlCommand, connectString);
+                result = DataLayerOleDb.ExecuteSqlCommand(sqlCommand, connectString, keyColumn);
             }
             else
             {

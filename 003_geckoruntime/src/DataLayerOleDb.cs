@@ -441,7 +441,7 @@ namespace gecko.runtime
         /// <summary>
         /// Runs arbitrary SQL text without parameters and returns the affected row count.
         /// </summary>
-        internal static DataLayer.DbOperationResult ExecuteSqlCommand(string sqlCommand, string connectString)
+        internal static DataLayer.DbOperationResult ExecuteSqlCommand(string sqlCommand, string connectString, DataColumn[] keyColumn = null)
         {
             DataLayer.DbOperationResult result = DataLayer.InitOperationResult();
 
@@ -452,6 +452,7 @@ namespace gecko.runtime
             {
                 OleDbCommand dataproviderCommand = new OleDbCommand(sqlCommand, dataproviderConnection);
                 dataproviderCommand.CommandType = System.Data.CommandType.Text;
+                PrepareCommand(dataproviderCommand, keyColumn);
 
                 // Command Ausführen:
                 try

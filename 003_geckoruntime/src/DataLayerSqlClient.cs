@@ -482,7 +482,7 @@ namespace gecko.runtime
       return result;
     }
 
-    internal static DataLayer.DbOperationResult ExecuteSqlCommand(string sqlCommand, string connectString)
+    internal static DataLayer.DbOperationResult ExecuteSqlCommand(string sqlCommand, string connectString, DataColumn[] keyColumn = null)
     {
       DataLayer.DbOperationResult result = DataLayer.InitOperationResult();
       if (connectString.Length == 0)
@@ -498,6 +498,7 @@ namespace gecko.runtime
         using (SqlCommand cmd = new SqlCommand(sqlCommand, conn))
         {
           cmd.CommandType = CommandType.Text;
+          PrepareCommand(cmd, keyColumn);
           try
           {
             conn.Open();

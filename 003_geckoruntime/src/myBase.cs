@@ -36,13 +36,13 @@ namespace gecko.runtime
       DataTable dt;
       try
       {
-        // Without useUTF the StreamReader default applies, which is UTF-8 with byte-order-mark
-        // detection, so both branches differ only in how a BOM-less file is decoded.
+        // Without useUTF a BOM-less file is decoded as legacy ANSI (Windows-1252); a file with a
+        // byte-order mark is still read by that mark.
         if (useUTF)
           using (StreamReader sr = new StreamReader(strFileName, System.Text.Encoding.UTF8))
             dt = GetTable(sr, FirstZeileIsHeader, strSeparator, sTrenn, strTexterkennung);
         else
-          using (StreamReader sr = new StreamReader(strFileName))
+          using (StreamReader sr = new StreamReader(strFileName, System.Text.Encoding.GetEncoding(1252)))
             dt = GetTable(sr, FirstZeileIsHeader, strSeparator, sTrenn, strTexterkennung);
       }
       catch (Exception)

@@ -180,6 +180,8 @@ namespace gecko.Tests
             Assert.Equal("ID,BEZ\n1,Schweiz\n2,Deutschland\n", File.ReadAllText(back).Replace("\r", ""));
             var again = myBase.ReadFromTextFileToDataTable(back, true, "", false);
             Assert.Equal("Schweiz", again.Rows[0]["BEZ"]);
+            File.WriteAllBytes(back, System.Text.Encoding.GetEncoding(1252).GetBytes("ID,ORT\n1,Zürich\n")); // legacy ANSI file
+            Assert.Equal("Zürich", myBase.ReadFromTextFileToDataTable(back, true, "", false).Rows[0]["ORT"]);
 
             File.WriteAllText(csv, "\"a;b\";c\n1;2\n");
             var q = myBase.ReadFromTextFileToDataTable(csv, false, ";", true, "\"");

@@ -1673,13 +1673,13 @@ Public Class CreateHtmlSeite
       End If
 
       If pCreateForWeb Then
-        Dim googleCode As String = "javascript:GoogleShowAddress('" & strasse & "');"
+        Dim googleCode As String = "javascript:GoogleShowAddress('" & System.Web.HttpUtility.JavaScriptStringEncode(strasse) & "');"
         result &= "<td><strong>"
         result &= "<a title='Google Map' href='javascript:;'"
-        result &= " onclick='" & googleCode & "'>"
-        result &= strasse & "</a></strong></td>"
+        result &= " onclick='" & System.Net.WebUtility.HtmlEncode(googleCode) & "'>"
+        result &= System.Net.WebUtility.HtmlEncode(strasse) & "</a></strong></td>"
       Else
-        result &= "<td><strong>" & strasse & "</strong></td>"
+        result &= "<td><strong>" & System.Net.WebUtility.HtmlEncode(strasse) & "</strong></td>"
       End If
 
       result &= "</tr>"

@@ -313,6 +313,12 @@ Public Class RuntimeTests
         Assert.EndsWith("Gecko_StammblattParzelle.htm", f.Url)
         Assert.Contains("<title>gecko.software</title>", File.ReadAllText(f.Url.Replace("\", "/")))
         Assert.Equal("", New CreateHtmlSeite().StammblattParzelle("404", True, cs).BodyInnerText)
+        ' the contact sheet (web): an address with an apostrophe stays inside the click handler and shows as typed
+        Dim kc = TestDb.NewDb("Adresse", "v_land", "AdrGruppe", "Besitzer", "Parzelle", "PenAdr", "PenKopf", "Bereich", "Pendenz", "PendenzAdr")
+        TestDb.Ins(kc, "Adresse", "ID, TYP, BEZ, BEZ1, STRASSE, PLZ, ORT", "'a1','P','Muster Hans','Muster Hans','Chemin de l''Eglise 3','1000','Lausanne'")
+        Dim k = New CreateHtmlSeite().StammblattKontakt("a1", New Karteien.Mandant.CurrentParameter(), True, kc)
+        Assert.Equal("", k.ErrorString)
+        Assert.Contains("onclick='javascript:GoogleShowAddress(&#39;Chemin de l\u0027Eglise 3, 1000 Lausanne&#39;);'>Chemin de l&#39;Eglise 3, 1000 Lausanne</a>", k.BodyInnerText)
         Assert.Equal("", New MailVersand("a@x;b@y", "me@z", "Verfügung", "Text").CreateDbEintrag("BAKO", "24-1", "", "u", cs))
         Dim m = New CreateHtmlSeite().MailVersand("MailVersand", "24-1", "BG", New Karteien.Mandant.CurrentParameter(), cs)
         Assert.Equal("", m.ErrorString)

@@ -70,6 +70,8 @@ Public Class RuntimeTests
     <Fact>
     Public Sub ChecksAndFormats()
         Assert.Equal("08:30", gFormat.FormatEingabeZeit("830"))
+        Assert.Equal("08:30", gFormat.FormatEingabeZeit("83"))
+        Assert.Equal("08:00", gFormat.FormatEingabeZeit("08"))
         Assert.Equal(12.35, gFormat.RundeBetrag(12.37), 5)
         Assert.Equal(12.4, gFormat.RundeBetrag(12.378), 5)
         Assert.Equal("", Check.IsVar(DBNull.Value))

@@ -91,11 +91,12 @@ Public Class gFormat
                 Case 1
                     sValue &= ":00"
                 Case 2
-                    ' Two digits starting with 1 or 2 are read as an hour, so "14" gives "14:00".
-                    If sValue.StartsWith("1") Or sValue.StartsWith("2") Then
+                    ' Two digits starting with 0, 1 or 2 are read as an hour, so "14" gives "14:00".
+                    ' Otherwise they are the hour and the tens of minutes, so "83" gives "8:30".
+                    If sValue.StartsWith("0") Or sValue.StartsWith("1") Or sValue.StartsWith("2") Then
                         sValue = sValue.Substring(0, 2) & ":00"
                     Else
-                        sValue = sValue.Substring(0, 2) & ":" & sValue.Substring(2) & "0"
+                        sValue = sValue.Substring(0, 1) & ":" & sValue.Substring(1) & "0"
                     End If
                 Case 3
                     ' "145" gives "14:50", and "830" gives "8:30".

@@ -57,7 +57,7 @@ Public Class vCalendar
     Private ReadOnly Property GetUID As String
         Get
             Dim d$ = GetTimeStamp
-            d &= "-" & Date.Today.Ticks.ToString & "@calendar.example"
+            d &= "-" & Guid.NewGuid().ToString("N") & "@calendar.example"
             Return d
         End Get
     End Property

@@ -484,6 +484,9 @@ Public Class RuntimeTests
         t = File.ReadAllText(v.MakeHourEvent("Sitzung", "Saal", New Date(2026, 3, 2), "8:15", "10:00"))
         Assert.Contains("DTSTART:20260302T081500", t)
         Assert.Contains("DTEND:20260302T100000", t)
+        ' two appointments made on the same day keep their own UID
+        Dim uid = Function(f As String) File.ReadAllLines(f).First(Function(l) l.StartsWith("UID:"))
+        Assert.NotEqual(uid(v.MakeHourEvent("Sitzung", "Saal", New Date(2026, 3, 2), "8:15", "10:00")), uid(v.MakeHourEvent("Kommission", "Saal", New Date(2026, 3, 9), "8:15", "10:00")))
         ' a subscription file: all-day (00:01–23:59) and timed entries, closed by SaveVCALENDAR
         Assert.Equal("", v.OpenFile(vCalendar.FileContent.Veranstaltungen, New Date(2026, 1, 1), New Date(2026, 12, 31)))
         v.WriteElement("e1", "Fest", "Platz", "Zeile1" & Environment.NewLine & "Zeile2", New Date(2026, 8, 1), "00:01", "23:59")

@@ -87,6 +87,10 @@ Public Class SozialhilfeTests
         Assert.Equal("ADR1", it.AP.PersonID)
         Assert.True(it.AP.HasGeburtsdatum)
         Assert.Equal(#5/12/1980#, it.AP.Geburtsdatum)
+        ' an applicant without basic health insurance is saved as 0 and reads back as uninsured
+        it.KK_Grundversichert = False
+        Assert.Equal("", it.Save(U, cs))
+        Assert.False(SH.Dossier.GetItem(d1, cs).KK_Grundversichert)
         Assert.Equal(d2, SH.Dossier.GetItem(d2, cs).DossierID)
         Dim items As New SH.Dossier.Items
         items.Read("", "sh_Dossier.FALLID", cs)

@@ -2481,6 +2481,7 @@ Namespace Sozialhilfe
 
                 Select Case Check.IsVar(dr("KK_Grund"))
                     Case "1" : Me._kkGrundversichert = True
+                    Case "0" : Me._kkGrundversichert = False
                 End Select
 
                 Select Case Check.IsVar(dr("KK_ZUSATZ"))

@@ -516,5 +516,9 @@ Public Class KarteienBTests
         Assert.Equal({"", ""}, Leistungsart.Delete("ADM", "L2", cs))
         Dim it As New Leistungsart.Items("ADM") : it.Read("", "", cs)
         Assert.Equal({"FE", "L3"}, it.List.Cast(Of Leistungsart.Item).Select(Function(x) x.ID).OrderBy(Function(s) s).ToArray())
+        ' IDs, wage types and areas with an apostrophe are bound as values
+        Assert.Equal("", New Leistungsart.Item("ADM") With {.ID = "O'Neil", .Bezeichnung = "Kurs"}.Save(U, cs))
+        Assert.Equal({"", ""}, Leistungsart.Copy("O'Neil", "D'Arc", "ADM", U, cs))
+        Assert.Equal("Kurs", Leistungsart.GetItem("ADM", "D'Arc", False, cs).Bezeichnung)
     End Sub
 End Class

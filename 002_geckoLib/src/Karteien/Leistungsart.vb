@@ -89,9 +89,11 @@ Namespace Karteien
             Dim retItem As Item = Nothing
             Dim itmLst As New Items(pBereichID)
             Dim strBed As String
+            Dim kc As New List(Of DataLayer.GetDataColumnResult)
 
-            strBed = String.Format("{0}.ID='{1}'", "Stamm", pItemID)
-            itmLst.Read(strBed, "", connectString)
+            kc.Add(DataLayer.GetDataColumn("ID", pItemID, False))
+            strBed = String.Format("{0}.ID=@ID", "Stamm")
+            itmLst.Read(strBed, "", connectString, DataLayer.CollectKeyColumns(kc))
 
             If Not itmLst.List Is Nothing Then
                 If itmLst.List.Count <> 0 Then
@@ -169,6 +171,7 @@ Namespace Karteien
             Dim strResult(1) As String
             Dim mySubFacility As Item
             Dim msgStr As String
+            Dim kc As New List(Of DataLayer.GetDataColumnResult)
 
             strResult(0) = String.Empty
             strResult(1) = String.Empty
@@ -195,8 +198,9 @@ Namespace Karteien
 
             lst = New Items(bereichID)
 
-            bedStr = String.Format("Stamm.ID='{0}'", strID_OLD)
-            lst.Read(bedStr, "", connectString)
+            kc.Add(DataLayer.GetDataColumn("ID", strID_OLD, False))
+            bedStr = "Stamm.ID=@ID"
+            lst.Read(bedStr, "", connectString, DataLayer.CollectKeyColumns(kc))
             If lst.List Is Nothing Then
                 strResult(0) = "iDataReader konnte nicht erstellt werden. Aktion abgebrochen."
                 Return strResult
@@ -1027,7 +1031,7 @@ Namespace Karteien
             ''' <param name="sortExpression">Sortierreihenfolge</param>
             ''' <remarks>Sortierreihenfolge muss in filterExpression aufgenommen werden
             ''' soll sie sich auf einen JOIN-Table beziehen</remarks>
-            Public Sub Read(ByVal filterExpression As String, ByVal sortExpression As String, ByVal connectString As String)
+            Public Sub Read(ByVal filterExpression As String, ByVal sortExpression As String, ByVal connectString As String, Optional ByVal keyColumns() As DataColumn = Nothing)
                 Dim dt As DataTable
                 Dim strOrderBy As String = sortExpression
                 Dim strFrom As String
@@ -1039,6 +1043,7 @@ Namespace Karteien
                 End If
 
                 strFrom = "SELECT * FROM Stamm"
+            ''' <param name="keyColumns">Werte der Platzhalter (@Spaltenname) in filterExpression</param>
                 strFrom &= " WHERE TYP='K'"
                 strFrom &= String.Format(" AND BEREICH='{0}'", _bereichID)
 
@@ -1050,7 +1055,7 @@ Namespace Karteien
                     strFrom &= " ORDER BY " & strOrderBy
                 End If
 
-                dt = DataLayer.GetData(strFrom, Nothing, connectString, pt, "", Nothing)
+                dt = DataLayer.GetData(strFrom, keyColumns, connectString, pt, "", Nothing)
 
                 If Not dt Is Nothing Then
 

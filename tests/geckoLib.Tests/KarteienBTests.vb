@@ -520,5 +520,11 @@ Public Class KarteienBTests
         Assert.Equal("", New Leistungsart.Item("ADM") With {.ID = "O'Neil", .Bezeichnung = "Kurs"}.Save(U, cs))
         Assert.Equal({"", ""}, Leistungsart.Copy("O'Neil", "D'Arc", "ADM", U, cs))
         Assert.Equal("Kurs", Leistungsart.GetItem("ADM", "D'Arc", False, cs).Bezeichnung)
+        TestDb.Exec(cs, "INSERT INTO Stunden (ID, KONTO, BEREICH, LC) VALUES ('S2','D''Arc','ADM','N')")
+        Assert.Contains("Referenzen vorhanden", Leistungsart.Delete("ADM", "D'Arc", cs)(0))
+        ' IDs, wage types and areas with an apostrophe are bound as values
+        Assert.Equal("", New Leistungsart.Item("ADM") With {.ID = "O'Neil", .Bezeichnung = "Kurs"}.Save(U, cs))
+        Assert.Equal({"", ""}, Leistungsart.Copy("O'Neil", "D'Arc", "ADM", U, cs))
+        Assert.Equal("Kurs", Leistungsart.GetItem("ADM", "D'Arc", False, cs).Bezeichnung)
     End Sub
 End Class

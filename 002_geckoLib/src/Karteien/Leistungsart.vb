@@ -436,7 +436,10 @@ Namespace Karteien
             Dim isReferencedTo As Boolean
             Dim strSql As String
             Dim tmpRes As String
+            Dim kc As New List(Of DataLayer.GetDataColumnResult)
 
+            kc.Add(DataLayer.GetDataColumn("ID", strID, False))
+            kc.Add(DataLayer.GetDataColumn("BEREICH", bereichID, False))
             For i = 0 To tblArr.Length - 1
 
                 isReferencedTo = False
@@ -445,14 +448,14 @@ Namespace Karteien
                     strSql = "SELECT TOP 1 LC FROM " & tblArr(i)
 
                     If tblArr(i) = "ZeitKarte" Then
-                        strSql &= String.Format(" WHERE ZEITART='{0}'", strID)
+                        strSql &= " WHERE ZEITART=@ID"
                     Else
-                        strSql &= String.Format(" WHERE KONTO='{0}'", strID)
-                        strSql &= String.Format(" AND BEREICH='{0}'", bereichID)
+                        strSql &= " WHERE KONTO=@ID"
+                        strSql &= " AND BEREICH=@BEREICH"
                     End If
                     strSql &= " AND LC<>'J'"
 
-                    tmpRes = DataLayer.GetSingleStringValue(strSql, Nothing, connectString, pt, "", Nothing)
+                    tmpRes = DataLayer.GetSingleStringValue(strSql, DataLayer.CollectKeyColumns(kc), connectString, pt, "", Nothing)
                     If tmpRes.Length <> 0 Then
                         isReferencedTo = True
                     End If

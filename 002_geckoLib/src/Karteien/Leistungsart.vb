@@ -479,6 +479,7 @@ Namespace Karteien
             Dim sqlStr As String
             Dim tblArr() As String = {"Stunden", "Buchung", "ZeitKarte"}
             Dim i As Integer
+            Dim kc As New List(Of DataLayer.GetDataColumnResult)
 
             retStr(0) = String.Empty
             retStr(1) = String.Empty
@@ -513,21 +514,24 @@ Namespace Karteien
                 End If
             End If
 
+            kc.Add(DataLayer.GetDataColumn("ID_NEW", strID_New, False))
+            kc.Add(DataLayer.GetDataColumn("ID_OLD", strID_Old, False))
+            kc.Add(DataLayer.GetDataColumn("BEREICH", strBereichID, False))
             For i = 0 To tblArr.Length - 1
 
                 If DataLayer.DbTableExists(tblArr(i), connectString, pt, "LC") Then
                     sqlStr = "UPDATE " & tblArr(i)
 
                     If tblArr(i) = "ZeitKarte" Then
-                        sqlStr &= String.Format(" SET ZEITART='{0}'", strID_New)
-                        sqlStr &= String.Format(" WHERE ZEITART='{0}'", strID_Old)
+                        sqlStr &= " SET ZEITART=@ID_NEW"
+                        sqlStr &= " WHERE ZEITART=@ID_OLD"
                     Else
-                        sqlStr &= String.Format(" SET KONTO='{0}'", strID_New)
-                        sqlStr &= String.Format(" WHERE KONTO='{0}'", strID_Old)
-                        sqlStr &= String.Format(" AND BEREICH='{0}'", strBereichID)
+                        sqlStr &= " SET KONTO=@ID_NEW"
+                        sqlStr &= " WHERE KONTO=@ID_OLD"
+                        sqlStr &= " AND BEREICH=@BEREICH"
                     End If
 
-                    dbResult = DataLayer.ExecuteSqlCommand(sqlStr, connectString, pt)
+                    dbResult = DataLayer.ExecuteSqlCommand(sqlStr, connectString, pt, DataLayer.CollectKeyColumns(kc))
                     If dbResult.ErrorMessage.Length <> 0 Then
                         retStr(0) = "Rename: KONTO konnte in der Tabelle " & tblArr(i) & " nicht aktualisiert werden."
                         retStr(1) = dbResult.ErrorMessage
@@ -538,10 +542,10 @@ Namespace Karteien
 
             If DataLayer.DbTableExists("MyInternCode", connectString, pt, "LC") Then
                 sqlStr = "UPDATE MyInternCode"
-                sqlStr &= String.Format(" SET OPTION1='{0}'", strID_New)
-                sqlStr &= String.Format(" WHERE OPTION1='{0}'", strID_Old)
+                sqlStr &= " SET OPTION1=@ID_NEW"
+                sqlStr &= " WHERE OPTION1=@ID_OLD"
                 sqlStr &= " AND GRUPPE='ABWCODE'"
-                dbResult = DataLayer.ExecuteSqlCommand(sqlStr, connectString, pt)
+                dbResult = DataLayer.ExecuteSqlCommand(sqlStr, connectString, pt, DataLayer.CollectKeyColumns(kc))
                 If dbResult.ErrorMessage.Length <> 0 Then
                     retStr(0) = "Rename: OPTION1 konnte in der Tabelle MyInternCode nicht aktualisiert werden."
                     retStr(1) = dbResult.ErrorMessage
@@ -551,11 +555,11 @@ Namespace Karteien
 
             If DataLayer.DbTableExists("Bereich", connectString, pt, "LC") Then
                 sqlStr = "UPDATE Bereich"
-                sqlStr &= String.Format(" SET KONTO3='{0}'", strID_New)
-                sqlStr &= String.Format(" WHERE KONTO3='{0}'", strID_Old)
-                sqlStr &= String.Format(" AND ID='{0}'", strBereichID)
+                sqlStr &= " SET KONTO3=@ID_NEW"
+                sqlStr &= " WHERE KONTO3=@ID_OLD"
+                sqlStr &= " AND ID=@BEREICH"
                 sqlStr &= " AND MODUL IN ('BAKO','PEKO')"
-                dbResult = DataLayer.ExecuteSqlCommand(sqlStr, connectString, pt)
+                dbResult = DataLayer.ExecuteSqlCommand(sqlStr, connectString, pt, DataLayer.CollectKeyColumns(kc))
                 If dbResult.ErrorMessage.Length <> 0 Then
                     retStr(0) = "Rename: KONTO3 konnte in der Tabelle Bereich nicht aktualisiert werden."
                     retStr(1) = dbResult.ErrorMessage
@@ -565,11 +569,11 @@ Namespace Karteien
 
             If DataLayer.DbTableExists("Settings", connectString, pt, "LC") Then
                 sqlStr = "Update Settings"
-                sqlStr &= String.Format(" Set WERT='{0}'", strID_New)
-                sqlStr &= String.Format(" Where WERT='{0}'", strID_Old)
+                sqlStr &= " Set WERT=@ID_NEW"
+                sqlStr &= " Where WERT=@ID_OLD"
                 sqlStr &= " And REGISTER='Favoriten'"
                 sqlStr &= " And EINTRAG='StammK'"
-                dbResult = DataLayer.ExecuteSqlCommand(sqlStr, connectString, pt)
+                dbResult = DataLayer.ExecuteSqlCommand(sqlStr, connectString, pt, DataLayer.CollectKeyColumns(kc))
                 If dbResult.ErrorMessage.Length <> 0 Then
                     retStr(0) = "Rename: WERT konnte in der Tabelle Settings nicht aktualisiert werden."
                     retStr(1) = dbResult.ErrorMessage
@@ -579,11 +583,11 @@ Namespace Karteien
 
             ' Gruppe-1 anpassen
             sqlStr = "Update Stamm"
-            sqlStr &= String.Format(" Set GRUPPE1='{0}'", strID_New)
-            sqlStr &= String.Format(" Where GRUPPE1='{0}'", strID_Old)
+            sqlStr &= " Set GRUPPE1=@ID_NEW"
+            sqlStr &= " Where GRUPPE1=@ID_OLD"
             sqlStr &= " And TYP In ('E','N','G','D')"
 
-            dbResult = DataLayer.ExecuteSqlCommand(sqlStr, connectString, pt)
+            dbResult = DataLayer.ExecuteSqlCommand(sqlStr, connectString, pt, DataLayer.CollectKeyColumns(kc))
             If dbResult.ErrorMessage.Length <> 0 Then
                 retStr(0) = "Rename: GRUPPE1 konnte in der Tabelle Stamm nicht aktualisiert werden."
                 retStr(1) = dbResult.ErrorMessage
@@ -593,11 +597,11 @@ Namespace Karteien
             If bExistsNew = True Then
 
                 sqlStr = "Update Stamm"
-                sqlStr &= String.Format(" Set ID='{0}'", strID_New)
-                sqlStr &= String.Format(" Where ID='{0}'", strID_Old)
-                sqlStr &= String.Format(" And BEREICH='{0}'", strBereichID)
+                sqlStr &= " Set ID=@ID_NEW"
+                sqlStr &= " Where ID=@ID_OLD"
+                sqlStr &= " And BEREICH=@BEREICH"
                 sqlStr &= " And TYP='K'"
-                dbResult = DataLayer.ExecuteSqlCommand(sqlStr, connectString, pt)
+                dbResult = DataLayer.ExecuteSqlCommand(sqlStr, connectString, pt, DataLayer.CollectKeyColumns(kc))
                 If dbResult.ErrorMessage.Length <> 0 Then
                     retStr(0) = "Rename: ID konnte in der Tabelle Stamm nicht aktualisiert werden."
                     retStr(1) = dbResult.ErrorMessage

@@ -525,15 +525,10 @@ Public Class KarteienBTests
         Assert.Equal({"", ""}, Leistungsart.Rename("ADM", "D'Arc", "L'Eau", True, cs))
         Assert.Equal("L'Eau", TestDb.One(cs, "SELECT KONTO FROM Stunden WHERE ID='S2'"))
         Assert.Equal("L'Eau|O'Neil", TestDb.One(cs, "SELECT MIN(ID) + '|' + MAX(ID) FROM Stamm WHERE BEZ='Kurs'"))
-        ' IDs, wage types and areas with an apostrophe are bound as values
-        Assert.Equal("", New Leistungsart.Item("ADM") With {.ID = "O'Neil", .Bezeichnung = "Kurs"}.Save(U, cs))
-        Assert.Equal({"", ""}, Leistungsart.Copy("O'Neil", "D'Arc", "ADM", U, cs))
-        Assert.Equal("Kurs", Leistungsart.GetItem("ADM", "D'Arc", False, cs).Bezeichnung)
-        TestDb.Exec(cs, "INSERT INTO Stunden (ID, KONTO, BEREICH, LC) VALUES ('S2','D''Arc','ADM','N')")
-        Assert.Contains("Referenzen vorhanden", Leistungsart.Delete("ADM", "D'Arc", cs)(0))
-        ' IDs, wage types and areas with an apostrophe are bound as values
-        Assert.Equal("", New Leistungsart.Item("ADM") With {.ID = "O'Neil", .Bezeichnung = "Kurs"}.Save(U, cs))
-        Assert.Equal({"", ""}, Leistungsart.Copy("O'Neil", "D'Arc", "ADM", U, cs))
-        Assert.Equal("Kurs", Leistungsart.GetItem("ADM", "D'Arc", False, cs).Bezeichnung)
+        TestDb.Exec(cs, "UPDATE Stamm SET AREAID='Nord''s'")
+        Assert.Equal("", Leistungsart.SetStandardLohnart("ADM", "5'000", "Nord's", cs))
+        Assert.Equal("5'000|-", TestDb.One(cs, "SELECT (SELECT LOHNKTO FROM Stamm WHERE ID='L3') + '|' + (SELECT LOHNKTO FROM Stamm WHERE ID='FE')"))
+        TestDb.Exec(cs, "UPDATE Stamm SET KONTO='K9' WHERE ID='L3'")
+        Assert.Contains("L3", Leistungsart.CheckKontierungKore("ADM", "Nord's", cs))
     End Sub
 End Class

@@ -624,16 +624,20 @@ Namespace Karteien
         Public Shared Function SetStandardLohnart(ByVal bereichID As String, ByVal lohnArtToSet As String, ByVal areaID As String, ByVal connectString As String) As String
             Dim dbResult As DataLayer.DbOperationResult
             Dim sqlStr As String
+            Dim kc As New List(Of DataLayer.GetDataColumnResult)
 
+            kc.Add(DataLayer.GetDataColumn("LOHNKTO", lohnArtToSet, False))
+            kc.Add(DataLayer.GetDataColumn("BEREICH", bereichID, False))
+            kc.Add(DataLayer.GetDataColumn("AREAID", areaID, False))
             sqlStr = "Update Stamm"
-            sqlStr &= String.Format(" Set LOHNKTO='{0}'", lohnArtToSet)
+            sqlStr &= " Set LOHNKTO=@LOHNKTO"
             sqlStr &= " Where TYP='K'"
-            sqlStr &= String.Format(" And BEREICH='{0}'", bereichID)
+            sqlStr &= " And BEREICH=@BEREICH"
             sqlStr &= " And VCODE In ('V', 'P', 'I')"
-            sqlStr &= String.Format(" And AREAID='{0}'", areaID)
+            sqlStr &= " And AREAID=@AREAID"
             sqlStr &= " And LC<>'J'"
 
-            dbResult = DataLayer.ExecuteSqlCommand(sqlStr, connectString, pt)
+            dbResult = DataLayer.ExecuteSqlCommand(sqlStr, connectString, pt, DataLayer.CollectKeyColumns(kc))
 
             Return dbResult.ErrorMessage
         End Function
@@ -645,24 +649,27 @@ Namespace Karteien
             Dim sqlStr As String
             Dim errStr As String
             Dim dr As DataRow
+            Dim kc As New List(Of DataLayer.GetDataColumnResult)
 
+            kc.Add(DataLayer.GetDataColumn("BEREICH", bereichID, False))
+            kc.Add(DataLayer.GetDataColumn("AREAID", areaID, False))
             sqlStr = "Select TYP, ID From Stamm"
             sqlStr &= " Where TYP In ('S','T')"
-            sqlStr &= String.Format(" And AREAID='{0}'", areaID)
+            sqlStr &= " And AREAID=@AREAID"
             sqlStr &= " And LC<>'J'"
             sqlStr &= " Order By ID"
-            gruppenDt = DataLayer.GetData(sqlStr, Nothing, connectString, pt, "", Nothing)
+            gruppenDt = DataLayer.GetData(sqlStr, DataLayer.CollectKeyColumns(kc), connectString, pt, "", Nothing)
 
             resStr = String.Empty
 
             sqlStr = "Select ID, KORE, KONTO From Stamm"
             sqlStr &= " Where TYP='K'"
-            sqlStr &= String.Format(" And BEREICH='{0}'", bereichID)
-            sqlStr &= String.Format(" And AREAID='{0}'", areaID)
+            sqlStr &= " And BEREICH=@BEREICH"
+            sqlStr &= " And AREAID=@AREAID"
             sqlStr &= " And LC<>'J'"
             sqlStr &= " Order By ID"
 
-            zeitartenDt = DataLayer.GetData(sqlStr, Nothing, connectString, pt, "", Nothing)
+            zeitartenDt = DataLayer.GetData(sqlStr, DataLayer.CollectKeyColumns(kc), connectString, pt, "", Nothing)
 
             If Not zeitartenDt Is Nothing Then
 
@@ -1036,6 +1043,7 @@ Namespace Karteien
             ''' </summary>
             ''' <param name="filterExpression">Where-Bedingung</param>
             ''' <param name="sortExpression">Sortierreihenfolge</param>
+            ''' <param name="keyColumns">Werte der Platzhalter (@Spaltenname) in filterExpression</param>
             ''' <remarks>Sortierreihenfolge muss in filterExpression aufgenommen werden
             ''' soll sie sich auf einen JOIN-Table beziehen</remarks>
             Public Sub Read(ByVal filterExpression As String, ByVal sortExpression As String, ByVal connectString As String, Optional ByVal keyColumns() As DataColumn = Nothing)
@@ -1050,7 +1058,6 @@ Namespace Karteien
                 End If
 
                 strFrom = "SELECT * FROM Stamm"
-            ''' <param name="keyColumns">Werte der Platzhalter (@Spaltenname) in filterExpression</param>
                 strFrom &= " WHERE TYP='K'"
                 strFrom &= String.Format(" AND BEREICH='{0}'", _bereichID)
 

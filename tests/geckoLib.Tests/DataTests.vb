@@ -16,6 +16,8 @@ Public Class DataTests
         Assert.Equal("", Db.RecAdd("Import", {"TYPE", "ID", "BEZ1"}, {"T1", "4711", "Muster"}, "admin", cs))
         Assert.Equal("", Db.RecAdd("Import", {"TYPE", "ID", "BEZ1"}, {"T1", "4712", "Beispiel"}, "admin", cs))
         Assert.True(Db.RecIsAdded("Import", {"TYPE", "ID"}, {"T1", "4711"}, cs))
+        Dim keys = DataMapping.CollectDataColumns("Import", {"TYPE", "ID"}, {"T1", "4711"})
+        Assert.True(Db.RecIsAdded("Import", {"TYPE", "ID"}, {"T1", "4711"}, cs, keys))
         Dim dt = Db.GetDataTable("SELECT ID, BEZ1, LC, BENUTZER FROM Import ORDER BY ID", cs)
         Assert.Equal(2, dt.Rows.Count)
         Assert.Equal("N", dt.Rows(0)("LC"))
@@ -24,6 +26,7 @@ Public Class DataTests
         Assert.Equal("Geändert", Db.GetDataRow("SELECT BEZ1 FROM Import WHERE ID='4711'", cs)("BEZ1"))
         Assert.Equal("", Db.RecDel("Import", {"TYPE", "ID"}, {"T1", "4711"}, cs))
         Assert.False(Db.RecIsAdded("Import", {"TYPE", "ID"}, {"T1", "4711"}, cs))
+        Assert.False(Db.RecIsAdded("Import", {"TYPE", "ID"}, {"T1", "4711"}, cs, keys))
         Assert.Equal("", Db.RecAdd("Import", {"TYPE", "ID", ""}, {"T1", "4713", ""}, "admin", cs))
         Dim fk = TestDb.NewDb("Faktura")
         Dim kultur = Threading.Thread.CurrentThread.CurrentCulture

@@ -92,6 +92,8 @@ Partial Public Class Db
       strSQL &= MakeSqlWhereClauseWithNull(strTableName, strKeyName, strKeyWert)
     Else
       strSQL &= MakeSqlWhereClauseWithParameter(keyColumn, IsSqlServer)
+      Dim dt As DataTable = GetDataTableWithParameter(strSQL, keyColumn, connectString)
+      Return dt Is Nothing OrElse dt.Rows.Count <> 0
     End If
     If IsSqlServer = True Then
       Dim msSql As New dbMsSql(connectString)

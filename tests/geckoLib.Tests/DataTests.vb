@@ -58,6 +58,11 @@ Public Class DataTests
         Assert.Equal("000124", Db.GetNewID("Stamm", "ID", cs, 6))
         Assert.Equal({"FALLID", "ZNR", "ID", "TYP", "PARZNR"}, Db.GetKeyFields("PenAdr", "U"))
         Assert.Equal(36, Db.GetNewID().Length)
+        ' an empty ID format (the default) numbers plainly
+        Dim pk = TestDb.NewDb("Pendenz")
+        TestDb.Exec(pk, "INSERT INTO Pendenz (ID, BEREICH) VALUES ('41','B1')")
+        Assert.Equal("42", Db.GetNewFallID("PEKO", pk, "B1"))
+        Assert.Equal("1", Db.GetNewFallID("PEKO", pk, "B2"))
     End Sub
 
     <Fact>

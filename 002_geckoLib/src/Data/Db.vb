@@ -603,7 +603,7 @@ Partial Public Class Db
                     '   ALTER ID-Format => Jahr + 5-stellig  "200102-0001" 
                     '********************************
                     '200102-0001     auto zu  200102-0002  usw.
-                    If pFormat.Substring(0, 1).ToLower = "y" Then    'VERSTECKTs  200102-0001 hochzählen
+                    If pFormat.ToLower.StartsWith("y") Then    'VERSTECKTs  200102-0001 hochzählen
                         If strHelp.Length >= 6 Then
                             Dim strHelpJahr As String = strHelp.Substring(0, 4)
                             If Check.IsShort(strHelpJahr) = True Then
@@ -621,7 +621,7 @@ Partial Public Class Db
                         '********************************
                         '00001          - Zustz   auto zu  00002  usw.
                         '               Jahr wird ausgelassen
-                    ElseIf pModulID = "PEKO" AndAlso pFormat.Substring(0, 1).ToLower = "x" Then    ' xyyyy-0000001 hochzählen
+                    ElseIf pModulID = "PEKO" AndAlso pFormat.ToLower.StartsWith("x") Then    ' xyyyy-0000001 hochzählen
                         Dim strjahrnr As String = ""
                         Dim strsplit() As String = strHelp.Split("-")
                         If strsplit.Length = 2 Then
@@ -723,11 +723,11 @@ Partial Public Class Db
         Else
             Dim lenFormatID As Integer = 1
             ' Für Pendenzfälle: yymmdd-001 usw.  = > 7-stellig
-            If pFormat.Substring(0, 1).ToLower = "y" Then
+            If pFormat.ToLower.StartsWith("y") Then
                 lenFormatID = pFormat.Length - 2
                 strNewFallID = strJahr & "-" & CStr(intNumHelp).PadLeft(lenFormatID, "0")
                 ' für BegehrenID:  x082222-000011 usw.  = > 11-stellig
-            ElseIf pFormat.Substring(0, 1).ToLower = "x" Then
+            ElseIf pFormat.ToLower.StartsWith("x") Then
                 lenFormatID = pFormat.Length - 2
                 strNewFallID = pFallBereichID & "-" & CStr(intNumHelp).PadLeft(lenFormatID, "0")
             ElseIf pFormat.ToLower = "nr" Then

@@ -1147,12 +1147,13 @@ Namespace Karteien
       End If
 
       Dim sql As String
+      Dim keyColumns() As DataColumn = CollectDataColumns(cTableName, New String() {"ID_NEW", "ID_OLD", DefTbl.GRUPPE}, New String() {ID_New, ID_Old, vGruppe})
 
       sql = "UPDATE " & cTableName
-      sql = sql & " SET ID='" & ID_New & "'"
-      sql = sql & " WHERE ID='" & ID_Old & "'"
-      sql = sql & " And GRUPPE='" & vGruppe & "'"
-      Dim result As DbOperationResult = ExecuteSqlCommand(sql, connectString, pt)
+      sql = sql & " SET ID=@ID_NEW"
+      sql = sql & " WHERE ID=@ID_OLD"
+      sql = sql & " And GRUPPE=@GRUPPE"
+      Dim result As DbOperationResult = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
       If result.ErrorMessage.Length <> 0 Then
         message(0) = "Rename: ID konnte in der Tabelle " & cTableName & " nicht aktualisiert werden."
         message(1) = result.ErrorMessage
@@ -1165,10 +1166,10 @@ Namespace Karteien
       If vGruppe.StartsWith("REGGRP_") Then
         If DbTableExists("Pendenz", connectString, pt, "LC") Then
           sql = "Update Pendenz"
-          sql = sql & " Set GRUPPE='" & ID_New & "'"
-          sql = sql & " Where GRUPPE='" & ID_Old & "'"
-          sql = sql & " And BEREICH='" & vGruppe.Substring(7) & "'"
-          result = ExecuteSqlCommand(sql, connectString, pt)
+          sql = sql & " Set GRUPPE=@ID_NEW"
+          sql = sql & " Where GRUPPE=@ID_OLD"
+          sql = sql & " And BEREICH=@BEREICH"
+          result = ExecuteSqlCommand(sql, connectString, pt, CollectDataColumns("Pendenz", New String() {"ID_NEW", "ID_OLD", "BEREICH"}, New String() {ID_New, ID_Old, vGruppe.Substring(7)}))
           If result.ErrorMessage.Length <> 0 Then
             message(0) = "Rename: GRUPPE konnte in der Tabelle Pendenz nicht aktualisiert werden."
             message(1) = result.ErrorMessage
@@ -1181,9 +1182,9 @@ Namespace Karteien
         For ix = 0 To tbl.Length - 1
           If DbTableExists(tbl(ix), connectString, pt, "LC") Then
             sql = "Update " & tbl(ix)
-            sql = sql & " Set TAXID='" & ID_New & "'"
-            sql = sql & " Where TAXID='" & ID_Old & "'"
-            result = ExecuteSqlCommand(sql, connectString, pt)
+            sql = sql & " Set TAXID=@ID_NEW"
+            sql = sql & " Where TAXID=@ID_OLD"
+            result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
             If result.ErrorMessage.Length <> 0 Then
               message(0) = "Rename: TAXID konnte in der Tabelle " & tbl(ix) & " nicht aktualisiert werden."
               message(1) = result.ErrorMessage
@@ -1200,9 +1201,9 @@ Namespace Karteien
             columnName = "HRMKLASSE"
           End If
           sql = "UPDATE " & tbl(0)
-          sql = sql & " SET " & columnName & "='" & ID_New & "'"
-          sql = sql & " WHERE " & columnName & "='" & ID_Old & "'"
-          result = ExecuteSqlCommand(sql, connectString, pt)
+          sql = sql & " SET " & columnName & "=@ID_NEW"
+          sql = sql & " WHERE " & columnName & "=@ID_OLD"
+          result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
           If result.ErrorMessage.Length <> 0 Then
             message(0) = "Rename: " & columnName & " konnte in der Tabelle " & tbl(0) & " nicht aktualisiert werden."
             message(1) = result.ErrorMessage
@@ -1212,28 +1213,28 @@ Namespace Karteien
 
       ElseIf vGruppe = "STDPLAN" Then
         sql = "Update SollStd"
-        sql = sql & " Set ID='" & ID_New & "'"
-        sql = sql & " Where ID='" & ID_Old & "'"
-        result = ExecuteSqlCommand(sql, connectString, pt)
+        sql = sql & " Set ID=@ID_NEW"
+        sql = sql & " Where ID=@ID_OLD"
+        result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
         If result.ErrorMessage.Length <> 0 Then
           message(0) = "Rename: ID konnte in der Tabelle SollStd nicht aktualisiert werden."
           message(1) = result.ErrorMessage
           Return message
         End If
         sql = "Update StdZuschlag"
-        sql = sql & " Set STDPLAN='" & ID_New & "'"
-        sql = sql & " Where STDPLAN='" & ID_Old & "'"
-        result = ExecuteSqlCommand(sql, connectString, pt)
+        sql = sql & " Set STDPLAN=@ID_NEW"
+        sql = sql & " Where STDPLAN=@ID_OLD"
+        result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
         If result.ErrorMessage.Length <> 0 Then
           message(0) = "Rename: STDPLAN konnte in der Tabelle StdZuschlag nicht aktualisiert werden."
           message(1) = result.ErrorMessage
           Return message
         End If
         sql = "Update StammJahr"
-        sql = sql & " Set STDPLAN='" & ID_New & "'"
-        sql = sql & " Where STDPLAN='" & ID_Old & "'"
+        sql = sql & " Set STDPLAN=@ID_NEW"
+        sql = sql & " Where STDPLAN=@ID_OLD"
         sql = sql & " And TYP='M'"
-        result = ExecuteSqlCommand(sql, connectString, pt)
+        result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
         If result.ErrorMessage.Length <> 0 Then
           message(0) = "Rename: STDPLAN konnte in der Tabelle StammJahr nicht aktualisiert werden."
           message(1) = result.ErrorMessage
@@ -1243,9 +1244,9 @@ Namespace Karteien
       ElseIf vGruppe = "ORGANKLASSE" Then
         If DbTableExists("Org_Organe", connectString, pt, "LC") Then
           sql = "Update Org_Organe"
-          sql = sql & " Set GRUPPE='" & ID_New & "'"
-          sql = sql & " Where GRUPPE='" & ID_Old & "'"
-          result = ExecuteSqlCommand(sql, connectString, pt)
+          sql = sql & " Set GRUPPE=@ID_NEW"
+          sql = sql & " Where GRUPPE=@ID_OLD"
+          result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
           If result.ErrorMessage.Length <> 0 Then
             message(0) = "Rename: GRUPPE konnte in der Tabelle Org_Organe nicht aktualisiert werden."
             message(1) = result.ErrorMessage
@@ -1259,9 +1260,9 @@ Namespace Karteien
         For ix = 0 To tbl.Length - 1
           If DbTableExists(tbl(ix), connectString, pt, "LC") Then
             sql = "UPDATE " & tbl(ix)
-            sql = sql & " SET " & fldName(ix) & "='" & ID_New & "'"
-            sql = sql & " Where " & fldName(ix) & "='" & ID_Old & "'"
-            result = ExecuteSqlCommand(sql, connectString, pt)
+            sql = sql & " SET " & fldName(ix) & "=@ID_NEW"
+            sql = sql & " Where " & fldName(ix) & "=@ID_OLD"
+            result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
             If result.ErrorMessage.Length <> 0 Then
               message(0) = "Rename: " & fldName(ix) & " konnte in der Tabelle " & tbl(ix) & " nicht aktualisiert werden."
               message(1) = result.ErrorMessage
@@ -1276,9 +1277,9 @@ Namespace Karteien
         For ix = 0 To tbl.Length - 1
           If DbTableExists(tbl(ix), connectString, pt, "LC") Then
             sql = "UPDATE " & tbl(ix)
-            sql = sql & " SET " & fldName(ix) & "='" & ID_New & "'"
-            sql = sql & " Where " & fldName(ix) & "='" & ID_Old & "'"
-            result = ExecuteSqlCommand(sql, connectString, pt)
+            sql = sql & " SET " & fldName(ix) & "=@ID_NEW"
+            sql = sql & " Where " & fldName(ix) & "=@ID_OLD"
+            result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
             If result.ErrorMessage.Length <> 0 Then
               message(0) = "Rename: " & fldName(ix) & " konnte in der Tabelle " & tbl(ix) & " nicht aktualisiert werden."
               message(1) = result.ErrorMessage
@@ -1293,9 +1294,9 @@ Namespace Karteien
         For ix = 0 To tbl.Length - 1
           If DbTableExists(tbl(ix), connectString, pt, "LC") Then
             sql = "UPDATE " & tbl(ix)
-            sql = sql & " SET " & fldName(ix) & "='" & ID_New & "'"
-            sql = sql & " Where " & fldName(ix) & "='" & ID_Old & "'"
-            result = ExecuteSqlCommand(sql, connectString, pt)
+            sql = sql & " SET " & fldName(ix) & "=@ID_NEW"
+            sql = sql & " Where " & fldName(ix) & "=@ID_OLD"
+            result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
             If result.ErrorMessage.Length <> 0 Then
               message(0) = "Rename: " & fldName(ix) & " konnte in der Tabelle " & tbl(ix) & " nicht aktualisiert werden."
               message(1) = result.ErrorMessage
@@ -1306,19 +1307,19 @@ Namespace Karteien
 
       ElseIf vGruppe = "KTOKLASSE" Then
         sql = "UPDATE Stamm"
-        sql = sql & " SET GRUPPE2='" & ID_New & "'"
-        sql = sql & " Where GRUPPE2='" & ID_Old & "'"
+        sql = sql & " SET GRUPPE2=@ID_NEW"
+        sql = sql & " Where GRUPPE2=@ID_OLD"
         sql = sql & " And TYP='K'"
-        result = ExecuteSqlCommand(sql, connectString, pt)
+        result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
         If result.ErrorMessage.Length <> 0 Then
           message(0) = "Rename: GRUPPE2 konnte in der Tabelle Stamm nicht aktualisiert werden."
           message(1) = result.ErrorMessage
           Return message
         End If
         sql = "UPDATE Sollzeit"
-        sql = sql & " SET ZEITGRUPPE='" & ID_New & "'"
-        sql = sql & " Where ZEITGRUPPE='" & ID_Old & "'"
-        result = ExecuteSqlCommand(sql, connectString, pt)
+        sql = sql & " SET ZEITGRUPPE=@ID_NEW"
+        sql = sql & " Where ZEITGRUPPE=@ID_OLD"
+        result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
         If result.ErrorMessage.Length <> 0 Then
           message(0) = "Rename: ZEITGRUPPE konnte in der Tabelle Sollzeit nicht aktualisiert werden."
           message(1) = result.ErrorMessage
@@ -1327,18 +1328,18 @@ Namespace Karteien
 
       ElseIf vGruppe = "ROLLE" Then
         sql = "Update Portal_Users"
-        sql = sql & " Set GRUPPE='" & ID_New & "'"
-        sql = sql & " Where GRUPPE='" & ID_Old & "'"
-        result = ExecuteSqlCommand(sql, connectString, pt)
+        sql = sql & " Set GRUPPE=@ID_NEW"
+        sql = sql & " Where GRUPPE=@ID_OLD"
+        result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
         If result.ErrorMessage.Length <> 0 Then
           message(0) = "Rename: GRUPPE konnte in der Tabelle Portal_Users nicht aktualisiert werden."
           message(1) = result.ErrorMessage
           Return message
         End If
         sql = "Update Zugriff"
-        sql = sql & " Set UserID='" & ID_New & "'"
-        sql = sql & " Where UserID='" & ID_Old & "'"
-        result = ExecuteSqlCommand(sql, connectString, pt)
+        sql = sql & " Set UserID=@ID_NEW"
+        sql = sql & " Where UserID=@ID_OLD"
+        result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
         If result.ErrorMessage.Length <> 0 Then
           message(0) = "Rename: UserID konnte in der Tabelle Zugriff nicht aktualisiert werden."
           message(1) = result.ErrorMessage
@@ -1347,10 +1348,10 @@ Namespace Karteien
 
       ElseIf vGruppe = "KTOGRUPPE" Then
         sql = "Update Stamm"
-        sql = sql & " Set GRUPPE1='" & ID_New & "'"
-        sql = sql & " Where GRUPPE1='" & ID_Old & "'"
+        sql = sql & " Set GRUPPE1=@ID_NEW"
+        sql = sql & " Where GRUPPE1=@ID_OLD"
         sql = sql & " And TYP='K'"
-        result = ExecuteSqlCommand(sql, connectString, pt)
+        result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
         If result.ErrorMessage.Length <> 0 Then
           message(0) = "Rename: GRUPPE1 konnte in der Tabelle Stamm nicht aktualisiert werden."
           message(1) = result.ErrorMessage
@@ -1359,10 +1360,10 @@ Namespace Karteien
 
       ElseIf vGruppe = "WE" Then
         sql = "Update Stamm"
-        sql = sql & " Set ME='" & ID_New & "'"
-        sql = sql & " Where ME='" & ID_Old & "'"
+        sql = sql & " Set ME=@ID_NEW"
+        sql = sql & " Where ME=@ID_OLD"
         sql = sql & " And TYP='Y'"
-        result = ExecuteSqlCommand(sql, connectString, pt)
+        result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
         If result.ErrorMessage.Length <> 0 Then
           message(0) = "Rename: ME konnte in der Tabelle Stamm nicht aktualisiert werden."
           message(1) = result.ErrorMessage
@@ -1371,10 +1372,10 @@ Namespace Karteien
 
       ElseIf vGruppe = "KTOKREIS" Then
         sql = "Update Stamm"
-        sql = sql & " Set GRUPPE1='" & ID_New & "'"
-        sql = sql & " Where GRUPPE1='" & ID_Old & "'"
+        sql = sql & " Set GRUPPE1=@ID_NEW"
+        sql = sql & " Where GRUPPE1=@ID_OLD"
         sql = sql & " And TYP='Y'"
-        result = ExecuteSqlCommand(sql, connectString, pt)
+        result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
         If result.ErrorMessage.Length <> 0 Then
           message(0) = "Rename: GRUPPE1 konnte in der Tabelle Stamm nicht aktualisiert werden."
           message(1) = result.ErrorMessage
@@ -1383,10 +1384,10 @@ Namespace Karteien
 
       ElseIf vGruppe = "KTOBEREICH" Then
         sql = "Update Stamm"
-        sql = sql & " Set GRUPPE3='" & ID_New & "'"
-        sql = sql & " Where GRUPPE3='" & ID_Old & "'"
+        sql = sql & " Set GRUPPE3=@ID_NEW"
+        sql = sql & " Where GRUPPE3=@ID_OLD"
         sql = sql & " And TYP='Y'"
-        result = ExecuteSqlCommand(sql, connectString, pt)
+        result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
         If result.ErrorMessage.Length <> 0 Then
           message(0) = "Rename: GRUPPE3 konnte in der Tabelle Stamm nicht aktualisiert werden."
           message(1) = result.ErrorMessage
@@ -1395,10 +1396,10 @@ Namespace Karteien
 
       ElseIf vGruppe = "KTOZUORD" Then
         sql = "Update Stamm"
-        sql = sql & " Set GRUPPE4='" & ID_New & "'"
-        sql = sql & " Where GRUPPE4='" & ID_Old & "'"
+        sql = sql & " Set GRUPPE4=@ID_NEW"
+        sql = sql & " Where GRUPPE4=@ID_OLD"
         sql = sql & " And TYP='Y'"
-        result = ExecuteSqlCommand(sql, connectString, pt)
+        result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
         If result.ErrorMessage.Length <> 0 Then
           message(0) = "Rename: GRUPPE4 konnte in der Tabelle Stamm nicht aktualisiert werden."
           message(1) = result.ErrorMessage
@@ -1407,10 +1408,10 @@ Namespace Karteien
 
       ElseIf vGruppe = "KTOCODE" Then
         sql = "Update Stamm"
-        sql = sql & " Set VCODE='" & ID_New & "'"
-        sql = sql & " Where VCODE='" & ID_Old & "'"
+        sql = sql & " Set VCODE=@ID_NEW"
+        sql = sql & " Where VCODE=@ID_OLD"
         sql = sql & " And TYP='Y'"
-        result = ExecuteSqlCommand(sql, connectString, pt)
+        result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
         If result.ErrorMessage.Length <> 0 Then
           message(0) = "Rename: VCODE konnte in der Tabelle Stamm nicht aktualisiert werden."
           message(1) = result.ErrorMessage
@@ -1419,10 +1420,10 @@ Namespace Karteien
 
       ElseIf vGruppe = "BFSARBEIT" Then
         sql = "Update Stamm"
-        sql = sql & " Set GRUPPE1='" & ID_New & "'"
-        sql = sql & " Where GRUPPE1='" & ID_Old & "'"
+        sql = sql & " Set GRUPPE1=@ID_NEW"
+        sql = sql & " Where GRUPPE1=@ID_OLD"
         sql = sql & " And TYP='C'"
-        result = ExecuteSqlCommand(sql, connectString, pt)
+        result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
         If result.ErrorMessage.Length <> 0 Then
           message(0) = "Rename: GRUPPE1 konnte in der Tabelle Stamm nicht aktualisiert werden."
           message(1) = result.ErrorMessage
@@ -1431,9 +1432,9 @@ Namespace Karteien
 
       ElseIf vGruppe = "BUCHTYP" Then
         sql = "Update Buchung"
-        sql = sql & " Set TYP='" & ID_New & "'"
-        sql = sql & " Where TYP='" & ID_Old & "'"
-        result = ExecuteSqlCommand(sql, connectString, pt)
+        sql = sql & " Set TYP=@ID_NEW"
+        sql = sql & " Where TYP=@ID_OLD"
+        result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
         If result.ErrorMessage.Length <> 0 Then
           message(0) = "Rename: TYP konnte in der Tabelle Buchung nicht aktualisiert werden."
           message(1) = result.ErrorMessage
@@ -1443,10 +1444,10 @@ Namespace Karteien
       ElseIf vGruppe = "ME" Then
         columnName = "ME"
         sql = "UPDATE Stamm"
-        sql = sql & " SET " & columnName & "='" & ID_New & "'"
-        sql = sql & " WHERE " & columnName & "='" & ID_Old & "'"
+        sql = sql & " SET " & columnName & "=@ID_NEW"
+        sql = sql & " WHERE " & columnName & "=@ID_OLD"
         sql = sql & " And TYP In ('E','N','G','D')"
-        result = ExecuteSqlCommand(sql, connectString, pt)
+        result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
         If result.ErrorMessage.Length <> 0 Then
           message(0) = "Rename: " & columnName & " konnte in der Tabelle Stamm nicht aktualisiert werden."
           message(1) = result.ErrorMessage
@@ -1454,9 +1455,9 @@ Namespace Karteien
         End If
         If DbTableExists("Faktura", connectString, pt, "LC") Then
           sql = "UPDATE Faktura"
-          sql = sql & " SET " & columnName & "='" & ID_New & "'"
-          sql = sql & " WHERE " & columnName & "='" & ID_Old & "'"
-          result = ExecuteSqlCommand(sql, connectString, pt)
+          sql = sql & " SET " & columnName & "=@ID_NEW"
+          sql = sql & " WHERE " & columnName & "=@ID_OLD"
+          result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
           If result.ErrorMessage.Length <> 0 Then
             message(0) = "Rename: " & columnName & " konnte in der Tabelle Faktura nicht aktualisiert werden."
             message(1) = result.ErrorMessage
@@ -1467,9 +1468,9 @@ Namespace Karteien
         If vGruppe = "ME" Then
           If DbTableExists("Buchung", connectString, pt, "LC") Then
             sql = "UPDATE Buchung"
-            sql = sql & " SET " & columnName & "='" & ID_New & "'"
-            sql = sql & " WHERE " & columnName & "='" & ID_Old & "'"
-            result = ExecuteSqlCommand(sql, connectString, pt)
+            sql = sql & " SET " & columnName & "=@ID_NEW"
+            sql = sql & " WHERE " & columnName & "=@ID_OLD"
+            result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
             If result.ErrorMessage.Length <> 0 Then
               message(0) = "Rename: " & columnName & " konnte in der Tabelle Buchung nicht aktualisiert werden."
               message(1) = result.ErrorMessage
@@ -1480,9 +1481,9 @@ Namespace Karteien
           If DbTableExists("Portal_Events", connectString, pt, "LC") Then
             For loopcount As Integer = 1 To 2
               sql = "UPDATE Portal_Events"
-              sql = sql & " SET PREIS_EINHEIT" & loopcount.ToString & "='" & ID_New & "'"
-              sql = sql & " WHERE PREIS_EINHEIT" & loopcount.ToString & "='" & ID_Old & "'"
-              result = ExecuteSqlCommand(sql, connectString, pt)
+              sql = sql & " SET PREIS_EINHEIT" & loopcount.ToString & "=@ID_NEW"
+              sql = sql & " WHERE PREIS_EINHEIT" & loopcount.ToString & "=@ID_OLD"
+              result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
               If result.ErrorMessage.Length <> 0 Then
                 message(0) = "Rename: PREIS_EINHEIT" & loopcount.ToString & " konnte in der Tabelle Portal_Events nicht aktualisiert werden."
                 message(1) = result.ErrorMessage
@@ -1501,9 +1502,9 @@ Namespace Karteien
         For ix = 0 To tblNames.Length - 1
           If DbTableExists(tblNames(ix), connectString, pt, "LC") Then
             sql = "UPDATE " & tblNames(ix)
-            sql = sql & " Set TYP='" & ID_New & "'"
-            sql = sql & " Where TYP='" & ID_Old & "'"
-            result = ExecuteSqlCommand(sql, connectString, pt)
+            sql = sql & " Set TYP=@ID_NEW"
+            sql = sql & " Where TYP=@ID_OLD"
+            result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
             If result.ErrorMessage.Length <> 0 Then
               message(0) = "Rename: TYP konnte in der Tabelle " & tblNames(ix) & " nicht aktualisiert werden."
               message(1) = result.ErrorMessage
@@ -1515,9 +1516,9 @@ Namespace Karteien
       ElseIf vGruppe = "REFERENZ" Then
         If DbTableExists("Adresse", connectString, pt, "LC") Then
           sql = "UPDATE Adresse"
-          sql = sql & " Set REFERENZ='" & ID_New & "'"
-          sql = sql & " Where REFERENZ='" & ID_Old & "'"
-          result = ExecuteSqlCommand(sql, connectString, pt)
+          sql = sql & " Set REFERENZ=@ID_NEW"
+          sql = sql & " Where REFERENZ=@ID_OLD"
+          result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
           If result.ErrorMessage.Length <> 0 Then
             message(0) = "Rename: REFERENZ konnte in der Tabelle Adresse nicht aktualisiert werden."
             message(1) = result.ErrorMessage
@@ -1528,9 +1529,9 @@ Namespace Karteien
       ElseIf vGruppe = "KONZERN" Then
         If DbTableExists("Adresse", connectString, pt, "LC") Then
           sql = "UPDATE Adresse"
-          sql = sql & " Set KONZERN='" & ID_New & "'"
-          sql = sql & " Where KONZERN='" & ID_Old & "'"
-          result = ExecuteSqlCommand(sql, connectString, pt)
+          sql = sql & " Set KONZERN=@ID_NEW"
+          sql = sql & " Where KONZERN=@ID_OLD"
+          result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
           If result.ErrorMessage.Length <> 0 Then
             message(0) = "Rename: KONZERN konnte in der Tabelle Adresse nicht aktualisiert werden."
             message(1) = result.ErrorMessage
@@ -1543,9 +1544,9 @@ Namespace Karteien
         For ix = 0 To tbl.Length - 1
           If DbTableExists(tbl(ix), connectString, pt, "LC") Then
             sql = "UPDATE " & tbl(ix)
-            sql = sql & " SET BRANCHE='" & ID_New & "'"
-            sql = sql & " WHERE BRANCHE='" & ID_Old & "'"
-            result = ExecuteSqlCommand(sql, connectString, pt)
+            sql = sql & " SET BRANCHE=@ID_NEW"
+            sql = sql & " WHERE BRANCHE=@ID_OLD"
+            result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
             If result.ErrorMessage.Length <> 0 Then
               message(0) = "Rename: BRANCHE konnte in der Tabelle " & tbl(ix) & " nicht aktualisiert werden."
               message(1) = result.ErrorMessage
@@ -1557,9 +1558,9 @@ Namespace Karteien
       ElseIf vGruppe = "ZIVILSTAND" Then
         If DbTableExists("Adresse", connectString, pt, "LC") Then
           sql = "UPDATE Adresse"
-          sql = sql & " SET ZIVILSTAND='" & ID_New & "'"
-          sql = sql & " WHERE ZIVILSTAND='" & ID_Old & "'"
-          result = ExecuteSqlCommand(sql, connectString, pt)
+          sql = sql & " SET ZIVILSTAND=@ID_NEW"
+          sql = sql & " WHERE ZIVILSTAND=@ID_OLD"
+          result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
           If result.ErrorMessage.Length <> 0 Then
             message(0) = "Rename: ZIVILSTAND konnte in der Tabelle Adresse nicht aktualisiert werden."
             message(1) = result.ErrorMessage
@@ -1571,9 +1572,9 @@ Namespace Karteien
         If DbTableExists("Adresse", connectString, pt, "LC") Then
           columnName = "KONFESSION"
           sql = "UPDATE Adresse"
-          sql = sql & " SET " & columnName & "='" & ID_New & "'"
-          sql = sql & " WHERE " & columnName & "='" & ID_Old & "'"
-          result = ExecuteSqlCommand(sql, connectString, pt)
+          sql = sql & " SET " & columnName & "=@ID_NEW"
+          sql = sql & " WHERE " & columnName & "=@ID_OLD"
+          result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
           If result.ErrorMessage.Length <> 0 Then
             message(0) = "Rename: " & columnName & " konnte in der Tabelle Adresse nicht aktualisiert werden."
             message(1) = result.ErrorMessage
@@ -1585,9 +1586,9 @@ Namespace Karteien
         If DbTableExists("QmsPendenz", connectString, pt, "LC") Then
           columnName = "BETREFF"
           sql = "UPDATE QmsPendenz"
-          sql = sql & " SET " & columnName & "='" & ID_New & "'"
-          sql = sql & " WHERE " & columnName & "='" & ID_Old & "'"
-          result = ExecuteSqlCommand(sql, connectString, pt)
+          sql = sql & " SET " & columnName & "=@ID_NEW"
+          sql = sql & " WHERE " & columnName & "=@ID_OLD"
+          result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
           If result.ErrorMessage.Length <> 0 Then
             message(0) = "Rename: " & columnName & " konnte in der Tabelle QmsPendenz nicht aktualisiert werden."
             message(1) = result.ErrorMessage
@@ -1597,10 +1598,10 @@ Namespace Karteien
         If DbTableExists("Stamm", connectString, pt, "LC") Then
           columnName = "GRUPPE4"
           sql = "UPDATE Stamm"
-          sql = sql & " SET " & columnName & "='" & ID_New & "'"
-          sql = sql & " WHERE " & columnName & "='" & ID_Old & "'"
+          sql = sql & " SET " & columnName & "=@ID_NEW"
+          sql = sql & " WHERE " & columnName & "=@ID_OLD"
           sql = sql & " AND TYP='F'"
-          result = ExecuteSqlCommand(sql, connectString, pt)
+          result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
           If result.ErrorMessage.Length <> 0 Then
             message(0) = "Rename: " & columnName & " konnte in der Tabelle Stamm nicht aktualisiert werden."
             message(1) = result.ErrorMessage
@@ -1622,14 +1623,14 @@ Namespace Karteien
         For ix = 0 To tblNames.Length - 1
           If DbTableExists(tblNames(ix), connectString, pt, "LC") Then
             sql = "UPDATE " & tblNames(ix)
-            sql = sql & " SET " & fldNames(ix) & "='" & ID_New & "'"
-            sql = sql & " WHERE " & fldNames(ix) & "='" & ID_Old & "'"
+            sql = sql & " SET " & fldNames(ix) & "=@ID_NEW"
+            sql = sql & " WHERE " & fldNames(ix) & "=@ID_OLD"
             If tblNames(ix) = "Bereich" Then
               sql = sql & " And MODUL='PEKO'"
             ElseIf tblNames(ix) = cTableName Then
               sql = sql & " And GRUPPE='QBETREFF'"
             End If
-            result = ExecuteSqlCommand(sql, connectString, pt)
+            result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
             If result.ErrorMessage.Length <> 0 Then
               message(0) = "Rename: " & fldNames(ix) & " konnte in der Tabelle " & tblNames(ix) & " nicht aktualisiert werden."
               message(1) = result.ErrorMessage
@@ -1638,10 +1639,10 @@ Namespace Karteien
           End If
         Next ix
         sql = "UPDATE " & cTableName
-        sql = sql & " SET " & DefTbl.OPTION2 & "='" & ID_New & "'"
-        sql = sql & " WHERE " & DefTbl.OPTION2 & "='" & ID_Old & "'"
+        sql = sql & " SET " & DefTbl.OPTION2 & "=@ID_NEW"
+        sql = sql & " WHERE " & DefTbl.OPTION2 & "=@ID_OLD"
         sql = sql & " And GRUPPE='VERTEILER'"
-        result = ExecuteSqlCommand(sql, connectString, pt)
+        result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
         If result.ErrorMessage.Length <> 0 Then
           message(0) = "Rename: Stellvertretung (OPTION2) konnte in der Tabelle " & cTableName & " nicht aktualisiert werden."
           message(1) = result.ErrorMessage
@@ -1652,9 +1653,9 @@ Namespace Karteien
           Dim colNames() As String = {"Recipient", "Recipient2"}
           For ixx As Integer = 0 To colNames.Length - 1
             sql = "UPDATE " & tblName
-            sql = sql & " SET " & colNames(ixx) & "='" & ID_New & "'"
-            sql = sql & " WHERE " & colNames(ixx) & "='" & ID_Old & "'"
-            result = ExecuteSqlCommand(sql, connectString, pt)
+            sql = sql & " SET " & colNames(ixx) & "=@ID_NEW"
+            sql = sql & " WHERE " & colNames(ixx) & "=@ID_OLD"
+            result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
             If result.ErrorMessage.Length <> 0 Then
               message(0) = "Rename: " & colNames(ixx) & " konnte in der Tabelle " & tblName & " nicht aktualisiert werden."
               message(1) = result.ErrorMessage
@@ -1675,11 +1676,11 @@ Namespace Karteien
               sql = sql & ", ID"
             End If
             sql = sql & " FROM " & tblNames(ix)
-            sql = sql & " WHERE " & fldNames(ix) & " Like '%" & ID_Old & "%'"
+            sql = sql & " WHERE " & fldNames(ix) & " Like '%' + @ID_OLD + '%'"
             If tblNames(ix) = cTableName And fldNames(ix) = "OPTION2" Then
               sql = sql & " AND GRUPPE='RAUMART'"
             End If
-            Dim dt As DataTable = GetData(sql, Nothing, connectString, pt)
+            Dim dt As DataTable = GetData(sql, keyColumns, connectString, pt)
             If Not dt Is Nothing Then
               result.ErrorMessage = ""
               For Each dr As DataRow In dt.Rows
@@ -1695,21 +1696,28 @@ Namespace Karteien
                     End If
                   Next iy
                   val_New = val_New.Substring(0, val_New.Length - 1)
+                  Dim rowArgs As New List(Of GetDataColumnResult)
+                  rowArgs.Add(GetDataColumn("WERT", val_New, False))
                   sql = "UPDATE " & tblNames(ix)
-                  sql = sql & " SET " & fldNames(ix) & "='" & val_New & "'"
+                  sql = sql & " SET " & fldNames(ix) & "=@WERT"
                   If tblNames(ix) = "KPunkt" Then
-                    sql = sql & " WHERE MODUL='" & Format.ToString(dr("MODUL")) & "'"
-                    sql = sql & " And BEREICH='" & Format.ToString(dr("BEREICH")) & "'"
-                    sql = sql & " And ID='" & Format.ToString(dr("ID")) & "'"
+                    sql = sql & " WHERE MODUL=@MODUL"
+                    sql = sql & " And BEREICH=@BEREICH"
+                    sql = sql & " And ID=@ID"
+                    rowArgs.Add(GetDataColumn("MODUL", Format.ToString(dr("MODUL")), False))
+                    rowArgs.Add(GetDataColumn("BEREICH", Format.ToString(dr("BEREICH")), False))
+                    rowArgs.Add(GetDataColumn("ID", Format.ToString(dr("ID")), False))
                   ElseIf tblNames(ix) = "Portal_Events" Then
-                    sql = sql & " WHERE ItemID='" & Format.ToString(dr("ItemID")) & "'"
+                    sql = sql & " WHERE ItemID=@ItemID"
+                    rowArgs.Add(GetDataColumn("ItemID", Format.ToString(dr("ItemID")), False))
                   Else
-                    sql = sql & " WHERE ID='" & Format.ToString(dr("ID")) & "'"
+                    sql = sql & " WHERE ID=@ID"
+                    rowArgs.Add(GetDataColumn("ID", Format.ToString(dr("ID")), False))
                     If tblNames(ix) = cTableName And fldNames(ix) = "OPTION2" Then
                       sql = sql & " AND GRUPPE='RAUMART'"
                     End If
                   End If
-                  result = ExecuteSqlCommand(sql, connectString, pt)
+                  result = ExecuteSqlCommand(sql, connectString, pt, CollectKeyColumns(rowArgs))
                   If result.ErrorMessage.Length <> 0 Then
                     Exit For
                   End If
@@ -1730,9 +1738,9 @@ Namespace Karteien
         For ix = 0 To tblNames.Length - 1
           If DbTableExists(tblNames(ix), connectString, pt, "LC") Then
             sql = "UPDATE " & tblNames(ix)
-            sql = sql & " SET " & fldNames(ix) & "='" & ID_New & "'"
-            sql = sql & " WHERE " & fldNames(ix) & "='" & ID_Old & "'"
-            result = ExecuteSqlCommand(sql, connectString, pt)
+            sql = sql & " SET " & fldNames(ix) & "=@ID_NEW"
+            sql = sql & " WHERE " & fldNames(ix) & "=@ID_OLD"
+            result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
             If result.ErrorMessage.Length <> 0 Then
               message(0) = "Rename: " & fldNames(ix) & " konnte in der Tabelle " & tblNames(ix) & " nicht aktualisiert werden."
               message(1) = result.ErrorMessage
@@ -1744,9 +1752,9 @@ Namespace Karteien
       ElseIf vGruppe = "EVENTMEMBERSTATUS" Then
         If DbTableExists("Portal_EventMembers", connectString, pt, "LC") Then
           sql = "UPDATE Portal_EventMembers"
-          sql = sql & " SET STATUS_CD='" & ID_New & "'"
-          sql = sql & " WHERE STATUS_CD='" & ID_Old & "'"
-          result = ExecuteSqlCommand(sql, connectString, pt)
+          sql = sql & " SET STATUS_CD=@ID_NEW"
+          sql = sql & " WHERE STATUS_CD=@ID_OLD"
+          result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
           If result.ErrorMessage.Length <> 0 Then
             message(0) = "Rename: STATUS_CD konnte in der Tabelle Portal_EventMembers nicht aktualisiert werden."
             message(1) = result.ErrorMessage
@@ -1757,9 +1765,9 @@ Namespace Karteien
       ElseIf vGruppe = "GESTPLAN" Then
         If DbTableExists("PenKopf", connectString, pt, "LC") Then
           sql = "Update PenKopf"
-          sql = sql & " Set GESTPLAN='" & ID_New & "'"
-          sql = sql & " Where GESTPLAN='" & ID_Old & "'"
-          result = ExecuteSqlCommand(sql, connectString, pt)
+          sql = sql & " Set GESTPLAN=@ID_NEW"
+          sql = sql & " Where GESTPLAN=@ID_OLD"
+          result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
           If result.ErrorMessage.Length <> 0 Then
             message(0) = "Rename: GESTPLAN konnte in der Tabelle PenKopf nicht aktualisiert werden."
             message(1) = result.ErrorMessage
@@ -1768,9 +1776,9 @@ Namespace Karteien
         End If
         If DbTableExists("Parzelle", connectString, pt, "LC") Then
           sql = "Update Parzelle"
-          sql = sql & " Set GESTPLAN='" & ID_New & "'"
-          sql = sql & " Where GESTPLAN='" & ID_Old & "'"
-          result = ExecuteSqlCommand(sql, connectString, pt)
+          sql = sql & " Set GESTPLAN=@ID_NEW"
+          sql = sql & " Where GESTPLAN=@ID_OLD"
+          result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
           If result.ErrorMessage.Length <> 0 Then
             message(0) = "Rename: GESTPLAN konnte in der Tabelle Parzelle nicht aktualisiert werden."
             message(1) = result.ErrorMessage
@@ -1780,10 +1788,10 @@ Namespace Karteien
 
       ElseIf vGruppe = "BAUAUFGABE" Then
         sql = "Update Stamm"
-        sql = sql & " Set GRUPPE2='" & ID_New & "'"
-        sql = sql & " Where GRUPPE2='" & ID_Old & "'"
+        sql = sql & " Set GRUPPE2=@ID_NEW"
+        sql = sql & " Where GRUPPE2=@ID_OLD"
         sql = sql & " And TYP='N'"
-        result = ExecuteSqlCommand(sql, connectString, pt)
+        result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
         If result.ErrorMessage.Length <> 0 Then
           message(0) = "Rename: GRUPPE2 konnte in der Tabelle Stamm nicht aktualisiert werden."
           message(1) = result.ErrorMessage
@@ -1791,9 +1799,9 @@ Namespace Karteien
         End If
         If DbTableExists("KPunkt", connectString, pt, "LC") Then
           sql = "Update KPunkt"
-          sql = sql & " SET AUFGABE='" & ID_New & "'"
-          sql = sql & " WHERE AUFGABE='" & ID_Old & "'"
-          result = ExecuteSqlCommand(sql, connectString, pt)
+          sql = sql & " SET AUFGABE=@ID_NEW"
+          sql = sql & " WHERE AUFGABE=@ID_OLD"
+          result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
           If result.ErrorMessage.Length <> 0 Then
             message(0) = "Rename: AUFGABE konnte in der Tabelle KPunkt nicht aktualisiert werden."
             message(1) = result.ErrorMessage
@@ -1802,9 +1810,9 @@ Namespace Karteien
         End If
         If DbTableExists("PenAufgabe", connectString, pt, "LC") Then
           sql = "Update PenAufgabe"
-          sql = sql & " Set ID='" & ID_New & "'"
-          sql = sql & " Where ID='" & ID_Old & "'"
-          result = ExecuteSqlCommand(sql, connectString, pt)
+          sql = sql & " Set ID=@ID_NEW"
+          sql = sql & " Where ID=@ID_OLD"
+          result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
           If result.ErrorMessage.Length <> 0 Then
             message(0) = "Rename: ID konnte in der Tabelle PenAufgabe nicht aktualisiert werden."
             message(1) = result.ErrorMessage
@@ -1815,9 +1823,9 @@ Namespace Karteien
       ElseIf vGruppe = "REGGDE" Then
         If DbTableExists("Adresse", connectString, pt, "LC") Then
           sql = "Update Adresse"
-          sql = sql & " Set AREAID='" & ID_New & "'"
-          sql = sql & " Where AREAID='" & ID_Old & "'"
-          result = ExecuteSqlCommand(sql, connectString, pt)
+          sql = sql & " Set AREAID=@ID_NEW"
+          sql = sql & " Where AREAID=@ID_OLD"
+          result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
           If result.ErrorMessage.Length <> 0 Then
             message(0) = "Rename: AREAID konnte in der Tabelle Adresse nicht aktualisiert werden."
             message(1) = result.ErrorMessage
@@ -1826,9 +1834,9 @@ Namespace Karteien
         End If
         If DbTableExists("Pendenz", connectString, pt, "LC") Then
           sql = "Update Pendenz"
-          sql = sql & " Set GEMEINDE='" & ID_New & "'"
-          sql = sql & " Where GEMEINDE='" & ID_Old & "'"
-          result = ExecuteSqlCommand(sql, connectString, pt)
+          sql = sql & " Set GEMEINDE=@ID_NEW"
+          sql = sql & " Where GEMEINDE=@ID_OLD"
+          result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
           If result.ErrorMessage.Length <> 0 Then
             message(0) = "Rename: GEMEINDE konnte in der Tabelle Pendenz nicht aktualisiert werden."
             message(1) = result.ErrorMessage
@@ -1839,9 +1847,9 @@ Namespace Karteien
       ElseIf vGruppe = "REGPLAN" Then
         If DbTableExists("Pendenz", connectString, pt, "LC") Then
           sql = "Update Pendenz"
-          sql = sql & " Set REGNRHRM='" & ID_New & "'"
-          sql = sql & " Where REGNRHRM='" & ID_Old & "'"
-          result = ExecuteSqlCommand(sql, connectString, pt)
+          sql = sql & " Set REGNRHRM=@ID_NEW"
+          sql = sql & " Where REGNRHRM=@ID_OLD"
+          result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
           If result.ErrorMessage.Length <> 0 Then
             message(0) = "Rename: REGNRHRM konnte in der Tabelle Pendenz nicht aktualisiert werden."
             message(1) = result.ErrorMessage
@@ -1850,9 +1858,9 @@ Namespace Karteien
         End If
         If DbTableExists("PenKopf", connectString, pt, "LC") Then
           sql = "Update PenKopf"
-          sql = sql & " Set REGNRHRM='" & ID_New & "'"
-          sql = sql & " Where REGNRHRM='" & ID_Old & "'"
-          result = ExecuteSqlCommand(sql, connectString, pt)
+          sql = sql & " Set REGNRHRM=@ID_NEW"
+          sql = sql & " Where REGNRHRM=@ID_OLD"
+          result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
           If result.ErrorMessage.Length <> 0 Then
             message(0) = "Rename: REGNRHRM konnte in der Tabelle PenKopf nicht aktualisiert werden."
             message(1) = result.ErrorMessage
@@ -1863,9 +1871,9 @@ Namespace Karteien
       ElseIf vGruppe = "ANSTOSSPLAN" Then
         If DbTableExists("Anstoss", connectString, pt, "LC") Then
           sql = "Update Anstoss"
-          sql = sql & " Set ANSTOSSPLAN='" & ID_New & "'"
-          sql = sql & " Where ANSTOSSPLAN='" & ID_Old & "'"
-          result = ExecuteSqlCommand(sql, connectString, pt)
+          sql = sql & " Set ANSTOSSPLAN=@ID_NEW"
+          sql = sql & " Where ANSTOSSPLAN=@ID_OLD"
+          result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
           If result.ErrorMessage.Length <> 0 Then
             message(0) = "Rename: ANSTOSSPLAN konnte in der Tabelle Anstoss nicht aktualisiert werden."
             message(1) = result.ErrorMessage
@@ -1874,9 +1882,9 @@ Namespace Karteien
         End If
         If DbTableExists("PenKopf", connectString, pt, "LC") Then
           sql = "Update PenKopf"
-          sql = sql & " Set ANSTOSSPLAN='" & ID_New & "'"
-          sql = sql & " Where ANSTOSSPLAN='" & ID_Old & "'"
-          result = ExecuteSqlCommand(sql, connectString, pt)
+          sql = sql & " Set ANSTOSSPLAN=@ID_NEW"
+          sql = sql & " Where ANSTOSSPLAN=@ID_OLD"
+          result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
           If result.ErrorMessage.Length <> 0 Then
             message(0) = "Rename: ANSTOSSPLAN konnte in der Tabelle PenKopf nicht aktualisiert werden."
             message(1) = result.ErrorMessage
@@ -1890,9 +1898,9 @@ Namespace Karteien
         For ix = 0 To tblNames.Length - 1
           If DbTableExists(tblNames(ix), connectString, pt, "LC") Then
             sql = "UPDATE " & tblNames(ix)
-            sql = sql & " SET " & fldNames(ix) & "='" & ID_New & "'"
-            sql = sql & " WHERE " & fldNames(ix) & "='" & ID_Old & "'"
-            result = ExecuteSqlCommand(sql, connectString, pt)
+            sql = sql & " SET " & fldNames(ix) & "=@ID_NEW"
+            sql = sql & " WHERE " & fldNames(ix) & "=@ID_OLD"
+            result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
             If result.ErrorMessage.Length <> 0 Then
               message(0) = "Rename: " & fldNames(ix) & " konnte in der Tabelle " & tblNames(ix) & " nicht aktualisiert werden."
               message(1) = result.ErrorMessage
@@ -1904,9 +1912,9 @@ Namespace Karteien
       ElseIf vGruppe = "INVGRUPPE" Then
         If DbTableExists("Inventar", connectString, pt, "LC") Then
           sql = "Update Inventar"
-          sql = sql & " Set GRUPPE='" & ID_New & "'"
-          sql = sql & " Where GRUPPE='" & ID_Old & "'"
-          result = ExecuteSqlCommand(sql, connectString, pt)
+          sql = sql & " Set GRUPPE=@ID_NEW"
+          sql = sql & " Where GRUPPE=@ID_OLD"
+          result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
           If result.ErrorMessage.Length <> 0 Then
             message(0) = "Rename: GRUPPE konnte in der Tabelle Inventar nicht aktualisiert werden."
             message(1) = result.ErrorMessage
@@ -1917,9 +1925,9 @@ Namespace Karteien
       ElseIf vGruppe = "INVKATEGORIE" Then
         If DbTableExists("Inventar", connectString, pt, "LC") Then
           sql = "Update Inventar"
-          sql = sql & " Set HAUPTGRUPPE='" & ID_New & "'"
-          sql = sql & " Where HAUPTGRUPPE='" & ID_Old & "'"
-          result = ExecuteSqlCommand(sql, connectString, pt)
+          sql = sql & " Set HAUPTGRUPPE=@ID_NEW"
+          sql = sql & " Where HAUPTGRUPPE=@ID_OLD"
+          result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
           If result.ErrorMessage.Length <> 0 Then
             message(0) = "Rename: HAUPTGRUPPE konnte in der Tabelle Inventar nicht aktualisiert werden."
             message(1) = result.ErrorMessage
@@ -1935,9 +1943,9 @@ Namespace Karteien
         tbl(0) = "Grab"
         If DbTableExists(tbl(0), connectString, pt, "LC") Then
           sql = "UPDATE " & tbl(0)
-          sql = sql & " SET " & columnName & "='" & ID_New & "'"
-          sql = sql & " WHERE " & columnName & "='" & ID_Old & "'"
-          result = ExecuteSqlCommand(sql, connectString, pt)
+          sql = sql & " SET " & columnName & "=@ID_NEW"
+          sql = sql & " WHERE " & columnName & "=@ID_OLD"
+          result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
           If result.ErrorMessage.Length <> 0 Then
             message(0) = "Rename: " & columnName & " konnte in der Tabelle " & tbl(0) & " nicht aktualisiert werden."
             message(1) = result.ErrorMessage
@@ -1948,11 +1956,11 @@ Namespace Karteien
       ElseIf vGruppe = "VERWANDT" Then
         If DbTableExists("PendenzAdr", connectString, pt, "LC") Then
           sql = "UPDATE PendenzAdr"
-          sql = sql & " SET GRUPPE='" & ID_New & "'"
-          sql = sql & " WHERE GRUPPE='" & ID_Old & "'"
+          sql = sql & " SET GRUPPE=@ID_NEW"
+          sql = sql & " WHERE GRUPPE=@ID_OLD"
           sql = sql & " And BEREICH='TO'"
           sql = sql & " And TYP In ('E','V')"
-          result = ExecuteSqlCommand(sql, connectString, pt)
+          result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
           If result.ErrorMessage.Length <> 0 Then
             message(0) = "Rename GRUPPE konnte in der Tabelle PendenzAdr nicht aktualisiert werden."
             message(1) = result.ErrorMessage
@@ -1961,9 +1969,9 @@ Namespace Karteien
         End If
         If DbTableExists("AdrGruppe", connectString, pt, "LC") Then
           sql = "UPDATE AdrGruppe"
-          sql = sql & " SET GRUPPE='" & ID_New & "'"
-          sql = sql & " WHERE GRUPPE='" & ID_Old & "'"
-          result = ExecuteSqlCommand(sql, connectString, pt)
+          sql = sql & " SET GRUPPE=@ID_NEW"
+          sql = sql & " WHERE GRUPPE=@ID_OLD"
+          result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
           If result.ErrorMessage.Length <> 0 Then
             message(0) = "Rename GRUPPE konnte in der Tabelle AdrGruppe nicht aktualisiert werden."
             message(1) = result.ErrorMessage
@@ -1974,9 +1982,9 @@ Namespace Karteien
       ElseIf vGruppe = "ORGEINHEIT" Then
         If DbTableExists("Meldung", connectString, pt, "LC") Then
           sql = "Update Meldung"
-          sql = sql & " Set BEREICH='" & ID_New & "'"
-          sql = sql & " Where BEREICH='" & ID_Old & "'"
-          result = ExecuteSqlCommand(sql, connectString, pt)
+          sql = sql & " Set BEREICH=@ID_NEW"
+          sql = sql & " Where BEREICH=@ID_OLD"
+          result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
           If result.ErrorMessage.Length <> 0 Then
             message(0) = "Rename: BEREICH konnte in der Tabelle Meldung nicht aktualisiert werden."
             message(1) = result.ErrorMessage
@@ -1987,9 +1995,9 @@ Namespace Karteien
       ElseIf vGruppe = "QMSKONTO" Then
         If DbTableExists("Meldung", connectString, pt, "LC") Then
           sql = "Update Meldung"
-          sql = sql & " Set KONTO='" & ID_New & "'"
-          sql = sql & " Where KONTO='" & ID_Old & "'"
-          result = ExecuteSqlCommand(sql, connectString, pt)
+          sql = sql & " Set KONTO=@ID_NEW"
+          sql = sql & " Where KONTO=@ID_OLD"
+          result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
           If result.ErrorMessage.Length <> 0 Then
             message(0) = "Rename: KONTO konnte in der Tabelle Meldung nicht aktualisiert werden."
             message(1) = result.ErrorMessage
@@ -1999,10 +2007,10 @@ Namespace Karteien
 
       ElseIf vGruppe = "QKARTE" Then
         sql = "Update " & cTableName
-        sql = sql & " Set " & DefTbl.OPTION1 & "='" & ID_New & "'"
-        sql = sql & " Where " & DefTbl.OPTION1 & "='" & ID_Old & "'"
+        sql = sql & " Set " & DefTbl.OPTION1 & "=@ID_NEW"
+        sql = sql & " Where " & DefTbl.OPTION1 & "=@ID_OLD"
         sql = sql & " And GRUPPE='QINDIKATOR'"
-        result = ExecuteSqlCommand(sql, connectString, pt)
+        result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
         If result.ErrorMessage.Length <> 0 Then
           message(0) = "Rename: OPTION1 konnte in der Tabelle " & cTableName & " nicht aktualisiert werden."
           message(1) = result.ErrorMessage
@@ -2010,9 +2018,9 @@ Namespace Karteien
         End If
         If DbTableExists("Meldung", connectString, pt, "LC") Then
           sql = "Update Meldung"
-          sql = sql & " Set KARTE='" & ID_New & "'"
-          sql = sql & " Where KARTE='" & ID_Old & "'"
-          result = ExecuteSqlCommand(sql, connectString, pt)
+          sql = sql & " Set KARTE=@ID_NEW"
+          sql = sql & " Where KARTE=@ID_OLD"
+          result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
           If result.ErrorMessage.Length <> 0 Then
             message(0) = "Rename: KARTE konnte in der Tabelle Meldung nicht aktualisiert werden."
             message(1) = result.ErrorMessage
@@ -2021,9 +2029,9 @@ Namespace Karteien
         End If
         If DbTableExists("cfCockpitZeile", connectString, pt, "LC") Then
           sql = "Update cfCockpitZeile"
-          sql = sql & " Set CKARTE='" & ID_New & "'"
-          sql = sql & " Where CKARTE='" & ID_Old & "'"
-          result = ExecuteSqlCommand(sql, connectString, pt)
+          sql = sql & " Set CKARTE=@ID_NEW"
+          sql = sql & " Where CKARTE=@ID_OLD"
+          result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
           If result.ErrorMessage.Length <> 0 Then
             message(0) = "Rename: CKARTE konnte in der Tabelle cfCockpitZeile nicht aktualisiert werden."
             message(1) = result.ErrorMessage
@@ -2032,9 +2040,9 @@ Namespace Karteien
         End If
         If DbTableExists("cfCockpitData", connectString, pt, "LC") Then
           sql = "Update cfCockpitData"
-          sql = sql & " Set CKARTE='" & ID_New & "'"
-          sql = sql & " Where CKARTE='" & ID_Old & "'"
-          result = ExecuteSqlCommand(sql, connectString, pt)
+          sql = sql & " Set CKARTE=@ID_NEW"
+          sql = sql & " Where CKARTE=@ID_OLD"
+          result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
           If result.ErrorMessage.Length <> 0 Then
             message(0) = "Rename: CKARTE konnte in der Tabelle cfCockpitData nicht aktualisiert werden."
             message(1) = result.ErrorMessage
@@ -2044,10 +2052,10 @@ Namespace Karteien
 
       ElseIf vGruppe = "QINDIKATOR" Then
         sql = "Update " & cTableName
-        sql = sql & " Set " & DefTbl.OPTION1 & "='" & ID_New & "'"
-        sql = sql & " Where " & DefTbl.OPTION1 & "='" & ID_Old & "'"
+        sql = sql & " Set " & DefTbl.OPTION1 & "=@ID_NEW"
+        sql = sql & " Where " & DefTbl.OPTION1 & "=@ID_OLD"
         sql = sql & " And GRUPPE='QMSKONTO'"
-        result = ExecuteSqlCommand(sql, connectString, pt)
+        result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
         If result.ErrorMessage.Length <> 0 Then
           message(0) = "Rename: OPTION1 konnte in der Tabelle " & cTableName & " nicht aktualisiert werden."
           message(1) = result.ErrorMessage
@@ -2055,9 +2063,9 @@ Namespace Karteien
         End If
         If DbTableExists("Meldung", connectString, pt, "LC") Then
           sql = "Update Meldung"
-          sql = sql & " Set INDIKATOR='" & ID_New & "'"
-          sql = sql & " Where INDIKATOR='" & ID_Old & "'"
-          result = ExecuteSqlCommand(sql, connectString, pt)
+          sql = sql & " Set INDIKATOR=@ID_NEW"
+          sql = sql & " Where INDIKATOR=@ID_OLD"
+          result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
           If result.ErrorMessage.Length <> 0 Then
             message(0) = "Rename: INDIKATOR konnte in der Tabelle Meldung nicht aktualisiert werden."
             message(1) = result.ErrorMessage
@@ -2068,9 +2076,9 @@ Namespace Karteien
       ElseIf vGruppe = "HSTGRUND" Then
         If DbTableExists("PendenzTagebuch", connectString, pt, "LC") Then
           sql = "Update PendenzTagebuch"
-          sql = sql & " Set ART='" & ID_New & "'"
-          sql = sql & " Where ART='" & ID_Old & "'"
-          result = ExecuteSqlCommand(sql, connectString, pt)
+          sql = sql & " Set ART=@ID_NEW"
+          sql = sql & " Where ART=@ID_OLD"
+          result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
           If result.ErrorMessage.Length <> 0 Then
             message(0) = "Rename: ART konnte in der Tabelle PendenzTagebuch nicht aktualisiert werden."
             message(1) = result.ErrorMessage
@@ -2081,9 +2089,9 @@ Namespace Karteien
       ElseIf vGruppe = "HSTBEFREIUNG" OrElse vGruppe = "GGSTBEFREIUNG" Then
         If DbTableExists("PendenzTagebuch", connectString, pt, "LC") Then
           sql = "Update PendenzTagebuch"
-          sql = sql & " Set BEFREIUNG='" & ID_New & "'"
-          sql = sql & " Where BEFREIUNG='" & ID_Old & "'"
-          result = ExecuteSqlCommand(sql, connectString, pt)
+          sql = sql & " Set BEFREIUNG=@ID_NEW"
+          sql = sql & " Where BEFREIUNG=@ID_OLD"
+          result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
           If result.ErrorMessage.Length <> 0 Then
             message(0) = "Rename: BEFREIUNG konnte in der Tabelle PendenzTagebuch nicht aktualisiert werden."
             message(1) = result.ErrorMessage
@@ -2094,9 +2102,9 @@ Namespace Karteien
       ElseIf vGruppe = "DOCREGISTER" Then
         If DbTableExists("Portal_Handbuch", connectString, pt, "LC") Then
           sql = "UPDATE Portal_Handbuch"
-          sql = sql & " SET GRUPPE='" & ID_New & "'"
-          sql = sql & " WHERE + GRUPPE='" & ID_Old & "'"
-          result = ExecuteSqlCommand(sql, connectString, pt)
+          sql = sql & " SET GRUPPE=@ID_NEW"
+          sql = sql & " WHERE + GRUPPE=@ID_OLD"
+          result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
           If result.ErrorMessage.Length <> 0 Then
             message(0) = "Rename: GRUPPE konnte in der Tabelle Portal_Handbuch nicht aktualisiert werden."
             message(1) = result.ErrorMessage
@@ -2109,9 +2117,9 @@ Namespace Karteien
         For ix = 0 To tblNames.Length - 1
           If DbTableExists(tblNames(ix), connectString, pt, "LC") Then
             sql = "Update " & tblNames(ix)
-            sql = sql & " Set TYP='" & ID_New & "'"
-            sql = sql & " Where TYP='" & ID_Old & "'"
-            result = ExecuteSqlCommand(sql, connectString, pt)
+            sql = sql & " Set TYP=@ID_NEW"
+            sql = sql & " Where TYP=@ID_OLD"
+            result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
             If result.ErrorMessage.Length <> 0 Then
               message(0) = "Rename: TYP konnte in der Tabelle " & tblNames(ix) & " nicht aktualisiert werden."
               message(1) = result.ErrorMessage
@@ -2123,9 +2131,9 @@ Namespace Karteien
       ElseIf vGruppe = "HEIZENERGIE" Then
         If DbTableExists("GebTeile", connectString, pt, "LC") Then
           sql = "Update GebTeile"
-          sql = sql & " SET CODE1='" & ID_New & "'"
-          sql = sql & " WHERE CODE1='" & ID_Old & "'"
-          result = ExecuteSqlCommand(sql, connectString, pt)
+          sql = sql & " SET CODE1=@ID_NEW"
+          sql = sql & " WHERE CODE1=@ID_OLD"
+          result = ExecuteSqlCommand(sql, connectString, pt, keyColumns)
           If result.ErrorMessage.Length <> 0 Then
             message(0) = "Rename: CODE1 konnte in der Tabelle GebTeile nicht aktualisiert werden."
             message(1) = result.ErrorMessage

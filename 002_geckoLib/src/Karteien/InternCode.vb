@@ -2207,88 +2207,89 @@ Namespace Karteien
     Private Shared Function HasReferenzItems(ByVal strGruppe As String, ByVal strID As String, ByVal connectString As String) As Boolean
       Dim sCheckSQls(0) As String
       sCheckSQls(0) = String.Empty
+      Dim keyColumns() As DataColumn = CollectDataColumns(cTableName, New String() {DefTbl.ID}, New String() {strID})
 
       If strGruppe = "TAXID" Then
         ReDim sCheckSQls(2)
-        sCheckSQls(0) = "Select LC From Stamm Where TAXID='" & strID & "'"
-        sCheckSQls(1) = "Select LC From Faktura Where TAXID='" & strID & "'"
-        sCheckSQls(2) = "Select LC From Buchung Where TAXID='" & strID & "'"
+        sCheckSQls(0) = "Select LC From Stamm Where TAXID=@ID"
+        sCheckSQls(1) = "Select LC From Faktura Where TAXID=@ID"
+        sCheckSQls(2) = "Select LC From Buchung Where TAXID=@ID"
         If DbTableExists("FibuBuchung", connectString, pt, "LC") Then
           ReDim Preserve sCheckSQls(sCheckSQls.Length)
-          sCheckSQls(sCheckSQls.Length - 1) = "Select LC From FibuBuchung Where TAXID='" & strID & "'"
+          sCheckSQls(sCheckSQls.Length - 1) = "Select LC From FibuBuchung Where TAXID=@ID"
         End If
 
       ElseIf strGruppe = "ROLLE" Then
-        sCheckSQls(0) = "Select LC From Portal_Users Where GRUPPE='" & strID & "'"
+        sCheckSQls(0) = "Select LC From Portal_Users Where GRUPPE=@ID"
 
       ElseIf strGruppe = "ORGANKLASSE" Then
         If DbTableExists("Org_Organe", connectString, pt, "LC") Then
-          sCheckSQls(0) = "Select LC From Org_Organe Where GRUPPE='" & strID & "'"
+          sCheckSQls(0) = "Select LC From Org_Organe Where GRUPPE=@ID"
         End If
 
       ElseIf strGruppe = "KTOGRUPPE" Then
-        sCheckSQls(0) = "Select LC From Stamm Where GRUPPE1='" & strID & "'"
+        sCheckSQls(0) = "Select LC From Stamm Where GRUPPE1=@ID"
         sCheckSQls(0) = sCheckSQls(0) & " And TYP='K'"
 
       ElseIf strGruppe = "BFSARBEIT" Then
-        sCheckSQls(0) = "Select LC From Stamm Where GRUPPE1='" & strID & "'"
+        sCheckSQls(0) = "Select LC From Stamm Where GRUPPE1=@ID"
         sCheckSQls(0) = sCheckSQls(0) & " And TYP='C'"
 
       ElseIf strGruppe = "BAUAUFGABE" Then
-        sCheckSQls(0) = "Select LC From Stamm Where GRUPPE2='" & strID & "'"
+        sCheckSQls(0) = "Select LC From Stamm Where GRUPPE2=@ID"
         sCheckSQls(0) = sCheckSQls(0) & " And TYP='N'"
         If DbTableExists("PenAufgabe", connectString, pt, "LC") Then
           ReDim Preserve sCheckSQls(1)
-          sCheckSQls(1) = "Select LC From PenAufgabe Where ID='" & strID & "'"
+          sCheckSQls(1) = "Select LC From PenAufgabe Where ID=@ID"
         End If
 
       ElseIf strGruppe = "ME" Then
-        sCheckSQls(0) = "Select LC From Stamm Where ME='" & strID & "'"
+        sCheckSQls(0) = "Select LC From Stamm Where ME=@ID"
         sCheckSQls(0) = sCheckSQls(0) & " And TYP In ('E','N','G','D')"
 
       ElseIf strGruppe = "WE" Then
-        sCheckSQls(0) = "Select LC From Stamm Where ME='" & strID & "'"
+        sCheckSQls(0) = "Select LC From Stamm Where ME=@ID"
         sCheckSQls(0) = sCheckSQls(0) & " And TYP='Y'"
 
       ElseIf strGruppe = "KTOCODE" Then
-        sCheckSQls(0) = "Select LC From Stamm Where VCODE='" & strID & "'"
+        sCheckSQls(0) = "Select LC From Stamm Where VCODE=@ID"
         sCheckSQls(0) = sCheckSQls(0) & " And TYP='Y'"
 
       ElseIf strGruppe = "KTOKREIS" Then
-        sCheckSQls(0) = "Select LC From Stamm Where GRUPPE1='" & strID & "'"
+        sCheckSQls(0) = "Select LC From Stamm Where GRUPPE1=@ID"
         sCheckSQls(0) = sCheckSQls(0) & " And TYP='Y'"
 
       ElseIf strGruppe = "KTOBEREICH" Then
-        sCheckSQls(0) = "Select LC From Stamm Where GRUPPE3='" & strID & "'"
+        sCheckSQls(0) = "Select LC From Stamm Where GRUPPE3=@ID"
         sCheckSQls(0) = sCheckSQls(0) & " And TYP='Y'"
 
       ElseIf strGruppe = "KTOZUORD" Then
-        sCheckSQls(0) = "Select LC From Stamm Where GRUPPE4='" & strID & "'"
+        sCheckSQls(0) = "Select LC From Stamm Where GRUPPE4=@ID"
         sCheckSQls(0) = sCheckSQls(0) & " And TYP='Y'"
 
       ElseIf strGruppe = "BUCHTYP" Then
-        sCheckSQls(0) = "Select LC From Buchung Where TYP='" & strID & "'"
+        sCheckSQls(0) = "Select LC From Buchung Where TYP=@ID"
 
       ElseIf strGruppe = "ADRART" Then
-        sCheckSQls(0) = "Select LC From Adresse WHERE TYP='" & strID & "'"
+        sCheckSQls(0) = "Select LC From Adresse WHERE TYP=@ID"
 
       ElseIf strGruppe = "REFERENZ" Then
-        sCheckSQls(0) = "Select LC From Adresse WHERE REFERENZ='" & strID & "'"
+        sCheckSQls(0) = "Select LC From Adresse WHERE REFERENZ=@ID"
 
       ElseIf strGruppe = "KONZERN" Then
-        sCheckSQls(0) = "Select LC From Adresse WHERE KONZERN='" & strID & "'"
+        sCheckSQls(0) = "Select LC From Adresse WHERE KONZERN=@ID"
 
       ElseIf strGruppe = "ABRANCHE" Then
-        sCheckSQls(0) = "SELECT LC FROM Adresse WHERE BRANCHE='" & strID & "'"
+        sCheckSQls(0) = "SELECT LC FROM Adresse WHERE BRANCHE=@ID"
 
       ElseIf strGruppe = "ASTATUS" Then
-        sCheckSQls(0) = "SELECT LC FROM Adresse WHERE AUFENTHALTSSTATUS='" & strID & "'"
+        sCheckSQls(0) = "SELECT LC FROM Adresse WHERE AUFENTHALTSSTATUS=@ID"
 
       ElseIf strGruppe = "ZIVILSTAND" Then
-        sCheckSQls(0) = "SELECT LC FROM Adresse WHERE ZIVILSTAND='" & strID & "'"
+        sCheckSQls(0) = "SELECT LC FROM Adresse WHERE ZIVILSTAND=@ID"
 
       ElseIf strGruppe = "KONFESSION" Then
-        sCheckSQls(0) = "SELECT LC FROM Adresse WHERE KONFESSION='" & strID & "'"
+        sCheckSQls(0) = "SELECT LC FROM Adresse WHERE KONFESSION=@ID"
 
       ElseIf strGruppe = "VERTEILER" Then
         Dim tblNames() As String = {"Bereich", "Pendenz", "PendenzPos", "PenKopf", _
@@ -2303,7 +2304,7 @@ Namespace Karteien
         For ix As Integer = 0 To tblNames.Length - 1
           If DbTableExists(tblNames(ix), connectString, pt, "LC") Then
             sCheckSQls(ix) = "SELECT TOP 1 LC FROM " & tblNames(ix)
-            sCheckSQls(ix) = sCheckSQls(ix) & " WHERE " & fldNames(ix) & "='" & strID & "'"
+            sCheckSQls(ix) = sCheckSQls(ix) & " WHERE " & fldNames(ix) & "=@ID"
             If tblNames(ix) = "Bereich" Then
               sCheckSQls(ix) = sCheckSQls(ix) & " And MODUL='PEKO'"
             End If
@@ -2312,48 +2313,48 @@ Namespace Karteien
 
       ElseIf strGruppe = "STDPLAN" Then
         ReDim sCheckSQls(2)
-        sCheckSQls(0) = "SELECT TOP 1 LC FROM SollStd WHERE ID='" & strID & "'"
-        sCheckSQls(1) = "SELECT TOP 1 LC From StdZuschlag WHERE STDPLAN='" & strID & "'"
-        sCheckSQls(2) = "SELECT TOP 1 LC From StammJahr WHERE STDPLAN='" & strID & "'"
+        sCheckSQls(0) = "SELECT TOP 1 LC FROM SollStd WHERE ID=@ID"
+        sCheckSQls(1) = "SELECT TOP 1 LC From StdZuschlag WHERE STDPLAN=@ID"
+        sCheckSQls(2) = "SELECT TOP 1 LC From StammJahr WHERE STDPLAN=@ID"
         sCheckSQls(2) = sCheckSQls(2) & " AND TYP='M'"
 
       ElseIf strGruppe = "KALENDER" Then
         ReDim sCheckSQls(2)
-        sCheckSQls(0) = "SELECT TOP 1 LC FROM SollStdDt WHERE ID='" & strID & "'"
-        sCheckSQls(1) = "SELECT TOP 1 LC FROM SollStd WHERE KALENDER='" & strID & "'"
-        sCheckSQls(2) = "SELECT TOP 1 LC FROM KPunkt WHERE KALENDER_ID='" & strID & "'"
+        sCheckSQls(0) = "SELECT TOP 1 LC FROM SollStdDt WHERE ID=@ID"
+        sCheckSQls(1) = "SELECT TOP 1 LC FROM SollStd WHERE KALENDER=@ID"
+        sCheckSQls(2) = "SELECT TOP 1 LC FROM KPunkt WHERE KALENDER_ID=@ID"
 
       ElseIf strGruppe = "KTOKLASSE" Then
         ReDim sCheckSQls(1)
-        sCheckSQls(0) = "SELECT TOP 1 LC FROM Sollzeit WHERE ZEITGRUPPE='" & strID & "'"
-        sCheckSQls(1) = "SELECT TOP 1 LC FROM Stamm WHERE GRUPPE2='" & strID & "'"
+        sCheckSQls(0) = "SELECT TOP 1 LC FROM Sollzeit WHERE ZEITGRUPPE=@ID"
+        sCheckSQls(1) = "SELECT TOP 1 LC FROM Stamm WHERE GRUPPE2=@ID"
         sCheckSQls(1) = sCheckSQls(1) & " AND TYP='K'"
 
       ElseIf strGruppe = "GESTPLAN" Then
         If DbTableExists("PenKopf", connectString, pt, "LC") Then
-          sCheckSQls(0) = "SELECT TOP 1 LC FROM PenKopf WHERE GESTPLAN='" & strID & "'"
+          sCheckSQls(0) = "SELECT TOP 1 LC FROM PenKopf WHERE GESTPLAN=@ID"
         End If
         If DbTableExists("Parzelle", connectString, pt, "LC") Then
           ReDim Preserve sCheckSQls(1)
-          sCheckSQls(1) = "SELECT TOP 1 LC FROM Parzelle WHERE GESTPLAN='" & strID & "'"
+          sCheckSQls(1) = "SELECT TOP 1 LC FROM Parzelle WHERE GESTPLAN=@ID"
         End If
 
       ElseIf strGruppe = "ANSTOSSPLAN" Then
         If DbTableExists("Anstoss", connectString, pt, "LC") Then
-          sCheckSQls(0) = "SELECT TOP 1 LC FROM Anstoss WHERE ANSTOSSPLAN='" & strID & "'"
+          sCheckSQls(0) = "SELECT TOP 1 LC FROM Anstoss WHERE ANSTOSSPLAN=@ID"
         Else
           Return False
         End If
 
       ElseIf strGruppe = "REGGDE" Then
         If DbTableExists("Adresse", connectString, pt, "LC") Then
-          sCheckSQls(0) = "SELECT TOP 1 LC FROM Adresse WHERE AREAID='" & strID & "'"
+          sCheckSQls(0) = "SELECT TOP 1 LC FROM Adresse WHERE AREAID=@ID"
           If DbTableExists("Pendenz", connectString, pt, "LC") Then
             ReDim Preserve sCheckSQls(1)
-            sCheckSQls(1) = "SELECT TOP 1 LC FROM Pendenz WHERE GEMEINDE='" & strID & "'"
+            sCheckSQls(1) = "SELECT TOP 1 LC FROM Pendenz WHERE GEMEINDE=@ID"
           End If
         ElseIf DbTableExists("Pendenz", connectString, pt, "LC") Then
-          sCheckSQls(0) = "SELECT TOP 1 LC FROM Pendenz WHERE GEMEINDE='" & strID & "'"
+          sCheckSQls(0) = "SELECT TOP 1 LC FROM Pendenz WHERE GEMEINDE=@ID"
         Else
           Return False
         End If
@@ -2363,7 +2364,7 @@ Namespace Karteien
         Dim tblPenKopf As Boolean = DbTableExists("PenKopf", connectString, pt, "LC")
         If tblPendenz Or tblPenKopf Then
           If tblPendenz Then
-            sCheckSQls(0) = "SELECT TOP 1 LC FROM Pendenz Where REGNRHRM='" & strID & "'"
+            sCheckSQls(0) = "SELECT TOP 1 LC FROM Pendenz Where REGNRHRM=@ID"
           End If
           If tblPenKopf Then
             Dim ix As Integer = 0
@@ -2371,7 +2372,7 @@ Namespace Karteien
               ix = 1
               ReDim Preserve sCheckSQls(1)
             End If
-            sCheckSQls(ix) = "SELECT TOP 1 LC FROM PenKopf Where REGNRHRM='" & strID & "'"
+            sCheckSQls(ix) = "SELECT TOP 1 LC FROM PenKopf Where REGNRHRM=@ID"
           End If
         Else
           Return False
@@ -2379,29 +2380,30 @@ Namespace Karteien
 
       ElseIf strGruppe.StartsWith("REGGRP_") Then
         If DbTableExists("Pendenz", connectString, pt, "LC") Then
-          sCheckSQls(0) = "SELECT TOP 1 LC FROM Pendenz Where GRUPPE='" & strID & "'"
-          sCheckSQls(0) = sCheckSQls(0) & " And BEREICH='" & strGruppe.Substring(7) & "'"
+          sCheckSQls(0) = "SELECT TOP 1 LC FROM Pendenz Where GRUPPE=@ID"
+          sCheckSQls(0) = sCheckSQls(0) & " And BEREICH=@BEREICH"
+          keyColumns = CollectDataColumns("Pendenz", New String() {DefTbl.ID, "BEREICH"}, New String() {strID, strGruppe.Substring(7)})
         Else
           Return False
         End If
 
       ElseIf strGruppe = "STANDORT" Then
         If DbTableExists("Inventar", connectString, pt, "LC") Then
-          sCheckSQls(0) = "SELECT TOP 1 LC FROM Inventar Where STANDORT='" & strID & "'"
+          sCheckSQls(0) = "SELECT TOP 1 LC FROM Inventar Where STANDORT=@ID"
         Else
           Return False
         End If
 
       ElseIf strGruppe = "INVKATEGORIE" Then
         If DbTableExists("Inventar", connectString, pt, "LC") Then
-          sCheckSQls(0) = "SELECT TOP 1 LC FROM Inventar Where HAUPTGRUPPE='" & strID & "'"
+          sCheckSQls(0) = "SELECT TOP 1 LC FROM Inventar Where HAUPTGRUPPE=@ID"
         Else
           Return False
         End If
 
       ElseIf strGruppe = "INVGRUPPE" Then
         If DbTableExists("Inventar", connectString, pt, "LC") Then
-          sCheckSQls(0) = "SELECT TOP 1 LC FROM Inventar Where GRUPPE='" & strID & "'"
+          sCheckSQls(0) = "SELECT TOP 1 LC FROM Inventar Where GRUPPE=@ID"
         Else
           Return False
         End If
@@ -2412,48 +2414,48 @@ Namespace Karteien
           If strGruppe = "GEBKLASSE" Then
             colName = "HRMKLASSE"
           End If
-          sCheckSQls(0) = "SELECT TOP 1 LC FROM GebKlasse WHERE " & colName & "='" & strID & "'"
+          sCheckSQls(0) = "SELECT TOP 1 LC FROM GebKlasse WHERE " & colName & "=@ID"
         Else
           Return False
         End If
 
       ElseIf strGruppe = "HEIZENERGIE" Then
-        sCheckSQls(0) = "SELECT TOP 1 LC FROM GebTeile Where CODE1='" & strID & "'"
+        sCheckSQls(0) = "SELECT TOP 1 LC FROM GebTeile Where CODE1=@ID"
 
       ElseIf strGruppe = "QBETREFF" Then
         ReDim sCheckSQls(1)
-        sCheckSQls(0) = "SELECT TOP 1 LC FROM Stamm WHERE GRUPPE4='" & strID & "'"
+        sCheckSQls(0) = "SELECT TOP 1 LC FROM Stamm WHERE GRUPPE4=@ID"
         sCheckSQls(0) = sCheckSQls(0) & " AND TYP='F'"
         If DbTableExists("QmsPendenz", connectString, pt, "LC") Then
-          sCheckSQls(1) = "SELECT TOP 1 LC FROM QmsPendenz WHERE BETREFF='" & strID & "'"
+          sCheckSQls(1) = "SELECT TOP 1 LC FROM QmsPendenz WHERE BETREFF=@ID"
         Else
           sCheckSQls(1) = String.Empty
         End If
 
       ElseIf strGruppe = "QKTRLBLATT" Then
         If DbTableExists("QmsPendenz", connectString, pt, "LC") Then
-          sCheckSQls(0) = "SELECT TOP 1 LC FROM QmsPendenz Where RESSOURCE='" & strID & "'"
+          sCheckSQls(0) = "SELECT TOP 1 LC FROM QmsPendenz Where RESSOURCE=@ID"
         Else
           sCheckSQls(0) = String.Empty
         End If
 
       ElseIf strGruppe = "QEMPFANG" Then
         If DbTableExists("QmsPendenz", connectString, pt, "LC") Then
-          sCheckSQls(0) = "SELECT TOP 1 LC FROM QmsPendenz Where EMPFANG='" & strID & "'"
+          sCheckSQls(0) = "SELECT TOP 1 LC FROM QmsPendenz Where EMPFANG=@ID"
         Else
           sCheckSQls(0) = String.Empty
         End If
 
       ElseIf strGruppe = "ORGEINHEIT" Then
         If DbTableExists("Meldung", connectString, pt, "LC") Then
-          sCheckSQls(0) = "SELECT TOP 1 LC FROM Meldung Where BEREICH='" & strID & "'"
+          sCheckSQls(0) = "SELECT TOP 1 LC FROM Meldung Where BEREICH=@ID"
         Else
           sCheckSQls(0) = String.Empty
         End If
 
       ElseIf strGruppe = "QMSKONTO" Then
         If DbTableExists("Meldung", connectString, pt, "LC") Then
-          sCheckSQls(0) = "SELECT TOP 1 LC FROM Meldung Where KONTO='" & strID & "'"
+          sCheckSQls(0) = "SELECT TOP 1 LC FROM Meldung Where KONTO=@ID"
         Else
           sCheckSQls(0) = String.Empty
         End If
@@ -2461,9 +2463,9 @@ Namespace Karteien
       ElseIf strGruppe = "QINDIKATOR" Then
         ReDim sCheckSQls(1)
         sCheckSQls(0) = "SELECT TOP 1 LC FROM " & cTableName & " Where GRUPPE='QMSKONTO'"
-        sCheckSQls(0) = sCheckSQls(0) & " And OPTION1='" & strID & "'"
+        sCheckSQls(0) = sCheckSQls(0) & " And OPTION1=@ID"
         If DbTableExists("Meldung", connectString, pt, "LC") Then
-          sCheckSQls(1) = "SELECT TOP 1 LC FROM Meldung Where INDIKATOR='" & strID & "'"
+          sCheckSQls(1) = "SELECT TOP 1 LC FROM Meldung Where INDIKATOR=@ID"
         Else
           sCheckSQls(1) = String.Empty
         End If
@@ -2471,89 +2473,89 @@ Namespace Karteien
       ElseIf strGruppe = "QKARTE" Then
         ReDim sCheckSQls(3)
         sCheckSQls(0) = "SELECT TOP 1 LC FROM " & cTableName & " Where GRUPPE='QINDIKATOR'"
-        sCheckSQls(0) = sCheckSQls(0) & " And OPTION1='" & strID & "'"
+        sCheckSQls(0) = sCheckSQls(0) & " And OPTION1=@ID"
         If DbTableExists("Meldung", connectString, pt, "LC") Then
-          sCheckSQls(1) = "SELECT TOP 1 LC FROM Meldung Where KARTE='" & strID & "'"
+          sCheckSQls(1) = "SELECT TOP 1 LC FROM Meldung Where KARTE=@ID"
         Else
           sCheckSQls(1) = String.Empty
         End If
         If DbTableExists("cfCockpitZeile", connectString, pt, "LC") Then
-          sCheckSQls(2) = "SELECT TOP 1 LC FROM cfCockpitZeile Where CKARTE='" & strID & "'"
+          sCheckSQls(2) = "SELECT TOP 1 LC FROM cfCockpitZeile Where CKARTE=@ID"
         Else
           sCheckSQls(2) = String.Empty
         End If
         If DbTableExists("cfCockpitData", connectString, pt, "LC") Then
-          sCheckSQls(3) = "SELECT TOP 1 LC FROM cfCockpitData Where CKARTE='" & strID & "'"
+          sCheckSQls(3) = "SELECT TOP 1 LC FROM cfCockpitData Where CKARTE=@ID"
         Else
           sCheckSQls(3) = String.Empty
         End If
 
       ElseIf strGruppe = "GRABART" Then
-        sCheckSQls(0) = "SELECT TOP 1 LC FROM Grab Where GRABART='" & strID & "'"
+        sCheckSQls(0) = "SELECT TOP 1 LC FROM Grab Where GRABART=@ID"
 
       ElseIf strGruppe = "VERWANDT" Then
         ReDim sCheckSQls(1)
-        sCheckSQls(0) = "SELECT TOP 1 LC FROM PendenzAdr Where GRUPPE='" & strID & "'"
+        sCheckSQls(0) = "SELECT TOP 1 LC FROM PendenzAdr Where GRUPPE=@ID"
         sCheckSQls(0) = sCheckSQls(0) & " And BEREICH='TO'"
         sCheckSQls(0) = sCheckSQls(0) & " And TYP In ('E','V')"
-        sCheckSQls(1) = "SELECT TOP 1 LC FROM AdrGruppe Where GRUPPE='" & strID & "'"
+        sCheckSQls(1) = "SELECT TOP 1 LC FROM AdrGruppe Where GRUPPE=@ID"
 
       ElseIf strGruppe = "FRSEKTOR" Then
-        sCheckSQls(0) = "SELECT TOP 1 LC FROM Grab Where SEKTOR='" & strID & "'"
+        sCheckSQls(0) = "SELECT TOP 1 LC FROM Grab Where SEKTOR=@ID"
 
       ElseIf strGruppe = "HSTGRUND" Then
-        sCheckSQls(0) = "SELECT TOP 1 LC FROM PendenzTagebuch Where ART='" & strID & "'"
+        sCheckSQls(0) = "SELECT TOP 1 LC FROM PendenzTagebuch Where ART=@ID"
 
       ElseIf strGruppe = "HSTBEFREIUNG" Or strGruppe = "GGSTBEFREIUNG" Then
-        sCheckSQls(0) = "SELECT TOP 1 LC FROM PendenzTagebuch Where BEFREIUNG='" & strID & "'"
+        sCheckSQls(0) = "SELECT TOP 1 LC FROM PendenzTagebuch Where BEFREIUNG=@ID"
 
       ElseIf strGruppe = "PROPAGANDIST" Then
         ReDim sCheckSQls(1)
         If DbTableExists("Portal_Events", connectString, pt, "LC") Then
-          sCheckSQls(0) = "SELECT TOP 1 LC FROM Portal_Events WHERE PROPAGANDIST='" & strID & "'"
+          sCheckSQls(0) = "SELECT TOP 1 LC FROM Portal_Events WHERE PROPAGANDIST=@ID"
         End If
         If DbTableExists("Jumbo", connectString, pt, "LC") Then
-          sCheckSQls(1) = "SELECT TOP 1 LC FROM Jumbo WHERE USER_ID='" & strID & "'"
-          sCheckSQls(1) = sCheckSQls(1) & " AND GRUPPE_ID='" & strID & "'"
+          sCheckSQls(1) = "SELECT TOP 1 LC FROM Jumbo WHERE USER_ID=@ID"
+          sCheckSQls(1) = sCheckSQls(1) & " AND GRUPPE_ID=@ID"
         End If
 
       ElseIf strGruppe = "EVENTMEMBERSTATUS" Then
         If DbTableExists("Portal_EventMembers", connectString, pt, "LC") Then
-          sCheckSQls(0) = "SELECT TOP 1 LC FROM Portal_EventMembers WHERE STATUS_CD ='" & strID & "'"
+          sCheckSQls(0) = "SELECT TOP 1 LC FROM Portal_EventMembers WHERE STATUS_CD =@ID"
         End If
 
       ElseIf strGruppe = "THEMA" Then
         ReDim sCheckSQls(1)
         If DbTableExists("Portal_Events", connectString, pt, "LC") Then
-          sCheckSQls(0) = "SELECT TOP 1 LC FROM Portal_Events WHERE THEMA ='" & strID & "'"
+          sCheckSQls(0) = "SELECT TOP 1 LC FROM Portal_Events WHERE THEMA =@ID"
         End If
         If DbTableExists("RaumBelegt", connectString, pt, "LC") Then
-          sCheckSQls(1) = "SELECT TOP 1 LC FROM RaumBelegt WHERE THEMA ='" & strID & "'"
+          sCheckSQls(1) = "SELECT TOP 1 LC FROM RaumBelegt WHERE THEMA =@ID"
         End If
 
       ElseIf strGruppe = "KFARBE" Then
         If DbTableExists("Jumbo", connectString, pt, "LC") Then
-          sCheckSQls(0) = "SELECT TOP 1 LC FROM Jumbo WHERE GRUPPE_ID ='" & strID & "'"
+          sCheckSQls(0) = "SELECT TOP 1 LC FROM Jumbo WHERE GRUPPE_ID =@ID"
         End If
 
       ElseIf strGruppe = "DOCREGISTER" Then
         If DbTableExists("Portal_Handbuch", connectString, pt, "LC") Then
-          sCheckSQls(0) = "SELECT TOP 1 LC FROM Portal_Handbuch Where GRUPPE='" & strID & "'"
+          sCheckSQls(0) = "SELECT TOP 1 LC FROM Portal_Handbuch Where GRUPPE=@ID"
         End If
 
       ElseIf strGruppe = "DOCGRUPPE" Then
         ReDim sCheckSQls(3)
         If DbTableExists("PenDok", connectString, pt, "LC") Then
-          sCheckSQls(0) = "SELECT TOP 1 LC FROM PenDok Where TYP='" & strID & "'"
+          sCheckSQls(0) = "SELECT TOP 1 LC FROM PenDok Where TYP=@ID"
         End If
         If DbTableExists("PendenzDok", connectString, pt, "LC") Then
-          sCheckSQls(1) = "SELECT TOP 1 LC FROM PendenzDok Where TYP='" & strID & "'"
+          sCheckSQls(1) = "SELECT TOP 1 LC FROM PendenzDok Where TYP=@ID"
         End If
         If DbTableExists("InventarDok", connectString, pt, "LC") Then
-          sCheckSQls(2) = "SELECT TOP 1 LC FROM InventarDok Where TYP='" & strID & "'"
+          sCheckSQls(2) = "SELECT TOP 1 LC FROM InventarDok Where TYP=@ID"
         End If
         If DbTableExists("AdresseDok", connectString, pt, "LC") Then
-          sCheckSQls(3) = "SELECT TOP 1 LC FROM AdresseDok Where TYP='" & strID & "'"
+          sCheckSQls(3) = "SELECT TOP 1 LC FROM AdresseDok Where TYP=@ID"
         End If
 
       Else
@@ -2566,7 +2568,7 @@ Namespace Karteien
           sCheckSQls(ix) = ""
         End If
         If sCheckSQls(ix).Length <> 0 Then
-          Dim result As String = GetSingleStringValue(sCheckSQls(ix), Nothing, connectString, pt)
+          Dim result As String = GetSingleStringValue(sCheckSQls(ix), keyColumns, connectString, pt)
           If result.Length <> 0 Then
             Return True
           End If

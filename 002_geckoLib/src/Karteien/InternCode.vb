@@ -562,10 +562,10 @@ Namespace Karteien
         Dim sql As String
 
         sql = "SELECT * FROM " & cTableName
-        sql = sql & " WHERE GRUPPE='" & strGruppeID & "'"
-        sql = sql & " AND ID='" & strID & "'"
+        sql = sql & " WHERE GRUPPE=@GRUPPE"
+        sql = sql & " AND ID=@ID"
 
-        Dim dr As DataRow = GetDataRow(sql, Nothing, connectString, pt)
+        Dim dr As DataRow = GetDataRow(sql, CollectDataColumns(cTableName, New String() {DefTbl.GRUPPE, DefTbl.ID}, New String() {strGruppeID, strID}), connectString, pt)
 
         GetCode = dr
       End Get

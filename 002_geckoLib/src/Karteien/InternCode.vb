@@ -613,15 +613,15 @@ Namespace Karteien
       sql = sql & ", " & DefTbl.GÜLTIGVON
       sql = sql & ", " & DefTbl.GÜLTIGBIS
       sql = sql & " FROM " & cTableName
-      sql = sql & " WHERE " & DefTbl.GRUPPE & "='" & gruppeID & "'"
+      sql = sql & " WHERE " & DefTbl.GRUPPE & "=@GRUPPE"
       sql = sql & " AND LC<>'J'"
       If gruppeID = "QMSKONTO" Or gruppeID = "QINDIKATOR" Then
         If referenzID.Length <> 0 Then
-          sql = sql & " AND OPTION1 IN ('" & referenzID & "','-','--')"
+          sql = sql & " AND OPTION1 IN (@OPTION1,'-','--')"
         End If
       ElseIf gruppeID = "KALENDER" Then
         If referenzID.Length <> 0 Then
-          sql = sql & " AND OPTION1='" & referenzID & "'"
+          sql = sql & " AND OPTION1=@OPTION1"
         End If
       End If
       If gruppeID = "BUCHJ" Then
@@ -636,7 +636,7 @@ Namespace Karteien
 
       Dim sql As String = SqlSelectCommandKeyValue(gruppeID, referenzID)
 
-      Dim dt As DataTable = GetData(sql, Nothing, connectString, pt)
+      Dim dt As DataTable = GetData(sql, CollectDataColumns(cTableName, New String() {DefTbl.GRUPPE, DefTbl.OPTION1}, New String() {gruppeID, referenzID}), connectString, pt)
       If Not dt Is Nothing Then
         For Each dr As DataRow In dt.Rows
           If Validation.RecIsGültig(dr, True) Then
@@ -660,7 +660,7 @@ Namespace Karteien
 
       Dim sql As String = SqlSelectCommandKeyValue("BUCHJ", "")
 
-      Dim dt As DataTable = GetData(sql, Nothing, connectString, pt)
+      Dim dt As DataTable = GetData(sql, CollectDataColumns(cTableName, New String() {DefTbl.GRUPPE}, New String() {"BUCHJ"}), connectString, pt)
       If Not dt Is Nothing Then
         For Each dr As DataRow In dt.Rows
           If Validation.RecIsGültig(dr, True) Then

@@ -1004,9 +1004,9 @@ Namespace Karteien
                           DefTbl.LABEL_INFO(2) & "," & DefTbl.LABEL_INFO(3) & "," & _
                           DefTbl.LABEL_INFO(4) & "," & DefTbl.LABEL_INFO(5)
         sql = sql & " From " & cTableName
-        sql = sql & " Where " & DefTbl.GRUPPE & "='" & pGruppe & "'"
-        sql = sql & " And " & DefTbl.ID & "='" & id & "'"
-        Dim dt As DataTable = gecko.runtime.DataLayer.GetData(sql, Nothing, connectString, pt)
+        sql = sql & " Where " & DefTbl.GRUPPE & "=@GRUPPE"
+        sql = sql & " And " & DefTbl.ID & "=@ID"
+        Dim dt As DataTable = gecko.runtime.DataLayer.GetData(sql, CollectDataColumns(cTableName, New String() {DefTbl.GRUPPE, DefTbl.ID}, New String() {pGruppe, id}), connectString, pt)
         If Not dt Is Nothing Then
           For Each dr As DataRow In dt.Rows
             For ix As Integer = 0 To DefTbl.LABEL_INFO.Length - 1

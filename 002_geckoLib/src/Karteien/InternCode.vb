@@ -1046,8 +1046,8 @@ Namespace Karteien
         sql = "SELECT MyInternCode.OPTION3"
         sql = sql & " FROM " & cTableName
         sql = sql & " WHERE MyInternCode.GRUPPE='VERTEILER'"
-        sql = sql & " AND MyInternCode.OPTION5='" & benutzerLogin & "'"
-        strEMail = GetSingleStringValue(sql, Nothing, connectString, pt)
+        sql = sql & " AND MyInternCode.OPTION5=@OPTION5"
+        strEMail = GetSingleStringValue(sql, CollectDataColumns(cTableName, New String() {DefTbl.OPTION5}, New String() {benutzerLogin}), connectString, pt)
         RolleEmail = strEMail
       End Get
     End Property
@@ -1058,8 +1058,8 @@ Namespace Karteien
         sql = "SELECT MyInternCode.ID"
         sql = sql & " FROM " & cTableName
         sql = sql & " WHERE MyInternCode.GRUPPE='VERTEILER'"
-        sql = sql & " AND MyInternCode.OPTION5='" & benutzerLogin & "'"
-        strEMail = GetSingleStringValue(sql, Nothing, connectString, pt)
+        sql = sql & " AND MyInternCode.OPTION5=@OPTION5"
+        strEMail = GetSingleStringValue(sql, CollectDataColumns(cTableName, New String() {DefTbl.OPTION5}, New String() {benutzerLogin}), connectString, pt)
         RolleID = strEMail
       End Get
     End Property

@@ -1080,10 +1080,10 @@ Namespace Karteien
       Dim result As DbOperationResult
       Dim sql As String
       sql = "UPDATE " & cTableName
-      sql = sql & " SET " & feldName & "='" & feldWert & "'"
-      sql = sql & " WHERE GRUPPE='" & gruppeID & "'"
-      sql = sql & " AND ID='" & strID & "'"
-      result = ExecuteSqlCommand(sql, connectString, pt)
+      sql = sql & " SET " & feldName & "=@WERT"
+      sql = sql & " WHERE GRUPPE=@GRUPPE"
+      sql = sql & " AND ID=@ID"
+      result = ExecuteSqlCommand(sql, connectString, pt, CollectDataColumns(cTableName, New String() {"WERT", DefTbl.GRUPPE, DefTbl.ID}, New String() {feldWert, gruppeID, strID}))
       SetValue = result.ErrorMessage
     End Function
 #End Region

@@ -1099,10 +1099,10 @@ Namespace Karteien
       Dim sql As String
       sql = "SELECT ID"
       sql = sql & " FROM " & cTableName
-      sql = sql & " WHERE GRUPPE='" & gruppe & "'"
-      sql = sql & " AND " & feldName & "='" & feldValue & "'"
+      sql = sql & " WHERE GRUPPE=@GRUPPE"
+      sql = sql & " AND " & feldName & "=@WERT"
 
-      idWert = GetSingleStringValue(sql, Nothing, connectString, pt)
+      idWert = GetSingleStringValue(sql, CollectDataColumns(cTableName, New String() {DefTbl.GRUPPE, "WERT"}, New String() {gruppe, feldValue}), connectString, pt)
       Return idWert
     End Function
 

@@ -2615,9 +2615,11 @@ Namespace Karteien
         sqlStmt = "UPDATE " & cTableName
         sqlStmt = sqlStmt & " SET " & DefTbl.BILD_CONTENT & "=@CONTENT"
         sqlStmt = sqlStmt & ", " & DefTbl.BILD_CONTENTSIZE & "=" & size.ToString
-        sqlStmt = sqlStmt & " WHERE " & DefTbl.ID & "='" & id & "'"
+        sqlStmt = sqlStmt & " WHERE " & DefTbl.ID & "=@ID"
         sqlStmt = sqlStmt & " AND " & DefTbl.GRUPPE & "='SCHULKURS'"
-        result = InsertBlobObject(sqlStmt, content, connectString, pt)
+        Dim blobColumns() As DataColumn = {New DataColumn("CONTENT", GetType(Byte())), CreateDataColumn(DefTbl.ID, id)}
+        blobColumns(0).DefaultValue = content
+        result = ExecuteSqlCommand(sqlStmt, connectString, pt, blobColumns)
       End If
       Return result.ErrorMessage
     End Function

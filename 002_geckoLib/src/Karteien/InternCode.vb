@@ -431,7 +431,7 @@ Namespace Karteien
       Public Sub Read1(ByVal vFilterExpression As String, ByVal kc As List(Of GetDataColumnResult), ByVal vSortExpression As String, ByVal connectString As String)
         Dim sql As String
         sql = "SELECT * FROM " & cTableName
-        sql = sql & " WHERE GRUPPE='" & _gruppe & "'"
+        sql = sql & " WHERE GRUPPE=@GRUPPE"
         If vFilterExpression.Length <> 0 Then
           If vFilterExpression.TrimStart.ToUpper.StartsWith("AND") = False Then
             sql = sql & " AND "
@@ -441,7 +441,10 @@ Namespace Karteien
         If vSortExpression.Length <> 0 Then
           sql = sql & " ORDER BY " & vSortExpression
         End If
-        Dim keyColumns() As DataColumn = gecko.runtime.DataLayer.CollectKeyColumns(kc)
+        Dim args As New List(Of GetDataColumnResult)
+        args.Add(GetDataColumn(DefTbl.GRUPPE, _gruppe, False))
+        If Not kc Is Nothing Then args.AddRange(kc)
+        Dim keyColumns() As DataColumn = gecko.runtime.DataLayer.CollectKeyColumns(args)
         Dim dt As DataTable = GetData(sql, keyColumns, connectString, pt)
         If Not dt Is Nothing Then
           For Each dr As DataRow In dt.Rows

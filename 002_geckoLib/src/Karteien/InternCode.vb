@@ -605,7 +605,7 @@ Namespace Karteien
 
       Dim sql As String = GetSql(gruppe, "", False, False)
 
-      Dim dt As DataTable = GetData(sql, Nothing, connectString, pt)
+      Dim dt As DataTable = GetData(sql, CollectDataColumns(cTableName, New String() {DefTbl.GRUPPE}, New String() {gruppe}), connectString, pt)
       Return dt
     End Function
     Private Shared Function SqlSelectCommandKeyValue(ByVal gruppeID As String, ByVal referenzID As String) As String
@@ -686,7 +686,7 @@ Namespace Karteien
         Return Nothing
       End If
       Dim sql As String = GetSql(gruppe, filter, pSortDescending, pShortList)
-      Dim dt As DataTable = GetData(sql, Nothing, connectString, pt)
+      Dim dt As DataTable = GetData(sql, CollectDataColumns(cTableName, New String() {DefTbl.GRUPPE}, New String() {gruppe}), connectString, pt)
       Return dt
     End Function
     Private Shared Function GetSql(ByVal gruppe As String, ByVal filter As String, ByVal pSortDescending As Boolean, ByVal pShortList As Boolean) As String
@@ -717,7 +717,7 @@ Namespace Karteien
       End If
 
       sql = sql & " FROM " & cTableName
-      sql = sql & " WHERE " & DefTbl.GRUPPE & "='" & gruppe & "'"
+      sql = sql & " WHERE " & DefTbl.GRUPPE & "=@GRUPPE"
       sql = sql & " AND LC<>'J'"
 
       If filter.Length <> 0 Then

@@ -2115,7 +2115,7 @@ namespace gecko.runtime
         /// </summary>
         /// <param name="sqlCommand"></param>
         public static DbOperationResult InsertBlobObject(string sqlCommand, byte[] content,
-            string connectString, ProviderType dbProvider)
+            string connectString, ProviderType dbProvider, DataColumn[] keyColumn = null)
         {
             var result = InitOperationResult();
             if (connectString.Length == 0)
@@ -2126,11 +2126,11 @@ namespace gecko.runtime
 
             if (dbProvider == ProviderType.SqlServer)
             {
-                result = DataLayerSqlClient.InsertBlobObject(sqlCommand, content, connectString);
+                result = DataLayerSqlClient.InsertBlobObject(sqlCommand, content, connectString, keyColumn);
             }
             else if (dbProvider == ProviderType.OleDB)
             {
-                result = DataLayerOleDb.InsertBlobObject(sqlCommand, content, connectString);
+                result = DataLayerOleDb.InsertBlobObject(sqlCommand, content, connectString, keyColumn);
             }
             else
             {

@@ -525,7 +525,7 @@ namespace gecko.runtime
         /// <summary>
         /// The SQL text must contain exactly one placeholder, which receives the byte content.
         /// </summary>
-        internal static DataLayer.DbOperationResult InsertBlobObject(string sqlCommand, byte[] content, string connectString)
+        internal static DataLayer.DbOperationResult InsertBlobObject(string sqlCommand, byte[] content, string connectString, DataColumn[] keyColumn = null)
         {
             DataLayer.DbOperationResult result = DataLayer.InitOperationResult();
 
@@ -538,6 +538,7 @@ namespace gecko.runtime
                 {
                     dataproviderCommand.CommandType = System.Data.CommandType.Text;
                     dataproviderCommand.Parameters.Add(new OleDbParameter("@CONTENT", content));
+                    PrepareCommand(dataproviderCommand, keyColumn);
 
                     try
                     {

@@ -571,7 +571,7 @@ namespace gecko.runtime
       return result;
     }
 
-    internal static DataLayer.DbOperationResult InsertBlobObject(string sqlCommand, byte[] content, string connectString)
+    internal static DataLayer.DbOperationResult InsertBlobObject(string sqlCommand, byte[] content, string connectString, DataColumn[] keyColumn = null)
     {
       DataLayer.DbOperationResult result = DataLayer.InitOperationResult();
       if (connectString.Length == 0)
@@ -590,6 +590,7 @@ namespace gecko.runtime
 
           cmd.Parameters.Add(new SqlParameter("@CONTENT", SqlDbType.Image));
           cmd.Parameters["@CONTENT"].Value = content;
+          PrepareCommand(cmd, keyColumn);
           try
           {
             conn.Open();

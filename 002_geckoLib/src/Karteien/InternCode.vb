@@ -2620,9 +2620,7 @@ Namespace Karteien
         sqlStmt = sqlStmt & ", " & DefTbl.BILD_CONTENTSIZE & "=" & size.ToString
         sqlStmt = sqlStmt & " WHERE " & DefTbl.ID & "=@ID"
         sqlStmt = sqlStmt & " AND " & DefTbl.GRUPPE & "='SCHULKURS'"
-        Dim blobColumns() As DataColumn = {New DataColumn("CONTENT", GetType(Byte())), CreateDataColumn(DefTbl.ID, id)}
-        blobColumns(0).DefaultValue = content
-        result = ExecuteSqlCommand(sqlStmt, connectString, pt, blobColumns)
+        result = InsertBlobObject(sqlStmt, content, connectString, pt, CollectDataColumns(cTableName, New String() {DefTbl.ID}, New String() {id}))
       End If
       Return result.ErrorMessage
     End Function

@@ -439,7 +439,7 @@ namespace gecko.runtime
         }
 
         /// <summary>
-        /// Runs arbitrary SQL text without parameters and returns the affected row count.
+        /// Runs arbitrary SQL text, with the keyColumn values as its parameters if given, and returns the affected row count.
         /// </summary>
         internal static DataLayer.DbOperationResult ExecuteSqlCommand(string sqlCommand, string connectString, DataColumn[] keyColumn = null)
         {
@@ -523,7 +523,7 @@ namespace gecko.runtime
         }
 
         /// <summary>
-        /// The SQL text must contain exactly one placeholder, which receives the byte content.
+        /// The SQL text's first placeholder receives the byte content, the further ones the keyColumn values in their order.
         /// </summary>
         internal static DataLayer.DbOperationResult InsertBlobObject(string sqlCommand, byte[] content, string connectString, DataColumn[] keyColumn = null)
         {

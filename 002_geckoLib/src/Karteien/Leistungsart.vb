@@ -436,10 +436,8 @@ Namespace Karteien
             Dim isReferencedTo As Boolean
             Dim strSql As String
             Dim tmpRes As String
-            Dim kc As New List(Of DataLayer.GetDataColumnResult)
+            Dim keyColumns() As DataColumn = DataLayer.CollectDataColumns("Stamm", New String() {"ID", "BEREICH"}, New String() {strID, bereichID})
 
-            kc.Add(DataLayer.GetDataColumn("ID", strID, False))
-            kc.Add(DataLayer.GetDataColumn("BEREICH", bereichID, False))
             For i = 0 To tblArr.Length - 1
 
                 isReferencedTo = False
@@ -455,7 +453,7 @@ Namespace Karteien
                     End If
                     strSql &= " AND LC<>'J'"
 
-                    tmpRes = DataLayer.GetSingleStringValue(strSql, DataLayer.CollectKeyColumns(kc), connectString, pt, "", Nothing)
+                    tmpRes = DataLayer.GetSingleStringValue(strSql, keyColumns, connectString, pt, "", Nothing)
                     If tmpRes.Length <> 0 Then
                         isReferencedTo = True
                     End If
@@ -479,7 +477,6 @@ Namespace Karteien
             Dim sqlStr As String
             Dim tblArr() As String = {"Stunden", "Buchung", "ZeitKarte"}
             Dim i As Integer
-            Dim kc As New List(Of DataLayer.GetDataColumnResult)
 
             retStr(0) = String.Empty
             retStr(1) = String.Empty
@@ -514,9 +511,7 @@ Namespace Karteien
                 End If
             End If
 
-            kc.Add(DataLayer.GetDataColumn("ID_NEW", strID_New, False))
-            kc.Add(DataLayer.GetDataColumn("ID_OLD", strID_Old, False))
-            kc.Add(DataLayer.GetDataColumn("BEREICH", strBereichID, False))
+            Dim keyColumns() As DataColumn = DataLayer.CollectDataColumns("Stamm", New String() {"ID_NEW", "ID_OLD", "BEREICH"}, New String() {strID_New, strID_Old, strBereichID})
             For i = 0 To tblArr.Length - 1
 
                 If DataLayer.DbTableExists(tblArr(i), connectString, pt, "LC") Then
@@ -531,7 +526,7 @@ Namespace Karteien
                         sqlStr &= " AND BEREICH=@BEREICH"
                     End If
 
-                    dbResult = DataLayer.ExecuteSqlCommand(sqlStr, connectString, pt, DataLayer.CollectKeyColumns(kc))
+                    dbResult = DataLayer.ExecuteSqlCommand(sqlStr, connectString, pt, keyColumns)
                     If dbResult.ErrorMessage.Length <> 0 Then
                         retStr(0) = "Rename: KONTO konnte in der Tabelle " & tblArr(i) & " nicht aktualisiert werden."
                         retStr(1) = dbResult.ErrorMessage
@@ -545,7 +540,7 @@ Namespace Karteien
                 sqlStr &= " SET OPTION1=@ID_NEW"
                 sqlStr &= " WHERE OPTION1=@ID_OLD"
                 sqlStr &= " AND GRUPPE='ABWCODE'"
-                dbResult = DataLayer.ExecuteSqlCommand(sqlStr, connectString, pt, DataLayer.CollectKeyColumns(kc))
+                dbResult = DataLayer.ExecuteSqlCommand(sqlStr, connectString, pt, keyColumns)
                 If dbResult.ErrorMessage.Length <> 0 Then
                     retStr(0) = "Rename: OPTION1 konnte in der Tabelle MyInternCode nicht aktualisiert werden."
                     retStr(1) = dbResult.ErrorMessage
@@ -559,7 +554,7 @@ Namespace Karteien
                 sqlStr &= " WHERE KONTO3=@ID_OLD"
                 sqlStr &= " AND ID=@BEREICH"
                 sqlStr &= " AND MODUL IN ('BAKO','PEKO')"
-                dbResult = DataLayer.ExecuteSqlCommand(sqlStr, connectString, pt, DataLayer.CollectKeyColumns(kc))
+                dbResult = DataLayer.ExecuteSqlCommand(sqlStr, connectString, pt, keyColumns)
                 If dbResult.ErrorMessage.Length <> 0 Then
                     retStr(0) = "Rename: KONTO3 konnte in der Tabelle Bereich nicht aktualisiert werden."
                     retStr(1) = dbResult.ErrorMessage
@@ -573,7 +568,7 @@ Namespace Karteien
                 sqlStr &= " Where WERT=@ID_OLD"
                 sqlStr &= " And REGISTER='Favoriten'"
                 sqlStr &= " And EINTRAG='StammK'"
-                dbResult = DataLayer.ExecuteSqlCommand(sqlStr, connectString, pt, DataLayer.CollectKeyColumns(kc))
+                dbResult = DataLayer.ExecuteSqlCommand(sqlStr, connectString, pt, keyColumns)
                 If dbResult.ErrorMessage.Length <> 0 Then
                     retStr(0) = "Rename: WERT konnte in der Tabelle Settings nicht aktualisiert werden."
                     retStr(1) = dbResult.ErrorMessage
@@ -587,7 +582,7 @@ Namespace Karteien
             sqlStr &= " Where GRUPPE1=@ID_OLD"
             sqlStr &= " And TYP In ('E','N','G','D')"
 
-            dbResult = DataLayer.ExecuteSqlCommand(sqlStr, connectString, pt, DataLayer.CollectKeyColumns(kc))
+            dbResult = DataLayer.ExecuteSqlCommand(sqlStr, connectString, pt, keyColumns)
             If dbResult.ErrorMessage.Length <> 0 Then
                 retStr(0) = "Rename: GRUPPE1 konnte in der Tabelle Stamm nicht aktualisiert werden."
                 retStr(1) = dbResult.ErrorMessage
@@ -601,7 +596,7 @@ Namespace Karteien
                 sqlStr &= " Where ID=@ID_OLD"
                 sqlStr &= " And BEREICH=@BEREICH"
                 sqlStr &= " And TYP='K'"
-                dbResult = DataLayer.ExecuteSqlCommand(sqlStr, connectString, pt, DataLayer.CollectKeyColumns(kc))
+                dbResult = DataLayer.ExecuteSqlCommand(sqlStr, connectString, pt, keyColumns)
                 If dbResult.ErrorMessage.Length <> 0 Then
                     retStr(0) = "Rename: ID konnte in der Tabelle Stamm nicht aktualisiert werden."
                     retStr(1) = dbResult.ErrorMessage
@@ -649,16 +644,14 @@ Namespace Karteien
             Dim sqlStr As String
             Dim errStr As String
             Dim dr As DataRow
-            Dim kc As New List(Of DataLayer.GetDataColumnResult)
+            Dim keyColumns() As DataColumn = DataLayer.CollectDataColumns("Stamm", New String() {"BEREICH", "AREAID"}, New String() {bereichID, areaID})
 
-            kc.Add(DataLayer.GetDataColumn("BEREICH", bereichID, False))
-            kc.Add(DataLayer.GetDataColumn("AREAID", areaID, False))
             sqlStr = "Select TYP, ID From Stamm"
             sqlStr &= " Where TYP In ('S','T')"
             sqlStr &= " And AREAID=@AREAID"
             sqlStr &= " And LC<>'J'"
             sqlStr &= " Order By ID"
-            gruppenDt = DataLayer.GetData(sqlStr, DataLayer.CollectKeyColumns(kc), connectString, pt, "", Nothing)
+            gruppenDt = DataLayer.GetData(sqlStr, keyColumns, connectString, pt, "", Nothing)
 
             resStr = String.Empty
 
@@ -669,7 +662,7 @@ Namespace Karteien
             sqlStr &= " And LC<>'J'"
             sqlStr &= " Order By ID"
 
-            zeitartenDt = DataLayer.GetData(sqlStr, DataLayer.CollectKeyColumns(kc), connectString, pt, "", Nothing)
+            zeitartenDt = DataLayer.GetData(sqlStr, keyColumns, connectString, pt, "", Nothing)
 
             If Not zeitartenDt Is Nothing Then
 

@@ -387,7 +387,13 @@ namespace gecko.runtime
                         sXPath = sXPath + sNsPrefix + ":";
                     }
                     XmlNode eData;
-                    sXPath = sXPath + _elementName + "[@" + attributName + "='" + value + "']";
+                    // A value with an apostrophe is quoted with ", one with both quote kinds is joined with concat()
+                    string sLiteral = "'" + value + "'";
+                    if (value.Contains("'"))
+                    {
+                        sLiteral = value.Contains("\"") ? "concat('" + value.Replace("'", "', \"'\", '") + "')" : "\"" + value + "\"";
+                    }
+                    sXPath = sXPath + _elementName + "[@" + attributName + "=" + sLiteral + "]";
                     eData = _doc.DocumentElement.SelectSingleNode(sXPath, ns);
                     if (eData != null)
                     {

@@ -131,6 +131,12 @@ namespace gecko.Tests
             Assert.Null(DataLayer.GetData("SELECT 1", null, db, DataLayer.ProviderType.XmlFile)); // no FROM: null, no exception
             Assert.Null(DataLayer.GetDataRow("SELECT 1", null, db, DataLayer.ProviderType.XmlFile));
             Assert.Null(DataLayer.GetData("SELECT ID FROM Fehlt", null, db, DataLayer.ProviderType.XmlFile));
+            var kunde = new DataLayerXml.Reader(db, "Kunden", "Kunde");
+            kunde.CreateElement(new[] { "NAME" }, new[] { "D'Amato" });
+            kunde.CreateElement(new[] { "NAME" }, new[] { "O'Neil \"Jr\"" });
+            Assert.True(kunde.IsMatching("NAME", "D'Amato"));
+            Assert.True(kunde.IsMatching("NAME", "O'Neil \"Jr\""));
+            Assert.False(kunde.IsMatching("NAME", "D'Arc"));
 
             var xls = Path.Combine(d, "a.xml");
             File.WriteAllText(xls, "<?xml version=\"1.0\"?><Workbook xmlns=\"urn:schemas-microsoft-com:office:spreadsheet\"><Worksheet><Table>"

@@ -297,7 +297,7 @@ Public Class KarteienBTests
     End Sub
 
     <Fact> Public Sub InternCode_RenameDelete()
-        Dim cs = TestDb.NewDb("MyInternCode", "Grab", "Stamm", "QmsPendenz", "Pendenz")
+        Dim cs = TestDb.NewDb("MyInternCode", "Grab", "Stamm", "QmsPendenz", "Pendenz", "Jumbo")
         Assert.Equal("", New InternCode.Item With {.Gruppe = "GRABART", .ID = "EF"}.Save(U, cs))
         Assert.Equal("", New InternCode.Item With {.Gruppe = "GRABART", .ID = "UR"}.Save(U, cs))
         Assert.Equal("", New Grab.Item With {.GrabNr = "12", .GrabartID = "EF"}.Save(U, cs))
@@ -330,6 +330,10 @@ Public Class KarteienBTests
         Assert.Contains("Referenzen vorhanden", InternCode.Delete("QBETREFF", "B1", cs)(0))
         TestDb.Exec(cs, "UPDATE Stamm SET TYP='K'")
         Assert.Equal({"", ""}, InternCode.Delete("QBETREFF", "B1", cs))
+        ' PROPAGANDIST: a Jumbo entry holding the code as USER_ID (colour in GRUPPE_ID) blocks the delete
+        Assert.Equal("", InternCode.Add("PROPAGANDIST", "P1", U, cs))
+        TestDb.Exec(cs, "INSERT INTO Jumbo (ID, USER_ID, GRUPPE_ID, LC) VALUES ('J1','P1','ROT','N')")
+        Assert.Contains("Referenzen vorhanden", InternCode.Delete("PROPAGANDIST", "P1", cs)(0))
         Assert.Equal("", InternCode.Add("LANDCD", "CH", U, cs))
         Assert.Equal("", InternCode.CleanUp(cs))
         Assert.False(InternCode.IsExisting("LANDCD", "CH", cs))

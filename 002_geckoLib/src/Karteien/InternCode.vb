@@ -2519,7 +2519,6 @@ Namespace Karteien
         End If
         If DbTableExists("Jumbo", connectString, pt, "LC") Then
           sCheckSQls(1) = "SELECT TOP 1 LC FROM Jumbo WHERE USER_ID=@ID"
-          sCheckSQls(1) = sCheckSQls(1) & " AND GRUPPE_ID=@ID"
         End If
 
       ElseIf strGruppe = "EVENTMEMBERSTATUS" Then

@@ -314,7 +314,7 @@ Namespace Umsystem
                     ' P_GEBNR make the whole register fail if absent.
                     colName.ObjektID = gecko.lib.Runtime.Check.IsVar(drSub1("P_ID"))
                     If colName.ObjektID.Length = 0 Then
-                        errTxt = "Spalte P_ID nicht definiert"
+                        Return "Spalte P_ID nicht definiert"
                     End If
                     colName.ObjektGebNr = gecko.lib.Runtime.Check.IsVar(drSub1("P_GEBNR"))
                     colName.ObjektStrasse = gecko.lib.Runtime.Check.IsVar(drSub1("P_STRASSE"))
@@ -343,15 +343,15 @@ Namespace Umsystem
                 If m_strRegister = registerEIGENTUM Or m_strRegister = registerADRESSE Or m_strRegister = registerEINWOHNER Then
                     colName.SubjektID = gecko.lib.Runtime.Check.IsVar(drSub1("S_ID"))
                     If colName.SubjektID.Length = 0 Then
-                        errTxt = "Spalte S_ID nicht definiert"
+                        Return "Spalte S_ID nicht definiert"
                     End If
                     colName.SubjektName = gecko.lib.Runtime.Check.IsVar(drSub1("S_NAME"))
                     If colName.SubjektName.Length = 0 Then
-                        errTxt = "Spalte S_NAME nicht definiert"
+                        Return "Spalte S_NAME nicht definiert"
                     End If
                     colName.SubjektVorname = gecko.lib.Runtime.Check.IsVar(drSub1("S_VORNAME"))
                     If colName.SubjektVorname.Length = 0 Then
-                        errTxt = "Spalte S_VORNAME nicht definiert"
+                        Return "Spalte S_VORNAME nicht definiert"
                     End If
                     colName.SubjektTitel = gecko.lib.Runtime.Check.IsVar(drSub1("S_TITEL"))
                     colName.SubjektAnrede = gecko.lib.Runtime.Check.IsVar(drSub1("S_ANREDE"))

@@ -715,6 +715,8 @@ Namespace Umsystem
                             Else
                                 vAnrede = anrede1
                             End If
+                        Else
+                            vAnrede = anrede1
                         End If
                     End If
                 End If

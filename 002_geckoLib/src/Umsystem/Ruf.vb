@@ -787,10 +787,10 @@ Namespace Umsystem
                 If colName.SubjektOrt.Length <> 0 Then
                     Dim vOrt = gecko.lib.Runtime.Check.IsVar(dr(colName.SubjektOrt))
                     If vOrt.Length <> 0 Then
-                        ' Example: "8000 Zürich" gives PLZ "8000" and Ort "Zürich". Only the
-                        ' second word becomes Ort.
+                        ' Example: "8000 St. Gallen" gives PLZ "8000" and Ort "St. Gallen". All
+                        ' after the first word becomes Ort.
                         If m_SplitPlzAndOrt_Adresse Then
-                            Dim vPlzOrt() As String = vOrt.Split(" "c)
+                            Dim vPlzOrt() As String = vOrt.Split({" "c}, 2)
                             If vPlzOrt.Length > 1 Then
                                 adrItem.PLZ = vPlzOrt(0).Trim
                                 adrItem.Ort = vPlzOrt(1).Trim
@@ -834,8 +834,8 @@ Namespace Umsystem
                 If colName.SubjektHeimatort.Length <> 0 Then
                     Dim vHeimatort = gecko.lib.Runtime.Check.IsVar(dr(colName.SubjektHeimatort))
                     If vHeimatort.Length <> 0 Then
-                        ' Up to three places of origin, separated by line breaks, fill Heimatort1
-                        ' to Heimatort3.
+                        ' The first three places of origin, separated by line breaks, fill
+                        ' Heimatort1 to Heimatort3.
                         vHeimatort = vHeimatort.Replace(vbLf, "#")
                         Dim heimat1() As String = vHeimatort.Split("#"c)
                         If heimat1.Length = 0 Then
@@ -845,7 +845,7 @@ Namespace Umsystem
                         ElseIf heimat1.Length = 2 Then
                             adrItem.Heimatort1 = heimat1(0)
                             adrItem.Heimatort2 = heimat1(1)
-                        ElseIf heimat1.Length = 3 Then
+                        Else
                             adrItem.Heimatort1 = heimat1(0)
                             adrItem.Heimatort2 = heimat1(1)
                             adrItem.Heimatort3 = heimat1(2)
@@ -971,10 +971,10 @@ Namespace Umsystem
                 If colName.ObjektOrt.Length <> 0 Then
                     vString = gecko.lib.Runtime.Check.IsVar(dr(colName.ObjektOrt))
                     If vString.Length <> 0 Then
-                        ' For parcels, the first word is dropped and only the second word is
-                        ' stored as Ort.
+                        ' For parcels, the first word is dropped and all after it is stored as
+                        ' Ort.
                         If m_SplitPlzAndOrt_Parzelle Then
-                            Dim vPlzOrt() As String = vString.Split(" "c)
+                            Dim vPlzOrt() As String = vString.Split({" "c}, 2)
                             If vPlzOrt.Length > 1 Then
                                 Dim vPLZ As String = vPlzOrt(0)
                                 parzItem.Ort = vPlzOrt(1).Trim

@@ -163,6 +163,20 @@ Public Class UmsystemTests
         Assert.Equal("250000", parz.Rows(0)("KATASTERWERT").ToString)
         ' a named file that does not exist
         Assert.Equal("Datei " & Path.Combine(d, "fehlt.txt") & " nicht gefunden.", New Ruf(False, gecko).Start(cfg, Path.Combine(d, "fehlt.txt")))
+        ' title and salutation both filled; no PLZ column, so PLZ and a two-word Ort are split
+        File.WriteAllText(Path.Combine(d, "ObjektDef.xml"), ObjektDef.Replace("<S_TITEL/><S_ANREDE/>", "<S_TITEL>Titel</S_TITEL><S_ANREDE>Anrede</S_ANREDE>").Replace("<S_PLZ>PLZ</S_PLZ>", "<S_PLZ/>").Replace("<SPLIT_ORT/>", "<SPLIT_ORT>1</SPLIT_ORT>"))
+        File.WriteAllLines(Path.Combine(d, "e3.txt"), {"Nr" & vbTab & "Name" & vbTab & "Vorname" & vbTab & "Titel" & vbTab & "Anrede" & vbTab & "Strasse" & vbTab & "HausNr" & vbTab & "Ort" & vbTab & "Nation",
+            "E3" & vbTab & "Keller" & vbTab & "Anna" & vbTab & "Dr." & vbTab & "Frau" & vbTab & "Ring" & vbTab & "3" & vbTab & "9000 St. Gallen" & vbTab & ""})
+        Assert.Equal("", New Ruf(False, gecko).Start(cfg, Path.Combine(d, "e3.txt")))
+        Dim e3 = Rows(gecko, "SELECT BEZ0, TITEL, PLZ, ORT FROM Adresse WHERE ADRNREXT='E3'").Rows(0)
+        Assert.Equal({"Frau", "Dr.", "9000", "St. Gallen"}, {e3("BEZ0").ToString, e3("TITEL").ToString, e3("PLZ").ToString, e3("ORT").ToString})
+        File.WriteAllLines(Path.Combine(d, "p3.csv"), {"ParzNr;Lage;Ort;Wert", "125;Ring 3;9000 St. Gallen;1"})
+        Assert.Equal("", New Ruf(Nothing, False, False, gecko).Start(cfg, Path.Combine(d, "p3.csv")))
+        Assert.Equal("St. Gallen", Rows(gecko, "SELECT ORT FROM Parzelle WHERE ID='125'").Rows(0)(0).ToString)
+        ' a required column left empty in the definition file
+        File.WriteAllText(Path.Combine(d, "ObjektDef.xml"), ObjektDef.Replace("<P_ID>ParzNr</P_ID>", "<P_ID/>").Replace("<S_NAME>Name</S_NAME>", "<S_NAME/>"))
+        Assert.Equal("Spalte P_ID nicht definiert", New Ruf(Nothing, False, False, gecko).Start(cfg, Path.Combine(d, "p3.csv")))
+        Assert.Equal("Spalte S_NAME nicht definiert", New Ruf(False, gecko).Start(cfg, Path.Combine(d, "e3.txt")))
     End Sub
 
     ' ---------- VRSG owner sync ----------

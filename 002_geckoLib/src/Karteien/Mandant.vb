@@ -2011,9 +2011,9 @@ Public Class Mandant
             ElseIf abschnittID = Mandant.Gruppe.WebPortal Then
                 Dim arrMoment() As String = {Mandant.mWeb_AppointmentBlockVON, Mandant.mWeb_AppointmentBlockBIS}
                 For i As Integer = 0 To arrMoment.Length - 1
-                    ' Empty times are written as "00:00". Other times are normalised by
+                    ' Empty or unset times are written as "00:00". Other times are normalised by
                     ' Format.Zeit.
-                    If arrMoment(i).Length = 0 Then
+                    If String.IsNullOrEmpty(arrMoment(i)) Then
                         arrMoment(i) = "00:00"
                     Else
                         arrMoment(i) = Format.Zeit(arrMoment(i))
@@ -2021,7 +2021,7 @@ Public Class Mandant
                 Next
                 Dim arrMoment1() As String = {Mandant.mWeb_AppointmentCheckIn, Mandant.mWeb_AppointmentCheckOut}
                 For i As Integer = 0 To arrMoment1.Length - 1
-                    If arrMoment1(i).Length = 0 Then
+                    If String.IsNullOrEmpty(arrMoment1(i)) Then
                         arrMoment1(i) = "00:00"
                     Else
                         arrMoment1(i) = Format.Zeit(arrMoment1(i))
@@ -2030,7 +2030,7 @@ Public Class Mandant
 
                 Dim arrMoment2() As String = {Mandant.mWeb_AppointmentHourFrom, Mandant.mWeb_AppointmentHourTo}
                 For i As Integer = 0 To arrMoment2.Length - 1
-                    If arrMoment2(i).Length = 0 Then
+                    If String.IsNullOrEmpty(arrMoment2(i)) Then
                         arrMoment2(i) = "00:00"
                     Else
                         arrMoment2(i) = Format.Zeit(arrMoment2(i))
@@ -2066,9 +2066,9 @@ Public Class Mandant
                 colValues(2) = Mandant.mWeb_Thema
                 colValues(3) = arrMoment1(0) & "-" & arrMoment1(1)
                 colValues(4) = Mandant.mWeb_AppointmentNutzungsartenExcluded
-                ' FELD6 receives only the start hour. The loader reads a value without "-" as
-                ' HourFrom alone.
-                colValues(5) = arrMoment2(0)
+                ' FELD6 receives the start and end hour as a "from-to" pair. The loader still reads
+                ' a value without "-" as HourFrom alone.
+                colValues(5) = arrMoment2(0) & "-" & arrMoment2(1)
                 colValues(6) = Mandant.mWeb_AppointmentDatumBis
                 ' FELD10 is always written as "-". The loader does not read it for this module.
                 colValues(7) = "-"
@@ -2229,10 +2229,11 @@ Public Class Mandant
                 colValues(15) = "0"
                 If (Mandant.mBako_GrundbuchKreisNrMelden = True) Then colValues(15) = "1"
                 ' These factors also use the current culture's decimal separator.
-                ' TageVerfallBewilligung is written as it is held in memory.
+                ' TageVerfallBewilligung is written as its offset to TageRechtskraft, the form
+                ' the loader adds back.
                 colValues(16) = Mandant.mBako_Brieftaxe.ToString
                 colValues(17) = Mandant.mBako_TageRechtskraft.ToString
-                colValues(18) = Mandant.mBako_TageVerfallBewilligung.ToString
+                colValues(18) = (Mandant.mBako_TageVerfallBewilligung - Mandant.mBako_TageRechtskraft).ToString
                 colValues(19) = Mandant.mBako_TageVorlaufAuflagen.ToString
 
             ElseIf abschnittID = Mandant.Gruppe.Sozialhilfe Then

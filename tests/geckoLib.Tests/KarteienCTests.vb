@@ -71,6 +71,32 @@ Public Class KarteienCTests
         Assert.Equal("05.03.2025", K.Mandant.BuchDatumGesperrtBis(cs))
     End Sub
 
+    <Fact>
+    Public Sub Mandant_SaveReload_BakoAndPortalRoundTrip()
+        Dim cs = TestDb.NewDb("Mandant")
+        TestDb.Exec(cs, "INSERT INTO Mandant (ID, MODUL, FAKTOR3, FAKTOR4, LC) VALUES ('SYSTEM','BAKO',30,365,'N')")
+        TestDb.Exec(cs, "INSERT INTO Mandant (ID, MODUL, LC) VALUES ('SYSTEM','PORTAL','N')")
+        ' BAKO: the permit expiry (30 + 365 days) stays 395 over load, save, load
+        Dim p As New K.Mandant.CurrentParameter(K.Mandant.GruppeCd.BAKO, cs, False)
+        Assert.Equal(395.0F, p.BakoTageVerfallBewilligung)
+        Assert.Equal("", p.Save("BAKO", "u", cs))
+        p = New K.Mandant.CurrentParameter(K.Mandant.GruppeCd.BAKO, cs, False)
+        Assert.Equal(395.0F, p.BakoTageVerfallBewilligung)
+        ' PORTAL: unset block, check-in and end times save as 00:00; the end hour survives reload and a second save
+        p.WebAppointmentBlockzeitVon = Nothing : p.WebAppointmentBlockzeitBis = Nothing
+        p.WebAppointmentCheckIn = Nothing : p.WebAppointmentCheckOut = Nothing
+        p.WebAppointmentHourFrom = "8" : p.WebAppointmentHourTo = Nothing
+        Assert.Equal("", p.Save("PORTAL", "u", cs))
+        Assert.Equal("00:00-00:00", TestDb.One(cs, "SELECT FELD2 FROM Mandant WHERE MODUL='PORTAL'"))
+        p.WebAppointmentHourTo = "17"
+        Assert.Equal("", p.Save("PORTAL", "u", cs))
+        p.WebAppointmentHourTo = Nothing
+        p = New K.Mandant.CurrentParameter(K.Mandant.GruppeCd.PORTAL, cs, False)
+        Assert.Equal("17:00", p.WebAppointmentHourTo)
+        Assert.Equal("", p.Save("PORTAL", "u", cs))
+        Assert.Equal("08:00-17:00", TestDb.One(cs, "SELECT FELD6 FROM Mandant WHERE MODUL='PORTAL'"))
+    End Sub
+
     ' ---- Mitarbeiter: employee card --------------------------------------------------------
     Private Shared Function NewMa(id As String, bez As String, login As String) As K.Mitarbeiter.Item
         Dim m As New K.Mitarbeiter.Item

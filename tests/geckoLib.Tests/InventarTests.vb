@@ -80,6 +80,11 @@ Public Class InventarTests
         Assert.Equal(1, dt.Rows.Count)
         Assert.Equal("ID Leistungsart nicht definiert", dt.Rows(0)("NOTIZ"))
         Assert.Equal("s2", dt.Rows(0)("ID"))
+        ' a date text of six characters is flagged, not an error for the whole list
+        Ins(cs, "Stunden", "ID, RESSOURCE, BEREICH, KONTO, DATUM, MENGE, VERRECH, MEHRZEIT, DATSORT", "'s3','M1','B1','K1','5.3.25',1,'N',0,'2025.03.05'")
+        dt = Rapport.Data.GetFehlerhafteEintragungen("M1", cs)
+        Assert.Equal(2, dt.Rows.Count)
+        Assert.Equal("Falsches Buchungsdatum", dt.Select("ID='s3'")(0)("NOTIZ"))
         Assert.False(Rapport.Data.KontoIsGesperrt("K1", "B1", True, cs))
     End Sub
 

@@ -219,8 +219,8 @@ Public Class Data
             DatumStunden = gecko.runtime.Format.ToString(recS("DATUM"))
             ' The date text is dd.MM.yyyy, so characters 6-7 are the first two year digits. For
             ' example, "20" in a four-digit year starting with 20. Any year outside 19xx or 20xx
-            ' is flagged.
-            If DatumStunden.Length >= 6 AndAlso (DatumStunden.Substring(6, 2) <> "19" And DatumStunden.Substring(6, 2) <> "20") Then
+            ' is flagged, and so is a text of six or seven characters, which holds no such year.
+            If DatumStunden.Length >= 6 AndAlso (DatumStunden.Length < 8 OrElse (DatumStunden.Substring(6, 2) <> "19" And DatumStunden.Substring(6, 2) <> "20")) Then
                 dr = StundenView.NewRow
                 dr.Item("ID") = gecko.runtime.Format.ToString(recS("ID"))
                 dr.Item("DATUM") = gecko.runtime.Format.ToString(recS("DATUM"))

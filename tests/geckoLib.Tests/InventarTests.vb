@@ -126,6 +126,13 @@ Public Class InventarTests
         Assert.Equal(42.0, Math.Round(Rapport.Data.MonatsSollPer("M1", "07.03.2025", p, cs), 2))
         Assert.Equal(0.0F, Rapport.Data.MonatsSollPer("M1", "kein Datum", p, cs))
         Assert.Equal(168.0F, Rapport.Data.RechneMonatssoll("P1", "", {8, 8, 8, 8, 8}, "03.2025", cs))
+        ' plan month target 155 h in March (31 days): hired in an earlier year counts the month from
+        ' day 1, hired on 10.03. counts the 11 days up to 20.03.
+        TestDb.Exec(cs, "UPDATE SollStd SET MONAT03=155")
+        TestDb.Exec(cs, "UPDATE Stamm SET GULTIGVON='15.01.2024' WHERE ID='M1'")
+        Assert.Equal(155.0, Rapport.Data.Monatssoll("M1", #3/31/2025#, cs), 3)
+        TestDb.Exec(cs, "UPDATE Stamm SET GULTIGVON='10.03.2025' WHERE ID='M1'")
+        Assert.Equal(55.0, Rapport.Data.Monatssoll("M1", #3/20/2025#, cs), 3)
     End Sub
 
     <Fact>

@@ -814,9 +814,10 @@ Public Class Data
 
         'Angestellt ab: Als Start Datum für das Berechnen verwenden
         strAngestellt = Karteien.Mitarbeiter.AngestelltSeit(mitarbeiterID, connectString)
-        ' Whenever the hire date is a valid date, the calculation continues with the hire date
-        ' instead of datumPer. The year, month and day count then come from the hire date.
-        If Validation.IsDate(strAngestellt) Then datumPer = System.Convert.ToDateTime(strAngestellt)
+        ' A hire date in the month of datumPer is the first day counted; datumPer stays the last.
+        ' A hire date in an earlier month counts the month from day 1.
+        Dim startTag As Integer = 1
+        If Validation.IsDate(strAngestellt) AndAlso System.Convert.ToDateTime(strAngestellt).ToString("yyyyMM") = datumPer.ToString("yyyyMM") Then startTag = System.Convert.ToDateTime(strAngestellt).Day
 
         Dim jahr As String = datumPer.Year.ToString
         Dim monat As String = datumPer.Month.ToString.PadLeft(2, "0"c)
@@ -825,15 +826,15 @@ Public Class Data
         If monthData.Pensum <> -1.0! Then pensum = monthData.Pensum
         'Tage des Monats
         Dim totalTage As Integer = FormatValue.LastDayOfMonth(datumPer)
-        Dim tag As Integer = datumPer.Day
+        Dim tag As Integer = datumPer.Day - startTag + 1
         Dim monthlySoll As Double = 0.0
 
         'Sollzeit IBAN
         Dim stdSoll As Double = Karteien.Stundenplan.Monatssoll(mitarbeiterID, jahr, datumPer.Month, connectString)
 
         If stdSoll > 0.0 Then
-            ' The month target is prorated by day. Example: 160 h in a 30-day month up to day 15
-            ' gives 80 h.
+            ' The month target is prorated by day. Example: 160 h in a 30-day month from day 1 up
+            ' to day 15 gives 80 h.
             monthlySoll = (stdSoll / totalTage) * tag
         End If
 

@@ -505,6 +505,18 @@ Public Class InventarTests
             Assert.Equal("", kz.Save(False, "u", cs))
         Next
         Assert.Equal(3.0, Controlling.Karten.IstWert("Bau", "Z", "2024", False, cs))
+        ' saving without Gemeinde leaves the one Gemeinde's row alone, also on a second save
+        Dim kg As New Controlling.Karten.Item With {.BuchJahr = "2024", .Controllingkarte = "Bau", .Indikator = "W", .Gemeinde = "G1"}
+        kg.WertMonat(0) = 7
+        Assert.Equal("", kg.Save(False, "u", cs))
+        For Each v In {1, 2}
+            Dim kw As New Controlling.Karten.Item With {.BuchJahr = "2024", .Controllingkarte = "Bau", .Indikator = "W"}
+            kw.WertMonat(0) = v
+            Assert.Equal("", kw.Save(False, "u", cs))
+        Next
+        Assert.Equal("2", Value(cs, "SELECT COUNT(LC) FROM cfCockpitData WHERE CINDIKATOR='W'"))
+        Assert.Equal("7", Value(cs, "SELECT MONAT01 FROM cfCockpitData WHERE CINDIKATOR='W' AND GEMEINDE='G1'"))
+        Assert.Equal("2", Value(cs, "SELECT MONAT01 FROM cfCockpitData WHERE CINDIKATOR='W' AND GEMEINDE IS NULL"))
         Assert.Equal("", Controlling.Karten.CopySollwerte("2024", "2025", cs))
         Dim dt = Rows(cs, "SELECT SOLL, IST FROM cfCockpitData WHERE JAHR='2025' AND CINDIKATOR='X'")
         Assert.Equal(1, dt.Rows.Count)

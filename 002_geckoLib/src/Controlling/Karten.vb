@@ -38,8 +38,8 @@ Partial Public Class Karten
 
         ''' <summary>
         ''' Returns an empty string on success or an error message. A single existing record
-        ''' matching year, card, indicator (and Gemeinde, if set) is edited; otherwise a new record
-        ''' is added.
+        ''' matching year, card, indicator and Gemeinde (or no Gemeinde, if not set) is edited;
+        ''' otherwise a new record is added.
         ''' </summary>
         Public Function Save(ByVal boolAddAutoValue As Boolean, ByVal benutzerID As String, ByVal connectString As String) As String
 
@@ -86,9 +86,11 @@ Partial Public Class Karten
             sSQL &= " Where CKARTE='" & Replace(Controllingkarte, "'", "''") & "'"
             sSQL &= " And CINDIKATOR='" & Replace(Indikator, "'", "''") & "'"
             sSQL &= " And JAHR='" & Replace(BuchJahr, "'", "''") & "'"
-            ' Without Gemeinde the filter covers all Gemeinden, so several rows may match.
+            ' Without Gemeinde only the rows without a Gemeinde match, so no Gemeinde's row is edited.
             If Gemeinde.Length <> 0 Then
                 sSQL &= " And GEMEINDE='" & Replace(Gemeinde, "'", "''") & "'"
+            Else
+                sSQL &= " And (GEMEINDE Is Null Or GEMEINDE='')"
             End If
 
             colRecords = gecko.lib.Data.Db.LoadDataArray(sSQL, connectString)
@@ -113,9 +115,9 @@ Partial Public Class Karten
             Dim sAttWhere(2) As String
             Dim sAttWhereValue(2) As String
             ' Where columns and their values are parallel arrays. Gemeinde adds a fourth pair only
-            ' when it is set.
+            ' when it is set; without it the record found above is edited by its ID.
             If Gemeinde.Length = 0 Then
-                sAttWhere(0) = "JAHR"
+                sAttWhere(0) = "ID"
                 sAttWhere(1) = "CKARTE"
                 sAttWhere(2) = "CINDIKATOR"
             Else
@@ -131,6 +133,8 @@ Partial Public Class Karten
             sAttWhereValue(2) = Indikator
             If Gemeinde.Length <> 0 Then
                 sAttWhereValue(3) = Gemeinde
+            Else
+                sAttWhereValue(0) = ID
             End If
 
             ' Column names and values must stay aligned by index. The Gemeinde variant appends

@@ -53,6 +53,10 @@ Public Class BauTests
         Assert.Equal("A1,A2", Dossier.GetBauParzellen1("2024-001", "00", False, cs))
         Assert.Equal({"A1", "A2"}, Dossier.GetBauParzellen("2024-001", "00", cs))
         Assert.Equal("12,15", Dossier.GebäudeNrn("2024-001", "00", False, cs))
+        ' the next file in the sorted set keeps a number the previous file ends with
+        TestDb.Exec(cs, "INSERT INTO PenParzGeb (FALLID, ZNR, PARZNR, GEBID, GEBNR, LC) VALUES ('2024-002','00','A1','G15X','15','N')")
+        Dim vers = Dossier.GebäudeVersNr(cs)
+        Assert.Equal("12,15|15", Dossier.GebäudeVersNrFall("2024-001", "00", vers) & "|" & Dossier.GebäudeVersNrFall("2024-002", "00", vers))
         Assert.Equal({""}, Dossier.GetBauParzellen("2024-002", "00", cs))
         For Each e In {"0", "0", "1"}
             TestDb.Exec(cs, "INSERT INTO PenEins (FALLID, ZNR, ID, STNAHME, ERLEDIGT, LC) VALUES ('2024-001','00','E" & Guid.NewGuid.ToString("N").Substring(0, 4) & "','" & e & "','N','N')")
@@ -120,6 +124,15 @@ Public Class BauTests
         TestDb.Exec(cs, "UPDATE PenKopf SET ABSCHLUSS='F', STATUSALT='A' WHERE ID='2024-002'")
         Assert.Equal("", New Dossier.Statuskontrolle().Reaktivieren("2024-002", "00", "01", "F", Params(), "admin", cs)(0))
         Assert.Equal("E", Dossier.StatusAktuell("2024-002", "00", cs))
+        ' a file suspended or annulled while approved comes back approved, and the suspension or annulment is closed
+        For Each st In {"S|SISTIERT", "Z|ANNULLIERT"}
+            Dim c = st.Split("|"c)
+            TestDb.Exec(cs, "UPDATE PenKopf SET ABSCHLUSS='" & c(0) & "', STATUSALT='E' WHERE ID='2024-002'")
+            Assert.Equal("", New gecko.Lib.Akte.Status.Item With {.ModulID = "BAKO", .StatusCode = c(1), .FallID = "2024-002", .FallZNR = "00"}.Save("admin", cs))
+            Assert.Equal("", New Dossier.Statuskontrolle().Reaktivieren("2024-002", "00", "01", c(0), Params(), "admin", cs)(0))
+            Assert.Equal("E", Dossier.StatusAktuell("2024-002", "00", cs))
+            Assert.False(gecko.Lib.Akte.Status.IstSistiert("BAKO", "2024-002", "00", "", cs) Or gecko.Lib.Akte.Status.IstAnnulliert("BAKO", "2024-002", "00", "", cs))
+        Next
     End Sub
 
     <Fact> Public Sub Dossier_Kopieren_Rename_Delete()

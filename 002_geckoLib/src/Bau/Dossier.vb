@@ -597,8 +597,8 @@ Namespace Bau
             '
             Dim strSql As String = "SELECT FALLID"
             ' Loads building insurance numbers of all files, sorted by file, sub-number and
-            ' number, leaving out LC 'J'. A row whose GEBNR equals the preceding row of the sorted
-            ' set is removed.
+            ' number, leaving out LC 'J'. A row whose file, sub-number and GEBNR equal the
+            ' preceding row of the sorted set is removed.
             strSql &= ", ZNR"
             strSql &= ", GEBNR"
             strSql &= " FROM PenParzGeb"
@@ -615,7 +615,7 @@ Namespace Bau
             If dt IsNot Nothing Then
                 strGebnrAlt = ""
                 For Each dr In dt.Rows
-                    strGebnr = Format.ToString(dr.Item("GEBNR"))
+                    strGebnr = Format.ToString(dr.Item("FALLID")) & vbTab & Format.ToString(dr.Item("ZNR")) & vbTab & Format.ToString(dr.Item("GEBNR"))
                     If strGebnr = strGebnrAlt Then
                         dr.Delete()
                     End If
@@ -2771,6 +2771,17 @@ Namespace Bau
                                             strReturn(0) =
                                                 "Der Fall wurde mit Status '" & StatusBezeichnung(strSTATUSBisher) &
                                                 "' reaktiviert."
+                                        End If
+                                    End If
+                                    ' A suspension or annulment entered for the file is reset, as
+                                    ' in the branch above.
+                                    If statusAktuell = "S" Or statusAktuell = "Z" Then
+                                        Dim strMsgReset As String =
+                                            Akte.Status.ResetStatus("BAKO", If(statusAktuell = "S", "SISTIERT", "ANNULLIERT"),
+                                                                    fallID, fallZNR, "", benutzerLogin, connectString)
+                                        If strMsgReset.Length Then
+                                            strReturn(0) = "Status konnte nicht zurückgesetzt werden."
+                                            strReturn(1) = strMsgReset
                                         End If
                                     End If
                                 End If

@@ -63,6 +63,16 @@ Public Class DataTests
         TestDb.Exec(pk, "INSERT INTO Pendenz (ID, BEREICH) VALUES ('41','B1')")
         Assert.Equal("42", Db.GetNewFallID("PEKO", pk, "B1"))
         Assert.Equal("1", Db.GetNewFallID("PEKO", pk, "B2"))
+        ' unpadded numbers: 10 is higher than 9, though it sorts lower as text
+        TestDb.Exec(pk, "INSERT INTO Pendenz (ID, BEREICH) VALUES ('9','B3')")
+        TestDb.Exec(pk, "INSERT INTO Pendenz (ID, BEREICH) VALUES ('10','B3')")
+        Assert.Equal("11", Db.GetNewFallID("PEKO", pk, "B3"))
+        Assert.Equal("42", Db.GetNewID("Pendenz", "ID", pk, 0))
+        Dim bk = TestDb.NewDb("PenKopf")
+        Dim j = Date.Today.ToString("yyyy")
+        TestDb.Exec(bk, "INSERT INTO PenKopf (ID, ZNR) VALUES ('" & j & "-99','00')")
+        TestDb.Exec(bk, "INSERT INTO PenKopf (ID, ZNR) VALUES ('" & j & "-100','00')")
+        Assert.Equal(j & "-101", Db.GetNewFallID("BAKO", bk))
     End Sub
 
     <Fact>

@@ -633,15 +633,13 @@ Partial Public Class Db
                         End If
                     Else
                         If Check.IsInteger(strHelp) Then
-                            intNumHelp = strHelp
-                            Exit For
+                            intNumHelp = Math.Max(intNumHelp, CInt(strHelp))
                         End If
                     End If
                 ElseIf pModulID = "BAKO" Then
                     If strFormatID.ToLower = "nr" Then
                         If Check.IsInteger(strHelp) = True Then
-                            intNumHelp = strHelp
-                            Exit For
+                            intNumHelp = Math.Max(intNumHelp, CInt(strHelp))
                         End If
                     Else
                         '********************************
@@ -654,8 +652,7 @@ Partial Public Class Db
                                 If strHelpJahr = strJahr Then   ' nur aktuelles Jahr suchen (ISAM: uncodierter Zugriff)
                                     Dim strNumHelp1 As String = strHelp.Substring(5).Trim()
                                     If Check.IsInteger(strNumHelp1) Then
-                                        intNumHelp = Convert.ToInt32(strNumHelp1)
-                                        Exit For
+                                        intNumHelp = Math.Max(intNumHelp, Convert.ToInt32(strNumHelp1))
                                     End If
                                 End If
                             End If
@@ -754,8 +751,7 @@ Partial Public Class Db
                 Dim value As Long
                 Dim success As Boolean = Int64.TryParse(ar(i).ToString(), value)
                 If success = True Then
-                    helpValue = value
-                    Exit For
+                    helpValue = Math.Max(helpValue, value)
                 End If
             Next
         End If

@@ -2194,6 +2194,8 @@ Public Class CreateHtmlSeite
         htmlString &= "<td>EDID</td>"
         If itemEingang IsNot Nothing Then
           htmlString &= "<td>" & itemEingang.EDID & "</td>"
+        Else
+          htmlString &= "<td></td>"
         End If
         htmlString &= "<td>" & itemGwrEingang.Eingang.EDID & "</td>"
         htmlString &= "</tr>"
@@ -2202,6 +2204,8 @@ Public Class CreateHtmlSeite
         htmlString &= "<td>Adresse</td>"
         If itemEingang IsNot Nothing Then
           htmlString &= "<td>" & itemEingang.StrassenameKurz & " " & itemEingang.HausNr & "</td>"
+        Else
+          htmlString &= "<td></td>"
         End If
         htmlString &= "<td>" & itemGwrEingang.Eingang.StrassenameKurz & " " & itemGwrEingang.Eingang.HausNr & "</td>"
         htmlString &= "</tr>"
@@ -2212,6 +2216,8 @@ Public Class CreateHtmlSeite
         htmlString &= "<td>Ortschaft</td>"
         If itemEingang IsNot Nothing Then
           htmlString &= "<td>" & itemEingang.PostCode.postcodeForAddress & " " & itemEingang.PostCode.nameOfPlace & "</td>"
+        Else
+          htmlString &= "<td></td>"
         End If
         htmlString &= "<td>" & itemGwrEingang.Eingang.PostCode.postcodeForAddress & " " & itemGwrEingang.Eingang.PostCode.nameOfPlace
         If Not itemGwrEingang.Eingang.PostCode.nameOfPlaceLong = itemGwrEingang.Eingang.PostCode.nameOfPlace Then
@@ -2252,6 +2258,8 @@ Public Class CreateHtmlSeite
               htmlString &= "<td>EWID</td>"
               If itemWhg IsNot Nothing Then
                 htmlString &= "<td>" & itemWhg.EWID & "</td>"
+              Else
+                htmlString &= "<td></td>"
               End If
               htmlString &= "<td>" & itemGwrWhg.EWID & "</td>"
               htmlString &= "</tr>"
@@ -2261,6 +2269,8 @@ Public Class CreateHtmlSeite
               htmlString &= "<td>Admin. Nr.</td>"
               If itemWhg IsNot Nothing Then
                 htmlString &= "<td>" & itemWhg.WohnungsNrAmtlich & "</td>"
+              Else
+                htmlString &= "<td></td>"
               End If
               htmlString &= "<td>" & itemGwrWhg.WohnungsNrAmtlich & "</td>"
               htmlString &= "</tr>"
@@ -2270,6 +2280,8 @@ Public Class CreateHtmlSeite
               htmlString &= "<td>Stockwerk</td>"
               If itemWhg IsNot Nothing Then
                 htmlString &= "<td>" & Karteien.Wohnung.StockwerksName(itemWhg.Stockwerk) & "</td>"
+              Else
+                htmlString &= "<td></td>"
               End If
               htmlString &= "<td>" & Karteien.Wohnung.StockwerksName(itemGwrWhg.Stockwerk) & "</td>"
               htmlString &= "</tr>"
@@ -2280,6 +2292,8 @@ Public Class CreateHtmlSeite
               htmlString &= "<td>Lage</td>"
               If itemWhg IsNot Nothing Then
                 htmlString &= "<td>" & itemWhg.Bezeichnung & "</td>"
+              Else
+                htmlString &= "<td></td>"
               End If
               htmlString &= "<td>" & itemGwrWhg.Bezeichnung & "</td>"
               htmlString &= "</tr>"
@@ -2290,6 +2304,8 @@ Public Class CreateHtmlSeite
               htmlString &= "<td>Zimmer</td>"
               If itemWhg IsNot Nothing Then
                 htmlString &= "<td>" & itemWhg.AnzahlZimmer.ToString & "</td>"
+              Else
+                htmlString &= "<td></td>"
               End If
               htmlString &= "<td>" & itemGwrWhg.AnzahlZimmer.ToString & "</td>"
               htmlString &= "</tr>"
@@ -2300,6 +2316,8 @@ Public Class CreateHtmlSeite
               htmlString &= "<td>Fläche</td>"
               If itemWhg IsNot Nothing Then
                 htmlString &= "<td>" & itemWhg.Fläche.ToString & " m2</td>"
+              Else
+                htmlString &= "<td></td>"
               End If
               htmlString &= "<td>" & itemGwrWhg.Fläche.ToString & " m2</td>"
               htmlString &= "</tr>"
@@ -2310,6 +2328,8 @@ Public Class CreateHtmlSeite
               htmlString &= "<td>Status</td>"
               If itemWhg IsNot Nothing Then
                 htmlString &= "<td>" & itemWhg.Status & "<br />(" & Karteien.Wohnung.StatusName(itemWhg.Status, False) & ")" & "</td>"
+              Else
+                htmlString &= "<td></td>"
               End If
               htmlString &= "<td>" & itemGwrWhg.Status & "<br />(" & Karteien.Wohnung.StatusName(itemGwrWhg.Status, False) & ")" & "</td>"
               htmlString &= "</tr>"
@@ -2656,6 +2676,8 @@ skipWarmwassersystem:
         htmlString &= "<td>EGID</td>"
         If itemGebäude IsNot Nothing Then
           htmlString &= "<td>" & itemGebäude.EidgGebIdentifikator & "</td>"
+        Else
+          htmlString &= "<td></td>"
         End If
         htmlString &= "<td>" & itm.EidgGebIdentifikator & "</td>"
         htmlString &= "</tr>"
@@ -2666,6 +2688,8 @@ skipWarmwassersystem:
         htmlString &= "<td>Gebäudenummer</td>"
         If itemGebäude IsNot Nothing Then
           htmlString &= "<td>" & itemGebäude.GebVersNr & "</td>"
+        Else
+          htmlString &= "<td></td>"
         End If
         htmlString &= "<td>" & itm.GebVersNr & "</td>"
         htmlString &= "</tr>"
@@ -2676,6 +2700,8 @@ skipWarmwassersystem:
         htmlString &= "<td>Bezeichnung</td>"
         If itemGebäude IsNot Nothing Then
           htmlString &= "<td>" & itemGebäude.Bezeichnung & "</td>"
+        Else
+          htmlString &= "<td></td>"
         End If
         htmlString &= "<td>" & itm.Bezeichnung & "</td>"
         htmlString &= "</tr>"
@@ -2686,6 +2712,8 @@ skipWarmwassersystem:
         htmlString &= "<td>Gebäudekategorie</td>"
         If itemGebäude IsNot Nothing Then
           htmlString &= "<td>" & itemGebäude.Kategorie & "</td>"
+        Else
+          htmlString &= "<td></td>"
         End If
         htmlString &= "<td>" & itm.Kategorie & "</td>"
         htmlString &= "</tr>"
@@ -2696,6 +2724,8 @@ skipWarmwassersystem:
         htmlString &= "<td>Gebäudeklasse</td>"
         If itemGebäude IsNot Nothing Then
           htmlString &= "<td>" & itemGebäude.Klasse & "</td>"
+        Else
+          htmlString &= "<td></td>"
         End If
         htmlString &= "<td>" & itm.Klasse & "</td>"
         htmlString &= "</tr>"
@@ -2706,6 +2736,8 @@ skipWarmwassersystem:
         htmlString &= "<td>Fläche in m2</td>"
         If itemGebäude IsNot Nothing Then
           htmlString &= "<td>" & itemGebäude.Fläche.ToString("#,##0") & "</td>"
+        Else
+          htmlString &= "<td></td>"
         End If
         htmlString &= "<td>" & itm.Fläche.ToString("#,##0") & "</td>"
         htmlString &= "</tr>"
@@ -2716,6 +2748,8 @@ skipWarmwassersystem:
         htmlString &= "<td>Geschosse</td>"
         If itemGebäude IsNot Nothing Then
           htmlString &= "<td>" & itemGebäude.Geschosse.ToString & "</td>"
+        Else
+          htmlString &= "<td></td>"
         End If
         htmlString &= "<td>" & itm.Geschosse.ToString & "</td>"
         htmlString &= "</tr>"
@@ -2726,6 +2760,8 @@ skipWarmwassersystem:
         htmlString &= "<td>Koordinaten (E/N)</td>"
         If itemGebäude IsNot Nothing Then
           htmlString &= "<td>" & itemGebäude.KoordinateE.ToString & " / " & itemGebäude.KoordinateN.ToString & "</td>"
+        Else
+          htmlString &= "<td></td>"
         End If
         htmlString &= "<td>" & itm.KoordinateE.ToString & " / " & itm.KoordinateN.ToString & "</td>"
 

@@ -359,6 +359,18 @@ Public Class RuntimeTests
         Assert.Contains("<td>Wohnhaus</td><td>Haus GWR</td>", html)
         Dim extra = html.Substring(html.IndexOf("Zusätzliches Heizsystem"))
         Assert.Contains("<td>Q-ZWEI<br /></td>", extra.Substring(0, extra.IndexOf("Zusätzliches System für Warmwasser")))
+        ' a GWR entrance and dwelling without a gecko match keep an empty gecko cell
+        Dim ein As New Karteien.GebEingang.Item() With {.EDID = "5", .StrassenameKurz = "Weg", .HausNr = "3", .PostCode = New Karteien.PLZ.PostcodeType() With {.postcodeForAddress = "4500", .nameOfPlace = "Solothurn", .nameOfPlaceLong = "Solothurn"}}
+        Dim e = New CreateHtmlSeite.ConvertGwrBuildingEntranceToItemResult() With {.Eingang = ein, .Wohnungen = New List(Of Karteien.Wohnung.Item) From {New Karteien.Wohnung.Item() With {.EWID = "7"}}}
+        r = New CreateHtmlSeite().GwrVergleichBuilding("999", New CreateHtmlSeite.ConvertGwrBuildingToItemResult() With {.Gebäude = gwr, .Eingänge = New List(Of CreateHtmlSeite.ConvertGwrBuildingEntranceToItemResult) From {e}}, New Karteien.Mandant.CurrentParameter(), cs)
+        html = File.ReadAllText(r.Url.Replace("\", "/"))
+        Assert.Contains("<td>Adresse</td><td></td><td>Weg 3</td>", html)
+        Assert.Contains("<td>EWID</td><td></td><td>7</td>", html)
+        TestDb.Exec(cs, "INSERT INTO PenKopf (ID, ZNR) VALUES ('24-1','00')")
+        TestDb.Exec(cs, "INSERT INTO BauPRO (FALLID, ZNR, EPROID, LC) VALUES ('24-1','00','55','N')")
+        r = New CreateHtmlSeite().GwrVergleichProject("55", New Bau.Statistik8.Projekt.Item() With {.EPROID = "55"}, New List(Of Karteien.Gebäude.Item) From {New Karteien.Gebäude.Item() With {.EidgGebIdentifikator = "888"}}, New Karteien.Mandant.CurrentParameter(), cs)
+        Assert.Equal("", r.ErrorString)
+        Assert.Contains("<td>EGID</td><td></td><td>888</td>", File.ReadAllText(r.Url.Replace("\", "/")))
         Assert.Equal("Mind. eine Datenquelle hat den Wert null.", New CreateHtmlSeite().GwrVergleichBuilding("404", Nothing, Nothing, cs).ErrorString)
     End Sub
 

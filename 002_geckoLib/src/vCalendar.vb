@@ -238,8 +238,8 @@ Public Class vCalendar
             Dim pDescription$ = description
             ' iCalendar text values carry line breaks as the two characters \n, so the description
             ' stays on one content line.
-            pDescription = pDescription.Replace(Environment.NewLine, "\n")
-            pDescription = pDescription.Replace("\r", "\n")
+            pDescription = pDescription.Replace(vbCrLf, "\n")
+            pDescription = pDescription.Replace(vbCr, "\n").Replace(vbLf, "\n")
 
             ' Does nothing when OpenFile was not called or failed, because then no writer exists.
             With mWriter

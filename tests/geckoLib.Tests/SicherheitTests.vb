@@ -377,7 +377,7 @@ Public Class SicherheitTests
     Public Sub FollowUpDates()
         Dim cs = CaseDb()
         For Each d In {"3.3.2025", "10.3.2025"}
-            Dim it As New Aufgaben.FolgeTermine.Item("BAKO") With {.ID = Guid.NewGuid().ToString(), .FALLID = "24-1", .ZNR = "00", .KPUNKT = "K1", .DATUM = d}
+            Dim it As New Aufgaben.FolgeTermine.Item("BAKO") With {.ID = Guid.NewGuid().ToString(), .FALLID = "24-1", .ZNR = "00", .KPUNKT = "K1", .BEREICH = "B", .DATUM = d}
             Assert.Equal("", it.Save("u", cs))
         Next
         Assert.Equal("KPUNKT nicht definiert", New Aufgaben.FolgeTermine.Item("BAKO") With {.FALLID = "24-1"}.Save("u", cs))
@@ -390,7 +390,7 @@ Public Class SicherheitTests
         ' a follow-up date read back is saved to its own row
         items.List(0).DATUM = "4.3.2025"
         Assert.Equal("", items.List(0).Save("u", cs))
-        Assert.Equal("2|04.03.2025", Value(cs, "SELECT COUNT(LC) FROM PenPosFolge") & "|" & One(cs, "SELECT MIN(DATUM) FROM PenPosFolge"))
+        Assert.Equal("2|04.03.2025|B", Value(cs, "SELECT COUNT(LC) FROM PenPosFolge") & "|" & One(cs, "SELECT MIN(DATUM) FROM PenPosFolge") & "|" & One(cs, "SELECT MIN(BEREICH) FROM PenPosFolge"))
         Assert.Equal("0", Value(cs, "SELECT COUNT(LC) FROM PenPos"))
     End Sub
 

@@ -8,6 +8,7 @@ Public Class DataTests
         Assert.Equal(" Like '%abc%'", Db.CreateSearchLike("*abc*"))
         Assert.DoesNotContain("Provider", Db.RemoveProviderFromConnectString("Provider=SQLOLEDB;Data Source=127.0.0.1,1;Initial Catalog=x"))
         Assert.DoesNotContain("Provider", Db.RemoveProviderFromConnectString("Data Source=127.0.0.1,1;Initial Catalog=x;Provider=SQLOLEDB"))
+        Assert.Equal(" Short", Db.MapDataType(Db.DbType.dbInt16, "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=x.mdb"))
     End Sub
 
     <Fact>

@@ -1481,8 +1481,7 @@ namespace gecko.runtime
 
                     if (Validation.IsLong(tempString))
                     {
-                        lastID = Convert.ToInt64(tempString);
-                        break;
+                        lastID = Math.Max(lastID, Convert.ToInt64(tempString));
                     }
                 }
             }

@@ -67,6 +67,7 @@ namespace gecko.Tests
             Assert.Equal(2, DataLayer.GetGenericList("SELECT BEZ FROM Tarif", null, cs, Sql).Count);
 
             Exec(cs, "INSERT INTO Tarif (ID, BEZ, LC) VALUES ('41', 'Nummer', 'N')");
+            Exec(cs, "INSERT INTO Tarif (ID, BEZ, LC) VALUES ('9', 'Nummer', 'N')"); // text order puts 9 first
             Assert.Equal("000042", DataLayer.GetNewID("Tarif", "ID", cs, Sql));
             Assert.Equal("42", DataLayer.GetNewID("Tarif", "ID", cs, Sql, 0));
 
